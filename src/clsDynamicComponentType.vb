@@ -1,0 +1,208 @@
+Imports System.Data.SqlClient
+''' <summary>
+''' Saves or looks up one row of DSDBA.component_types, identified by ComponentId and Company.
+''' Errors are stored in ErrorMessage and are never printed.
+''' </summary>
+Public Class clsDynamicComponentType
+    Private mstrConnection As String
+    Private mstrErrorMessage As String
+
+    Private mstrComponentId As String
+    Private mstrCompany As String
+    Private mstrDescription As String
+    Private mstrStatus As String
+    Private mintDisplaySeq As Integer
+
+    ''' <summary>
+    ''' Inserts when the key is not found, otherwise updates the found row. Returns True only when
+    ''' exactly one row is written.
+    ''' </summary>
+    Public Function Save() As Boolean
+        Save = False
+        Try
+            Dim myConnection As New SqlConnection
+            myConnection.ConnectionString = mstrConnection
+            myConnection.Open()
+            Dim sSQL As String
+            sSQL = "SELECT *" & vbNewLine
+            sSQL &= " FROM DSDBA.component_types" & vbNewLine
+            sSQL &= " WHERE component_id = @ComponentId" & vbNewLine
+            sSQL &= " AND company = @Company"
+            Dim myCommand As New SqlCommand(sSQL, myConnection)
+            ' Nothing keys are sent as empty strings so each parameter always carries a value; an
+            ' empty key matches no row.
+            myCommand.Parameters.AddWithValue("@ComponentId", If(Me.ComponentId, ""))
+            myCommand.Parameters.AddWithValue("@Company", If(Me.Company, ""))
+            Dim myCommandBuilder As SqlCommandBuilder
+            Dim myDataAdapter As New SqlDataAdapter
+            Dim myDataSet As New DataSet("dsInsert")
+            Dim myRow As DataRow
+            Dim intResult As Integer
+            myDataAdapter.SelectCommand = myCommand
+            myDataAdapter.Fill(myDataSet, "Insert")
+            ' The INSERT and UPDATE commands are generated from the SELECT, so its column list and
+            ' key decide what can be written.
+            myCommandBuilder = New SqlCommandBuilder(myDataAdapter)
+            Using myConnection
+                If myDataSet.Tables.Item(0).Rows.Count = 0 Then
+                    myRow = myDataSet.Tables.Item(0).NewRow()
+                    myDataSet.Tables.Item(0).Rows.Add(myRow)
+                    ' Key columns are checked and set only for a new row; a found row already
+                    ' holds them from the lookup and they are never changed.
+                    If Me.ComponentId <> "" Then
+                        myRow("component_id") = Me.ComponentId
+                    Else
+                        'Data validation error line
+                        Me.ErrorMessage = "The property for string field " & _
+                          "ComponentId cannot be null."
+                        Exit Function
+                    End If
+                    If Me.Company <> "" Then
+                        myRow("company") = Me.Company
+                    Else
+                        'Data validation error line
+                        Me.ErrorMessage = "The property for string field " & _
+                          "Company cannot be null."
+                        Exit Function
+                    End If
+                Else
+                    myRow = myDataSet.Tables.Item(0).Rows(0)
+                End If
+                ' Description and Status are required on insert and update alike. An empty value
+                ' or Nothing exits before Update, so the pending row is never sent and Save
+                ' returns False with ErrorMessage set.
+                If Me.Description <> "" Then
+                    myRow("description") = Me.Description
+                Else
+                    'Data validation error line
+                    Me.ErrorMessage = "The property for string field " & _
+                      "Description cannot be null."
+                    Exit Function
+                End If
+                If Me.Status <> "" Then
+                    myRow("status") = Me.Status
+                Else
+                    'Data validation error line
+                    Me.ErrorMessage = "The property for string field " & _
+                      "Status cannot be null."
+                    Exit Function
+                End If
+                ' DisplaySeq has no check and is written as is, including 0.
+                myRow("display_seq") = Me.DisplaySeq
+                intResult = myDataAdapter.Update(myDataSet, "Insert")
+                ' Zero rows written, or more than one, leaves Save False.
+                If intResult = 1 Then Save = True
+            End Using
+            myDataAdapter = Nothing
+            myDataSet = Nothing
+            myConnection.Close()
+        Catch e As Exception
+            ' Any database or conversion error lands here and Save keeps its initial False.
+            mstrErrorMessage = e.Message()
+        End Try
+    End Function
+    ''' <summary>
+    ''' Fills the properties only when exactly one row matches; otherwise they are left as they were
+    ''' and the result is False.
+    ''' </summary>
+    Public Function Retrieve() As Boolean
+        Retrieve = False
+        Try
+            Dim myConnection As New SqlConnection
+            myConnection.ConnectionString = mstrConnection
+            myConnection.Open()
+            Dim sSQL As String
+            sSQL = "SELECT *" & vbNewLine
+            sSQL &= " FROM DSDBA.component_types" & vbNewLine
+            sSQL &= " WHERE component_id = @ComponentId" & vbNewLine
+            sSQL &= " AND company = @Company"
+            Dim myCommand As New SqlCommand(sSQL, myConnection)
+            myCommand.Parameters.AddWithValue("@ComponentId", If(Me.ComponentId, ""))
+            myCommand.Parameters.AddWithValue("@Company", If(Me.Company, ""))
+            Dim myDataAdapter As New SqlDataAdapter
+            Dim myDataSet As New DataSet("dsLookup")
+            Dim myRow As DataRow
+
+            myDataAdapter.SelectCommand = myCommand
+            myDataAdapter.Fill(myDataSet, "Lookup")
+            If myDataSet.Tables.Item(0).Rows.Count = 1 Then
+                myRow = myDataSet.Tables.Item(0).Rows(0)
+                ' A DBNull in any column raises a conversion error, caught below, after the
+                ' properties before it were already overwritten.
+                Me.ComponentId = myRow("component_id")
+                Me.Company = myRow("company")
+                Me.Description = myRow("description")
+                Me.Status = myRow("status")
+                Me.DisplaySeq = myRow("display_seq")
+                Retrieve = True
+            End If
+            myDataAdapter = Nothing
+            myDataSet = Nothing
+            myConnection.Close()
+        Catch e As Exception
+            mstrErrorMessage = e.Message()
+        End Try
+    End Function
+
+    Public Property ConnectString() As String
+        Get
+            Return mstrConnection
+        End Get
+        Set(ByVal Value As String)
+            mstrConnection = Value
+        End Set
+    End Property
+    Public Property ErrorMessage() As String
+        Get
+            Return mstrErrorMessage
+        End Get
+        Set(ByVal Value As String)
+            mstrErrorMessage = Value
+        End Set
+    End Property
+
+    Public Property ComponentId() As String
+        Get
+            Return mstrComponentId
+        End Get
+        Set(ByVal Value As String)
+            mstrComponentId = Value
+        End Set
+    End Property
+
+    Public Property Company() As String
+        Get
+            Return mstrCompany
+        End Get
+        Set(ByVal Value As String)
+            mstrCompany = Value
+        End Set
+    End Property
+
+    Public Property Description() As String
+        Get
+            Return mstrDescription
+        End Get
+        Set(ByVal Value As String)
+            mstrDescription = Value
+        End Set
+    End Property
+
+    Public Property Status() As String
+        Get
+            Return mstrStatus
+        End Get
+        Set(ByVal Value As String)
+            mstrStatus = Value
+        End Set
+    End Property
+
+    Public Property DisplaySeq() As Integer
+        Get
+            Return mintDisplaySeq
+        End Get
+        Set(ByVal Value As Integer)
+            mintDisplaySeq = Value
+        End Set
+    End Property
+End Class

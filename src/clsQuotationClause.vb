@@ -1,0 +1,240 @@
+Option Explicit On
+Option Strict On
+
+Imports System.Data.SqlClient
+
+''' <summary>
+''' Holds one row of PCSDBA.D_QUOTATION_CLAUSES. Errors are caught into ErrorMessage, which these
+''' methods never clear, and the methods return 0 or False. Only a failure to open the connection
+''' reaches the caller as an exception.
+''' </summary>
+Public Class clsQuotationClause
+
+#Region "Class-level Variable Declarations"
+    Private mstrConnection As String
+    Private mblnTesting As Boolean
+    Private mstrErrorMessage As String
+    Private mintQuotationClauseId As Integer
+    Private mintQuotationId As Integer
+    Private mintClauseId As Integer
+    Private mintClauseSeq As Integer
+#End Region
+
+#Region "Class-level Property Declarations"
+    Public Property ConnectString() As String
+        Get
+            ConnectString = mstrConnection
+        End Get
+        Set(ByVal Value As String)
+            mstrConnection = Value
+        End Set
+    End Property
+
+    Public Property Testing() As Boolean
+        Get
+            Testing = mblnTesting
+        End Get
+        Set(ByVal Value As Boolean)
+            mblnTesting = Value
+        End Set
+    End Property
+
+    Public Property ErrorMessage() As String
+        Get
+            ErrorMessage = mstrErrorMessage
+        End Get
+        Set(ByVal Value As String)
+            mstrErrorMessage = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' A value of zero makes Save insert a new row; this property then holds the identity the
+    ''' database assigns.
+    ''' </summary>
+    Public Property QuotationClauseId() As Integer
+        Get
+            QuotationClauseId = mintQuotationClauseId
+        End Get
+        Set(ByVal Value As Integer)
+            mintQuotationClauseId = Value
+        End Set
+    End Property
+
+    Public Property QuotationId() As Integer
+        Get
+            QuotationId = mintQuotationId
+        End Get
+        Set(ByVal Value As Integer)
+            mintQuotationId = Value
+        End Set
+    End Property
+
+    Public Property ClauseId() As Integer
+        Get
+            ClauseId = mintClauseId
+        End Get
+        Set(ByVal Value As Integer)
+            mintClauseId = Value
+        End Set
+    End Property
+
+    Public Property ClauseSeq() As Integer
+        Get
+            ClauseSeq = mintClauseSeq
+        End Get
+        Set(ByVal Value As Integer)
+            mintClauseSeq = Value
+        End Set
+    End Property
+
+#End Region
+
+#Region "Public Class Methods"
+    ''' <summary>
+    ''' Inserts when no row has QuotationClauseId, otherwise updates it. Returns the id, or 0 after
+    ''' a caught error.
+    ''' </summary>
+    Public Function Save() As Integer
+        Save = 0
+        Dim strsql As String
+        Dim mcnPackages As New SqlConnection
+        mcnPackages.ConnectionString = mstrConnection
+        mcnPackages.Open()
+
+        Try
+            strsql = "SELECT *" & vbCrLf
+            strsql = strsql & " FROM PCSDBA.D_QUOTATION_CLAUSES" & vbCrLf
+            strsql = strsql & " WHERE QUOTATION_CLAUSE_ID = @QUOTATION_CLAUSE_ID" & vbCrLf
+            Dim cmdPackages As New SqlCommand(strsql, mcnPackages)
+            cmdPackages.Parameters.AddWithValue("@QUOTATION_CLAUSE_ID", mintQuotationClauseId)
+            Dim daChargeTo As New SqlDataAdapter
+            Dim dstChargeTo As New DataSet("dsInsert")
+            daChargeTo.SelectCommand = cmdPackages
+            daChargeTo.Fill(dstChargeTo, "Insert")
+            Dim drChargeTo As DataRow
+            ' Creating the builder binds it to the adapter, so Update can generate the INSERT or
+            ' UPDATE from the single-table SELECT.
+            Dim custCB As SqlCommandBuilder = New SqlCommandBuilder(daChargeTo)
+            Dim insCommand As SqlCommand
+            Dim intRecAffected As Integer
+
+            Using mcnPackages
+                If dstChargeTo.Tables(0).Rows.Count = 0 Then
+                    drChargeTo = dstChargeTo.Tables(0).NewRow
+                    dstChargeTo.Tables(0).Rows.Add(drChargeTo)
+                Else
+                    drChargeTo = dstChargeTo.Tables(0).Rows(0)
+                End If
+
+
+                ' All three values are always written, so unset ones are stored as 0; this class
+                ' never sends NULL.
+                drChargeTo.Item("QUOTATION_ID") = mintQuotationId
+                drChargeTo.Item("CLAUSE_ID") = mintClauseId
+                drChargeTo.Item("CLAUSE_SEQ") = mintClauseSeq
+
+                intRecAffected = daChargeTo.Update(dstChargeTo, "Insert")
+
+
+                ' The identity is read only after a single-row insert. It must use the same
+                ' connection as the Update, because @@IDENTITY is tracked per connection.
+                If intRecAffected = 1 Then
+                    If mintQuotationClauseId = 0 Then
+                        insCommand = New SqlCommand
+                        insCommand.Connection = mcnPackages
+                        insCommand.CommandText = "SELECT @@IDENTITY"
+                        mintQuotationClauseId = Convert.ToInt32(insCommand.ExecuteScalar)
+                    End If
+                End If
+            End Using
+            Save = mintQuotationClauseId
+            daChargeTo = Nothing
+            dstChargeTo = Nothing
+        Catch er As System.Exception
+            mstrErrorMessage = er.Message
+            If mblnTesting Then
+                System.Console.WriteLine(mstrErrorMessage)
+            End If
+        End Try
+
+
+        mcnPackages.Close()
+    End Function
+
+    ''' <summary>
+    ''' Returns True only when exactly one row matches. No match returns False without setting
+    ''' ErrorMessage.
+    ''' </summary>
+    Public Function Retrieve() As Boolean
+        Retrieve = False
+        Dim strsql As String
+
+        Dim mcnPackages As New SqlConnection
+        mcnPackages.ConnectionString = mstrConnection
+        mcnPackages.Open()
+
+        Try
+            strsql = "SELECT *" & vbCrLf
+            strsql = strsql & " FROM PCSDBA.D_QUOTATION_CLAUSES" & vbCrLf
+            strsql = strsql & " WHERE QUOTATION_CLAUSE_ID = @QUOTATION_CLAUSE_ID" & vbCrLf
+            Dim cmdPackages As New SqlCommand(strsql, mcnPackages)
+            cmdPackages.Parameters.AddWithValue("@QUOTATION_CLAUSE_ID", mintQuotationClauseId)
+            Dim daChargeTo As New SqlDataAdapter
+            Dim dstChargeTo As New DataSet("dsLookup")
+            Dim drChargeTo As DataRow
+
+
+            daChargeTo.SelectCommand = cmdPackages
+            daChargeTo.Fill(dstChargeTo, "Lookup")
+
+            If dstChargeTo.Tables(0).Rows.Count = 1 Then
+                drChargeTo = dstChargeTo.Tables(0).Rows(0)
+                ' Every column is read without a NULL check. A NULL raises a cast error, which is
+                ' caught and leaves Retrieve False.
+                mintQuotationClauseId = CInt(drChargeTo.Item("QUOTATION_CLAUSE_ID"))
+                mintQuotationId = CInt(drChargeTo.Item("QUOTATION_ID"))
+                mintClauseId = CInt(drChargeTo.Item("CLAUSE_ID"))
+                mintClauseSeq = CInt(drChargeTo.Item("CLAUSE_SEQ"))
+                Retrieve = True
+            End If
+            daChargeTo = Nothing
+            dstChargeTo = Nothing
+        Catch er As System.Exception
+            mstrErrorMessage = er.Message
+            If mblnTesting Then
+                System.Console.WriteLine(mstrErrorMessage)
+            End If
+        End Try
+        mcnPackages.Close()
+    End Function
+
+    ''' <summary>
+    ''' Returns the number of rows deleted; 0 means no match or a caught error.
+    ''' </summary>
+    Public Function Delete() As Integer
+        Delete = 0
+        Dim strsql As String
+        Dim mcnPackages As New SqlConnection
+        mcnPackages.ConnectionString = mstrConnection
+        mcnPackages.Open()
+
+        Try
+            strsql = "DELETE" & vbCrLf
+            strsql = strsql & " FROM PCSDBA.D_QUOTATION_CLAUSES" & vbCrLf
+            strsql = strsql & " WHERE QUOTATION_CLAUSE_ID = @QUOTATION_CLAUSE_ID" & vbCrLf
+            Dim cmdPackages As New SqlCommand(strsql, mcnPackages)
+            cmdPackages.Parameters.AddWithValue("@QUOTATION_CLAUSE_ID", mintQuotationClauseId)
+
+            Delete = CInt(cmdPackages.ExecuteNonQuery())
+        Catch er As System.Exception
+            mstrErrorMessage = er.Message
+            If mblnTesting Then
+                System.Console.WriteLine(mstrErrorMessage)
+            End If
+        End Try
+        mcnPackages.Close()
+    End Function
+
+#End Region
+End Class
