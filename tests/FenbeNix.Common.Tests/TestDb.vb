@@ -1,0 +1,91 @@
+' Shared test helpers: a logon to the SQL Server stand-in's test database, plain SQL for the rows that a
+' test makes, and a way to drive a modal dialog from a test.
+Imports System.Globalization
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module TestDb
+    Public ReadOnly Port As String = If(Environment.GetEnvironmentVariable("FNX_SQL_PORT"), "14330")
+    Public ReadOnly DatabaseName As String = If(Environment.GetEnvironmentVariable("FNX_SQL_DATABASE"), "FNXTEST")
+    Public Const Company As String = "T1"
+
+    Public Function ConnectString() As String
+        Return "Data Source=127.0.0.1," & Port & ";Initial Catalog=" & DatabaseName & ";User Id=sa;Password=standin;"
+    End Function
+
+    ''' <summary>A logon as a calling program holds it after Connect: pointed at the stand-in, company T1, home currency GBP.</summary>
+    Public Function Logon(Optional dreamVersion As Short = 0) As clsDatabaseLogon
+        UseBritishCulture()
+        Dim dl As New clsDatabaseLogon(True)
+        dl.Server = "127.0.0.1," & Port
+        dl.Database = DatabaseName
+        dl.UserName = "sa"
+        dl.Password = "standin"
+        dl.ConnectString = ConnectString()
+        dl.CompanyCode = Company
+        dl.CompanyName = "Test Company"
+        dl.HomeCurrency = "GBP"
+        dl.DreamVersion = dreamVersion
+        dl.SystemDBMS = "MSSQL"
+        Return dl
+    End Function
+
+    Public Sub UseBritishCulture()
+        Dim gb As New CultureInfo("en-GB")
+        CultureInfo.DefaultThreadCurrentCulture = gb
+        Thread.CurrentThread.CurrentCulture = gb
+    End Sub
+
+    Private Function Command(cn As SqlConnection, sql As String, values() As Object) As SqlCommand
+        Dim cmd As New SqlCommand(sql, cn)
+        For i As Integer = 0 To values.Length - 1
+            cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+        Next
+        Return cmd
+    End Function
+
+    ''' <summary>Runs SQL with values as @p0, @p1, ...; returns the rows affected.</summary>
+    Public Function Exec(sql As String, ParamArray values() As Object) As Integer
+        Using cn As New SqlConnection(ConnectString())
+            cn.Open()
+            Return Command(cn, sql, values).ExecuteNonQuery()
+        End Using
+    End Function
+
+    Public Function Scalar(sql As String, ParamArray values() As Object) As Object
+        Using cn As New SqlConnection(ConnectString())
+            cn.Open()
+            Return Command(cn, sql, values).ExecuteScalar()
+        End Using
+    End Function
+
+    Public Function Table(sql As String, ParamArray values() As Object) As DataTable
+        Using cn As New SqlConnection(ConnectString())
+            Dim dt As New DataTable
+            Dim da As New SqlDataAdapter(Command(cn, sql, values))
+            da.Fill(dt)
+            Return dt
+        End Using
+    End Function
+
+    ''' <summary>Shows a modal form; once it is up, runs act on it (set controls, click a button) and closes it if still open.</summary>
+    Public Function ShowDialogWith(frm As Form, act As Action(Of Form)) As DialogResult
+        Dim t As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               t.Stop()
+                               Try
+                                   act(frm)
+                               Finally
+                                   If frm.Visible Then frm.Close()
+                               End Try
+                           End Sub
+        t.Start()
+        Return frm.ShowDialog()
+    End Function
+
+    ''' <summary>A control of a form or user control, found by name anywhere inside it.</summary>
+    Public Function Ctl(Of T As Control)(parent As Control, name As String) As T
+        Return CType(parent.Controls.Find(name, True)(0), T)
+    End Function
+End Module

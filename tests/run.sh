@@ -1,0 +1,27 @@
+#!/usr/bin/env bash
+# The one test command: builds the library and its tests, starts what the tests need (PostgreSQL with the
+# SQL Server stand-in and its database from db/, and Xvfb for the forms) and runs every test under Mono.
+set -euo pipefail
+root=$(cd "$(dirname "$0")/.." && pwd)
+export LANG=en_GB.UTF-8 MONO_IOMAP=all
+export FNX_SQL_PORT=${FNX_SQL_PORT:-14330} FNX_SQL_DATABASE=${FNX_SQL_DATABASE:-FNXTEST}
+
+bash "$root/stubs/SqlServer/start.sh"
+if [ -z "${DISPLAY:-}" ] || ! xdpyinfo >/dev/null 2>&1; then
+  export DISPLAY=:97
+  pgrep -f "Xvfb :97" >/dev/null || { Xvfb :97 -screen 0 1280x1024x24 >/tmp/fnx-xvfb.log 2>&1 & sleep 1; }
+fi
+
+dotnet build "$root/tests/FenbeNix.Common.Tests/FenbeNix.Common.Tests.vbproj" -c Release -nologo -v q
+out="$root/tests/FenbeNix.Common.Tests/bin/Release/net48"
+runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48" -name xunit.console.exe | head -1)
+set +e
+mono "$runner" "$out/FenbeNix.Common.Tests.dll" -noshadow -parallel none -noappdomain "$@" | tee /tmp/fnx-tests.log
+rc=${PIPESTATUS[0]}
+set -e
+# the plain closing line: "N passed, N failed, N skipped"
+if line=$(grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*" /tmp/fnx-tests.log | tail -1); then
+  read -r total errors failed skipped <<<"$(echo "$line" | tr -dc '0-9 ')"
+  echo "$((total - failed - skipped)) passed, $((failed + errors)) failed, $skipped skipped"
+fi
+exit $rc
