@@ -1762,9 +1762,41 @@ Public Class clsPrototype
         End Set
     End Property
 
+    ''' <summary>
+    ''' Finds the company's template prototype (TEMPLATE_PROTOTYPE 'T') with this DOCUMENT_LABEL
+    ''' and loads it as Retrieve does. True only when exactly one template matches and loads.
+    ''' </summary>
     Public Function RetrieveTemplateFromLabel(ByVal strLabel As String) As Boolean
 
         RetrieveTemplateFromLabel = False
+
+        Dim strSQL As String
+        Dim dsLookup As New DataSet("dsLookup")
+
+        Dim connSql As New SqlClient.SqlConnection
+        connSql.ConnectionString = mstrConnection
+        connSql.Open()
+        Try
+            strSQL = "SELECT prototype_no" & vbNewLine
+            strSQL = strSQL & " FROM DSDBA.PROTOTYPES" & vbNewLine
+            strSQL = strSQL & " WHERE company = @company" & vbNewLine
+            strSQL = strSQL & " AND document_label = @document_label" & vbNewLine
+            strSQL = strSQL & " AND template_prototype = 'T'"
+            Dim cmdLookup As New SqlClient.SqlCommand(strSQL, connSql)
+            cmdLookup.Parameters.AddWithValue("@company", If(mstrCompany, ""))
+            cmdLookup.Parameters.AddWithValue("@document_label", If(strLabel, ""))
+            Dim sdaLookup As New SqlClient.SqlDataAdapter
+            sdaLookup.SelectCommand = cmdLookup
+            sdaLookup.Fill(dsLookup, "Lookup")
+        Catch ex As Exception
+            mstrErrorMessage = ex.Message
+        End Try
+        connSql.Close()
+
+        If dsLookup.Tables.Count = 1 AndAlso dsLookup.Tables(0).Rows.Count = 1 Then
+            mintProtoTypeNo = CInt(dsLookup.Tables(0).Rows(0).Item("prototype_no"))
+            RetrieveTemplateFromLabel = Retrieve()
+        End If
 
     End Function
 

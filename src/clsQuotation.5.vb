@@ -32,6 +32,8 @@ Partial Public Class clsQuotation
             strSQL = strSQL & vbNewLine & " END_RANGE"
             strSQL = strSQL & vbNewLine & " FROM DSDBA.DOCUMENT_RANGES"
             strSQL = strSQL & vbNewLine & " WHERE DOCUMENT_LABEL = @DocumentLabel"
+            ' The lowest open range first, as SetNextDocumentNumber writes back to it.
+            strSQL = strSQL & vbNewLine & " ORDER BY CASE WHEN DOCUMENT_NO_SEQ < END_RANGE THEN 0 ELSE 1 END, START_RANGE"
 
             Dim cmdDocumentNo As SqlCommand = New SqlCommand(strSQL, cnDocumentNo)
             cmdDocumentNo.Parameters.AddWithValue("@DocumentLabel", If(strLabel, ""))
@@ -147,22 +149,16 @@ Partial Public Class clsQuotation
 
             If mintPrototypeNo = 0 Then
                 If Not pt.RetrieveTemplateFromLabel(strTemplateLabel) Then
-                    If mintPrototypeNo = 0 And strTemplateLabel = "" Then
-
-                        mstrImportStatus = "Failed"
-                        mintReturnCode = 1010
-                        Exit Sub
-                    End If
+                    mstrImportStatus = "Failed"
+                    mintReturnCode = 1010
+                    Exit Sub
                 End If
             Else
                 pt.PrototypeNo = mintPrototypeNo
                 If Not pt.Retrieve Then
-                    If mintPrototypeNo = 0 And strTemplateLabel = "" Then
-
-                        mstrImportStatus = "Failed"
-                        mintReturnCode = 1010
-                        Exit Sub
-                    End If
+                    mstrImportStatus = "Failed"
+                    mintReturnCode = 1010
+                    Exit Sub
                 End If
             End If
 

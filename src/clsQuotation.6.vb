@@ -75,13 +75,13 @@ Partial Public Class clsQuotation
             Else
                 intNextNumber = GetNextDocumentNumber(mstrDocLabel)
                 If intNextNumber = -1 Then
-                    ' Code 1120 is set only while the return code is still 1000. The number is not
-                    ' consumed here; it is reserved only after the row is saved.
+                    ' Code 1120 is set only while the return code is still 1000; either way the
+                    ' quotation is not saved. The number is reserved only after the row is saved.
                     If mintReturnCode = 1000 Then
                         mstrImportStatus = "Failed"
                         mintReturnCode = 1120 ' No Doc Sequence record set up
-                        Exit Try
                     End If
+                    Exit Try
                 End If
                 ' The label and number are joined as text. For example, label "Q" and number 42
                 ' give "Q42".

@@ -165,7 +165,7 @@ Public Class clsQuotingUpdates
                     ' ------------------------------------------
                     ' Yes, that this record was not saved in db.
                     ' ------------------------------------------
-                    MessageBox.Show("Could not update attachment " & rdoRow("DESCRIPTION") & ":" & vbNewLine & objAttachment.ErrorMessage, gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    MessageBox.Show("Could not update attachment " & rdoRow2("DESCRIPTION") & ":" & vbNewLine & objAttachment.ErrorMessage, gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
                   End If
 
@@ -293,7 +293,7 @@ Public Class clsQuotingUpdates
       objAttachment = Nothing
 
       blnReturn = True
-      MessageBox.Show("Refresh complete across " & shtFiles & " sub-folders.", gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+      MessageBox.Show("Refresh complete across " & intLinkOrder & " sub-folders.", gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
 
     Catch ex As Exception
 

@@ -531,10 +531,10 @@ Public Class ucIntrastat
 
                     If blnUseQuoteObject Then
                         If mblnRALNONIXMode Then
-                            If clsQuote.Reference(4) = "" Then
+                            If clsQuote.Reference4 = "" Then
                                 cboCountryOfOrigin.SelectedIndex = 1
                             Else
-                                cboCountryOfOrigin.Text = clsQuote.Reference(4)
+                                cboCountryOfOrigin.Text = clsQuote.Reference4
                             End If
                         Else
                             If clsQuote.CountryOfOrigin <> 0 Then
