@@ -2,7 +2,6 @@ Imports System
 Imports System.Data
 Imports System.Math
 Imports System.Data.SqlClient
-Imports System.Data.SqlDbType
 Imports System.Windows.Forms
 Imports FenbeNix.Net
 
