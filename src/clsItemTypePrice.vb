@@ -487,6 +487,8 @@ Public Class clsItemTypePrice
 						Dim intDBRow As Integer
 						For intDBRow = 0 To objDataSet.Tables(0).Rows.Count - 1
 							objRow = objDataSet.Tables(0).Rows(intDBRow)
+							' Each row starts from the full item id, not one blanked by an earlier retry.
+							strItemIDParts = Split(strFullItemID, strSeparator)
 							strDBItemTypePortion = objRow("ITEM_TYPE")
 							' "_", "*" and "%" all become "?", so a pattern stored in SQL or Like
 							' style matches the same way. For example, "AB%" becomes "AB?".
