@@ -30,10 +30,9 @@ Public Class clsBOMDetail
 
     ''' <summary>
     ''' Inserts the line if its full key is not found, otherwise updates the existing row's
-    ''' quantity. The return type is Integer, so success comes back as True converted to Integer
-    ''' (-1) and failure as 0. On failure the reason is in ErrorMessage.
+    ''' quantity. Returns True on success; on failure the reason is in ErrorMessage.
     ''' </summary>
-    Public Function Save() As Integer
+    Public Function Save() As Boolean
 
       Dim blnAns As Boolean = False
 

@@ -529,7 +529,7 @@ Public Class clsBOMHeader
 #Region "Property Declarations - Data collection Related"
   Public ReadOnly Property SubItemCount()
     Get
-      SubItemCount = mshtItemCount
+      SubItemCount = mclsDetails.Count()
     End Get
   End Property
 

@@ -71,7 +71,7 @@ Public Class clsCSVMapping
             strSQL = strSQL & " WHERE M.MAPPING_TYPE = @MappingType" & vbCrLf
             strSQL = strSQL & " AND M.MAPPING_ACCOUNT = @MappingAccount" & vbCrLf
             strSQL = strSQL & " AND M.MAPPING_DOCTYPE = @MappingDoctype" & vbCrLf
-            strSQL = strSQL & " AND M.MAPPING_STATUS = 'A'"
+            strSQL = strSQL & " AND M.STATUS = 'A'"
 
             ' Set the command object
             objCommand = New SqlCommand(strSQL, objConnection)
@@ -546,7 +546,10 @@ Public Class clsCSVMapping
 
                     Case "OTHERS"
 
-                        ' We don't care about these
+                        ' We don't care about these: an empty column, without the table prefix,
+                        ' keeps the line in step with the header
+                        strExportQuery = Left(strExportQuery, InStrRev(strExportQuery, " "))
+                        strFileField = "''"
 
                     Case Else
 

@@ -1417,7 +1417,7 @@ Public Class clsDynamicItem
                 Case 1      ' *** the stem
                     Select Case strSectionType
                         Case "S"      ' *** static text
-                            If strElementType = "" And strElementType = "" Then
+                            If strElementType = "" And strExtraValueType = "" Then
                                 strResult = AddNextElement(strResult, strStem)
                             End If
 

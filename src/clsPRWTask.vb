@@ -81,7 +81,7 @@ Public Class clsPRWTask
 
 				If intRowsAffected = 1 Then
 					'get identity of inserted row
-					If intID = 0 Then
+					If mintTaskId = 0 Then
 						Dim objSelect As New SqlCommand
 						objSelect.Connection = objConnection
 						' Runs on the same open connection as the Update, because @@IDENTITY is
@@ -89,6 +89,9 @@ Public Class clsPRWTask
 						objSelect.CommandText = "SELECT @@IDENTITY"
 						' Option Strict Off converts the scalar result to Integer implicitly.
 						intID = objSelect.ExecuteScalar()
+						mintTaskId = intID
+					Else
+						intID = mintTaskId
 					End If
 				End If
 

@@ -294,6 +294,7 @@ Public Class clsWorksOrderAllocation
 			myCommand.Parameters.AddWithValue("@Company", If(mstrCompany, ""))
 			myCommand.Parameters.AddWithValue("@DocumentNo", If(mstrDocumentNo, ""))
 			myCommand.ExecuteNonQuery()
+			DeleteForDocument = True
 			
 			.Close()
 			
