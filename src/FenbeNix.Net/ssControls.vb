@@ -163,6 +163,19 @@ Namespace Global.FenbeNix.Net
             Return dt
         End Function
 
+        Public Function GetMessageTypeDatatable() As DataTable
+            '-----------------------------------------------------------------------------
+            ' CODE/DESCRIPTION table of the message types a message master can have
+            '-----------------------------------------------------------------------------
+            Dim dt As New DataTable("MessageTypes")
+            dt.Columns.Add("CODE", GetType(String))
+            dt.Columns.Add("DESCRIPTION", GetType(String))
+            dt.Rows.Add("E", "Email")
+            dt.Rows.Add("L", "Letter")
+            dt.Rows.Add("S", "SMS")
+            Return dt
+        End Function
+
 #End Region
 
 #Region "Combos"
