@@ -404,7 +404,19 @@ Public Class ssDatabaseServices
         Dim blnIntegrated As Boolean = False
         Dim strDatabase As String = dl.Database
 
-        Return ""
+        strPW = GetSaPassword(dl, False)
+        blnIntegrated = dl.IntegratedLogon
+        If blnIntegrated Then
+            GetPSFDBConnectString = "Data Source=" & dl.Server & _
+                                  ";Initial Catalog=" & strDatabase & _
+                                  ";Persist Security Info=False" & _
+                                  ";Integrated Security=true;"
+        Else
+            GetPSFDBConnectString = "Data Source=" & dl.Server & _
+                                  ";Initial Catalog=" & strDatabase & _
+                                  ";User Id=" & strUser & _
+                                  ";Password=" & strPW & ";"
+        End If
 
     End Function
 
@@ -1139,7 +1151,8 @@ Public Class ssDatabaseServices
             strSQL = "SELECT MAX(" & strFieldName & ")" & vbCrLf
             strSQL &= "FROM " & strTableName
             Dim cm As New SqlCommand(strSQL, cn)
-            ssGetNextIncrementingInteger = cm.ExecuteScalar
+            Dim objMax As Object = cm.ExecuteScalar
+            If Not IsDBNull(objMax) AndAlso objMax IsNot Nothing Then ssGetNextIncrementingInteger = objMax
             ssGetNextIncrementingInteger += 1
         Catch ex As Exception
         End Try
