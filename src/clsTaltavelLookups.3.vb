@@ -878,11 +878,14 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & " AND PLS.CURRENCY = @Currency"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND PLI.ITEM_ID = @ItemID"
+            strSql = strSql & " AND PLS.SERIES_ID = (SELECT SERIES_ID FROM DSDBA.ACCOUNTS WHERE COMPANY = PLI.COMPANY AND LEDGER = @Ledger AND ACCOUNT = @Account)"
             strSql = strSql & " ORDER BY PLH.EFFECTIVE_FROM DESC"
             Dim cmdPrice As SqlClient.SqlCommand
             cmdPrice = New SqlClient.SqlCommand(strSql, conn)
             AddLookupParameter(cmdPrice, "@Currency", strCurrency)
             AddLookupParameter(cmdPrice, "@ItemID", strItemID)
+            AddLookupParameter(cmdPrice, "@Ledger", strLedger)
+            AddLookupParameter(cmdPrice, "@Account", strAccount)
 
             Dim daPrice As New SqlClient.SqlDataAdapter
             Dim dsPrice As New DataSet("dsLookup")
@@ -950,11 +953,13 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & " AND PLS.CURRENCY = @Currency"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND PLI.ITEM_ID = @ItemID"
+            strSql = strSql & " AND PLS.SERIES_ID = (SELECT SERIES_ID FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @Template)"
             strSql = strSql & " ORDER BY PLH.EFFECTIVE_FROM DESC"
             Dim cmdPrice As SqlClient.SqlCommand
             cmdPrice = New SqlClient.SqlCommand(strSql, conn)
             AddLookupParameter(cmdPrice, "@Currency", strCurrency)
             AddLookupParameter(cmdPrice, "@ItemID", strItemID)
+            cmdPrice.Parameters.AddWithValue("@Template", intTemplate)
 
             Dim daPrice As New SqlClient.SqlDataAdapter
             Dim dsPrice As New DataSet("dsLookup")

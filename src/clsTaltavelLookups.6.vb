@@ -206,6 +206,7 @@ Partial Public Class clsTaltavelLookups
             End Select
             strSQL += " WHERE D.COMPANY = @Company" & vbCrLf
             strSQL += " AND D.DOCUMENT_NO = @DocumentNo" & vbCrLf
+            strSQL += " AND DI.TAX_CODE = V.TAX_CODE" & vbCrLf
             strSQL += " GROUP BY D.DOCUMENT_DATE," & vbCrLf
             strSQL += " V.TAX_CODE," & vbCrLf
             Select Case iVatRate
@@ -381,7 +382,7 @@ Partial Public Class clsTaltavelLookups
                     strSQL += " AND ISNULL(COMPANYCODE,@Company) = @Company" & vbCrLf
                 End If
                 If blnDreamIsMELRETIX Then
-                    strSQL += " OR COMPANYCODE = ''" & vbCrLf
+                    strSQL += " OR (TYPE = 'X' AND COMPANYCODE = '')" & vbCrLf
                 End If
                 strSQL += ")" & vbCrLf
                 ' Only automatic output tax accounts whose end date is on or after dtWhen are

@@ -445,7 +445,7 @@ Partial Public Class clsTaltavelLookups
             strLocation = objDetails.GetValue(2, i)
             strSubLocation = objDetails.GetValue(3, i)
 
-            dblStock = GetStockAtSubLocation(dl, strItem, strLocation, strSubLocation)
+            dblStock = GetStockAtSubLocation(dl, strItem, If(strSubLocation <> "", strSubLocation, strLocation))
 
             ' Only a quantity strictly above stock is flagged, so taking exactly the stock on hand
             ' (leaving 0) passes.
@@ -521,7 +521,7 @@ Partial Public Class clsTaltavelLookups
             strLocation = dtDetails.Rows(i).Item(2)
             strSubLocation = dtDetails.Rows(i).Item(3)
 
-            dblStock = GetStockAtSubLocation(dl, strItem, strLocation, strSubLocation)
+            dblStock = GetStockAtSubLocation(dl, strItem, If(strSubLocation <> "", strSubLocation, strLocation))
 
             If dblQty > dblStock Then
                 blnError = True

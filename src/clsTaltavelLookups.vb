@@ -496,7 +496,7 @@ Partial Public Class clsTaltavelLookups
 				strTemp &= " AND F.RETURN_ITEM_ID IN (SELECT I.ITEM_ID UNION SELECT SUBSTRING(I.ITEM_ID,1,CHARINDEX((SELECT DYNAMIC_ITEM_SEP FROM DSDBA.SYSTEM_SETTINGS WHERE COMPANY = '" & strCompany & "'),I.ITEM_ID,1))" & vbNewLine
 				strTemp &= " + ELEMENT_VALUE" & vbNewLine
 				strTemp &= " + (SELECT DYNAMIC_ITEM_SEP FROM DSDBA.SYSTEM_SETTINGS WHERE COMPANY = '" & strCompany & "')" & vbNewLine
-				strTemp &= " + SUBSTRING(I.ITEM_ID,CHARINDEX((SELECT DYNAMIC_ITEM_SEP FROM DSDBA.SYSTEM_SETTINGS WHERE COMPANY = '" & strCompany & "'),I.ITEM_ID,1)+1,LEN(MI.ITEM_ID))" & vbNewLine
+				strTemp &= " + SUBSTRING(I.ITEM_ID,CHARINDEX((SELECT DYNAMIC_ITEM_SEP FROM DSDBA.SYSTEM_SETTINGS WHERE COMPANY = '" & strCompany & "'),I.ITEM_ID,1)+1,LEN(I.ITEM_ID))" & vbNewLine
 				strTemp &= " FROM DSDBA.ELEMENT_VALUES" & vbNewLine
 				strTemp &= " WHERE ELEMENT_TYPE = 1" & vbNewLine
 				strTemp &= " AND STATUS = 'A')" & vbNewLine

@@ -292,7 +292,7 @@ Partial Public Class clsTaltavelPopulate
             strSQLSelect &= " 'No Item Selected' AS CODE,"
             strSQLSelect &= vbNewLine
             If blnOrderByRefString Then
-                strSQLSelect &= " ''" & strItemRef
+                strSQLSelect &= " ''"
             Else
                 If blnOrderByRefValue Then
                     strSQLSelect &= " 0"
@@ -626,7 +626,7 @@ Partial Public Class clsTaltavelPopulate
             strSQLSelect &= " WHERE GROUP_CODE = GROUP_CODE" & vbCrLf
         End If
         If blnHasCodeOnly Then
-            strSQLSelect &= " AND CODE <> '0'" & vbCrLf
+            strSQLSelect &= " AND UOM_CODE <> '0'" & vbCrLf
         End If
         If blnPositivesOnly Then
             strSQLSelect &= " AND UOM_CODE > 0" & vbCrLf
@@ -866,7 +866,7 @@ Partial Public Class clsTaltavelPopulate
         strSQLSelect &= vbCrLf
         strSQLSelect &= " INNER JOIN DSDBA.UNITS_OF_MEASURE U"
         strSQLSelect &= vbCrLf
-        strSQLSelect &= " ON U.GROUP_CODE = UG.BASE_UNIT"
+        strSQLSelect &= " ON U.UOM_CODE = UG.BASE_UNIT"
         strSQLSelect &= vbCrLf
         strSQLSelect &= " WHERE U.STATUS = 'S'"
         strSQLSelect &= vbCrLf

@@ -581,13 +581,13 @@ Partial Public Class clsTaltavelPopulate
 
         Try
             If dgvCtlToPop Is Nothing = True Then
-                ' With blnForceAll, index 1 is '<All Locations>' only while blnAllowNone is False.
-                ' With '<None>' present, sort key 2 comes first and index 1 is '<None>'.
+                ' With blnForceAll, '<All Locations>' (code 'ALL') is selected by its value, since
+                ' '<None>' sorts ahead of it when present.
                 If blnIsTemplate = True Then
                     'An existing template should be selected
                     If blnIncAll = True And blnForceAll = True Then
                         'This form forces the first value in the list
-                        ctlToPop.SelectedIndex = 1
+                        ctlToPop.SelectedValue = "ALL"
                     Else
                         ctlToPop.SelectedIndex = stratlRecNum
                     End If

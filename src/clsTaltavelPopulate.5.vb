@@ -154,7 +154,7 @@ Partial Public Class clsTaltavelPopulate
           Case "A"
             Select Case strDoctype
               Case "PO", "SO"
-                ' Order types use the AO and UO status codes, while the other types use A and U.
+                ' Order types use the AO and UO status codes, while the other types use A and UA.
                 sSQL = sSQL & " AND D.STATUS = 'AO'" & vbCrLf
               Case Else
                 sSQL = sSQL & " AND D.STATUS = 'A'" & vbCrLf
@@ -164,7 +164,7 @@ Partial Public Class clsTaltavelPopulate
               Case "PO", "SO"
                 sSQL = sSQL & " AND D.STATUS = 'UO'" & vbCrLf
               Case Else
-                sSQL = sSQL & " AND D.STATUS = 'U'" & vbCrLf
+                sSQL = sSQL & " AND D.STATUS = 'UA'" & vbCrLf
             End Select
           Case "B"
             Select Case strDoctype

@@ -221,6 +221,7 @@ Partial Public Class clsTaltavelPopulate
         iFound = -1
 
         iRowsFound = ds.Tables(0).Rows.Count
+        ctlLV.Items.Clear()
 
         For iIndex = 0 To iRowsFound - 1
 
@@ -239,7 +240,7 @@ Partial Public Class clsTaltavelPopulate
         Next
 
         iFound += 1
-        res = iFound
+        res = iRowsFound
 
         da = Nothing
         ds = Nothing

@@ -146,13 +146,13 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         ' Column jCol stands for the week dtFirstMonday + 7 *
-                                        ' (jCol - 5) days, so column 6 is dtFirstMonday + 7 and
-                                        ' column 7 is dtFirstMonday + 14. A date that matches no
+                                        ' (jCol - first balance column) days, so the column after
+                                        ' the first is dtFirstMonday + 7. A date that matches no
                                         ' column, such as one not on a Monday at midnight, is
                                         ' dropped without notice. This Exit For ends only the week
                                         ' search. The row search carries on, so a later grid row
                                         ' with the same item ID is also updated.
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value - dblBalance
                                             Exit For
@@ -239,7 +239,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value - dblBalance
                                             Exit For
@@ -301,7 +301,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value - dblBalance
                                             Exit For
@@ -347,7 +347,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value - dblBalance
                                             Exit For
@@ -407,7 +407,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value + dblBalance
                                             Exit For
@@ -467,7 +467,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value + dblBalance
                                             Exit For
@@ -530,7 +530,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value + dblBalance
                                             Exit For
@@ -589,7 +589,7 @@ Partial Public Class clsTaltavelPopulate
                                     If dtRequiredDate > dtLastMonday Then Exit For
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
-                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 5), dtFirstMonday) Then
+                                        If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
                                             cellValue = .Rows(jRow).Cells(jCol)
                                             cellValue.Value = cellValue.Value + dblBalance
                                             Exit For

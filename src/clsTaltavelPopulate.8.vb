@@ -406,6 +406,8 @@ Partial Public Class clsTaltavelPopulate
 
         recCommon.Close()
 
+        Return intShowInactiveStockWarning
+
     End Function
 
     ' purpose: to populate a TreeView with the list of dynamic kit trees and items for a given module. The module will either be DK for full-blown dynamic kit trees or CK for single-node simple kit components

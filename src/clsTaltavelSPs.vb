@@ -259,10 +259,12 @@ Public Class clsTaltavelSPs
                 cmProcess.Parameters.AddWithValue("@af_quantity", dblQuantity)
                 cmProcess.Parameters.AddWithValue("@af_received_value", dblPrice * dblQuantity)
             End If
-            cmProcess.Parameters.AddWithValue("@ad_average_price", dblAVP)
-            cmProcess.Parameters.AddWithValue("@ad_cost_of_sales", dblCoS)
+            cmProcess.Parameters.AddWithValue("@ad_average_price", dblAVP).Direction = ParameterDirection.InputOutput
+            cmProcess.Parameters.AddWithValue("@ad_cost_of_sales", dblCoS).Direction = ParameterDirection.InputOutput
 
             cmProcess.ExecuteNonQuery()
+            If Not IsDBNull(cmProcess.Parameters("@ad_average_price").Value) Then dblAVP = CDbl(cmProcess.Parameters("@ad_average_price").Value)
+            If Not IsDBNull(cmProcess.Parameters("@ad_cost_of_sales").Value) Then dblCoS = CDbl(cmProcess.Parameters("@ad_cost_of_sales").Value)
             blnReturn = True
         Catch exError As Exception
             'something went wrong
@@ -1144,7 +1146,7 @@ Public Class clsTaltavelSPs
                 'add to the string list
                 intProcesseParentCount += 1
                 ReDim Preserve strProcessedParents(intProcesseParentCount)
-                strProcessedParents(intProcesseParentCount) = strDocuments(1)
+                strProcessedParents(intProcesseParentCount) = strDocuments(0)
             End If
 
             If strDocuments(1) <> "" Then
