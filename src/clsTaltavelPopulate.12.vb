@@ -245,11 +245,11 @@ Partial Public Class clsTaltavelPopulate
             strSQL &= vbNewLine & " ON NA.LEDGER = A.LEDGER"
             strSQL &= vbNewLine & " AND NA.ACCOUNT = A.ACCOUNT"
         Else
-            ' The zero-version layout reads the invoice address held on the account itself.
-            strSQL &= vbNewLine & " '' AS PRENAME, ISNULL(A.INV_ADDRESS_NAME,'') AS ADDRESSNAME, ISNULL(A.INV_ADDRESS1,'') AS ADDRESS1,"
-            strSQL &= vbNewLine & " ISNULL(A.INV_ADDRESS2,'') AS ADDRESS2, ISNULL(A.INV_ADDRESS3,'') AS ADDRESS3, ISNULL(A.INV_POST_TOWN,'') AS POSTTOWN,"
-            strSQL &= vbNewLine & " ISNULL(A.INV_POST_CODE,'') AS POSTCODE1, '' AS POSTCODE2, ISNULL(A.INV_COUNTY,'') AS COUNTY, ISNULL(A.INV_COUNTRY,'') AS COUNTRY,"
-            strSQL &= vbNewLine & " '' AS TELEPHONE, '' AS TELEPHONE2, '' AS FAXNO, '' AS EMAILADDRESS, '' AS CONTACT, '' AS SALUTATION"
+            ' The zero-version layout reads the name and address held on the account itself.
+            strSQL &= vbNewLine & " ISNULL(A.PRENAME,'') AS PRENAME, ISNULL(A.ADDRESSNAME,'') AS ADDRESSNAME, ISNULL(A.ADDRESS1,'') AS ADDRESS1,"
+            strSQL &= vbNewLine & " ISNULL(A.ADDRESS2,'') AS ADDRESS2, ISNULL(A.ADDRESS3,'') AS ADDRESS3, ISNULL(A.POSTTOWN,'') AS POSTTOWN,"
+            strSQL &= vbNewLine & " ISNULL(A.POSTCODE1,'') AS POSTCODE1, ISNULL(A.POSTCODE2,'') AS POSTCODE2, ISNULL(A.COUNTY,'') AS COUNTY, ISNULL(A.COUNTRY,'') AS COUNTRY,"
+            strSQL &= vbNewLine & " ISNULL(A.TELEPHONE,'') AS TELEPHONE, '' AS TELEPHONE2, ISNULL(A.FAXNO,'') AS FAXNO, ISNULL(A.EMAIL,'') AS EMAILADDRESS, ISNULL(A.CONTACT,'') AS CONTACT, ISNULL(A.SALUTATION,'') AS SALUTATION"
             strSQL &= vbNewLine & " FROM DSDBA.ACCOUNTS A"
         End If
 
@@ -266,7 +266,7 @@ Partial Public Class clsTaltavelPopulate
         If strTitleContains <> "" Then
             ' The title search also matches the address name.
             strSQL &= vbNewLine & " AND (A.TITLE LIKE '%' + @TitleContains + '%'"
-            strSQL &= vbNewLine & If(dl.DreamVersion > 0, " OR NA.ADDRESSNAME", " OR A.INV_ADDRESS_NAME") & " LIKE '%' + @TitleContains + '%')"
+            strSQL &= vbNewLine & If(dl.DreamVersion > 0, " OR NA.ADDRESSNAME", " OR A.ADDRESSNAME") & " LIKE '%' + @TitleContains + '%')"
         End If
         ' Limits the joined rows to default addresses coded ADD1 or DEFAULT. With MELRETIX, every
         ' address row joins, so an account can appear more than once.
