@@ -1,0 +1,524 @@
+-- SQSDBA: the "Dream" ledger tables, including the per-currency account tables.
+-- Columns are worked out from the SQL and DataRow use in src/.
+
+CREATE TABLE SQSDBA.DUG_CURRENT_USERS (
+    LOGON_TIME datetime NULL,
+    COMPUTER varchar(255) NULL,
+    USERID varchar(40) NULL,
+    LOGON_APPLICATION varchar(255) NULL,
+    LOGON_SEQ int NULL,
+    LOGON_VERSION varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_ACCTKEYS (
+    KEYVALUE varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    KEYNAME varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_COMPANY (
+    COMPANYCODE varchar(10) NULL,
+    APPLICATION varchar(255) NULL,
+    GROUP_ID varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_CURRENCY (
+    CURRRATE float NULL,
+    FIXEDRATE varchar(255) NULL,
+    CURRENCY varchar(10) NULL,
+    STARTDATE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_DETAILS (
+    VALUE float NULL,
+    NOMINAL varchar(255) NULL,
+    ACCOUNT varchar(40) NULL,
+    COMPANYCODE varchar(10) NULL,
+    UNALLOCATED float NULL,
+    DOCTYPE varchar(255) NULL,
+    DESCRIPTION varchar(255) NULL,
+    USERFIELD1 varchar(255) NULL,
+    DOCDATE varchar(255) NULL,
+    DOCNUM varchar(30) NULL,
+    LEDGER varchar(20) NULL,
+    DETAILSTATUS varchar(255) NULL,
+    TRANTYPE varchar(255) NULL,
+    ACCCURRENCY varchar(255) NULL,
+    PAYLIST varchar(255) NULL,
+    USERVALUE varchar(255) NULL,
+    TAXTYPE varchar(255) NULL,
+    ID int NULL,
+    USERFIELD2 varchar(255) NULL,
+    USERFIELD3 varchar(255) NULL,
+    YEARCODE varchar(20) NULL,
+    PERIOD varchar(20) NULL,
+    HIGHDATE varchar(255) NULL,
+    DUEDATE datetime NULL,
+    DOCCURRENCY varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_DETAIL_USERFIELDS (
+    DETAIL_ID int NULL,
+    USERFIELD_ID int NULL,
+    USERFIELD_VALUE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_INDEXITEMS (
+    KEYNAME varchar(255) NULL,
+    KEYVALUE varchar(255) NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_INDEXMAP (
+    KEYVALUE varchar(255) NULL,
+    SQSIDENTITY varchar(255) NULL,
+    KEYNAME varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_KEYLISTKEY (
+    ID int IDENTITY(1,1) NOT NULL,
+    KEYLIST varchar(255) NULL,
+    KEYLISTKEY varchar(255) NULL,
+    PARENT_NODE_ID int NULL,
+    FOLDER smallint NULL,
+    TITLE varchar(255) NULL,
+    KEYLISTNUMBER int NULL,
+    KEYLISTVALUE float NULL,
+    KEYLISTTEXT varchar(255) NULL,
+    CONSTRAINT PK_SQSDBA_D_KEYLISTKEY PRIMARY KEY (ID)
+)
+GO
+
+CREATE TABLE SQSDBA.D_KEYVALUES (
+    KEYNAME varchar(255) NULL,
+    KEYVALUE varchar(255) NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_NAMEBANKINFO (
+    FACTORLEDGER varchar(255) NULL,
+    FACTORACCOUNT varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_PAYLISTDET (
+    PAYLIST varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.D_TABLEACCESS (
+    ACCESSID int NULL,
+    SQSUSERGROUP varchar(255) NULL,
+    TABLEID varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_ABAL (
+    BALANCE float NULL,
+    ACCCURRENCY varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_ACCOUNT (
+    TITLE varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    ACCOUNTID varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_ACCOUNT_EUR (
+    TITLE varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    ACCOUNTID varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_ACCOUNT_GBP (
+    ACCOUNT varchar(40) NULL,
+    LEDGER varchar(20) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    ACCOUNTID varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_ACCOUNT_USD (
+    TITLE varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    ACCOUNTID varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_BUDGET (
+    BUDGETCODE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_COMPANY (
+    COMPANYCODE varchar(10) NULL,
+    TITLE varchar(255) NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESSID int NULL,
+    SQSUSERGROUP varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_CURRENCY (
+    CURRENCY varchar(10) NOT NULL,
+    TITLE varchar(255) NULL,
+    SYMBOL varchar(255) NULL,
+    NODP smallint NULL,
+    SQSACCESS int NULL,
+    ACCESS int NULL,
+    COMMID int NULL,
+    DISPLAYDECIMALS smallint NULL,
+    RATEDECIMALS smallint NULL,
+    ID int NULL,
+    CONSTRAINT PK_SQSDBA_M_CURRENCY PRIMARY KEY (CURRENCY)
+)
+GO
+
+CREATE TABLE SQSDBA.M_DOCTYPE (
+    REVERSAL varchar(255) NULL,
+    DOCTYPE varchar(255) NULL,
+    RANGETYPE varchar(255) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_DOCUMENT (
+    DOCTYPE varchar(255) NULL,
+    DOCNUM varchar(30) NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_INDICES (
+    OBJECTID varchar(255) NULL,
+    FIELDID int NULL,
+    FIELDVALUE varchar(255) NULL,
+    KEYNAME varchar(255) NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_KEYLIST (
+    KEYLIST varchar(255) NOT NULL,
+    TITLE varchar(255) NULL,
+    KEYLISTKEY varchar(255) NULL,
+    HIERARCHICAL smallint NULL,
+    CONSTRAINT PK_SQSDBA_M_KEYLIST PRIMARY KEY (KEYLIST)
+)
+GO
+
+CREATE TABLE SQSDBA.M_KEYS (
+    KEYLEDGER varchar(255) NULL,
+    KEYNAME varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_LEDGER (
+    LEDGER varchar(20) NULL,
+    TYPE varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL,
+    NOMINAL varchar(255) NULL,
+    KEYNAME varchar(255) NULL,
+    LEDGER_TYPE varchar(255) NULL,
+    COMPANY varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_NAMEACCOUNT (
+    LEDGER varchar(20) NOT NULL,
+    ACCOUNT varchar(40) NOT NULL,
+    ADDRESSNAME varchar(255) NULL,
+    ADDRESS1 varchar(255) NULL,
+    ADDRESS2 varchar(255) NULL,
+    ADDRESS3 varchar(255) NULL,
+    POSTTOWN varchar(255) NULL,
+    POSTCODE1 varchar(255) NULL,
+    POSTCODE2 varchar(255) NULL,
+    COUNTY varchar(255) NULL,
+    COUNTRY varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    EMAILADDRESS varchar(255) NULL,
+    FAXNO varchar(255) NULL,
+    CONTACT varchar(255) NULL,
+    SALUTATION varchar(255) NULL,
+    FACTORLEDGER varchar(255) NULL,
+    FACTORACCOUNT varchar(255) NULL,
+    TAXCTRYCODE varchar(255) NULL,
+    PRENAME varchar(255) NULL,
+    TELEPHONE varchar(255) NULL,
+    TELEPHONE2 varchar(255) NULL,
+    ADDRESSCODE varchar(255) NULL,
+    DEFAULTADDRESS varchar(255) NULL,
+    RSCOMMENT varchar(255) NULL,
+    TAXNUMBER varchar(255) NULL,
+    ADDRESSFORMAT varchar(255) NULL,
+    USERNID varchar(255) NULL,
+    INPUTTIME datetime NULL,
+    URL varchar(255) NULL,
+    ADDRESSTYPE varchar(255) NULL,
+    SQSACCESS int NULL,
+    CONSTRAINT PK_SQSDBA_M_NAMEACCOUNT PRIMARY KEY (LEDGER, ACCOUNT)
+)
+GO
+
+CREATE TABLE SQSDBA.M_NAMEACCOUNT_EUR (
+    LEDGER varchar(20) NOT NULL,
+    ACCOUNT varchar(40) NOT NULL,
+    ADDRESSNAME varchar(255) NULL,
+    ADDRESS1 varchar(255) NULL,
+    ADDRESS2 varchar(255) NULL,
+    ADDRESS3 varchar(255) NULL,
+    POSTTOWN varchar(255) NULL,
+    POSTCODE1 varchar(255) NULL,
+    POSTCODE2 varchar(255) NULL,
+    COUNTY varchar(255) NULL,
+    COUNTRY varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    EMAILADDRESS varchar(255) NULL,
+    FAXNO varchar(255) NULL,
+    CONTACT varchar(255) NULL,
+    SALUTATION varchar(255) NULL,
+    FACTORLEDGER varchar(255) NULL,
+    FACTORACCOUNT varchar(255) NULL,
+    TAXCTRYCODE varchar(255) NULL,
+    PRENAME varchar(255) NULL,
+    TELEPHONE varchar(255) NULL,
+    TELEPHONE2 varchar(255) NULL,
+    ADDRESSCODE varchar(255) NULL,
+    DEFAULTADDRESS varchar(255) NULL,
+    RSCOMMENT varchar(255) NULL,
+    TAXNUMBER varchar(255) NULL,
+    ADDRESSFORMAT varchar(255) NULL,
+    USERNID varchar(255) NULL,
+    INPUTTIME datetime NULL,
+    URL varchar(255) NULL,
+    ADDRESSTYPE varchar(255) NULL,
+    SQSACCESS int NULL,
+    CONSTRAINT PK_SQSDBA_M_NAMEACCOUNT_EUR PRIMARY KEY (LEDGER, ACCOUNT)
+)
+GO
+
+CREATE TABLE SQSDBA.M_NAMEACCOUNT_GBP (
+    LEDGER varchar(20) NOT NULL,
+    ACCOUNT varchar(40) NOT NULL,
+    ADDRESSNAME varchar(255) NULL,
+    ADDRESS1 varchar(255) NULL,
+    ADDRESS2 varchar(255) NULL,
+    ADDRESS3 varchar(255) NULL,
+    POSTTOWN varchar(255) NULL,
+    POSTCODE1 varchar(255) NULL,
+    POSTCODE2 varchar(255) NULL,
+    COUNTY varchar(255) NULL,
+    COUNTRY varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    EMAILADDRESS varchar(255) NULL,
+    FAXNO varchar(255) NULL,
+    CONTACT varchar(255) NULL,
+    SALUTATION varchar(255) NULL,
+    FACTORLEDGER varchar(255) NULL,
+    FACTORACCOUNT varchar(255) NULL,
+    TAXCTRYCODE varchar(255) NULL,
+    PRENAME varchar(255) NULL,
+    TELEPHONE varchar(255) NULL,
+    TELEPHONE2 varchar(255) NULL,
+    ADDRESSCODE varchar(255) NULL,
+    DEFAULTADDRESS varchar(255) NULL,
+    RSCOMMENT varchar(255) NULL,
+    TAXNUMBER varchar(255) NULL,
+    ADDRESSFORMAT varchar(255) NULL,
+    USERNID varchar(255) NULL,
+    INPUTTIME datetime NULL,
+    URL varchar(255) NULL,
+    ADDRESSTYPE varchar(255) NULL,
+    SQSACCESS int NULL,
+    CONSTRAINT PK_SQSDBA_M_NAMEACCOUNT_GBP PRIMARY KEY (LEDGER, ACCOUNT)
+)
+GO
+
+CREATE TABLE SQSDBA.M_NAMEACCOUNT_USD (
+    LEDGER varchar(20) NOT NULL,
+    ACCOUNT varchar(40) NOT NULL,
+    ADDRESSNAME varchar(255) NULL,
+    ADDRESS1 varchar(255) NULL,
+    ADDRESS2 varchar(255) NULL,
+    ADDRESS3 varchar(255) NULL,
+    POSTTOWN varchar(255) NULL,
+    POSTCODE1 varchar(255) NULL,
+    POSTCODE2 varchar(255) NULL,
+    COUNTY varchar(255) NULL,
+    COUNTRY varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    EMAILADDRESS varchar(255) NULL,
+    FAXNO varchar(255) NULL,
+    CONTACT varchar(255) NULL,
+    SALUTATION varchar(255) NULL,
+    FACTORLEDGER varchar(255) NULL,
+    FACTORACCOUNT varchar(255) NULL,
+    TAXCTRYCODE varchar(255) NULL,
+    PRENAME varchar(255) NULL,
+    TELEPHONE varchar(255) NULL,
+    TELEPHONE2 varchar(255) NULL,
+    ADDRESSCODE varchar(255) NULL,
+    DEFAULTADDRESS varchar(255) NULL,
+    RSCOMMENT varchar(255) NULL,
+    TAXNUMBER varchar(255) NULL,
+    ADDRESSFORMAT varchar(255) NULL,
+    USERNID varchar(255) NULL,
+    INPUTTIME datetime NULL,
+    URL varchar(255) NULL,
+    ADDRESSTYPE varchar(255) NULL,
+    SQSACCESS int NULL,
+    CONSTRAINT PK_SQSDBA_M_NAMEACCOUNT_USD PRIMARY KEY (LEDGER, ACCOUNT)
+)
+GO
+
+CREATE TABLE SQSDBA.M_NOMINAL (
+    NOMINAL varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    L3LEDGER varchar(255) NULL,
+    CURRENCY varchar(10) NULL,
+    EXTERNALALLOC varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    TYPE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_PARAMNUMS (
+    PARAMVALUE varchar(255) NULL,
+    PARAMKEY int NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_PAYLIST (
+    PAYLIST varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL,
+    DUEDATE datetime NULL,
+    AMOUNT float NULL,
+    CURRENCY varchar(10) NULL,
+    MEDIATYPE varchar(255) NULL,
+    MEDIADATE datetime NULL,
+    REMITTANCE varchar(255) NULL,
+    CRDOCTYPE varchar(255) NULL,
+    DOCDATE datetime NULL,
+    STATUS varchar(20) NULL,
+    SQSACCESS int NULL,
+    USERNID varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_PERIOD (
+    YEARCODE varchar(20) NULL,
+    PERIOD varchar(20) NULL,
+    PERIODEND datetime NULL,
+    COMPANYCODE varchar(10) NULL,
+    TITLE varchar(255) NULL,
+    SQSACCESS int NULL,
+    MNEMONIC varchar(255) NULL,
+    ACCESS int NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_TAXACCOUNT (
+    STARTDATE varchar(255) NULL,
+    ENDDATE varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    TAXSTATUS varchar(255) NULL,
+    AUTOMATIC varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_TRANTYPE (
+    TRANTYPE varchar(255) NULL,
+    TRANTYPETYPE varchar(255) NULL,
+    USAGE varchar(255) NULL,
+    SQSACCESS int NULL,
+    POPSOP int NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_USER (
+    USERNID varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    EMAILADDRESS varchar(255) NULL,
+    SQSUSERGROUP varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_USERFIELDS (
+    ID int NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SQSDBA.M_USERGROUP (
+    SQSUSERGROUP varchar(255) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    WRITEACCESS varchar(255) NULL
+)
+GO

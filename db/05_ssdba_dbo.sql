@@ -1,0 +1,329 @@
+-- SSDBA (Melviza) tables, and dbo tables: unqualified names (MELRETIX mode and the
+-- system-user tables) resolve to the default schema dbo.
+-- Columns are worked out from the SQL and DataRow use in src/.
+
+CREATE TABLE DBO.M_ACCOUNT (
+    ACCOUNT varchar(40) NULL,
+    LEDGER varchar(20) NULL,
+    TITLE varchar(255) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    ACCOUNTID varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE DBO.M_ACCOUNT_GBP (
+    TITLE varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    ACCOUNTID varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE DBO.M_COMPANY (
+    COMPANYCODE varchar(10) NULL,
+    TITLE varchar(255) NULL,
+    CURRENCY varchar(10) NULL,
+    ACCESSID int NULL,
+    SQSUSERGROUP varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_CURRENCY (
+    CURRENCY varchar(10) NOT NULL,
+    TITLE varchar(255) NULL,
+    ACCESS int NULL,
+    COMMID int NULL,
+    SYMBOL varchar(255) NULL,
+    DISPLAYDECIMALS smallint NULL,
+    RATEDECIMALS smallint NULL,
+    ID int NULL,
+    NODP smallint NULL,
+    SQSACCESS int NULL,
+    CONSTRAINT PK_DBO_M_CURRENCY PRIMARY KEY (CURRENCY)
+)
+GO
+
+CREATE TABLE DBO.M_DATABASE (
+    ID int NULL,
+    NAME varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_DATABASEACCESS (
+    ACCESS_LEVEL int NULL,
+    GROUP_ID int NULL,
+    DATABASE_ID int NULL,
+    APPLICATION varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_DOCTYPE (
+    REVERSAL varchar(255) NULL,
+    DOCTYPE varchar(255) NULL,
+    RANGETYPE varchar(255) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    TITLE varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_DOCUMENT (
+    DOCTYPE varchar(255) NULL,
+    DOCNUM varchar(30) NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE DBO.M_KEYS (
+    KEYLEDGER varchar(255) NULL,
+    KEYNAME varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_LEDGER (
+    LEDGER varchar(20) NULL,
+    TITLE varchar(255) NULL,
+    TYPE varchar(255) NULL,
+    LEDGER_TYPE varchar(255) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    COMPANY varchar(10) NULL,
+    COMPANYCODE varchar(10) NULL,
+    NOMINAL varchar(255) NULL,
+    KEYNAME varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_NAMEACCOUNT_GBP (
+    LEDGER varchar(20) NOT NULL,
+    ACCOUNT varchar(40) NOT NULL,
+    ADDRESSNAME varchar(255) NULL,
+    ADDRESS1 varchar(255) NULL,
+    ADDRESS2 varchar(255) NULL,
+    ADDRESS3 varchar(255) NULL,
+    POSTTOWN varchar(255) NULL,
+    POSTCODE1 varchar(255) NULL,
+    POSTCODE2 varchar(255) NULL,
+    COUNTY varchar(255) NULL,
+    COUNTRY varchar(255) NULL,
+    CREDITLIMIT float NULL,
+    TURNOVERLIMIT float NULL,
+    EMAILADDRESS varchar(255) NULL,
+    FAXNO varchar(255) NULL,
+    CONTACT varchar(255) NULL,
+    SALUTATION varchar(255) NULL,
+    FACTORLEDGER varchar(255) NULL,
+    FACTORACCOUNT varchar(255) NULL,
+    TAXCTRYCODE varchar(255) NULL,
+    PRENAME varchar(255) NULL,
+    TELEPHONE varchar(255) NULL,
+    TELEPHONE2 varchar(255) NULL,
+    ADDRESSCODE varchar(255) NULL,
+    DEFAULTADDRESS varchar(255) NULL,
+    RSCOMMENT varchar(255) NULL,
+    TAXNUMBER varchar(255) NULL,
+    ADDRESSFORMAT varchar(255) NULL,
+    USERNID varchar(255) NULL,
+    INPUTTIME datetime NULL,
+    URL varchar(255) NULL,
+    ADDRESSTYPE varchar(255) NULL,
+    SQSACCESS int NULL,
+    CONSTRAINT PK_DBO_M_NAMEACCOUNT_GBP PRIMARY KEY (LEDGER, ACCOUNT)
+)
+GO
+
+CREATE TABLE DBO.M_NOMINAL (
+    NOMINAL varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL,
+    INPUTALLOWED varchar(255) NULL,
+    LEDGER varchar(20) NULL,
+    L3LEDGER varchar(255) NULL,
+    CURRENCY varchar(10) NULL,
+    EXTERNALALLOC varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    TYPE varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_PARAMNUMS (
+    PARAMVALUE varchar(255) NULL,
+    PARAMKEY int NULL
+)
+GO
+
+CREATE TABLE DBO.M_PERIOD (
+    YEARCODE varchar(20) NULL,
+    PERIOD varchar(20) NULL,
+    PERIODEND datetime NULL,
+    COMPANYCODE varchar(10) NULL,
+    TITLE varchar(255) NULL,
+    SQSACCESS int NULL,
+    MNEMONIC varchar(255) NULL,
+    ACCESS int NULL
+)
+GO
+
+CREATE TABLE DBO.M_TAXACCOUNT (
+    LEDGER varchar(20) NULL,
+    ACCOUNT varchar(40) NULL,
+    TAXSTATUS varchar(255) NULL,
+    AUTOMATIC varchar(255) NULL,
+    ENDDATE varchar(255) NULL,
+    STARTDATE varchar(255) NULL,
+    COMPANYCODE varchar(10) NULL
+)
+GO
+
+CREATE TABLE DBO.M_USER (
+    USERID varchar(40) NULL,
+    TITLE varchar(255) NULL,
+    EMAILADDR varchar(255) NULL,
+    GROUP_ID int NULL,
+    USERNID varchar(255) NULL,
+    EMAILADDRESS varchar(255) NULL,
+    SQSUSERGROUP varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.M_USERGROUP (
+    USERGROUP varchar(255) NULL,
+    ID int NULL,
+    SQSUSERGROUP varchar(255) NULL,
+    ACCESS int NULL,
+    SQSACCESS int NULL,
+    WRITEACCESS varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.TBLSYSTEMUSER (
+    SYSTEMUSERID varchar(255) NULL,
+    USERLOGIN varchar(255) NULL
+)
+GO
+
+CREATE TABLE DBO.TBLSYSTEMUSERS (
+    USERNAME varchar(255) NULL,
+    CAN_MAINT_USERS varchar(255) NULL,
+    LOGGED_ON_AT varchar(255) NULL,
+    STATUS varchar(20) NULL,
+    USER_NAME varchar(255) NULL,
+    USERNEEDSOFFICELICENCE varchar(255) NULL,
+    USERLOGGEDONAT varchar(255) NULL,
+    USERCANMAINTUSERS varchar(255) NULL,
+    USERPASSWORD varchar(255) NULL
+)
+GO
+
+CREATE TABLE SSDBA.D_APPLIED_UPDATES (
+    UPDATE_NAME varchar(255) NULL,
+    APPLIED_DATE datetime NULL
+)
+GO
+
+CREATE TABLE SSDBA.D_REPORT_USERS (
+
+)
+GO
+
+CREATE TABLE SSDBA.D_TIMESHEET (
+    TIMESHEET_DETAIL_ID int IDENTITY(1,1) NOT NULL,
+    TIMESHEET_ID int NULL,
+    WORK_DATE datetime NULL,
+    AUTHORISOR varchar(255) NULL,
+    JOB_REFERENCE varchar(255) NULL,
+    STANDARD_HOURS float NULL,
+    OVERTIME_HOURS float NULL,
+    MATE_NAME varchar(255) NULL,
+    MATE_STANDARD_HOURS float NULL,
+    MATE_OVERTIME_HOURS float NULL,
+    STATUS varchar(20) NULL,
+    WORK_STATUS varchar(255) NULL,
+    MATE_WORK_STATUS varchar(255) NULL,
+    CONSTRAINT PK_SSDBA_D_TIMESHEET PRIMARY KEY (TIMESHEET_DETAIL_ID)
+)
+GO
+
+CREATE TABLE SSDBA.M_EMPLOYEE (
+    EMPLOYEE_ID int IDENTITY(1,1) NOT NULL,
+    TRADER_LOGON varchar(255) NULL,
+    TRADER_EMPLOYEE_ID int NULL,
+    EMAIL varchar(255) NULL,
+    MOBILE varchar(255) NULL,
+    TITLE varchar(255) NULL,
+    FIRST_NAME varchar(255) NULL,
+    MID_INIT varchar(255) NULL,
+    SURNAME varchar(255) NULL,
+    ADDRESS1 varchar(255) NULL,
+    ADDRESS2 varchar(255) NULL,
+    ADDRESS3 varchar(255) NULL,
+    POSTTOWN varchar(255) NULL,
+    COUNTY varchar(255) NULL,
+    POSTCODE varchar(255) NULL,
+    COUNTRY varchar(255) NULL,
+    TELEPHONE varchar(255) NULL,
+    SALUTATION varchar(255) NULL,
+    STATUS varchar(20) NULL,
+    CONSTRAINT PK_SSDBA_M_EMPLOYEE PRIMARY KEY (EMPLOYEE_ID)
+)
+GO
+
+CREATE TABLE SSDBA.M_PROD_SYSTEM_USER (
+    PERSON_ID int IDENTITY(1,1) NOT NULL,
+    STATUS varchar(20) NULL,
+    PERSON_NAME varchar(255) NULL,
+    BARCODE varchar(255) NULL,
+    JOB_TITLE varchar(255) NULL,
+    USER_NAME varchar(255) NULL,
+    PASSWORD varchar(255) NULL,
+    DATABASE_NAME varchar(255) NULL,
+    SERVER_NAME varchar(255) NULL,
+    ACCESS_LEVEL int NULL,
+    CONSTRAINT PK_SSDBA_M_PROD_SYSTEM_USER PRIMARY KEY (PERSON_ID)
+)
+GO
+
+CREATE TABLE SSDBA.M_REPORT_DEFINITIONS (
+    REPORT_ID int NULL,
+    REPORT_NAME varchar(255) NULL,
+    REPORT_FILE varchar(255) NULL
+)
+GO
+
+CREATE TABLE SSDBA.M_TIMESHEET (
+    TIMESHEET_ID int IDENTITY(1,1) NOT NULL,
+    FILE_NAME varchar(255) NULL,
+    TRADER_EMPLOYEE_ID int NULL,
+    BORIS_EMPLOYEE_ID int NULL,
+    JANICE_EMPLOYEE_ID int NULL,
+    JANICE_EMPLOYEE_CODE varchar(255) NULL,
+    CUSTOMER_CODE varchar(255) NULL,
+    CUSTOMER_ORDER_CODE varchar(255) NULL,
+    OUR_ORDER_CODE varchar(255) NULL,
+    WEEK_COMMENCING datetime NULL,
+    WEEK_ENDING datetime NULL,
+    DAYS_WORKED float NULL,
+    DAYS_HOLIDAY float NULL,
+    DAYS_SICK float NULL,
+    OVERTIME_DAYS float NULL,
+    OVERTIME_HOURS float NULL,
+    MATE_NAME varchar(255) NULL,
+    MATE_DAYS_WORKED float NULL,
+    MATE_DAYS_HOLIDAY float NULL,
+    MATE_DAYS_SICK float NULL,
+    MATE_OVERTIME_DAYS float NULL,
+    MATE_OVERTIME_HOURS float NULL,
+    STATUS varchar(20) NULL,
+    CONSTRAINT PK_SSDBA_M_TIMESHEET PRIMARY KEY (TIMESHEET_ID)
+)
+GO
