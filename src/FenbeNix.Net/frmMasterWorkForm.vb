@@ -23,6 +23,8 @@ Namespace Global.FenbeNix.Net
 
         Private mstrWebHelpURL As String = ""
         Private mblnTopBitsVisible As Boolean = True
+        Private mblnActionButtonVisible As Boolean = True
+        Private mblnActionButtonSet As Boolean = False
 
         Public Sub New()
             MyBase.New()
@@ -150,16 +152,27 @@ Namespace Global.FenbeNix.Net
         End Property
 
         ''' <summary>
-        ''' Whether the action button (which raises TakeActionNow) is shown.
+        ''' Whether the action button (which raises TakeActionNow) is shown. Unless set, it shows
+        ''' only when the form handles TakeActionNow.
         ''' </summary>
         Public Property ActionButtonVisible() As Boolean
             Get
-                Return btnAction.Visible
+                Return mblnActionButtonVisible
             End Get
             Set(ByVal value As Boolean)
+                mblnActionButtonSet = True
+                mblnActionButtonVisible = value
                 btnAction.Visible = value
             End Set
         End Property
+
+        Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+            If Not mblnActionButtonSet Then
+                mblnActionButtonVisible = (TakeActionNowEvent IsNot Nothing)
+                btnAction.Visible = mblnActionButtonVisible
+            End If
+            MyBase.OnLoad(e)
+        End Sub
 
         Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
             MyBase.OnTextChanged(e)
