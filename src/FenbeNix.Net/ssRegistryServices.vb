@@ -14,6 +14,9 @@ Namespace Global.FenbeNix.Net
 
         Private Function FullKey(ByVal strKey As String) As String
             Dim strWork As String = If(strKey, "").Trim("\"c)
+            Do While strWork.Contains("\\")
+                strWork = strWork.Replace("\\", "\")
+            Loop
             If strWork.StartsWith("Software\", StringComparison.OrdinalIgnoreCase) OrElse
                strWork.Equals("Software", StringComparison.OrdinalIgnoreCase) Then
                 Return strWork
