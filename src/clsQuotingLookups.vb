@@ -77,7 +77,7 @@ Public Class clsQuotingLookups
             strSQL = strSQL & " APPLIES_TO," & vbCrLf
             strSQL = strSQL & " CODE_FIND," & vbCrLf
             strSQL = strSQL & " ISNULL(CODE_REPLACE,'') AS CODE_REPLACE," & vbCrLf
-            strSQL = strSQL & " ISNULL(UPLIFT,0) AS UPLIFT" & vbCrLf
+            strSQL = strSQL & " UPLIFT" & vbCrLf
             strSQL = strSQL & " FROM PCSDBA.M_ITEM_TYPE_PRICING_RULES" & vbCrLf
             strSQL = strSQL & " WHERE COMPANY = @COMPANY" & vbCrLf
             strSQL = strSQL & " AND PRICE_LIST_ID = @PRICE_LIST_ID" & vbCrLf
@@ -106,13 +106,13 @@ Public Class clsQuotingLookups
                     intPart = CInt(Val(objRow("APPLIES_TO") & "")) - 1
                     If intPart >= 0 And intPart <= strItemIDParts.GetUpperBound(0) Then
                         If strFind <> "" AndAlso InStr(strItemIDParts(intPart), strFind) > 0 Then
-                            dblReturn = dblReturn * (1 + CDbl(objRow("UPLIFT")) / 100)
+                            dblReturn = dblReturn * (1 + Val(objRow("UPLIFT") & "") / 100)
                             If CStr(objRow("CODE_REPLACE")) <> "" Then
                                 strItemIDParts(intPart) = Replace(strItemIDParts(intPart), strFind, CStr(objRow("CODE_REPLACE")))
                             End If
                         End If
                     ElseIf strFind <> "" AndAlso InStr(Join(strItemIDParts, strSeparator), strFind) > 0 Then
-                        dblReturn = dblReturn * (1 + CDbl(objRow("UPLIFT")) / 100)
+                        dblReturn = dblReturn * (1 + Val(objRow("UPLIFT") & "") / 100)
                         If CStr(objRow("CODE_REPLACE")) <> "" Then
                             strItemIDParts = Split(Replace(Join(strItemIDParts, strSeparator), strFind, CStr(objRow("CODE_REPLACE"))), strSeparator)
                         End If

@@ -1,0 +1,178 @@
+' P10 other business classes: jobs J167-J217, each run as a calling program runs it against the SQL
+' Server stand-in (and, for SFTP, Debian's OpenSSH server on 127.0.0.1).
+Imports System.IO
+
+Public Class P10BusinessTests
+
+    Private ReadOnly dl As clsDatabaseLogon = Logon()
+
+    Private Sub MakeItem(item As String, status As String, salesUom As String)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = @p1", Company, item)
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = @p1", Company, item)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STATUS, SALES_UOM, SKU_UNITS, STOCK_ITEM) VALUES (@p0, @p1, @p2, @p3, 'TEA', 'Y')", Company, item, status, salesUom)
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, DESCRIPTION) VALUES (@p0, @p1, 'SA', @p2)", Company, item, "Sales " & item)
+    End Sub
+
+    <Fact>
+    Public Sub J168_ElementTypeAndValue_SaveRetrieve()
+        Exec("DELETE FROM DSDBA.ELEMENT_TYPES WHERE ELEMENT_TYPE = 'TCOL'")
+        Exec("DELETE FROM DSDBA.ELEMENT_VALUES WHERE ELEMENT_TYPE = 'TCOL'")
+        Dim t As New clsDynamicElementType With {.ConnectString = dl.ConnectString, .ElementType = "TCOL", .Company = Company, .ElementSeq = 1, .Description = "Colour",
+            .Status = "A", .RequiredType = "M", .ItemDescFlag = "Y", .ItemPriceFlag = "N", .ItemIdFlag = "Y"}
+        Assert.True(t.Save(), t.ErrorMessage)
+        Dim v As New clsDynamicElementValue With {.ConnectString = dl.ConnectString, .ElementType = "TCOL", .ElementValue = "RED", .Company = Company, .Description = "Red", .Status = "A", .DisplaySeq = 1}
+        Assert.True(v.Save(), v.ErrorMessage)
+        Dim r As New clsDynamicElementValue With {.ConnectString = dl.ConnectString, .ElementType = "TCOL", .ElementValue = "RED", .Company = Company}
+        Assert.True(r.Retrieve())
+        Assert.Equal("Red", r.Description)
+    End Sub
+
+    <Fact>
+    Public Sub J173_CheckStandardItemStatus()
+        MakeItem("TSTA", "A", "EA")
+        MakeItem("TSTB", "A", "")
+        MakeItem("TSTC", "I", "EA")
+        Assert.Equal(1S, clsDynamicItem.CheckStandardItemStatus(dl.ConnectString, Company, "TSTA", "SA"))
+        Assert.Equal(3S, clsDynamicItem.CheckStandardItemStatus(dl.ConnectString, Company, "TSTB", "SA"))
+        Assert.Equal(0S, clsDynamicItem.CheckStandardItemStatus(dl.ConnectString, Company, "TSTC", "SA"))
+        Assert.Equal(-1S, clsDynamicItem.CheckStandardItemStatus(dl.ConnectString, Company, "TSTNONE", "SA"))
+    End Sub
+
+    <Fact>
+    Public Sub J176_ItemTypePrice_WithPricingRule()
+        Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_PRICING WHERE COMPANY = @p0", Company)
+        Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_PRICING_RULES WHERE COMPANY = @p0", Company)
+        Exec("INSERT INTO PCSDBA.M_ITEM_TYPE_PRICING (COMPANY, TEST_SEQ, ITEM_TYPE, MATERIAL, BASE_PRICE, PRICE_LIST_ID) VALUES (@p0, 1, 'ABS', 'S', 100, 1)", Company)
+        Dim rule As New clsItemTypePricingRule With {.ConnectString = dl.ConnectString, .Company = Company, .PriceListId = 1, .ItemType = "AB%", .AppliesTo = "2", .CodeFind = "10", .Uplift = 10}
+        Assert.True(rule.Save() > 0, rule.ErrorMessage)
+        Assert.Equal(110.0, clsItemTypePrice.GetItemTypePrice(dl, 1, "ABS-10-20-30", "-", False), 4)
+        Assert.Equal(100.0, clsItemTypePrice.GetItemTypePrice(dl, 1, "ABS-11-20-30", "-", False), 4)
+        Assert.Equal(0.0, clsItemTypePrice.GetItemTypePrice(dl, 2, "ABS-10-20-30", "-", False), 4)
+    End Sub
+
+    <Fact>
+    Public Sub J177_BillOfMaterials_HeaderAndDetails()
+        Exec("DELETE FROM DSDBA.BOM_HEADER WHERE ITEM_ID = 'TBOM'")
+        Exec("DELETE FROM DSDBA.BOM_DETAILS WHERE ITEM_ID = 'TBOM'")
+        Dim h As New clsBOMHeader With {.ConnectString = dl.ConnectString, .ItemId = "TBOM", .Company = Company, .BomSeq = 1, .EffectiveFrom = Date.Today}
+        Assert.True(h.Save(), h.ErrorMessage)
+        For Each part In {"TP1", "TP2"}
+            Dim d As New clsBOMDetail With {.ConnectString = dl.ConnectString, .ItemId = "TBOM", .Company = Company, .BomSeq = 1, .MadeFromItemId = part, .Quantity = 2}
+            Assert.True(d.Save(), d.ErrorMessage)
+        Next
+        Dim r As New clsBOMHeader With {.ConnectString = dl.ConnectString, .ItemId = "TBOM", .Company = Company, .BomSeq = 1}
+        Assert.True(r.Retrieve())
+        r.LoadDetailsFromDatabase()
+        Assert.Equal(2, CInt(r.ItemCount()))
+        Assert.Equal(2, CInt(r.SubItemCount))
+    End Sub
+
+    <Fact>
+    Public Sub J185_CsvExport_HeaderAndQuotedLines()
+        Exec("DELETE FROM PCSDBA.D_CSV_MAPPING WHERE MAPPING_ID = 901")
+        Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_ELEMENTS WHERE MAPPING_ID = 901")
+        Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_FIELDS WHERE MAPPING_FIELD_ID IN (9011, 9012, 9013)")
+        Exec("INSERT INTO PCSDBA.D_CSV_MAPPING (MAPPING_ID, MAPPING_TYPE, MAPPING_ACCOUNT, MAPPING_DOCTYPE, STATUS, MAPPING_OWNER, MAPPING_NAME) VALUES (901, 'E', 'TCSV', 'SI', 'A', 'T', 'Test')")
+        Exec("INSERT INTO PCSDBA.D_CSV_MAPPING_FIELDS (MAPPING_FIELD_NAME, MAPPING_FIELD_LEVEL, MAPPING_FIELD_ID, STATUS) VALUES ('DOCUMENT_DATE', 'H', 9011, 'A'), ('OTHERS', 'I', 9012, 'A'), ('QUANTITY', 'I', 9013, 'A')")
+        Exec("INSERT INTO PCSDBA.D_CSV_MAPPING_ELEMENTS (MAPPING_ID, YOUR_FIELD_NAME, OUR_FIELD_MAPPING_ID, FIELD_SEQUENCE) VALUES (901, 'Date', 9011, 1), (901, 'Spare', 9012, 2), (901, 'Qty', 9013, 3)")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'TCSV1'")
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'TCSV1'")
+        Exec("DELETE FROM DSDBA.UNITS_OF_MEASURE WHERE UOM_CODE = 'TEA'")
+        Exec("INSERT INTO DSDBA.UNITS_OF_MEASURE (UOM_CODE, SYMBOL, DESCRIPTION, CONV_FACTOR) VALUES ('TEA', 'ea', 'Each', 1)")
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_DATE) VALUES (@p0, 'TCSV1', @p1)", Company, #3/4/2024#)
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, UOM_CODE, QUANTITY) VALUES (@p0, 'TCSV1', 'X1', 0, 'TEA', 5)", Company)
+        Dim file = Path.Combine(Path.GetTempPath(), "fnx-csv-" & Guid.NewGuid().ToString("N") & ".csv")
+        Dim m As New clsCSVMapping With {.ConnectString = dl.ConnectString, .MappingType = "E", .MappingAccount = "TCSV", .MappingDoctype = "SI", .DocumentNo = "TCSV1"}
+        Assert.True(m.RetrieveHeader(), m.ErrorMessage)
+        m.CreateFile(file)
+        Assert.True(m.WriteHeaderRow(), m.ErrorMessage)
+        Assert.True(m.WriteDataRows(), m.ErrorMessage)
+        m.Closefile()
+        Dim lines = IO.File.ReadAllLines(file)
+        Assert.Equal("""Date"",""Spare"",""Qty""", lines(0))
+        Assert.Equal("""2024-03-04"","""",""5""", lines(1))
+    End Sub
+
+    <Fact>
+    Public Sub J196_Prototype_TemplateFoundByLabel()
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'TPL'", Company)
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE, AUTO_INCREMENT, GOODS_OR_SERVICE, START_RANGE, END_RANGE, AUTHORISED, COMMITMENTS) VALUES (@p0, 'SO', 'Sales order', 'TPL', 'P', 'Y', 'G', 1, 9, 'N', 'N')", Company)
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE, AUTO_INCREMENT, GOODS_OR_SERVICE, START_RANGE, END_RANGE, AUTHORISED, COMMITMENTS) VALUES (@p0, 'SO', 'Order template', 'TPL', 'T', 'Y', 'G', 1, 9, 'N', 'N')", Company)
+        Dim p As New clsPrototype With {.ConnectString = dl.ConnectString, .Company = Company}
+        Assert.True(p.RetrieveTemplateFromLabel("TPL"))
+        Assert.Equal("Order template", p.DocumentTitle)
+        Assert.True(p.PrototypeNo > 0)
+        Assert.False(New clsPrototype With {.ConnectString = dl.ConnectString, .Company = Company}.RetrieveTemplateFromLabel("NONE"))
+    End Sub
+
+    <Fact>
+    Public Sub J198_PrwTask_SaveReturnsNewId()
+        Dim t As New clsPRWTask With {.ConnectString = dl.ConnectString, .TaskName = "Check stock"}
+        Dim id = t.Save()
+        Assert.True(id > 0, t.ErrorMessage)
+        Assert.Equal(id, t.TaskId)
+        t.TaskName = "Check stock again"
+        Assert.Equal(id, t.Save())
+        Assert.Equal("Check stock again", Scalar("SELECT TASK_NAME FROM DSDBA.PRW_TASKS WHERE TASK_ID = @p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub J206_Sftp_UploadAndDownload()
+        Dim port = StartSftpServer()
+        Dim work = Path.Combine(Path.GetTempPath(), "fnx-sftp-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(work)
+        Dim local = Path.Combine(work, "order.csv")
+        File.WriteAllText(local, "a,b")
+        Dim s As New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = SftpUser, .FTPPassword = SftpPassword}
+        Assert.True(s.UploadViaRebexSFTP(local, SftpFolder & "/out"), s.ErrorMessage)
+        Assert.Equal("a,b", File.ReadAllText(SftpFolder & "/out/order.csv"))
+        Dim incoming = Path.Combine(work, "in")
+        Assert.True(s.DownloadViaRebexSFTP(incoming, SftpFolder & "/out"), s.ErrorMessage)
+        Assert.Equal("a,b", File.ReadAllText(Path.Combine(incoming, "order.csv")))
+        Assert.False(New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = SftpUser, .FTPPassword = "wrong"}.UploadViaRebexSFTP(local, SftpFolder))
+    End Sub
+
+    <Fact>
+    Public Sub J216_WorksOrderAllocation_DeleteForDocument()
+        Exec("DELETE FROM DSDBA.WORKS_ORDER_ALLOCS WHERE DOCUMENT_NO = 'TWO1'")
+        Dim a As New clsWorksOrderAllocation With {.ConnectString = dl.ConnectString, .Authorised = True, .ItemId = "TC1", .Company = Company, .Description = "Component",
+            .DocumentNo = "TWO1", .ParentItemId = "TP", .ParentItemSeq = 0, .Quantity = 3, .UomCode = "TEA", .QtyPerUnit = 1}
+        Assert.True(a.Save(), a.ErrorMessage)
+        Assert.True(a.Retrieve())
+        Assert.True(a.DeleteForDocument())
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.WORKS_ORDER_ALLOCS WHERE DOCUMENT_NO = 'TWO1'")))
+    End Sub
+
+    <Fact>
+    Public Sub J217_WorksOrderUpdate_SaveRetrieveAndItems()
+        Exec("DELETE FROM DSDBA.WRKS_ORD_UPDATES WHERE DOCUMENT_NO = 'TWO2'")
+        Dim u As New clsWorksOrderUpdate With {.ConnectString = dl.ConnectString, .DocumentNo = "TWO2", .UpdateNo = 1, .DocumentDate = Date.Today,
+            .Creator = "tester", .StartDate = Date.Today, .Status = "O"}
+        Assert.True(u.Save(), u.ErrorMessage)
+        u.AddItem(1)
+        u.AddItem(2)
+        Assert.Equal(2, CInt(u.ItemCount()))
+        Assert.Equal("2", u(2).Row)
+        Dim r As New clsWorksOrderUpdate With {.ConnectString = dl.ConnectString, .DocumentNo = "TWO2", .UpdateNo = 1}
+        Assert.True(r.Retrieve())
+        Assert.Equal("tester", r.Creator)
+    End Sub
+
+    Private Const SftpUser As String = "fnxsftp"
+    Private Const SftpPassword As String = "Sftp-Test-1"
+    Private Const SftpFolder As String = "/home/fnxsftp"
+
+    ''' <summary>Makes the SFTP user and its folder and starts an OpenSSH server for it on 127.0.0.1:2222.</summary>
+    Private Shared Function StartSftpServer() As Integer
+        Dim script = "id " & SftpUser & " >/dev/null 2>&1 || useradd -m -s /bin/bash " & SftpUser & "; " &
+                     "echo '" & SftpUser & ":" & SftpPassword & "' | chpasswd; " &
+                     "mkdir -p " & SftpFolder & "/out /run/sshd; chown -R " & SftpUser & " " & SftpFolder & "; " &
+                     "printf 'Port 2222\nListenAddress 127.0.0.1\nHostKey /etc/ssh/ssh_host_ed25519_key\nPasswordAuthentication yes\nUsePAM yes\nPidFile /tmp/fnx-sshd.pid\nSubsystem sftp internal-sftp\n' > /tmp/fnx-sshd_config; " &
+                     "[ -f /etc/ssh/ssh_host_ed25519_key ] || ssh-keygen -A >/dev/null; " &
+                     "if ! (kill -0 $(cat /tmp/fnx-sshd.pid 2>/dev/null) 2>/dev/null); then /usr/sbin/sshd -f /tmp/fnx-sshd_config; sleep 1; fi"
+        Using p = Process.Start(New ProcessStartInfo("bash", "-c """ & script & """") With {.UseShellExecute = False})
+            p.WaitForExit()
+        End Using
+        Return 2222
+    End Function
+End Class
