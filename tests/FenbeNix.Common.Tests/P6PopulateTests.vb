@@ -1,0 +1,127 @@
+' P6: clsTaltavelPopulate fills real controls (under Xvfb) from rows the test makes; clsTaltavelSearches returns
+' what is picked in its dialog.
+Public Class P6PopulateTests
+
+    ''' <summary>A control on a (hidden) form, so data binding works as it does in a calling program.</summary>
+    Private Shared Function OnForm(Of T As {Control, New})() As T
+        Dim c As New T
+        Dim f As New Form
+        f.Controls.Add(c)
+        c.BindingContext = New BindingContext()
+        Return c
+    End Function
+
+    ''' <summary>Once a dialog of type T is up, runs act on it (from a timer, inside its modal loop).</summary>
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim tm As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler tm.Tick, Sub()
+                                For Each f As Form In Application.OpenForms
+                                    If TypeOf f Is T Then
+                                        tm.Stop()
+                                        act(CType(f, T))
+                                        Exit For
+                                    End If
+                                Next
+                            End Sub
+        tm.Start()
+    End Sub
+
+    Private Shared Sub PickRow(f As Form, text As String)
+        Dim lv = Ctl(Of ListView)(f, "lvwSearch")
+        For Each it As ListViewItem In lv.Items
+            If it.Text = text Then it.Selected = True
+        Next
+        f.DialogResult = DialogResult.OK
+    End Sub
+
+    ' J46: a fixed status list bound to CODE/DESCRIPTION with the placeholder first.
+    <Fact> Public Sub StatusComboHasPlaceholderThenStatuses()
+        Dim cbo = OnForm(Of ComboBox)()
+        clsTaltavelPopulate.PopulateStatusControl("*", False, Nothing, cbo)
+        Assert.Equal("XX", CStr(cbo.SelectedValue))
+        Assert.Equal("<Select Status>", cbo.Text)
+        Assert.True(cbo.Items.Count > 1)
+    End Sub
+
+    ' J48: a location combo lists the company's locations after '<Select Location>'; forced 'All' is selected by value.
+    <Fact> Public Sub LocationComboSelectsAllLocationsWhenForced()
+        Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = @p0", Company)
+        Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, GROUP_ITEM, PARENT_LOCATION, STATUS) VALUES (@p0, 'P6WH', 'Warehouse', 'Y', 'ROOT', 'A')", Company)
+        Dim cbo = OnForm(Of ComboBox)()
+        Dim dl = Logon()
+        clsTaltavelPopulate.PopulateLocationCombo(dl, cbo, True, False, Nothing, True, True)
+        Assert.Equal(4, cbo.Items.Count)
+        Assert.Equal("ALL", CStr(cbo.SelectedValue))
+        clsTaltavelPopulate.PopulateLocationCombo(dl, cbo, False)
+        Assert.Equal("P6WH", CStr(cbo.SelectedValue))
+    End Sub
+
+    ' Message masters: value MESSAGE_ID, text MESSAGE_NAME, sorted, filtered by type when asked.
+    <Fact> Public Sub MessageListShowsNamesWithIds()
+        Exec("DELETE FROM PCSDBA.M_MESSAGE_MASTERS WHERE MESSAGE_NAME LIKE 'P6%'")
+        Exec("INSERT INTO PCSDBA.M_MESSAGE_MASTERS (MESSAGE_ID, MESSAGE_NAME, MESSAGE_TYPE) VALUES (96002, 'P6 Zulu', 'I'), (96001, 'P6 Alpha', 'S')")
+        Dim lst = OnForm(Of ListBox)()
+        clsTaltavelPopulate.PopulateMessageList(Logon(), lst, "")
+        Assert.Equal(-1, lst.SelectedIndex)
+        Dim names = Enumerable.Range(0, lst.Items.Count).Select(Function(i) lst.GetItemText(lst.Items(i))).Where(Function(n) n.StartsWith("P6")).ToArray()
+        Assert.Equal({"P6 Alpha", "P6 Zulu"}, names)
+        lst.SelectedIndex = Array.IndexOf(Enumerable.Range(0, lst.Items.Count).Select(Function(i) lst.GetItemText(lst.Items(i))).ToArray(), "P6 Zulu")
+        Assert.Equal(96002, CInt(lst.SelectedValue))
+        clsTaltavelPopulate.PopulateMessageList(Logon(), lst, "S")
+        Assert.DoesNotContain("P6 Zulu", Enumerable.Range(0, lst.Items.Count).Select(Function(i) lst.GetItemText(lst.Items(i))))
+    End Sub
+
+    ' Languages as CODE/DESCRIPTION, with the select row first when asked.
+    <Fact> Public Sub LanguagesTable()
+        Exec("DELETE FROM PCSDBA.M_LANGUAGES WHERE LANGUAGE_CODE IN ('en', 'cy')")
+        Exec("INSERT INTO PCSDBA.M_LANGUAGES (LANGUAGE_CODE, LANGUAGAE_NAME) VALUES ('en', 'English'), ('cy', 'Welsh')")
+        Dim dt = clsTaltavelPopulate.GetLanguages(Logon(), True)
+        Assert.Equal({"CODE", "DESCRIPTION"}, dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal("<Select Language>", CStr(dt.Rows(0)("DESCRIPTION")))
+        Assert.Equal(1, dt.Select("CODE = 'en' AND DESCRIPTION = 'English'").Length)
+        Assert.Equal(0, clsTaltavelPopulate.GetLanguages(Logon(), False).Select("CODE = ''").Length)
+    End Sub
+
+    ' One tree node per year, newest first; plain Active/Inactive status items.
+    <Fact> Public Sub YearTreeAndSimpleStatus()
+        Exec("DELETE FROM DSDBA.PERIOD WHERE COMPANY = @p0", Company)
+        For Each p In {"Y24|2024-12-31", "Y25|2025-06-30", "Y25|2025-12-31", "Y26|2026-12-31"}
+            Dim a = p.Split("|"c)
+            Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY) VALUES (@p0, '01', 'x', @p1, 'x', @p2)", a(0), Date.Parse(a(1)), Company)
+        Next
+        Dim tv = OnForm(Of TreeView)()
+        clsTaltavelPopulate.PopulateTaltavelYearTreeview(Logon(), tv, True)
+        Assert.Equal({"Y26", "Y25", "Y24"}, tv.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+        clsTaltavelPopulate.PopulateTaltavelYearTreeview(Logon(), tv, False)
+        Assert.Equal("Y24", tv.Nodes(0).Text)
+
+        Dim cbo = OnForm(Of ComboBox)()
+        clsTaltavelPopulate.PopulateSimpleStatusCombo(cbo)
+        Assert.Equal({"Active", "Inactive"}, cbo.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToArray())
+    End Sub
+
+    ' J61: the account search lists input-allowed accounts of the ledger and returns the one picked; "" when cancelled.
+    <Fact> Public Sub AccountSearchReturnsPickedCode()
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P6L'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE, INPUTALLOWED) VALUES ('P6L', 'ACME', 'Acme Ltd', 'Y'), ('P6L', 'SHUT', 'Closed Ltd', 'N'), ('P6L', 'BETA', 'Beta plc', 'Y')")
+        Dim shown As String() = Nothing
+        WhenShown(Of frmSearchListDouble)(Sub(f)
+                                              shown = Ctl(Of ListView)(f, "lvwSearch").Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+                                              PickRow(f, "BETA")
+                                          End Sub)
+        Assert.Equal("BETA", clsTaltavelSearches.ShowAccountSearch(Logon(), "P6L", "customer"))
+        Assert.Equal({"ACME", "BETA"}, shown.OrderBy(Function(s) s).ToArray())
+
+        WhenShown(Of frmSearchListDouble)(Sub(f) f.DialogResult = DialogResult.Cancel)
+        Assert.Equal("", clsTaltavelSearches.ShowAccountSearch(Logon(), "P6L"))
+    End Sub
+
+    ' J61: the duplicate-item selector shows the given codes in one column and returns the one picked.
+    <Fact> Public Sub DuplicateItemSelectorReturnsPickedItem()
+        WhenShown(Of frmSearchListSingle)(Sub(f) PickRow(f, "WIDGET-2"))
+        Assert.Equal("WIDGET-2", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1", "WIDGET-2"}, "item"))
+        WhenShown(Of frmSearchListSingle)(Sub(f) f.DialogResult = DialogResult.Cancel)
+        Assert.Equal("", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1"}))
+    End Sub
+
+End Class
