@@ -158,6 +158,124 @@ Public Class P10BusinessTests
         Assert.Equal("tester", r.Creator)
     End Sub
 
+    <Fact>
+    Public Sub J187_Country_SaveAndFindByCode()
+        Exec("DELETE FROM DSDBA.COUNTRIES WHERE SHORT_CODE = 'TQ'")
+        Dim c As New clsCountry With {.ConnectString = dl.ConnectString, .ShortCode = "TQ", .Country = "Testland", .CountryType = "E", .Intrastat = "Y"}
+        Dim id = c.Save()
+        Assert.True(id > 0, c.ErrorMessage)
+        Dim r As New clsCountry With {.ConnectString = dl.ConnectString, .ShortCode = "TQ"}
+        Assert.True(r.RetrieveFromCode())
+        Assert.Equal(id, r.CountryId)
+        Assert.Equal("Testland", r.Country)
+    End Sub
+
+    <Fact>
+    Public Sub J188_DeliveryMessage_FindByIntrastatCode()
+        Exec("DELETE FROM DSDBA.DELIVERY_MSGS WHERE INTRASTAT_CODE = 'TQX'")
+        Dim m As New clsDeliveryMessage With {.ConnectString = dl.ConnectString, .Message = "Ex works", .IntrastatCode = "TQX"}
+        Dim code = m.Save()
+        Assert.True(code > 0, m.ErrorMessage)
+        Dim r As New clsDeliveryMessage With {.ConnectString = dl.ConnectString, .IntrastatCode = "TQX"}
+        Assert.True(r.RetrieveFromCode())
+        Assert.Equal(code, CInt(r.MessageCode))
+        Assert.Equal("Ex works", r.Message)
+    End Sub
+
+    <Fact>
+    Public Sub J189_GdprBasis_SaveRetrieveDelete()
+        Dim g As New clsGDPRBasis With {.ConnectString = dl.ConnectString, .GdprBasisCode = "TC", .GdprBasisDescription = "Consent", .RequiresDate = "Y", .Status = "A"}
+        Assert.Equal("TC", g.Save())
+        Dim r As New clsGDPRBasis With {.ConnectString = dl.ConnectString, .GdprBasisCode = "TC"}
+        Assert.True(r.Retrieve())
+        Assert.Equal("Consent", r.GdprBasisDescription)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J190_ItemBatch_SaveRetrieve()
+        Exec("DELETE FROM DSDBA.ITEM_BATCHES WHERE ITEM_ID = 'TBAT'")
+        Dim b As New clsItemBatch With {.ConnectString = dl.ConnectString, .ItemId = "TBAT", .Company = Company, .BatchNo = "B1", .Status = "A", .Comments = "first"}
+        Assert.True(b.Save(), b.ErrorMessage)
+        Dim r As New clsItemBatch With {.ConnectString = dl.ConnectString, .ItemId = "TBAT", .Company = Company, .BatchNo = "B1"}
+        Assert.True(r.Retrieve())
+        Assert.Equal("first", r.Comments)
+    End Sub
+
+    <Fact>
+    Public Sub J200_PackagingTypeAndFit_SaveRetrieve()
+        Dim t As New clsPackagingType With {.ConnectString = dl.ConnectString, .PackagingCode = "TBOX", .Company = Company, .ItemId = "TBOXITEM", .Description = "Box", .Status = "A", .PackagingLevel = 1}
+        Dim outer = t.Save()
+        Assert.True(outer > 0, t.ErrorMessage)
+        Dim f As New clsPackagingFit With {.ConnectString = dl.ConnectString, .OuterPackagingTypeId = outer, .InnerPackagingTypeId = outer, .MaxQuantity = 6}
+        Dim id = f.Save()
+        Assert.True(id > 0, f.ErrorMessage)
+        Dim r As New clsPackagingFit With {.ConnectString = dl.ConnectString, .PackagingFitId = id}
+        Assert.True(r.Retrieve())
+        Assert.Equal(6.0, r.MaxQuantity, 2)
+    End Sub
+
+    <Fact>
+    Public Sub J209_SurchargeGroup_SaveRetrieve()
+        Exec("DELETE FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'TSG'")
+        Dim g As New clsSurchargeGroup With {.ConnectString = dl.ConnectString, .Company = Company, .SurchargeGroupCode = "TSG", .SurchargeGroupName = "Fuel"}
+        Assert.True(g.Save(), g.ErrorMessage)
+        Dim r As New clsSurchargeGroup With {.ConnectString = dl.ConnectString, .Company = Company, .SurchargeGroupCode = "TSG"}
+        Assert.True(r.Retrieve())
+        Assert.Equal("Fuel", r.SurchargeGroupName)
+    End Sub
+
+    <Fact>
+    Public Sub J210_Timesheet_SaveRetrieve()
+        Dim t As New clsTimesheet With {.ConnectString = dl.ConnectString, .FileName = "week1.xls", .Status = "N", .WeekCommencing = #1/1/2024#, .WeekEnding = #1/7/2024#, .DaysWorked = 5}
+        Dim id = t.Save()
+        Assert.True(id > 0, t.ErrorMessage)
+        Dim r As New clsTimesheet With {.ConnectString = dl.ConnectString, .TimesheetId = id}
+        Assert.True(r.Retrieve())
+        Assert.Equal(5.0, r.DaysWorked, 2)
+    End Sub
+
+    <Fact>
+    Public Sub J211_TransactionType_SaveRetrieveDelete()
+        Dim t As New clsTransactionType With {.ConnectString = dl.ConnectString, .Code = "T9", .Title = "Test sale"}
+        Assert.Equal("T9", t.Save())
+        Dim r As New clsTransactionType With {.ConnectString = dl.ConnectString, .Code = "T9"}
+        Assert.True(r.Retrieve())
+        Assert.Equal("Test sale", r.Title)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J212_TransportMessage_FindByIntrastatCode()
+        Exec("DELETE FROM DSDBA.TRANSPORT_MSGS WHERE INTRASTAT_CODE = 'TQ3'")
+        Dim m As New clsTransportMessage With {.ConnectString = dl.ConnectString, .Message = "Road", .IntrastatCode = "TQ3"}
+        Dim code = m.Save()
+        Assert.True(code > 0, m.ErrorMessage)
+        Dim r As New clsTransportMessage With {.ConnectString = dl.ConnectString, .IntrastatCode = "TQ3"}
+        Assert.True(r.RetrieveFromCode())
+        Assert.Equal("Road", r.Message)
+    End Sub
+
+    <Fact>
+    Public Sub J213_UnitOfMeasure_SaveRetrieveDelete()
+        Dim u As New clsUnitOfMeasure With {.ConnectString = dl.ConnectString, .UomCode = "TBX", .Description = "Box of 10", .Status = "A", .ConvFactor = 10, .Symbol = "bx"}
+        Assert.Equal("TBX", u.Save())
+        Dim r As New clsUnitOfMeasure With {.ConnectString = dl.ConnectString, .UomCode = "TBX"}
+        Assert.True(r.Retrieve())
+        Assert.Equal(10.0, r.ConvFactor, 2)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J215_User_SaveRetrieveDelete()
+        Dim u As New clsUser With {.ConnectString = dl.ConnectString, .Userid = "tuser", .Usergroup = "SALES", .Title = "Test User"}
+        Assert.Equal("tuser", u.Save())
+        Dim r As New clsUser With {.ConnectString = dl.ConnectString, .Userid = "tuser"}
+        Assert.True(r.Retrieve())
+        Assert.Equal("SALES", r.Usergroup)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
     Private Const SftpUser As String = "fnxsftp"
     Private Const SftpPassword As String = "Sftp-Test-1"
     Private Const SftpFolder As String = "/home/fnxsftp"
