@@ -43,7 +43,7 @@ CREATE TABLE SQSDBA.D_DETAILS (
     DOCTYPE varchar(255) NULL,
     DESCRIPTION varchar(255) NULL,
     USERFIELD1 varchar(255) NULL,
-    DOCDATE varchar(255) NULL,
+    DOCDATE datetime NULL,
     DOCNUM varchar(30) NULL,
     LEDGER varchar(20) NULL,
     DETAILSTATUS varchar(255) NULL,
@@ -57,7 +57,7 @@ CREATE TABLE SQSDBA.D_DETAILS (
     USERFIELD3 varchar(255) NULL,
     YEARCODE varchar(20) NULL,
     PERIOD varchar(20) NULL,
-    HIGHDATE varchar(255) NULL,
+    HIGHDATE datetime NULL,
     DUEDATE datetime NULL,
     DOCCURRENCY varchar(255) NULL
 )
