@@ -276,6 +276,44 @@ Public Class P10BusinessTests
         Assert.Equal(1, r.Delete())
     End Sub
 
+    <Fact>
+    Public Sub J184_DebugFile_HoldsDebugText()
+        Dim file = Path.Combine(Path.GetTempPath(), "fnx-debug-" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim m As New clsErrorMessage With {.DebugFile = file, .DebugText = "step 3 failed"}
+        m.WriteDebugFile()
+        Assert.Contains("step 3 failed", IO.File.ReadAllText(file))
+    End Sub
+
+    <Fact>
+    Public Sub J186_MessageTags_FilledFromQuotation()
+        Dim q As New clsQuotation(False, dl, "TQ77")
+        q.Reference1 = "PO-1"
+        Assert.Equal("Quote TQ77" & vbCrLf & "ref PO-1", clsCommonUDO.ReplaceMessageTags("Quote <<QuotationNo>>|ref <<Reference1>>", "", q))
+        Assert.Equal("a|b", clsCommonUDO.ReplaceMessageBars("a|b", "S"))
+    End Sub
+
+    <Fact>
+    Public Sub J203_ProductionUser_RetrieveFromBarcode()
+        Exec("DELETE FROM SSDBA.M_PROD_SYSTEM_USER WHERE BARCODE = 'TBC1'")
+        Dim u As New clsProductionSystemUser With {.ConnectString = dl.ConnectString, .PersonName = "Pat", .JobTitle = "Picker", .Barcode = "TBC1", .UserName = "pat",
+            .Password = "pw", .DatabaseName = "FNXTEST", .ServerName = "127.0.0.1", .AccessLevel = 2, .Status = "A"}
+        Assert.True(u.Save() > 0, u.ErrorMessage)
+        Dim r As New clsProductionSystemUser With {.ConnectString = dl.ConnectString}
+        Assert.True(r.RetrieveFromBarcode("TBC1"))
+        Assert.Equal("Pat", r.PersonName)
+        Assert.Equal(2, r.AccessLevel)
+    End Sub
+
+    <Fact>
+    Public Sub J214_UoMConversion_SaveRetrieve()
+        Exec("DELETE FROM PCSDBA.M_ITEM_UOM_CONVERSIONS WHERE ITEM_ID = 'TUOM'")
+        Dim c As New clsUoMConversion With {.ConnectString = dl.ConnectString, .Company = Company, .ItemID = "TUOM", .UoMConversion = "1 box = 12 each"}
+        Assert.True(c.Save(), c.ErrorMessage)
+        Dim r As New clsUoMConversion With {.ConnectString = dl.ConnectString, .Company = Company, .ItemID = "TUOM"}
+        Assert.True(r.Retrieve())
+        Assert.Equal("1 box = 12 each", r.UoMConversion)
+    End Sub
+
     Private Const SftpUser As String = "fnxsftp"
     Private Const SftpPassword As String = "Sftp-Test-1"
     Private Const SftpFolder As String = "/home/fnxsftp"
