@@ -69,10 +69,11 @@ Public Class P6LookupsTests
         Assert.Equal("P6REP", clsTaltavelLookups.GetReplacementNonDK(dl, "P6GEN"))
         Assert.Equal("", clsTaltavelLookups.GetReplacementNonDK(dl, "P6KIT"))
 
-        Exec("DELETE FROM DSDBA.DIVISIONS WHERE COMPANY = @p0", Company)
+        Exec("DELETE FROM DSDBA.DIVISIONS WHERE COMPANY = 'P6CO'")
         For Each d In {"B", "A", "LONG"}
-            Exec("INSERT INTO DSDBA.DIVISIONS (COMPANY, DIVISION, DESCRIPTION) VALUES (@p0, @p1, 'x')", Company, d)
+            Exec("INSERT INTO DSDBA.DIVISIONS (COMPANY, DIVISION, DESCRIPTION) VALUES ('P6CO', @p0, 'x')", d)
         Next
+        dl.CompanyCode = "P6CO"
         Assert.Equal("AB", clsTaltavelLookups.GetDivisionListAsString(dl))
     End Sub
 
@@ -91,10 +92,11 @@ Public Class P6LookupsTests
     ' The period of a date is the first ordinary period ending on or after it.
     <Fact> Public Sub YearAndPeriodOfADate()
         Dim dl = Logon()
-        Exec("DELETE FROM DSDBA.PERIOD WHERE YEARCODE = 'P6Y'")
+        dl.CompanyCode = "P6CP"
+        Exec("DELETE FROM DSDBA.PERIOD WHERE COMPANY = 'P6CP'")
         For Each p In {"01|2026-01-31", "02|2026-02-28", "13|2026-03-05", "03|2026-03-31"}
             Dim a = p.Split("|"c)
-            Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY) VALUES ('P6Y', @p0, 'x', @p1, 'x', @p2)", a(0), Date.Parse(a(1)), Company)
+            Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY) VALUES ('P6Y', @p0, 'x', @p1, 'x', 'P6CP')", a(0), Date.Parse(a(1)))
         Next
         Assert.Equal("P6Y:02", clsTaltavelLookups.GetYearAndPeriod(dl, New Date(2026, 2, 28)))
         Assert.Equal("P6Y:03", clsTaltavelLookups.GetYearAndPeriod(dl, New Date(2026, 3, 1)))

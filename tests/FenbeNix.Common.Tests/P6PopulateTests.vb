@@ -45,10 +45,11 @@ Public Class P6PopulateTests
 
     ' J48: a location combo lists the company's locations after '<Select Location>'; forced 'All' is selected by value.
     <Fact> Public Sub LocationComboSelectsAllLocationsWhenForced()
-        Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = @p0", Company)
-        Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, GROUP_ITEM, PARENT_LOCATION, STATUS) VALUES (@p0, 'P6WH', 'Warehouse', 'Y', 'ROOT', 'A')", Company)
+        Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = 'P6CO'")
+        Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, GROUP_ITEM, PARENT_LOCATION, STATUS) VALUES ('P6CO', 'P6WH', 'Warehouse', 'Y', 'ROOT', 'A')")
         Dim cbo = OnForm(Of ComboBox)()
         Dim dl = Logon()
+        dl.CompanyCode = "P6CO"
         clsTaltavelPopulate.PopulateLocationCombo(dl, cbo, True, False, Nothing, True, True)
         Assert.Equal(4, cbo.Items.Count)
         Assert.Equal("ALL", CStr(cbo.SelectedValue))
@@ -84,15 +85,17 @@ Public Class P6PopulateTests
 
     ' One tree node per year, newest first; plain Active/Inactive status items.
     <Fact> Public Sub YearTreeAndSimpleStatus()
-        Exec("DELETE FROM DSDBA.PERIOD WHERE COMPANY = @p0", Company)
+        Exec("DELETE FROM DSDBA.PERIOD WHERE COMPANY = 'P6CO'")
         For Each p In {"Y24|2024-12-31", "Y25|2025-06-30", "Y25|2025-12-31", "Y26|2026-12-31"}
             Dim a = p.Split("|"c)
-            Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY) VALUES (@p0, '01', 'x', @p1, 'x', @p2)", a(0), Date.Parse(a(1)), Company)
+            Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY) VALUES (@p0, '01', 'x', @p1, 'x', 'P6CO')", a(0), Date.Parse(a(1)))
         Next
+        Dim dl = Logon()
+        dl.CompanyCode = "P6CO"
         Dim tv = OnForm(Of TreeView)()
-        clsTaltavelPopulate.PopulateTaltavelYearTreeview(Logon(), tv, True)
+        clsTaltavelPopulate.PopulateTaltavelYearTreeview(dl, tv, True)
         Assert.Equal({"Y26", "Y25", "Y24"}, tv.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
-        clsTaltavelPopulate.PopulateTaltavelYearTreeview(Logon(), tv, False)
+        clsTaltavelPopulate.PopulateTaltavelYearTreeview(dl, tv, False)
         Assert.Equal("Y24", tv.Nodes(0).Text)
 
         Dim cbo = OnForm(Of ComboBox)()
