@@ -26,6 +26,7 @@ Public Class P5QuotationTests
         q.Company = Company
         q.DocumentType = "QT"
         q.DocumentTitle = "Quotation"
+        q.PrototypeNo = 1
         q.QuotationDate = Date.Today
         q.DeliveryDate = Date.Today.AddDays(7)
         q.GoodsOrService = "G"
