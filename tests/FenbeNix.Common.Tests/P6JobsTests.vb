@@ -70,4 +70,19 @@ Public Class P6JobsTests
         Assert.Equal(3, clsTaltavelPopulate.PopulateItemCombo(Logon(), cbo, "P6", False, "", False, True))
     End Sub
 
+    ' J57: a goods note passes its delivered quantity up to the parent order line and status.
+    <Fact> Public Sub GoodsNoteUpdatesParentOrder()
+        For Each d In {"P6PO9|PO|AO", "P6GR9|GR|A"}
+            Dim a = d.Split("|"c)
+            Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = @p0", a(0))
+            Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = @p0", a(0))
+            Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS) VALUES (@p0, @p1, @p2, @p3)", Company, a(0), a(1), a(2))
+        Next
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, STATUS) VALUES (@p0, 'P6PO9', 'P6W', 1, 10, 'B')", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, PARENT_ITEM_SEQ, STATUS) VALUES (@p0, 'P6GR9', 'P6W', 1, 6, 1, 'T')", Company)
+        Assert.True(clsTaltavelSPs.UpdateParentOrderFromGoodsNote(Logon(), "P6GR9", "P6PO9", "PO"))
+        Assert.Equal(6.0, CDbl(Scalar("SELECT DELIVERED_QUANTITY FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P6PO9'")))
+        Assert.Equal("PD", CStr(Scalar("SELECT STATUS FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P6PO9'")).Trim)
+    End Sub
+
 End Class
