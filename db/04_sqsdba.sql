@@ -2,12 +2,13 @@
 -- Columns are worked out from the SQL and DataRow use in src/.
 
 CREATE TABLE SQSDBA.DUG_CURRENT_USERS (
+    USERID varchar(40) NOT NULL,
+    LOGON_APPLICATION varchar(255) NOT NULL,
     LOGON_TIME datetime NULL,
     COMPUTER varchar(255) NULL,
-    USERID varchar(40) NULL,
-    LOGON_APPLICATION varchar(255) NULL,
     LOGON_SEQ int NULL,
-    LOGON_VERSION varchar(255) NULL
+    LOGON_VERSION varchar(255) NULL,
+    CONSTRAINT PK_SQSDBA_DUG_CURRENT_USERS PRIMARY KEY (USERID, LOGON_APPLICATION)
 )
 GO
 
