@@ -268,8 +268,7 @@ Public Class clsElectronicTradingDetails
 
     Public Function GetUDOSeq(strDT As String) As Integer
 
-        ' The Boolean result is converted implicitly to the Integer return type. Callers get
-        ' -1 when exactly one row is found, and 0 otherwise, including on error.
+        ' Returns the UDOSeq of the single matching row, and 0 otherwise, including on error.
         Dim blnFound As Boolean = False
         Dim strSQL As String
         Dim sqlConn As New SqlConnection
@@ -315,7 +314,7 @@ Public Class clsElectronicTradingDetails
         End Try
         sqlConn.Close()
 
-        Return blnFound
+        Return If(blnFound, mintUDOSeq, 0)
 
     End Function
 

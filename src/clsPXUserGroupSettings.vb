@@ -87,7 +87,7 @@ Public Class clsPXUserGroupSettings
                             Return blnReturn
                         End If
                     Else
-                        If mdl.UserGroup <> "" Then
+                        If strUserGroup <> "" Then
                             drSaveRecord("USERGROUP") = strUserGroup
                         Else
                             mstrErrorMessage = "The property for string field Usergroup cannot be null."

@@ -975,6 +975,9 @@ Public Class clsSystemSettings
                 If Not rowValue.IsNull("retrieve_all_items") Then
                     mstrRetrieveAllItems = rowValue("retrieve_all_items")
                 End If
+                If Not rowValue.IsNull("udo_application") Then
+                    mstrUdoApplication = rowValue("udo_application")
+                End If
                 If Not rowValue.IsNull("supp_items_auto") Then
                     mstrSuppItemsAuto = rowValue("supp_items_auto")
                 End If

@@ -120,7 +120,7 @@ Public Class clsTaltavelLicence
             If idt_expiry_date = Date.MinValue Then
                 Exit Function
             End If
-            lintDaysLeft = DateDiff(DateInterval.Day, idt_expiry_date, Date.Today)
+            lintDaysLeft = DateDiff(DateInterval.Day, Date.Today, idt_expiry_date)
             If lintDaysLeft < 0 Then
                 Exit Function
             End If

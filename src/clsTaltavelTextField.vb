@@ -216,7 +216,7 @@ Public Class clsTaltavelTextField
                 If Not drLookup.IsNull("DISPLAY_TYPE") Then
                     mstrDisplayType = drLookup.Item("DISPLAY_TYPE")
                 End If
-                mstrDocumentLabel = drLookup.Item("DOCUMENT_LABEL")
+                If Not drLookup.IsNull("DOCUMENT_LABEL") Then mstrDocumentLabel = drLookup.Item("DOCUMENT_LABEL")
 
                 blnReturn = True
             End If

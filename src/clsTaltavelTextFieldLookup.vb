@@ -172,7 +172,7 @@ Public Class clsTaltavelTextFieldLookup
 				mstrFieldName = thisRow("field_name")
 				mintSeqno = thisRow("seqno")
 				mstrValue = thisRow("value")
-				mstrDocumentLabel = thisRow("DOCUMENT_LABEL")
+				If Not thisRow.IsNull("DOCUMENT_LABEL") Then mstrDocumentLabel = thisRow("DOCUMENT_LABEL")
 
 				blnSuccess = True
 			End If

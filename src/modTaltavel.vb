@@ -141,7 +141,6 @@ Public Class clsTaltavelNominal
       End If
     End Using
 
-    blnOK = True
       objInsertAdapter = Nothing
       sdsInsert = Nothing
 
@@ -485,7 +484,7 @@ Public Class clsTextFieldLookup
         mstrErrorMessage = "The property for string field Value cannot be null."
         Return blnOK
       End If
-      If mstrDocumentLabel Is DBNull.Value Then
+      If mstrDocumentLabel Is Nothing Then
         mstrErrorMessage = "The property for string field DocumentLabel cannot be null."
         Return blnOK
       Else
