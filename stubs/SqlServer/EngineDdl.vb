@@ -687,7 +687,12 @@ Partial Public Class EngineSession
             End If
             fr.Vars(p.Name) = New VarSlot With {.Name = p.Name, .Type = p.Type, .Value = Coerce(v, p.Type)}
         Next
-        RunList(def.Body, fr)
+        Dim savedNoCount = _noCount
+        Try
+            RunList(def.Body, fr)
+        Finally
+            _noCount = savedNoCount
+        End Try
         For Each p In def.Params
             If p.IsOutput Then
                 outs(p.Name) = fr.Vars(p.Name).Value

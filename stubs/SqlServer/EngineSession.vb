@@ -214,7 +214,7 @@ Partial Public Class EngineSession
         Try
             RunList(stmts, f)
         Catch ex As PostgresException
-            Throw MapError(ex)
+            Throw RestoreCase(MapError(ex), sql)
         Catch ex As NpgsqlException
             Throw New TSqlException(ex.Message, 50000, ex)
         End Try
@@ -504,6 +504,10 @@ Partial Public Class EngineSession
                        End Select
                    End If
                    Dim slot = GetVar(f, nm)
+                   If slot.Value Is Nothing OrElse slot.Value Is DBNull.Value Then
+                       If slot.Type Is Nothing OrElse slot.Type.IsString Then Return "NULL"
+                       Return "CAST(NULL AS " & PgTypeForParam(slot.Type) & ")"
+                   End If
                    ps.Add(MakeParam(slot.Value, slot.Type))
                    Return "$" & ps.Count.ToString()
                End Function
@@ -710,7 +714,7 @@ Partial Public Class EngineSession
             If fd.TableOid <> 0 Then m = LookupColumn(fd.TableOid, fd.AttNum)
             Dim ci As New ColumnInfo()
             Dim nm = fd.Name
-            If nm = "?column?" Then nm = ""
+            If nm = "?column?" OrElse (m Is Nothing AndAlso ExprNames.Contains(nm) AndAlso (aliases Is Nothing OrElse Not aliases.ContainsKey(nm))) Then nm = ""
             If m IsNot Nothing AndAlso m.Column = nm AndAlso m.DeclName IsNot Nothing Then nm = m.DeclName
             Dim orig As String = Nothing
             If aliases IsNot Nothing AndAlso aliases.TryGetValue(nm.ToLowerInvariant(), orig) AndAlso (m Is Nothing OrElse m.Column <> fd.Name OrElse m.DeclName Is Nothing) Then nm = orig
@@ -788,6 +792,15 @@ Partial Public Class EngineSession
         res.RecordsAffected = res.Rows.Count
         Return res
     End Function
+
+    ''' <summary>Names PostgreSQL gives unnamed expressions; SQL Server leaves such columns unnamed.</summary>
+    Private Shared ReadOnly ExprNames As New HashSet(Of String)(StringComparer.Ordinal) From {
+        "count", "sum", "max", "min", "avg", "coalesce", "nullif", "case", "left", "right", "substring", "len", "charindex", "upper",
+        "lower", "replace", "ltrim", "rtrim", "stuff", "to_int", "to_bigint", "to_datetime", "to_date", "to_bit", "fmt", "datepart",
+        "dateadd", "datediff", "datename", "isnumeric", "isdate", "round", "numeric", "int4", "int2", "int8", "float8", "float4",
+        "text", "citext", "varchar", "bpchar", "timestamp", "date", "abs", "repeat", "ceil", "floor", "power", "sqrt", "localtimestamp",
+        "timezone", "gen_random_uuid", "octet_length", "str", "patindex", "object_id", "pg_backend_pid", "exists", "bool", "concat",
+        "current_setting", "stdev", "uuid"}
 
     Private Function LookupColumn(tableOid As UInteger, attNum As Integer) As ColMeta
         Dim cols As Dictionary(Of Integer, ColMeta) = Nothing
@@ -917,7 +930,7 @@ Partial Public Class EngineSession
             Dim q = String.Join(".", nameToks.Where(Function(x) x.Kind <> TokKind.Op).Select(Function(x) Translator.Ident(x.Text)))
             Exec("SELECT setval(pg_get_serial_sequence('" & q.Replace("'", "''") & "', '" & ident.Column & "'), GREATEST((SELECT max(" & Translator.Ident(ident.Column) & ") FROM " & q & "), 1))")
         End If
-        AddResult(f, New StatementResult With {.RecordsAffected = lastRowCount})
+        AddResult(f, New StatementResult With {.RecordsAffected = If(_noCount, -1, lastRowCount)})
     End Sub
 
     Private Sub RunDml(toks As List(Of Tok), f As Frame)
@@ -930,7 +943,7 @@ Partial Public Class EngineSession
             cmd.CommandTimeout = 0
             lastRowCount = cmd.ExecuteNonQuery()
         End Using
-        AddResult(f, New StatementResult With {.RecordsAffected = lastRowCount})
+        AddResult(f, New StatementResult With {.RecordsAffected = If(_noCount, -1, lastRowCount)})
     End Sub
 
     ''' <summary>Index of the first depth-0 keyword from start, or -1.</summary>
@@ -1181,11 +1194,21 @@ Partial Public Class EngineSession
 
     ' ------------------------------------------------------------------ errors
 
+    ''' <summary>Gives a name in an error message the letter case it has in the batch text.</summary>
+    Private Shared Function RestoreCase(e As TSqlException, sql As String) As TSqlException
+        Dim m = Text.RegularExpressions.Regex.Match(e.Message, "^(Invalid (?:column|object) name ')([^']+)('.*)$")
+        If Not m.Success Then Return e
+        Dim name = m.Groups(2).Value
+        Dim k = sql.IndexOf(name, StringComparison.OrdinalIgnoreCase)
+        If k < 0 Then Return e
+        Return New TSqlException(m.Groups(1).Value & sql.Substring(k, name.Length) & m.Groups(3).Value, e.Number, e.InnerException)
+    End Function
+
     Friend Shared Function MapError(ex As PostgresException) As TSqlException
         Dim msg = ex.MessageText
         Select Case ex.SqlState
             Case "42703"
-                Dim m = Text.RegularExpressions.Regex.Match(msg, "column ""?([^""\s]+)""? does not exist")
+                Dim m = Text.RegularExpressions.Regex.Match(msg, "column ""([^""]+)""")
                 Dim col = If(m.Success, m.Groups(1).Value, msg)
                 If col.Contains(".") Then col = col.Substring(col.LastIndexOf("."c) + 1)
                 Return New TSqlException("Invalid column name '" & col & "'.", 207, ex)

@@ -342,6 +342,8 @@ Friend Class Translator
                             ElseIf x.Text = "*" Then
                                 sb.Append(" *")
                             Else
+                                If prev IsNot Nothing AndAlso (prev.IsOp(")") OrElse prev.Kind = TokKind.QIdent OrElse (prev.Kind = TokKind.Ident AndAlso Not IsKeyword(prev.Upper) AndAlso Not NotAliasPrev.Contains(prev.Text))) AndAlso
+                                   (nxt Is Nothing OrElse nxt.IsOp(",") OrElse nxt.IsKw("FROM")) Then AddAlias(x.Text)
                                 ' alias without AS after a select-list expression?
                                 sb.Append(" ").Append(Ident(x.Text))
                             End If
