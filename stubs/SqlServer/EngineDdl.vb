@@ -330,12 +330,10 @@ Partial Public Class EngineSession
         Dim sql = "CREATE SCHEMA IF NOT EXISTS " & Translator.Ident(sch) & "; CREATE TABLE " & QName(sch, tbl) & " (" & String.Join(", ", defs) & "); " &
                   "DELETE FROM tsql.columns WHERE schema_name = " & Translator.Lit(sch) & " AND table_name = " & Translator.Lit(tbl) & "; " & meta.ToString()
         Try
-            Exec("BEGIN; " & sql & " COMMIT;")
+            Exec(sql)
         Catch ex As PostgresException When ex.SqlState = "42P07"
-            Exec("ROLLBACK")
             Throw New TSqlException("There is already an object named '" & parts.Last() & "' in the database.", 2714)
         Catch ex As PostgresException
-            Exec("ROLLBACK")
             Throw MapError(ex)
         End Try
     End Sub
@@ -384,7 +382,7 @@ Partial Public Class EngineSession
                     ElseIf toks(a).IsKw("FOREIGN", "CHECK") Then
                     Else
                         Dim cd = ParseColumnDef(toks, a, b)
-                        Exec("BEGIN; ALTER TABLE " & q & " ADD COLUMN " & cd.PgDef & "; " & MetaInsert(sch, tbl, cd) & " COMMIT;")
+                        Exec("ALTER TABLE " & q & " ADD COLUMN " & cd.PgDef & "; " & MetaInsert(sch, tbl, cd))
                         If cd.IsPk Then Exec("ALTER TABLE " & q & " ADD PRIMARY KEY (" & Translator.Ident(cd.Name) & ")")
                     End If
                 Next
@@ -393,8 +391,8 @@ Partial Public Class EngineSession
                 Dim cd = ParseColumnDef(toks, i, toks.Count)
                 Dim c = Translator.Ident(cd.Name)
                 Dim notNull = toks.Skip(i).Any(Function(x) x.IsKw("NOT"))
-                Exec("BEGIN; ALTER TABLE " & q & " ALTER COLUMN " & c & " TYPE " & cd.Type.PgType() & " USING " & c & "::text::" & cd.Type.PgType() &
-                     ", ALTER COLUMN " & c & If(notNull, " SET NOT NULL", " DROP NOT NULL") & "; " & MetaInsert(sch, tbl, cd) & " COMMIT;")
+                Exec("ALTER TABLE " & q & " ALTER COLUMN " & c & " TYPE " & cd.Type.PgType() & " USING " & c & "::text::" & cd.Type.PgType() &
+                     ", ALTER COLUMN " & c & If(notNull, " SET NOT NULL", " DROP NOT NULL") & "; " & MetaInsert(sch, tbl, cd))
             Case "DROP"
                 If toks(i).IsKw("CONSTRAINT") Then Return
                 If toks(i).IsKw("COLUMN") Then i += 1

@@ -198,6 +198,9 @@ Friend Class FlowStmt : Inherits Stmt
 End Class
 Friend Class NoopStmt : Inherits Stmt
 End Class
+Friend Class TranStmt : Inherits Stmt
+    Public Word As String          ' BEGIN / COMMIT / ROLLBACK
+End Class
 ''' <summary>CREATE/ALTER PROCEDURE or VIEW: the text up to the end of the batch.</summary>
 Friend Class CreateModuleStmt : Inherits Stmt
     Public Toks As List(Of Tok)
@@ -385,7 +388,7 @@ Friend Class Parser
                 If AtKw("TRAN", "TRANSACTION") Then
                     p += 1
                     If Peek() IsNot Nothing AndAlso (Peek().Kind = TokKind.Ident AndAlso Not StartWords.Contains(Peek().Text)) Then p += 1
-                    Return New NoopStmt()
+                    Return New TranStmt With {.Word = "BEGIN"}
                 End If
                 If AtKw("TRY") Then p += 1 : Return New NoopStmt()
                 Dim b As New BlockStmt()
@@ -404,7 +407,7 @@ Friend Class Parser
                 p += 1
                 If AtKw("TRAN", "TRANSACTION", "WORK") Then p += 1
                 If Peek() IsNot Nothing AndAlso Peek().Kind = TokKind.Ident AndAlso Not StartWords.Contains(Peek().Text) Then p += 1
-                Return New NoopStmt()
+                Return New TranStmt With {.Word = x.Upper}
             Case "IF"
                 p += 1
                 Dim st As New IfStmt With {.Cond = TakeCondition()}

@@ -60,6 +60,7 @@ Partial Public Class EngineSession
     Private lastIdentity As Object = DBNull.Value
     Private lastRowCount As Integer
     Private fetchStatus As Integer = -1
+    Private tranCount As Integer
     Private fmtOnly As Boolean
     Private _browse As Boolean
     Private _noCount As Boolean
@@ -180,6 +181,13 @@ Partial Public Class EngineSession
     End Sub
 
     Public Sub ResetConnection()
+        If tranCount > 0 Then
+            tranCount = 0
+            Try
+                Exec("ROLLBACK")
+            Catch ex As Exception
+            End Try
+        End If
         lastIdentity = DBNull.Value
         lastRowCount = 0
         fmtOnly = False
@@ -318,6 +326,20 @@ Partial Public Class EngineSession
                 RunExec(DirectCast(s, ExecStmt), f)
             Case TypeOf s Is CreateModuleStmt
                 RunCreateModule(DirectCast(s, CreateModuleStmt), f)
+            Case TypeOf s Is TranStmt
+                Select Case DirectCast(s, TranStmt).Word
+                    Case "BEGIN"
+                        If tranCount = 0 Then Exec("BEGIN")
+                        tranCount += 1
+                    Case "COMMIT"
+                        If tranCount = 0 Then Throw New TSqlException("The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3902)
+                        tranCount -= 1
+                        If tranCount = 0 Then Exec("COMMIT")
+                    Case "ROLLBACK"
+                        If tranCount = 0 Then Throw New TSqlException("The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3903)
+                        tranCount = 0
+                        Exec("ROLLBACK")
+                End Select
             Case TypeOf s Is NoopStmt
         End Select
         Return Flow.Normal
@@ -493,7 +515,8 @@ Partial Public Class EngineSession
                                Return "CAST(" & Convert.ToString(lastIdentity, Globalization.CultureInfo.InvariantCulture) & " AS numeric(38,0))"
                            Case "@@ROWCOUNT" : Return lastRowCount.ToString()
                            Case "@@FETCH_STATUS" : Return fetchStatus.ToString()
-                           Case "@@ERROR", "@@TRANCOUNT", "@@NESTLEVEL" : Return "0"
+                           Case "@@TRANCOUNT" : Return tranCount.ToString()
+                           Case "@@ERROR", "@@NESTLEVEL" : Return "0"
                            Case "@@SPID" : Return "pg_backend_pid()"
                            Case "@@VERSION" : Return "'Microsoft SQL Server 2019 (stand-in over PostgreSQL ' || current_setting('server_version') || ')'"
                            Case "@@SERVERNAME" : Return "'localhost'"
@@ -588,6 +611,25 @@ Partial Public Class EngineSession
     End Sub
 
     Private Sub RunSql(toks As List(Of Tok), f As Frame)
+        If tranCount = 0 Then
+            RunSqlCore(toks, f)
+            Return
+        End If
+        ' inside a transaction a failed statement must not abort the whole PostgreSQL transaction
+        Exec("SAVEPOINT tsql_stmt")
+        Try
+            RunSqlCore(toks, f)
+        Catch ex As Exception
+            Try
+                Exec("ROLLBACK TO SAVEPOINT tsql_stmt")
+            Catch
+            End Try
+            Throw
+        End Try
+        Exec("RELEASE SAVEPOINT tsql_stmt")
+    End Sub
+
+    Private Sub RunSqlCore(toks As List(Of Tok), f As Frame)
         Dim verb = toks(0).Upper
         Select Case verb
             Case "SELECT", "WITH", "("

@@ -464,6 +464,7 @@ Friend Class Translator
             Case "DB_NAME" : Return Lit(DatabaseName)
             Case "SUSER_SNAME", "SUSER_NAME", "USER_NAME", "CURRENT_USER" : Return Lit(UserName)
             Case "OBJECT_ID" : Return all("tsql.object_id")
+            Case "SCOPE_IDENTITY", "IDENT_CURRENT" : Return BindVar(New Tok With {.Kind = TokKind.Var, .Text = "@@IDENTITY"})
             Case "COUNT", "COUNT_BIG"
                 If args.Count = 1 AndAlso args(0).Item2 - args(0).Item1 = 1 AndAlso (t(args(0).Item1).Kind = TokKind.Str OrElse t(args(0).Item1).Kind = TokKind.Num) Then
                     Return "COUNT(*)"
