@@ -102,15 +102,15 @@ Partial Public Class clsDocument
                     mstrDocumentNo = mstrUseSeafoodDocumentNo
                 Else
                     iNextDocNo = GetNextDocumentNumber(mstrDocLabel)
-                    ' GetNextDocumentNumber returns -1 on failure. Code 1120 is set only while the
-                    ' return code is still 1000, so a code set by GetNextDocumentNumber is not
-                    ' overwritten.
+                    ' GetNextDocumentNumber returns -1 on failure, and the save stops. Code 1120 is
+                    ' set only while the return code is still 1000, so a code set by
+                    ' GetNextDocumentNumber is not overwritten.
                     If iNextDocNo = -1 Then
                         If mintReturnCode = 1000 Then
                             mstrImportStatus = "Failed"
                             mintReturnCode = 1120 '1120 = Unable to obtain next Doc No
-                            GoTo Insert_Exit
                         End If
+                        GoTo Insert_Exit
                     End If
 
                     ' The number is appended without padding. For example, label "PO" and number
@@ -1452,7 +1452,7 @@ Partial Public Class clsDocument
             ' Auto Authorise option.
             If mblnInsertAsAuthorised = True Then
                 ' This step does not check mstrImportStatus or mintReturnCode before authorising.
-                AuthoriseDocument(blnRetail, #12:00:00 AM#, False, False, False)
+                AuthoriseDocument(False, #12:00:00 AM#, blnRetail, False, blnMultiSource)
             End If
 
 ' This label is reached both after a normal save and after every early failure. It only clears

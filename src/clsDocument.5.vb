@@ -405,7 +405,7 @@ Partial Public Class clsDocument
             mstrDocStatus = CStr(sqlDr.Item("status")) ' char  3  60
             If Not sqlDr.IsNull("invoice_status") Then mstrInvStatus = CStr(sqlDr.Item("invoice_status")) Else mstrInvStatus = "" ' char  3  64
             If Not sqlDr.IsNull("accounting_doc_num") Then mstrAccountingDocNum = CStr(sqlDr.Item("accounting_doc_num")) Else mstrAccountingDocNum = "" ' char  8  65
-            If Not sqlDr.IsNull("posted_date") Then mdtPostedDate = CStr(sqlDr.Item("posted_date")) ' char  8  66
+            If Not sqlDr.IsNull("posted_date") Then mdtPostedDate = CDate(sqlDr.Item("posted_date")) ' char  8  66
             ' A null MATCHED is stored as "N".
             If sqlDr.IsNull("MATCHED") Then mstrMatched = "N" Else mstrMatched = CStr(sqlDr.Item("MATCHED")) ' 64.01.10 matching
             If Not sqlDr.IsNull("requisitions") Then mstrRequisitions = CStr(sqlDr.Item("requisitions")) ' char  100 70

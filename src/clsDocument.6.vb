@@ -252,9 +252,10 @@ Partial Public Class clsDocument
                 If mdblVATForcedTotal <> 0 Then
                     ' The whole forced total goes into slot 1, with the quantities of up to three
                     ' groups summed into it and the nominal of the first group; slots 2 and 3 keep
-                    ' their stored values. dblTotalVATValue stays 0 on this path, so a positive
-                    ' dblForceVAT is added to slot 1 in full.
+                    ' their stored values. The forced total counts as the VAT total, so a positive
+                    ' dblForceVAT below replaces it rather than adding to it.
                     drUpdate1Row("VAT_TOTAL_RATE1") = mdblVATForcedTotal
+                    dblTotalVATValue = mdblVATForcedTotal
                     drUpdate1Row("DOCUMENT_VAT_TOTAL_RATE1") = mdblVATForcedTotal
                     drUpdate1Row("QUANTITY_VAT_RATE1") = 0
                     intTest = 1

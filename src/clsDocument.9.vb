@@ -453,7 +453,7 @@ Partial Public Class clsDocument
 			ImportStatus = mstrImportStatus
 		End Get
 		Set(ByVal Value As String)
-			mstrImportStatus = ImportStatus
+			mstrImportStatus = Value
 		End Set
 	End Property
 	''' <summary>

@@ -30,7 +30,7 @@ Partial Public Class clsDocument
     Private mstrDocStatus As String
     Private mstrInvStatus As String
     Private mstrAccountingDocNum As String
-    Private mdtPostedDate As String
+    Private mdtPostedDate As Date
     Private mstrMatched As String
     Private mcParentDoc As clsDocument
     Private mstrParentDoc As String

@@ -360,6 +360,12 @@ Public Class clsManageDocument
                                 gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Error)
                            GoTo closeandexit
                        End If
+                   Else
+                       MessageBox.Show("The new document did not validate!" & vbNewLine & _
+                           "Please quote error code " & dcRetrieveDocument.ReturnCode & ".", _
+                            gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                       intError = dcRetrieveDocument.ReturnCode
+                       GoTo closeandexit
                    End If
 
                    ' Insert must come before the item loop and the two SQL copies, because those

@@ -1470,7 +1470,7 @@ Public Class clsTaltavelDocumentItem
             cnDelete.Open()
             'Build the SQL string
             strSQL = "DELETE" & vbCrLf
-            strSQL &= " FROM PCSBA.D_DOCUMENT_SUBITEMS" & vbCrLf
+            strSQL &= " FROM PCSDBA.D_DOCUMENT_SUBITEMS" & vbCrLf
             strSQL &= " WHERE COMPANY = @Company" & vbCrLf
             strSQL &= " AND DOCUMENT_NO = @DocumentNo" & vbCrLf
             strSQL &= " AND ITEM_ID = @ItemId" & vbCrLf
@@ -1566,8 +1566,8 @@ Public Class clsTaltavelDocumentItem
     ''' <summary>
     ''' Reads this line and its components together with each item's average price. The line itself
     ''' contributes a unit quantity of 1. UNION, not UNION ALL, merges identical rows, so two
-    ''' components with the same item, quantities and price come back as one. Returns True once the
-    ''' query has run.
+    ''' components with the same item, quantities and price come back as one. CostOfSales becomes the
+    ''' sum of unit quantity × average price over those rows. Returns True once the query has run.
     ''' </summary>
     Public Function RecalculateAveragePrice()
         Dim strSQL As String
@@ -1621,10 +1621,15 @@ Public Class clsTaltavelDocumentItem
             dadLookup.SelectCommand = cmdLookup
             dadLookup.Fill(dsLookup, "Lookup")
 
+            ' The line's cost of sales is the sum of unit quantity × average price over the line
+            ' and its components, e.g. components 2 × 1.50 and 1 × 4.00 with a line item at 0 give 7.00.
             intTopElement = dsLookup.Tables(0).Rows.Count - 1
+            Dim dblCost As Double = 0
             For intCounter = 0 To intTopElement
-                drLookup = dsLookup.Tables(0).Rows(0)
+                drLookup = dsLookup.Tables(0).Rows(intCounter)
+                If Not drLookup.IsNull("UNIT_QUANTITY") Then dblCost += drLookup("UNIT_QUANTITY") * drLookup("AVP")
             Next
+            mdblCostOfSales = dblCost
             RecalculateAveragePrice = True
             'Clear up
             dadLookup = Nothing
