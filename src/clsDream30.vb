@@ -1194,6 +1194,7 @@ Public Class clsDream30
                 Exit Function
             End If
 
+            blnReturnVal = True
         Catch ex As Exception
 
         End Try
@@ -1419,6 +1420,7 @@ Public Class clsDream30
                 End If
             End If
 
+            blnReturnVal = True
         Catch ex As Exception
 
         End Try

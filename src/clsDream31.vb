@@ -1005,6 +1005,7 @@ Public Class clsDream31
             End If
             If SqsSetOption(mintInputID, SQSOP_WARNINGS, SQSOP_SUPPRESSWARNINGS, "") = False Then Return False
             If SqsSetOption(mintInputID, SQSOP_LISTS, SQSOP_SUPPRESSLISTS, "") = False Then Return False
+            ssSetOptions = True
         Catch ex As Exception
         End Try
     End Function
@@ -1154,6 +1155,7 @@ Public Class clsDream31
                 If SqsSetRowItem(mintInputID, intRowNumber, 2001, Math.Round((dblValue * dblDefaultFXrate), intDPs)) = False Then Return False
             End If
 
+            ssAddLine = True
         Catch ex As Exception
 
         End Try

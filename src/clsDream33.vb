@@ -373,6 +373,7 @@ Public Class clsDream33
                 Exit Function
             End If
 
+            ssSetOptions = True
         Catch ex As Exception
 
         End Try
@@ -555,6 +556,7 @@ Public Class clsDream33
                 If Not SqsSetRowItem(mintInputID, intRowNumber, QC_ACCCURRENCY, Math.Round(dblValue * dblDefaultFXrate, intDPs)) Then Exit Function
             End If
 
+            ssAddLine = True
         Catch ex As Exception
 
         End Try

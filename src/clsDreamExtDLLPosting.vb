@@ -712,6 +712,7 @@ Public Class clsDreamExtDLLPosting
                 strDebitNominal = clsFenbeNixCommonGlobals.gcPXSS.LedgerForRef1 ''Get Ledger for account in ref 1
                 strDebitAccount = clsDreamLookups.GetAccountCode(mdl, strDebitNominal, drwHeader("REFERENCE_1")) ''Get account Code from Ref 1 and Ledger
                 If strDebitAccount = "" Then strDebitAccount = clsTaltavelSearches.ShowAccountSearch(mdl, strDebitNominal, "", "", False)
+                Dim strRef1Account As String = strDebitAccount
                 For Each objSurchargeItem In colSurchargeItems
                     ' Need other credit account from divison if v for nom as target account needs adding
                     strCreditNominal = objSurchargeItem.strNom
@@ -724,12 +725,14 @@ Public Class clsDreamExtDLLPosting
                         Case "n"
                             strCreditAccount = drwHeader("ACCOUNT")
                     End Select
-                    strDebitAccount = objSurchargeItem.str2Acc
-                    Select Case strDebitAccount
+                    ' "m" is the debit account found from reference 1 above.
+                    Select Case objSurchargeItem.str2Acc
                         Case "m"
-                            strDebitAccount = strDebitAccount
+                            strDebitAccount = strRef1Account
                         Case "n"
                             strDebitAccount = drwHeader("ACCOUNT")
+                        Case Else
+                            strDebitAccount = objSurchargeItem.str2Acc
                     End Select
                     ' The line value is signed from bytIsNegative with the same rule used when
                     ' the surcharge total was built. The header line and the surcharge lines
@@ -1404,7 +1407,7 @@ Public Class clsDreamExtDLLPosting
     ''' <summary>
     ''' This changes the due date of a confirmed document. For status "P" it first updates,
     ''' validates and reposts the ledger document. In every case where the document can be
-    ''' retrieved, it then saves the new due date locally.
+    ''' retrieved, it then saves the new due date locally; True when that save succeeds.
     ''' </summary>
     Public Shared Function ChangeDreamDocument(dl As clsDatabaseLogon,
                                                strDocumentNo As String,
@@ -1509,8 +1512,7 @@ Public Class clsDreamExtDLLPosting
                     Return False
                 End If
 
-                ' The result is True only after a successful repost. A failed local save below
-                ' sets it back to False.
+                ' After a successful repost the result is that of the local save below.
                 ChangeDreamDocument = True
                 '-------------------
                 ' Carry on and process the current document's header
@@ -1528,8 +1530,8 @@ Public Class clsDreamExtDLLPosting
             cProDoc.DueDate = dtNewDueDate
             ' The local due date is saved for any retrieved document, including ones not in
             ' status "P" that were never sent to the ledger.
-            If Not cProDoc.Save Then
-                ChangeDreamDocument = False
+            ChangeDreamDocument = cProDoc.Save
+            If Not ChangeDreamDocument Then
                 MessageBox.Show("Sorry, could not save the original document!", dl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         Else
@@ -1855,8 +1857,8 @@ Public Class clsDreamExtDLLPosting
 
         Try
             If strPath.Contains("Unit4") Then
-                strRtnValue = Trim(ssRightOfChar(strPath, "4"))
-                strRtnValue = strRtnValue.Replace("\Dream", "")
+                strRtnValue = ssRightOfChar(strPath, "4")
+                strRtnValue = Trim(strRtnValue.Replace("\Dream", ""))
             Else
                 If strPath = "" Then
                     strRtnValue = "Not Found"

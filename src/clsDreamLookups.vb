@@ -551,7 +551,7 @@ Public Class clsDreamLookups
 
     ''' <summary>
     ''' Returns "DEFAULT" unless exactly one trantype matches; zero, several or an error all
-    ''' give "DEFAULT". From version 302 rows must also have POPSOP 'N'.
+    ''' give "DEFAULT". From version 302 rows must also have POPSOP 0.
     ''' </summary>
     Public Shared Function GetDefaultTranType(
                                               dl As clsDatabaseLogon
@@ -569,7 +569,7 @@ Public Class clsDreamLookups
             strSQL = strSQL & " AND USAGE = 'N'" & vbCrLf
             strSQL = strSQL & " AND SQSACCESS = 0"
             If dl.DreamVersion >= 302 Then
-                strSQL = strSQL & " AND POPSOP = 'N'"
+                strSQL = strSQL & " AND POPSOP = 0"
             End If
             Dim cmd As New SqlClient.SqlCommand(strSQL, cn)
             Dim da As New SqlClient.SqlDataAdapter
@@ -758,6 +758,7 @@ Public Class clsDreamLookups
         strSQL = strSQL & " AND PERIOD NOT IN ('R','00','13','14','15','98','99')" & vbCrLf
         strSQL = strSQL & " AND PERIOD IS NOT NULL" & vbCrLf
         strSQL = strSQL & " AND PERIODEND IS NOT NULL" & vbCrLf
+        If dl.DreamVersion >= 300 Then strSQL = strSQL & " AND COMPANYCODE = @Company" & vbCrLf
         strSQL = strSQL & " ORDER BY PERIODEND DESC)" & vbCrLf
         'end get previous period end date 
         'ensures all the current period end dates are next the previous period end date
@@ -1891,10 +1892,10 @@ Public Class clsDreamLookups
         Return intDPs
     End Function
 
-    Public Shared Function GetCurrencyTitle(dl As clsDatabaseLogon, strCurrency As String) As Integer
+    Public Shared Function GetCurrencyTitle(dl As clsDatabaseLogon, strCurrency As String) As String
         Dim strSQL As String
         Dim cn As New SqlClient.SqlConnection()
-        Dim intDPs As Integer = 2
+        Dim strTitle As String = ""
         Try
             strSQL = "SELECT TITLE"
             strSQL = strSQL & " FROM SQSDBA.M_CURRENCY"
@@ -1910,7 +1911,7 @@ Public Class clsDreamLookups
             If ds.Tables(0).Rows.Count = 1 Then
                 Dim dr As DataRow
                 dr = ds.Tables(0).Rows(0)
-                intDPs = CInt(dr(0).ToString)
+                strTitle = dr(0).ToString
             End If
             da = Nothing
             ds = Nothing
@@ -1919,7 +1920,7 @@ Public Class clsDreamLookups
 
         End Try
 
-        Return intDPs
+        Return strTitle
     End Function
 
 

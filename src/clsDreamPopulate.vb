@@ -835,7 +835,7 @@ Public Class clsDreamPopulate
     End Sub
 
     ''' <summary>
-    ''' Binds every key list key, ordered by key list.
+    ''' Binds the keys of the key list strKeyList, ordered by key.
     ''' </summary>
     Public Shared Sub PopulateKeyListKeyCombo(ByVal dl As clsDatabaseLogon, ByVal ctlToPop As System.Windows.Forms.ComboBox, ByVal strKeyList As String)
 
@@ -852,13 +852,15 @@ Public Class clsDreamPopulate
         Try
             strSQL = "SELECT KEYLISTKEY AS CODE," & vbNewLine
             strSQL = strSQL & " TITLE AS DESCRIPTION" & vbNewLine
-            strSQL = strSQL & " FROM SQSDBA.M_KEYLIST" & vbNewLine
+            strSQL = strSQL & " FROM SQSDBA.D_KEYLISTKEY" & vbNewLine
+            strSQL = strSQL & " WHERE KEYLIST = @KeyList" & vbNewLine
             ' There is no placeholder here, so index 0 is the first real key. An empty result
             ' leaves the selection at -1.
-            strSQL = strSQL & " ORDER BY KEYLIST"
+            strSQL = strSQL & " ORDER BY KEYLISTKEY"
 
             ' now set up command object
             SQLComm = New SqlCommand(strSQL, SQLConn)
+            SQLComm.Parameters.AddWithValue("@KeyList", If(strKeyList, ""))
 
             ' and data adaptor to run it
             SQLAdaptor = New SqlDataAdapter
@@ -1000,8 +1002,9 @@ Public Class clsDreamPopulate
                 If blnIncNone Then
                     strSQL = "SELECT 1," & vbNewLine
                     strSQL = strSQL & " 'XXXX' AS AMALGAMATION," & vbNewLine
+                    strSQL = strSQL & " '' AS OBJECTNAME, '' AS FIELDVALUE," & vbNewLine
                     strSQL = strSQL & " '<None>' AS KEYNAME," & vbNewLine
-                    strSQL = strSQL & " '' AS TITLE"
+                    strSQL = strSQL & " '' AS TITLE" & vbNewLine
                     strSQL = strSQL & "UNION" & vbNewLine
                     strSQL = strSQL & " SELECT 2," & vbNewLine
                 Else

@@ -186,7 +186,7 @@ Public Class clsPSFAPIPosting
         Dim intUF1ForVat As Integer = GetDAFID(mdl, "DAF_VAT Amount")
         Dim intUF3ForDescription As Integer = GetDAFID(mdl, "DAF_Description")
         Dim intItemUF1ForItemID As Integer = 0
-        Dim intAcc2UF As Integer = 0
+        Dim intAcc2UF As Integer = GetDAFID(mdl, "DAF_Account2")
         intItemUF1ForItemID = GetDAFID(mdl, "DAF_ItemID")
         Dim strMiscItems As String = ""
 
@@ -327,6 +327,7 @@ Public Class clsPSFAPIPosting
         strSQL = strSQL & " D.REFERENCE_4," & vbCrLf
         strSQL = strSQL & " D.REFERENCE_1," & vbCrLf
         strSQL = strSQL & " D.ORIGINATING_SCREEN," & vbCrLf
+        strSQL = strSQL & " ISNULL(D.EVENT_ACCOUNT,'') AS EVENT_ACCOUNT," & vbCrLf
         strSQL = strSQL & " D.DEPARTMENT," & vbCrLf
         strSQL = strSQL & " D.DIVISION" & vbCrLf
 
@@ -338,7 +339,7 @@ Public Class clsPSFAPIPosting
 
         strSQL = strSQL & " FROM DSDBA.DOCUMENTS D" & vbCrLf
         strSQL = strSQL & " LEFT JOIN SQSDBA.M_NOMINAL N" & vbCrLf
-        strSQL = strSQL & " ON N.COMPANYCODE = D.NOMINAL" & vbCrLf
+        strSQL = strSQL & " ON N.NOMINAL = D.NOMINAL AND N.COMPANYCODE = D.COMPANY" & vbCrLf
         strSQL = strSQL & " LEFT JOIN SQSDBA.M_ACCOUNT A" & vbCrLf
         strSQL = strSQL & " ON A.LEDGER = D.LEDGER" & vbCrLf
         strSQL = strSQL & " AND A.ACCOUNT = D.ACCOUNT" & vbCrLf
@@ -652,7 +653,7 @@ Public Class clsPSFAPIPosting
 
         ' Spreads the control value over SLLines monthly lines. A home value of 300.00 over 3
         ' lines gives 100.00 for each of the first two lines. The last line gets 300.00 minus
-        ' (300.00 / 3) x 2. Descriptions carry the month of the document date and of each
+        ' the two rounded shares, so 100.00 over 3 gives 33.33, 33.33 and 33.34. Descriptions carry the month of the document date and of each
         ' following month. Arrays are sized SLLines + 1, but only 0 to SLLines - 1 are used.
         If cPostingOptions.SLLines > 1 Then
             'first build the splits and reallocate
@@ -666,9 +667,9 @@ Public Class clsPSFAPIPosting
                 dblLineAccCurrValue(intVATRateIndex) = Math.Round(dblAccValue / cPostingOptions.SLLines, intDocDecs, MidpointRounding.AwayFromZero)
                 dblLineDocCurrValue(intVATRateIndex) = Math.Round(dblDocValue / cPostingOptions.SLLines, intDocDecs, MidpointRounding.AwayFromZero)
             Next
-            dblLineVatCurrValue(cPostingOptions.SLLines - 1) = dblHomeValue - ((dblHomeValue / cPostingOptions.SLLines) * (cPostingOptions.SLLines - 1))
-            dblLineAccCurrValue(cPostingOptions.SLLines - 1) = dblAccValue - ((dblAccValue / cPostingOptions.SLLines) * (cPostingOptions.SLLines - 1))
-            dblLineDocCurrValue(cPostingOptions.SLLines - 1) = dblDocValue - ((dblDocValue / cPostingOptions.SLLines) * (cPostingOptions.SLLines - 1))
+            dblLineVatCurrValue(cPostingOptions.SLLines - 1) = Math.Round(dblHomeValue - (dblLineVatCurrValue(0) * (cPostingOptions.SLLines - 1)), intDocDecs)
+            dblLineAccCurrValue(cPostingOptions.SLLines - 1) = Math.Round(dblAccValue - (dblLineAccCurrValue(0) * (cPostingOptions.SLLines - 1)), intDocDecs)
+            dblLineDocCurrValue(cPostingOptions.SLLines - 1) = Math.Round(dblDocValue - (dblLineDocCurrValue(0) * (cPostingOptions.SLLines - 1)), intDocDecs)
 
             'then reallocate
 
@@ -1717,7 +1718,7 @@ Public Class clsPSFAPIPosting
 
         strSQL = strSQL & " FROM DSDBA.DOCUMENTS D" & vbCrLf
         strSQL = strSQL & " LEFT JOIN SQSDBA.M_NOMINAL N" & vbCrLf
-        strSQL = strSQL & " ON N.COMPANYCODE = D.NOMINAL" & vbCrLf
+        strSQL = strSQL & " ON N.NOMINAL = D.NOMINAL AND N.COMPANYCODE = D.COMPANY" & vbCrLf
         strSQL = strSQL & " LEFT JOIN SQSDBA.M_ACCOUNT A" & vbCrLf
         strSQL = strSQL & " ON A.LEDGER = D.LEDGER" & vbCrLf
         strSQL = strSQL & " AND A.ACCOUNT = D.ACCOUNT" & vbCrLf
@@ -2159,8 +2160,8 @@ Public Class clsPSFAPIPosting
         objDoc.SetValue("DOCDATE", cPostingOptions.PXDocDate)
         objDoc.SetValue("CURRENCY", cPostingOptions.DocCurrencyCode)
         Dim strWhereIP As String = clsTaltavelLookups.GetYearAndPeriod(mdl, cPostingOptions.PXDocDate)
-        objDoc.SetValue("YEARCODE", ssLeftOfChar(strWhereIP, "|"))
-        objDoc.SetValue("PERIOD", ssRightOfChar(strWhereIP, "|"))
+        objDoc.SetValue("YEARCODE", ssLeftOfChar(strWhereIP, ":"))
+        objDoc.SetValue("PERIOD", ssRightOfChar(strWhereIP, ":"))
 
         'LINE ITEM DETAIL
         Dim objLine As MELRETIXNetObjects.IPSFNetDataItem = Nothing
@@ -2303,8 +2304,8 @@ Public Class clsPSFAPIPosting
         objDoc = objMELRETIXRef.DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, cPostingOptions.PXDocType, cPostingOptions.PXDocNum, Nothing, Nothing)
         objDoc.SetValue("DOCDATE", cPostingOptions.PXDocDate)
         Dim strWhereIP As String = clsTaltavelLookups.GetYearAndPeriod(mdl, cPostingOptions.PXDocDate)
-        objDoc.SetValue("YEARCODE", ssLeftOfChar(strWhereIP, "|"))
-        objDoc.SetValue("PERIOD", ssRightOfChar(strWhereIP, "|"))
+        objDoc.SetValue("YEARCODE", ssLeftOfChar(strWhereIP, ":"))
+        objDoc.SetValue("PERIOD", ssRightOfChar(strWhereIP, ":"))
 
         Dim dtl As MELRETIXNetObjects.IPSFNetDataList
         dtl = objDoc.AssocList(MELRETIXNetObjects.DataTypes.DOCUMENT_DETAIL)
