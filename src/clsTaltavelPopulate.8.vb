@@ -370,7 +370,7 @@ Partial Public Class clsTaltavelPopulate
                 strSQL = strSQL & " '<Select Item>' AS DESCRIPTION"
                 strSQL = strSQL & vbNewLine
             End If
-            strSQL = strSQL & " ORDER BY MI.ITEM_ID"
+            strSQL = strSQL & " ORDER BY 1, " & If(blnBackwards, "3", "2")
 
             Dim codeCount As Integer
             sqlCommon = New DbSqlServer.SqlCommand(strSQL, recCommon)
