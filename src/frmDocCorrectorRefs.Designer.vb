@@ -319,7 +319,7 @@ Partial Class frmDocCorrectorRefs
         Me.ucIntrastat.Name = "ucIntrastat"
         Me.ucIntrastat.PrototypeID = CType(0, Short)
         Me.ucIntrastat.Size = New System.Drawing.Size(322, 180)
-        Me.ucIntrastat.SODKMode = False
+        Me.ucIntrastat.RALNONIXMode = False
         Me.ucIntrastat.TabIndex = 0
         Me.ucIntrastat.TermsCaption = Nothing
         Me.ucIntrastat.TermsMandatory = False

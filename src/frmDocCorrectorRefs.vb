@@ -199,7 +199,7 @@ Public Class frmDocCorrectorRefs
                 .ControlType = "TextBox",
                 .InputMethod = clsFenbeNixCommonGlobals.gstrUDIMethodStandard
              }
-            myUDISetting.SetUpField(mdl.AppAndVersion.Item(2), False, Nothing, False)
+            myUDISetting.SetUpField(mdl.AppAndVersion(2), False, Nothing, False)
             ' Each header field gets a fresh setting object.
             myUDISetting = Nothing
 
@@ -215,7 +215,7 @@ Public Class frmDocCorrectorRefs
          .ControlType = "Combo",
          .InputMethod = clsFenbeNixCommonGlobals.gstrUDIMethodStandard
         }
-            myUDISetting.SetUpField(mdl.AppAndVersion.Item(2), False, Nothing, False)
+            myUDISetting.SetUpField(mdl.AppAndVersion(2), False, Nothing, False)
             myUDISetting = Nothing
 
             '-- division
@@ -229,7 +229,7 @@ Public Class frmDocCorrectorRefs
          .ControlType = "Combo",
          .InputMethod = clsFenbeNixCommonGlobals.gstrUDIMethodStandard
         }
-            myUDISetting.SetUpField(mdl.AppAndVersion.Item(2), False, Nothing, False)
+            myUDISetting.SetUpField(mdl.AppAndVersion(2), False, Nothing, False)
             myUDISetting = Nothing
 
 
@@ -238,7 +238,7 @@ Public Class frmDocCorrectorRefs
         Else
             ' On failure Load skips ApplySettings, so the option boxes keep their designer
             ' defaults.
-            MessageBox.Show("Could Not retrieve details for document " & mstrDocumentNo & ": " & ControlChars.CrLf & mcDoc.ErrorMessage, mdl.AppAndVersion.Item(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            MessageBox.Show("Could Not retrieve details for document " & mstrDocumentNo & ": " & ControlChars.CrLf & mcDoc.ErrorMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
         End If
         Return blnOk
@@ -253,7 +253,7 @@ Public Class frmDocCorrectorRefs
 
         ' When Hide warnings is checked, the update proceeds without asking.
         If Me.chkHideWarnings.Checked = False Then
-            If MessageBox.Show("This will update data in Taltavel." & vbLf & "Are you sure?", mdl.AppAndVersion.Item(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
+            If MessageBox.Show("This will update data in Taltavel." & vbLf & "Are you sure?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
                 Return False
             End If
         End If
@@ -275,7 +275,7 @@ Public Class frmDocCorrectorRefs
             strFieldValue = txtReference.Text
             ' Only an empty string fails. A reference of spaces passes.
             If strFieldValue = "" Then
-                MessageBox.Show("You must enter a document reference!", mdl.AppAndVersion.Item(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show("You must enter a document reference!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 txtReference.Focus()
                 Return False
             End If
@@ -290,7 +290,7 @@ Public Class frmDocCorrectorRefs
             End If
             ' An empty value or "XXXX" counts as nothing selected.
             If strFieldValue = "" Or strFieldValue = "XXXX" Then
-                MessageBox.Show("You must select a " & clsFenbeNixCommonGlobals.gcSS.LongDepartment & "!", mdl.AppAndVersion.Item(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show("You must select a " & clsFenbeNixCommonGlobals.gcSS.LongDepartment & "!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 cboDepartment.Focus()
                 Return False
             End If
@@ -304,7 +304,7 @@ Public Class frmDocCorrectorRefs
                 strFieldValue = cboDivision.SelectedValue.ToString
             End If
             If strFieldValue = "" Or strFieldValue = "XXXX" Then
-                MessageBox.Show("You must select a " & clsFenbeNixCommonGlobals.gcSS.LongDivision & "!", mdl.AppAndVersion.Item(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show("You must select a " & clsFenbeNixCommonGlobals.gcSS.LongDivision & "!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 cboDivision.Focus()
                 Return False
             End If
@@ -483,12 +483,12 @@ Public Class frmDocCorrectorRefs
             If strValue <> "" Then
                 strMessage = strMessage & ControlChars.CrLf & strValue
             End If
-            MessageBox.Show(strMessage, mdl.AppAndVersion.Item(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(strMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch Ex As Exception
             ' Outside test mode an exception shows no message. The function returns False, so
             ' TakeActionNow neither closes nor refreshes the form.
             If mdl.TestMode = True Then
-                MessageBox.Show("Error updating document(s):" & ControlChars.CrLf & Ex.Message, mdl.AppAndVersion.Item(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show("Error updating document(s):" & ControlChars.CrLf & Ex.Message, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         End Try
         Return blnOk
