@@ -27,7 +27,7 @@ export DOTNET_NOLOGO=1 DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_SKIP_FIRST_TIME_EXPE
 
 mkdir -p "$RUN"
 exec 9>"$RUN/start.lock"
-flock 9
+flock -w 60 9 || echo "[sql-stand-in] $RUN/start.lock still held after 60 s (an old stand-in may hold it); going on" >&2
 
 log() { echo "[sql-stand-in] $*"; }
 
