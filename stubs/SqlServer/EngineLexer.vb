@@ -263,6 +263,7 @@ Friend Class Parser
             ElseIf x.IsOp(";") AndAlso depth = 0 Then
                 Exit While
             ElseIf x.Kind = TokKind.Ident Then
+                If depth = 0 AndAlso x.IsKw("VALUES") Then seenSelect = True
                 If x.IsKw("CASE") Then
                     caseDepth += 1
                 ElseIf x.IsKw("END") AndAlso caseDepth > 0 Then

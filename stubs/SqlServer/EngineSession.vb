@@ -6,6 +6,7 @@ Option Explicit On
 
 Imports System.Data
 Imports System.Text
+Imports System.Linq
 Imports Npgsql
 Imports NpgsqlTypes
 
@@ -210,7 +211,17 @@ Partial Public Class EngineSession
 
     ' ------------------------------------------------------------------ public entry points
 
+    Private Shared ReadOnly traceFile As String = Environment.GetEnvironmentVariable("FNX_SQL_TRACE")
+    ''' <summary>Appends to the file named by FNX_SQL_TRACE (unset: no trace).</summary>
+    Friend Shared Sub Trace(msg As String)
+        If String.IsNullOrEmpty(traceFile) Then Return
+        SyncLock setupLock
+            IO.File.AppendAllText(traceFile, Date.Now.ToString("HH:mm:ss.fff") & " " & msg & Environment.NewLine)
+        End SyncLock
+    End Sub
+
     Public Function ExecuteBatch(sql As String, parameters As IList(Of SqlParam)) As ExecResult
+        Trace("BATCH " & sql & If(parameters IsNot Nothing AndAlso parameters.Count > 0, "  PARAMS " & String.Join(", ", parameters.Select(Function(p) p.Name & "=" & Convert.ToString(p.Value) & If(p.IsOutput, " OUT", ""))), ""))
         Dim f As New Frame With {.Result = New ExecResult()}
         If parameters IsNot Nothing Then
             For Each p In parameters
@@ -238,6 +249,7 @@ Partial Public Class EngineSession
     End Function
 
     Public Function ExecuteProcedure(name As String, parameters As IList(Of SqlParam)) As ExecResult
+        Trace("PROC " & name & If(parameters IsNot Nothing AndAlso parameters.Count > 0, "  PARAMS " & String.Join(", ", parameters.Select(Function(p) p.Name & "=" & Convert.ToString(p.Value) & If(p.IsOutput, " OUT", ""))), ""))
         Dim result As New ExecResult()
         Dim args As New List(Of (String, Object, Boolean))
         If parameters IsNot Nothing Then
@@ -708,6 +720,7 @@ Partial Public Class EngineSession
         Dim ps As New List(Of NpgsqlParameter)
         Dim tr = NewTranslator(f, ps)
         Dim sql = tr.Translate(toks)
+        Trace("  PG " & sql)
         Using cmd As New NpgsqlCommand(sql, conn)
             cmd.Parameters.AddRange(ps.ToArray())
             cmd.CommandTimeout = 0
@@ -950,6 +963,7 @@ Partial Public Class EngineSession
         Dim tr = NewTranslator(f, ps)
         Dim sql = tr.Translate(newToks)
         If ident IsNot Nothing Then sql &= " RETURNING " & Translator.Ident(ident.Column)
+        Trace("  PG " & sql)
         Using cmd As New NpgsqlCommand(sql, conn)
             cmd.Parameters.AddRange(ps.ToArray())
             cmd.CommandTimeout = 0
@@ -980,6 +994,7 @@ Partial Public Class EngineSession
         Dim ps As New List(Of NpgsqlParameter)
         Dim tr = NewTranslator(f, ps)
         Dim sql = tr.Translate(toks)
+        Trace("  PG " & sql)
         Using cmd As New NpgsqlCommand(sql, conn)
             cmd.Parameters.AddRange(ps.ToArray())
             cmd.CommandTimeout = 0
