@@ -31,7 +31,7 @@ CREATE TABLE SQSDBA.D_CURRENCY (
     CURRRATE float NULL,
     FIXEDRATE varchar(255) NULL,
     CURRENCY varchar(10) NULL,
-    STARTDATE varchar(255) NULL
+    STARTDATE datetime NULL
 )
 GO
 
@@ -482,8 +482,8 @@ CREATE TABLE SQSDBA.M_PERIOD (
 GO
 
 CREATE TABLE SQSDBA.M_TAXACCOUNT (
-    STARTDATE varchar(255) NULL,
-    ENDDATE varchar(255) NULL,
+    STARTDATE datetime NULL,
+    ENDDATE datetime NULL,
     LEDGER varchar(20) NULL,
     ACCOUNT varchar(40) NULL,
     TAXSTATUS varchar(255) NULL,

@@ -179,8 +179,8 @@ CREATE TABLE DBO.M_TAXACCOUNT (
     ACCOUNT varchar(40) NULL,
     TAXSTATUS varchar(255) NULL,
     AUTOMATIC varchar(255) NULL,
-    ENDDATE varchar(255) NULL,
-    STARTDATE varchar(255) NULL,
+    ENDDATE datetime NULL,
+    STARTDATE datetime NULL,
     COMPANYCODE varchar(10) NULL
 )
 GO
