@@ -209,6 +209,17 @@ Friend Class TdsType
             t.Type = NVARCHAR
             t.MaxLen = If(c.MaxLength > 0 AndAlso c.MaxLength <= 4000, c.MaxLength * 2, &HFFFF)
         End If
+        If Not c.AllowNull Then
+            ' As SQL Server does, NOT NULL columns of these types are sent with the fixed-length type
+            ' (clients such as Mono's SqlClient read them so).
+            Select Case t.Type
+                Case INTN : t.Type = If(t.MaxLen = 1, INT1, If(t.MaxLen = 2, INT2, If(t.MaxLen = 4, INT4, INT8)))
+                Case BITN : t.Type = BIT
+                Case FLTN : t.Type = If(t.MaxLen = 4, FLT4, FLT8)
+                Case MONEYN : t.Type = MONEY
+                Case DATETIMN : t.Type = DATETIM8
+            End Select
+        End If
         Return t
     End Function
 
@@ -509,9 +520,9 @@ Friend Class TdsType
                 Dim data = EncodeBytes(value)
                 b.U8(16) : b.Bytes(New Byte(15) {}) : b.Bytes(New Byte(7) {}) : b.I32(data.Length) : b.Bytes(data)
             Case INT1, BIT, INT2, INT4, DATETIM4, FLT4, MONEY, DATETIM8, FLT8, MONEY4, INT8
+                If isNull Then b.Bytes(New Byte(MaxLen - 1) {}) : Return
                 Dim asN As New TdsType With {.Type = NullableOf(Type), .MaxLen = MaxLen}
-                Dim data = asN.EncodeByteLen(If(isNull, 0, value))
-                b.Bytes(data)
+                b.Bytes(asN.EncodeByteLen(value))
             Case Else
                 Throw New NotSupportedException(String.Format("cannot send values of TDS type 0x{0:X2}", Type))
         End Select
