@@ -73,7 +73,7 @@ Public Class P4DocumentTests
         d.DocumentReference = "REF-J1"
         d.Insert()
 
-        Assert.Equal("OK", d.ImportStatus)
+        Assert.True(d.ImportStatus = "OK", d.ReturnCode & " " & d.ErrorMessage)
         Assert.Equal(1000, CInt(d.ReturnCode))
         Assert.Equal("P4T100", d.DocumentNumber)
         Dim row = Table("SELECT * FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4T100'").Rows(0)
@@ -237,7 +237,7 @@ Public Class P4DocumentTests
         MakeDoc("P4TF8", "TF", "UA")
         MakeLine("P4TF8", "P4STK", 0, 5, 2)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
-        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, DESCRIPTION, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Stock item', 'Y', 'N', 2, 2)", Company)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
         Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4TF8'")
 
         Dim d = Loaded("P4TF8")
@@ -283,7 +283,7 @@ Public Class P4DocumentTests
         MakeDoc("P4D11", "PO", "UO")
         MakeLine("P4D11", "P4BUY", 0, 1, 10)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4BUY'", Company)
-        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, DESCRIPTION, BUYER) VALUES (@p0, 'P4BUY', 'Bought item', 42)", Company)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, BUYER) VALUES (@p0, 'P4BUY', 42)", Company)
         Exec("DELETE FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")
 
         Dim d = Loaded("P4D11")
@@ -303,8 +303,17 @@ Public Class P4DocumentTests
         clsFenbeNixCommonGlobals.gcPXSS = New clsPXSystemSettings
         dl.UserName = "tester"
 
+        ' A failing copy reports through message boxes: close any that come up so the run cannot hang.
+        Dim closer As New Timer With {.Interval = 500}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        f.Close()
+                                    Next
+                                End Sub
+        closer.Start()
         Dim err As Short
         Dim newNo = clsManageDocument.CopyDocument(dl, err, "P4SRC12", proto)
+        closer.Stop()
 
         Assert.Equal("P4T200", newNo)
         Assert.Equal(1000, CInt(err))
