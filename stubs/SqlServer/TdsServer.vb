@@ -66,6 +66,8 @@ Friend Class TdsConnection
     Private Const DONE_FINAL = 0, DONE_MORE = 1, DONE_ERROR = 2, DONE_INXACT = 4, DONE_COUNT = &H10, DONE_ATTN = &H20
     Private Const CMD_SELECT = &HC1
     Public Const ServerName As String = "FNXSQL"
+    ''' <summary>FNX_TDS_TRACE=1 logs every request on standard error.</summary>
+    Private Shared ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("FNX_TDS_TRACE") = "1"
 
     Private ReadOnly _client As TcpClient
     Private ReadOnly _stream As NetworkStream
@@ -301,6 +303,7 @@ Friend Class TdsConnection
         Dim start = SkipAllHeaders(msg.Payload)
         Dim sql = Encoding.Unicode.GetString(msg.Payload, start, msg.Payload.Length - start)
         Dim dbBefore = _engine.Database
+        If Trace Then Console.Error.WriteLine("[spid {0}] batch{1}: {2}", _spid, If((msg.Status And &H18) <> 0, " (reset)", ""), sql)
         Try
             Dim res = _engine.ExecuteBatch(sql, New List(Of SqlParam)())
             WriteDatabaseChange(b, dbBefore)
@@ -371,6 +374,9 @@ Friend Class TdsConnection
         Dim bare = procName.Trim().Replace("[", "").Replace("]", "")
         If bare.Contains(".") Then bare = bare.Substring(bare.LastIndexOf("."c) + 1)
         Dim sqlText = procName
+        If Trace Then
+            Console.Error.WriteLine("[spid {0}] rpc {1}: {2}", _spid, procName, String.Join(", ", params.Select(Function(p) p.Name & " " & p.TypeName & If(p.IsOutput, " OUT", "") & " = " & Shorten(Convert.ToString(p.Value)))))
+        End If
         Try
             Dim res As ExecResult
             Dim firstUserParam = 0
@@ -379,7 +385,16 @@ Friend Class TdsConnection
                 sqlText = Convert.ToString(If(TypeOf params(0).Value Is DBNull, "", params(0).Value))
                 firstUserParam = Math.Min(params.Count, 2)
                 Dim userParams = params.GetRange(firstUserParam, params.Count - firstUserParam)
-                res = _engine.ExecuteBatch(sqlText, userParams)
+                Try
+                    res = _engine.ExecuteBatch(sqlText, userParams)
+                Finally
+                    ' SET options made inside sp_executesql end with it (SqlClient's SchemaOnly/KeyInfo wrapper
+                    ' "SET FMTONLY ON;..." comes with no SET FMTONLY OFF when the command has parameters).
+                    If sqlText.IndexOf("FMTONLY", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
+                       sqlText.IndexOf("NO_BROWSETABLE", StringComparison.OrdinalIgnoreCase) >= 0 Then
+                        _engine.ExecuteBatch("SET FMTONLY OFF; SET NO_BROWSETABLE OFF;", New List(Of SqlParam)())
+                    End If
+                End Try
             Else
                 res = _engine.ExecuteProcedure(procName, params)
             End If
@@ -483,7 +498,7 @@ Friend Class TdsConnection
             Dim flags = 0
             If c.AllowNull Then flags = flags Or 1
             If c.IsIdentity Then flags = flags Or &H10
-            If Not (c.IsIdentity OrElse c.IsReadOnly) Then flags = flags Or (1 << 2)   ' updateable: read/write
+            If Not (c.IsIdentity OrElse c.IsReadOnly) Then flags = flags Or &H8   ' usUpdateable 2 (unknown), as SQL Server sends; 0 = read-only
             If c.BaseTable Is Nothing AndAlso c.IsReadOnly Then flags = flags Or &H20     ' computed
             b.U16(flags)
             t.Write(b)
