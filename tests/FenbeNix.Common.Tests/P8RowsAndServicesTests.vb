@@ -130,4 +130,24 @@ Public Class P8RowsAndServicesTests
         Assert.True(ssDatabaseServices.CheckReportingSystem(ConnectString()))
     End Sub
 
+    <Fact>
+    Public Sub J98_CompanyDefaults_ByDatabaseName()
+        Dim d As clsDatabaseLogon = Logon()
+        d.Database = "EPLSTOCKTEST"
+        Assert.Equal("Contract No", clsCompanyDefaults.GetDefaultOption(d, "Ref1 Alias"))
+        d.Database = "P8OTHERDB"
+        Assert.Equal("Reference", clsCompanyDefaults.GetDefaultOption(d, "Ref1 Alias"))
+        Assert.EndsWith("\_Exportlog.txt", clsCompanyDefaults.GetDefaultOption(d, "Output Log File"))
+        Assert.Equal("", clsCompanyDefaults.GetDefaultOption(d, "P8 no such option"))
+    End Sub
+
+    <Fact>
+    Public Sub J122_ComboOfDistinctExistingValues()
+        Exec("DELETE FROM DSDBA.VAT WHERE TAX_CODE IN ('T8P', 'T8Q', 'T8R')")
+        Exec("INSERT INTO DSDBA.VAT (TAX_CODE, DESCRIPTION, CURRENCY) VALUES ('T8P', 'p', 'T8A'), ('T8Q', 'q', 'T8A'), ('T8R', 'r', 'T8B')")
+        Dim cbo As New ComboBox
+        ssDatabaseServices.PopulateComboWithExistingValues(dl, cbo, "DSDBA.VAT", "CURRENCY", "CURRENCY LIKE 'T8%'")
+        Assert.Equal({"T8A", "T8B"}, cbo.Items.Cast(Of Object).Select(Function(o) CStr(o)).Where(Function(x) x.StartsWith("T8")).OrderBy(Function(x) x).ToArray())
+    End Sub
+
 End Class
