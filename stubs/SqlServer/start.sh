@@ -100,7 +100,11 @@ fi
 
 # 3. Build the stand-in
 log "building the stand-in"
-dotnet build "$HERE/SqlServerStandIn.vbproj" -c Release -o "$RUN/bin" -nologo -v q >"$RUN/build.log" 2>&1 ||
+# (from a copy under $RUN, so that several runs with their own FNX_SQL_RUN never share obj/ and the tree stays clean)
+mkdir -p "$RUN/src"
+rm -f "$RUN/src/"*.vb
+cp "$HERE/"*.vb "$HERE/SqlServerStandIn.vbproj" "$RUN/src/"
+dotnet build "$RUN/src/SqlServerStandIn.vbproj" -c Release -o "$RUN/bin" -nologo -v q >"$RUN/build.log" 2>&1 ||
     { grep -E "error|Error" "$RUN/build.log" >&2 || cat "$RUN/build.log" >&2; exit 1; }
 
 # 4. (Re)start it in the background
