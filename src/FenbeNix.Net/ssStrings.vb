@@ -117,11 +117,12 @@ Namespace Global.FenbeNix.Net
         Public Function ssStringMeetsDatabaseFieldCriteria(ByVal strValue As String,
                                                            ByVal strCriteria As String,
                                                            ByVal strDelimiter As String,
-                                                           ByVal blnWithoutWildcards As Boolean) As Boolean
+                                                           ByVal blnValueWithoutWildcards As Boolean) As Boolean
             '-----------------------------------------------------------------------------
             ' True when strValue matches one entry of strCriteria (a list split on
-            ' strDelimiter, or one entry when strDelimiter is ""). Entries may hold the
-            ' wildcards "?" (one character) and "*" (any run) unless blnWithoutWildcards.
+            ' strDelimiter, or one entry when strDelimiter is ""). When blnValueWithoutWildcards
+            ' (the value is a plain code) the entries may hold the wildcards "?" (one
+            ' character) and "*" (any run); otherwise they are compared as they stand.
             ' A blank criteria matches anything. Comparison ignores case.
             '-----------------------------------------------------------------------------
             If strValue Is Nothing Then strValue = ""
@@ -135,7 +136,7 @@ Namespace Global.FenbeNix.Net
             Dim strTest As String = strValue.Trim().ToUpper()
             For Each strEntry As String In strEntries
                 Dim strPattern As String = strEntry.Trim().ToUpper()
-                If blnWithoutWildcards Then
+                If Not blnValueWithoutWildcards Then
                     If strTest = strPattern Then Return True
                 Else
                     Dim sb As New StringBuilder

@@ -15,14 +15,14 @@ Public Class P10BusinessTests
 
     <Fact>
     Public Sub J168_ElementTypeAndValue_SaveRetrieve()
-        Exec("DELETE FROM DSDBA.ELEMENT_TYPES WHERE ELEMENT_TYPE = 'TCOL'")
-        Exec("DELETE FROM DSDBA.ELEMENT_VALUES WHERE ELEMENT_TYPE = 'TCOL'")
-        Dim t As New clsDynamicElementType With {.ConnectString = dl.ConnectString, .ElementType = "TCOL", .Company = Company, .ElementSeq = 1, .Description = "Colour",
+        Exec("DELETE FROM DSDBA.ELEMENT_TYPES WHERE ELEMENT_TYPE = 91")
+        Exec("DELETE FROM DSDBA.ELEMENT_VALUES WHERE ELEMENT_TYPE = 91")
+        Dim t As New clsDynamicElementType With {.ConnectString = dl.ConnectString, .ElementType = "91", .Company = Company, .ElementSeq = 1, .Description = "Colour",
             .Status = "A", .RequiredType = "M", .ItemDescFlag = "Y", .ItemPriceFlag = "N", .ItemIdFlag = "Y"}
         Assert.True(t.Save(), t.ErrorMessage)
-        Dim v As New clsDynamicElementValue With {.ConnectString = dl.ConnectString, .ElementType = "TCOL", .ElementValue = "RED", .Company = Company, .Description = "Red", .Status = "A", .DisplaySeq = 1}
+        Dim v As New clsDynamicElementValue With {.ConnectString = dl.ConnectString, .ElementType = "91", .ElementValue = "RED", .Company = Company, .Description = "Red", .Status = "A", .DisplaySeq = 1}
         Assert.True(v.Save(), v.ErrorMessage)
-        Dim r As New clsDynamicElementValue With {.ConnectString = dl.ConnectString, .ElementType = "TCOL", .ElementValue = "RED", .Company = Company}
+        Dim r As New clsDynamicElementValue With {.ConnectString = dl.ConnectString, .ElementType = "91", .ElementValue = "RED", .Company = Company}
         Assert.True(r.Retrieve())
         Assert.Equal("Red", r.Description)
     End Sub
@@ -42,7 +42,7 @@ Public Class P10BusinessTests
     Public Sub J176_ItemTypePrice_WithPricingRule()
         Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_PRICING WHERE COMPANY = @p0", Company)
         Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_PRICING_RULES WHERE COMPANY = @p0", Company)
-        Exec("INSERT INTO PCSDBA.M_ITEM_TYPE_PRICING (COMPANY, TEST_SEQ, ITEM_TYPE, MATERIAL, BASE_PRICE, PRICE_LIST_ID) VALUES (@p0, 1, 'ABS', 'S', 100, 1)", Company)
+        Exec("INSERT INTO PCSDBA.M_ITEM_TYPE_PRICING (COMPANY, TEST_SEQ, ITEM_TYPE, MATERIAL, BASE_PRICE, PRICE_LIST_ID) VALUES (@p0, 1, 'AB%', 'S', 100, 1)", Company)
         Dim rule As New clsItemTypePricingRule With {.ConnectString = dl.ConnectString, .Company = Company, .PriceListId = 1, .ItemType = "AB%", .AppliesTo = "2", .CodeFind = "10", .Uplift = 10}
         Assert.True(rule.Save() > 0, rule.ErrorMessage)
         Assert.Equal(110.0, clsItemTypePrice.GetItemTypePrice(dl, 1, "ABS-10-20-30", "-", False), 4)
