@@ -24,6 +24,8 @@ Public Class P4DocumentTests
         If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.LEDGERS WHERE LEDGER_TYPE = 'X'")) = 0 Then
             Exec("INSERT INTO DSDBA.LEDGERS (LEDGER, LEDGER_TYPE, TITLE, COMPANY) VALUES ('P4VX', 'X', 'VAT', @p0)", Company)
         End If
+        Exec("DELETE FROM DSDBA.LEDGERS WHERE LEDGER = 'P4L'")
+        Exec("INSERT INTO DSDBA.LEDGERS (LEDGER, LEDGER_TYPE, TITLE, NOMINAL, COMPANY) VALUES ('P4L', 'P', 'Purchases', '4000', @p0)", Company)
         Exec("DELETE FROM DSDBA.ACCOUNTS WHERE LEDGER = 'P4L' AND ACCOUNT = 'P4SUP'")
         Exec("INSERT INTO DSDBA.ACCOUNTS (COMPANY, LEDGER, ACCOUNT, ADDRESSNAME, ADDRESS1, POSTTOWN, POSTCODE1, POSTCODE2, TITLE) VALUES (@p0, 'P4L', 'P4SUP', 'Supplier Ltd', '1 Mill Lane', 'Leeds', 'LS1', '1AA', 'Supplier Ltd')", Company)
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO LIKE 'P4T%'")
@@ -80,6 +82,7 @@ Public Class P4DocumentTests
         Assert.Equal(proto, CInt(row("PROTOTYPE_NO")))
         Assert.Equal("P4SUP", row("ACCOUNT"))
         Assert.Equal("1 Mill Lane", row("ADDRESS1"))
+        Assert.Equal("4000", row("NOMINAL"))
         Assert.Equal("UO", row("STATUS"))
         Assert.Equal(100, CInt(Scalar("SELECT DOCUMENT_NO_SEQ FROM DSDBA.DOCUMENT_RANGES WHERE DOCUMENT_LABEL = 'P4T'")))
     End Sub
@@ -145,7 +148,7 @@ Public Class P4DocumentTests
         Assert.Equal("ITEMB", d.DocumentItem(2).ItemID)
         Assert.Equal("Ordered", d.DocumentItem(1).StatusName)
         Assert.Equal(4.0, d.DocumentItem(1).VatValue)
-        Assert.Equal(1, d.GetItemSequence("ITEMB"))
+        Assert.Equal(0, CInt(d.GetItemSequence("ITEMB")))
         Assert.Equal("Supplier Ltd" & vbNewLine & "1 Mill Lane" & vbNewLine & "Leeds", d.GetAddress())
     End Sub
 
@@ -195,6 +198,7 @@ Public Class P4DocumentTests
 
     <Fact>
     Public Sub J6_OrphanDeliveryLineFromParentOrder()
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4DS6'")
         MakeDoc("P4O6", "SO", "AO")
         MakeLine("P4O6", "CDELIVERY", 0, 1, 7.5, lineNo:=1)
         MakeLine("P4O6", "WIDGET", 0, 4, 2, lineNo:=2)
@@ -207,6 +211,16 @@ Public Class P4DocumentTests
         Assert.Equal("CDELIVERY", d.DocumentItem(2).ItemID)
         Assert.Equal(7.5, d.DocumentItem(2).Price)
         Assert.Equal("EA", d.DocumentItem(2).UoMCode)
+
+        ' Once a live goods note of the same order (same REFERENCE_1) carries the delivery line, it is not added again.
+        MakeDoc("P4DS6", "DS", "UA", parent:="P4O6")
+        Exec("UPDATE DSDBA.DOCUMENTS SET REFERENCE_1 = 'R1-P4O6' WHERE DOCUMENT_NO = 'P4DS6'")
+        MakeLine("P4DS6", "CDELIVERY", 0, 1, 7.5)
+        d = New clsDocument(Nothing, "")
+        d.DatabaseLogon = dl
+        d.AddItem(1)
+        Assert.True(d.AddOrphanOrderItems(1, "P4O6"))
+        Assert.Equal(1, CInt(d.ItemCount()))
     End Sub
 
     <Fact>
@@ -239,6 +253,7 @@ Public Class P4DocumentTests
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
         Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
         Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4TF8'")
+        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
 
         Dim d = Loaded("P4TF8")
         Assert.True(d.CreateStockTransactions(), d.ErrorMessage)
@@ -249,6 +264,8 @@ Public Class P4DocumentTests
         Assert.Equal(-5.0, CDbl(rows(0)("QUANTITY")))
         Assert.Equal("RE", rows(1)("TRANSACTION_TYPE"))
         Assert.Equal(5.0, CDbl(rows(1)("QUANTITY")))
+        ' The period balance of the receiving sublocation goes up by the quantity moved.
+        Assert.Equal(5.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK' AND STOCK_LOCATION = 'L1A'", Company)))
     End Sub
 
     <Fact>
@@ -288,8 +305,20 @@ Public Class P4DocumentTests
 
         Dim d = Loaded("P4D11")
         Assert.True(d.AddDocToBuyersDocs())
-        Assert.Equal(1000, CInt(d.ReturnCode))
+        Assert.Equal("", d.ErrorMessage)
         Assert.Equal(1, CInt(Scalar("SELECT TRAY FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11' AND BUYER = 42")))
+
+        ' Items with different buyers: the document goes to the default buyer instead.
+        MakeLine("P4D11", "P4BUY2", 0, 1, 10, lineNo:=2)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4BUY2'", Company)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, BUYER) VALUES (@p0, 'P4BUY2', 43)", Company)
+        If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.EMPLOYEES WHERE DEFAULT_BUYER = 'Y'")) = 0 Then
+            Exec("INSERT INTO DSDBA.EMPLOYEES (SURNAME, DEFAULT_BUYER) VALUES ('P4Buyer', 'Y')")
+        End If
+        Dim defaultBuyer = CInt(Scalar("SELECT EMPLOYEE_ID FROM DSDBA.EMPLOYEES WHERE DEFAULT_BUYER = 'Y'"))
+        Exec("DELETE FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")
+        Assert.True(d.AddDocToBuyersDocs())
+        Assert.Equal(defaultBuyer, CInt(Scalar("SELECT BUYER FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")))
     End Sub
 
     <Fact>
