@@ -269,15 +269,36 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
+    Public Sub J8_StocktakePostsCountedMinusRecorded()
+        DocType("ST", "ST")
+        MakeTemplate()
+        MakeDoc("P4ST8", "ST", "UA")
+        MakeLine("P4ST8", "P4STK", 0, 10, 2)
+        Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET STOCKTAKE_QUANTITY = 8 WHERE DOCUMENT_NO = 'P4ST8'")
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
+        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4ST8'")
+
+        Assert.True(Loaded("P4ST8").CreateStockTransactions())
+        Dim rows = Table("SELECT TRANSACTION_TYPE, STOCK_LOCATION, QUANTITY FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4ST8'").Rows
+        Assert.Equal(1, rows.Count)
+        Assert.Equal("IS", rows(0)("TRANSACTION_TYPE"))
+        Assert.Equal("L1A", rows(0)("STOCK_LOCATION"))
+        Assert.Equal(-2.0, CDbl(rows(0)("QUANTITY")))
+    End Sub
+
+    <Fact>
     Public Sub J9_CancelDocument()
         MakeDoc("P4D9", "PO", "AO")
         MakeLine("P4D9", "ITEMA", 0, 1, 10)
+        Exec("UPDATE DSDBA.DOCUMENTS SET AUTHORISOR = 'boss', AUTHORISED_DATE = @p0, ACCOUNTING_DOC_NUM = 'ACC9', POSTED_DATE = @p0 WHERE DOCUMENT_NO = 'P4D9'", Date.Today)
         dl.UserName = "canceller"
         Dim d = Loaded("P4D9")
         Assert.True(d.SetAsCancelled(False))
-        Dim row = Table("SELECT STATUS, CANCELLED_BY FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4D9'").Rows(0)
+        Dim row = Table("SELECT STATUS, CANCELLED_BY, AUTHORISOR, ACCOUNTING_DOC_NUM, POSTED_DATE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4D9'").Rows(0)
         Assert.Equal("ZZ", row("STATUS"))
         Assert.Equal("canceller", row("CANCELLED_BY"))
+        Assert.True(row.IsNull("AUTHORISOR") AndAlso row.IsNull("ACCOUNTING_DOC_NUM") AndAlso row.IsNull("POSTED_DATE"))
         Assert.Equal("ZZ", Scalar("SELECT STATUS FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P4D9'"))
     End Sub
 
