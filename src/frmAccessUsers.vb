@@ -71,6 +71,7 @@ Public Class frmAccessUsers
                 strFldUserName = "USER_NAME"
                 strFldUserFullName = "USER_FULL_NAME"
                 strFldUserEmail = "USER_EMAIL"
+                strFldUserMobile = "USER_MOBILE"
                 strFldUserDept = "DEPARTMENT_ID"
                 strFldUserLoggedOnAt = "LOGGED_ON_AT"
                 strFldCanMaintUsers = "CAN_MAINT_USERS"
@@ -85,6 +86,7 @@ Public Class frmAccessUsers
                 strFldUserName = "UserName"
                 strFldUserFullName = "UserFullName"
                 strFldUserEmail = "UserEmail"
+                strFldUserMobile = "UserMobile"
                 ' Left empty because blnDepartment is False, so this name never reaches the SQL.
                 strFldUserDept = ""
                 strFldUserLoggedOnAt = "UserLoggedOnAt"
@@ -93,13 +95,13 @@ Public Class frmAccessUsers
                 strFldStatus = "Status"
                 blnDepartment = False
                 blnOfficeLicences = True
-            Case "Membership Management", "Membership Management Admin"
-                'Nothing set here
             Case "Charity Demo"
                 strFldUserID = "ID"
                 strFldUserName = "UserName"
                 strFldUserEmail = "Email"
                 strFldUserMobile = "Mobile"
+                strFldUserLoggedOnAt = "LoggedOnAt"
+                strFldCanMaintUsers = "CanMaintUsers"
                 strFldStatus = "Status"
                 blnDepartment = False
                 blnOfficeLicences = False
@@ -514,7 +516,7 @@ Public Class frmAccessUsers
             ' by the same flags.
             strSQL = strSQL & " " & strFldUserID & ","
             strSQL = strSQL & " " & strFldUserName & ","
-            strSQL = strSQL & " " & strFldUserFullName & ","
+            strSQL = strSQL & " " & strFldUserMobile & ","
             strSQL = strSQL & " " & strFldUserEmail & ","
             If blnDepartment = True Then strSQL = strSQL & " " & strFldUserDept & ","
             strSQL = strSQL & " " & strFldUserLoggedOnAt & ","
@@ -595,7 +597,7 @@ Public Class frmAccessUsers
             End If
 
             strSQL = "UPDATE tblSystemUsers"
-            strSQL = strSQL & " set " & strFldUserFullName & " = '" & Replace(txtUserFullName.Text, "'", "''") & "',"
+            strSQL = strSQL & " set " & strFldUserMobile & " = '" & Replace(txtUserFullName.Text, "'", "''") & "',"
             strSQL = strSQL & " " & strFldUserEmail & " = '" & Replace(txtUserEmail.Text, "'", "''") & "',"
             If blnDepartment = True Then strSQL = strSQL & " " & strFldUserDept & " = '" & Replace(ssLeftOfChar(cboDepartment.Text, ":"), "'", "''") & "',"
             ' An empty box writes NULL. Any other text is written as a quoted literal.
@@ -781,8 +783,6 @@ Public Class frmAccessUsers
         With rst
             .Open(strSQL, mcnADO, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockUnspecified, -1)
         End With
-
-        lstUsers.Items.Clear()
 
         If Not rst.EOF Then
             boolUserInUse = True

@@ -82,7 +82,7 @@ Public Class frmMaintainMessageMasters
 
         If mblnDataChanged Then
             If MessageBox.Show("Data has changed. Save changes?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                If SavePrintType() Then Exit Sub
+                If Not SavePrintType() Then Exit Sub
             End If
         End If
 

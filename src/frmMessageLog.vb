@@ -113,11 +113,7 @@ Public Class frmMessageLog
         sqlConnection1.Open()
 
         Select Case mdl.LogonProgram
-            Case Is = "Results Processor"
-
-                lstrSQL = "SELECT"
-
-            Case Is = "Taltavel Extra", "FenbeNix"
+            Case Is = "Results Processor", "Taltavel Extra", "FenbeNix"
                 lstrSQL = "SELECT ML.MESSAGING_ID AS 'ID'," & vbCrLf
                 lstrSQL &= " CASE ML.SEND_METHOD WHEN 'O' THEN 'Outlook' ELSE 'Direct' END AS 'Sent By'," & vbCrLf
                 lstrSQL &= " ML.MESSAGE_SUBJECT AS 'Subject'," & vbCrLf

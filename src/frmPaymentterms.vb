@@ -87,12 +87,14 @@ Public Class frmPaymentterms
         sSQL &= vbCrLf & " PAYMENT_TERM,"
         sSQL &= vbCrLf & " STATUS"
         sSQL &= vbCrLf & " FROM DSDBA.PAYMENT_TERMS"
+        sSQL &= vbCrLf & " WHERE COMPANY = @Company"
         sSQL &= vbCrLf & " ORDER BY PAYMENT_TERM"
 
         ' Each load creates a new binding source, adapter and dataset, so any edits not yet saved
         ' are dropped.
         dbsData = New BindingSource
         cmdSelect = New SqlCommand(sSQL, db)
+        cmdSelect.Parameters.AddWithValue("@Company", If(mdl.CompanyCode, ""))
         daData = New SqlDataAdapter
         dsData = New DataSet("dsData")
         ' The command builder generates the insert, update and delete commands that daData.Update
@@ -204,7 +206,7 @@ Public Class frmPaymentterms
                 Return
             End If
 
-            sSQL = "DELETE FROM PCSDBA.payment_terms WHERE COMPANY = '" & Replace(mdl.CompanyCode, "'", "''") &
+            sSQL = "DELETE FROM DSDBA.PAYMENT_TERMS WHERE COMPANY = '" & Replace(mdl.CompanyCode, "'", "''") &
                    "' AND payment_term_code = '" & sqlTermCode & "'"
             Dim wasOK As Int32 = ssDatabaseServices.ssExecuteScript(mdl, sError, sSQL, 30)
 

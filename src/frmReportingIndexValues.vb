@@ -352,7 +352,7 @@ Public Class frmReportingIndexValues
         pstrIndexValueCode = ""
         pstrIndexValueCode = GetValueFromCellAsString(dgvData.Rows(dgvData.CurrentCell.RowIndex).Cells(mgcIndexValueCode))
         If pstrIndexValueCode <> "" Then
-            Dim strSQL As String = "DELETE FROM PCSDBA.D_REPORT_INDEX_VALUES WHERE REPORT_INDEX_VALUE_CODE = '" & Replace(pstrIndexValueCode, "'", "''") & "'"
+            Dim strSQL As String = "DELETE FROM PCSDBA.D_REPORT_INDEX_VALUES WHERE REPORT_INDEX_ID = " & CStr(mintIndexID) & " AND REPORT_INDEX_VALUE_CODE = '" & Replace(pstrIndexValueCode, "'", "''") & "'"
             Dim err As String = ""
             Dim intCno As Integer = -1
             Try
@@ -411,7 +411,7 @@ Public Class frmReportingIndexValues
             strSQL = strSQL & " AND ACCOUNT NOT IN " & vbNewLine
             strSQL = strSQL & " (SELECT REPORT_INDEX_VALUE_ACCOUNT " & vbNewLine
             strSQL = strSQL & " FROM PCSDBA.D_REPORT_INDEX_VALUES" & vbNewLine
-            strSQL = strSQL & " WHERE ACCOUNT IS NOT NULL)" & vbNewLine
+            strSQL = strSQL & " WHERE REPORT_INDEX_VALUE_ACCOUNT IS NOT NULL)" & vbNewLine
             strSQL = strSQL & " ORDER BY TITLE"
 
         ElseIf rbIAoff.Checked Then
@@ -605,10 +605,9 @@ Public Class frmReportingIndexValues
             End If
             strAccount = Trim$(txtAccount.Text)
             .ReportIndexValueAccount = strAccount
-            ' Save returns the value code, and an empty result is treated as failure. In that case
-            ' the error is shown and appended to the error log.
-            mstrReportIndexValueCode = .Save()
-            If mstrReportIndexValueCode = "" Then
+            ' Save returns the saved row's id, and 0 is treated as failure. In that case the error
+            ' is shown and appended to the error log.
+            If .Save() = 0 Then
                 Dim strMessage As String
                 strMessage = "Error Code " & .ErrorMessage
                 MessageBox.Show("An Error occurred saving this record:" & vbNewLine & strMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Stop)

@@ -77,10 +77,12 @@ Public Class frmSurchargeGroupItems
         lstrSelect &= " SURCHARGE_GROUP_CODE," & vbNewLine
         lstrSelect &= " SURCHARGE_CODE" & vbNewLine
         lstrSelect &= " FROM PCSDBA.D_SURCHARGE_GROUPS" & vbNewLine
+        lstrSelect &= " WHERE COMPANY = @Company" & vbNewLine
         lstrSelect &= " ORDER BY SURCHARGE_GROUP_CODE, SURCHARGE_CODE"
 
         dbsData = New BindingSource
         Dim lcmmData As New SqlCommand(lstrSelect, dbcData)
+        lcmmData.Parameters.AddWithValue("@Company", If(mdl.CompanyCode, ""))
         daData = New SqlDataAdapter
         dsData = New DataSet("dsData")
         ' The builder makes the INSERT, UPDATE and DELETE commands from the select below. It needs
@@ -109,7 +111,7 @@ Public Class frmSurchargeGroupItems
             lstrSelect = "SELECT SURCHARGE_GROUP_CODE AS CODE, SURCHARGE_GROUP_NAME AS DESCRIPTION FROM PCSDBA.M_SURCHARGE_GROUPS WHERE COMPANY = '" & _
                 Replace(mdl.CompanyCode, "'", "''") & "'"
             ldstSelect = ssDatabaseServices.ssGetDataset(mdl, lstrError, lstrSelect, "", "", 0)
-            ldtbSelect = ldstSelect.Tables(0)
+            ldtbSelect = LookupTable(ldstSelect)
             ' Swaps the bound text column for a drop-down column that still writes to
             ' SURCHARGE_GROUP_CODE.
             .Columns.Remove("SURCHARGE_GROUP_CODE")
@@ -119,7 +121,7 @@ Public Class frmSurchargeGroupItems
             lstrSelect = "SELECT SURCHARGE_CODE AS CODE, SURCHARGE_NAME AS DESCRIPTION FROM PCSDBA.M_SURCHARGES WHERE COMPANY = '" & _
                 Replace(mdl.CompanyCode, "'", "''") & "'"
             ldstSelect = ssDatabaseServices.ssGetDataset(mdl, lstrError, lstrSelect, "", "", 0)
-            ldtbSelect = ldstSelect.Tables(0)
+            ldtbSelect = LookupTable(ldstSelect)
             .Columns.Remove("SURCHARGE_CODE")
             Net.ssControls.AddGridColumn(dgvData, mgcSurchargeCode, "Combobox", "SURCHARGE_CODE", "Surcharge Code", ldtbSelect, "", "", 0, "", False, True, False, False, False, False, False)
 
@@ -129,6 +131,15 @@ Public Class frmSurchargeGroupItems
 
     End Sub
     
+    ' Description:  The look-up rows, or an empty CODE/DESCRIPTION table when there are none
+    Private Shared Function LookupTable(ByVal ldstSelect As DataSet) As DataTable
+        If ldstSelect IsNot Nothing Then Return ldstSelect.Tables(0)
+        Dim ldtbEmpty As New DataTable("Lookup")
+        ldtbEmpty.Columns.Add("CODE", GetType(String))
+        ldtbEmpty.Columns.Add("DESCRIPTION", GetType(String))
+        Return ldtbEmpty
+    End Function
+
     ' Description:  Customises the Datagrid
     Private Sub CustomiseDataGrid()
 

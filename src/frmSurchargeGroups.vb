@@ -71,10 +71,12 @@ Public Class frmSurchargeGroups
         lstrSelect &= " SURCHARGE_GROUP_CODE," & vbNewLine
         lstrSelect &= " SURCHARGE_GROUP_NAME" & vbNewLine
         lstrSelect &= " FROM PCSDBA.M_SURCHARGE_GROUPS" & vbNewLine
+        lstrSelect &= " WHERE COMPANY = @Company" & vbNewLine
         lstrSelect &= " ORDER BY SURCHARGE_GROUP_NAME"
 
         dbsData = New BindingSource
         Dim lcmmData As New SqlCommand(lstrSelect, dbcData)
+        lcmmData.Parameters.AddWithValue("@Company", If(mdl.CompanyCode, ""))
         daData = New SqlDataAdapter
         dsData = New DataSet("dsData")
         ' Builds the save commands from the select below. Update and delete need a key column in

@@ -264,6 +264,7 @@ Public Class ucAttachmentTree
             Next
             'If we found at least 1 Attachment expand All the nodes
             If shtCounter > -1 Then tvItems.ExpandAll()
+            SetSelections = True
 
         Catch ex As Exception
 
@@ -425,7 +426,7 @@ Public Class ucAttachmentTree
 
     Default Public ReadOnly Property ItemTag(index As Int16) As String
         Get
-            Return tvItems.SelectedNode.Tag(index)
+            Return ssArrays.ssSplitStringOnChar(tvItems.SelectedNode.Tag, "|", index, False)
         End Get
     End Property
 

@@ -24,6 +24,8 @@ Public Class ucBasketSummarySimple
             lblGoodsValue.Text = "Goods: " & Format(mdblGoodsValue, "0.00")
             lblVATValue.Text = "VAT: " & Format(mdblVATValue, "0.00")
             lblGrossValue.Text = "Gross: " & Format(mdblGoodsValue + mdblVATValue, "0.00")
+            lblVATValue.Visible = True
+            lblGrossValue.Visible = True
         Else
             ' The order-value caption applies only when VAT is hidden. With VAT shown, the first
             ' caption is always "Goods".
@@ -95,6 +97,8 @@ Public Class ucBasketSummaryWithVAT
             lblGoodsValue.Text = "Goods: " & Format(mdblGoodsValue, "0.00")
             lblVATValue.Text = "VAT: " & Format(mdblVATValue, "0.00")
             lblGrossValue.Text = "Gross: " & Format(mdblGoodsValue + mdblVATValue, "0.00")
+            lblVATValue.Visible = True
+            lblGrossValue.Visible = True
         Else
             lblGoodsValue.Text = "Sales: " & Format(mdblGoodsValue, "0.00")
             lblVATValue.Visible = False

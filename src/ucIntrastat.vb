@@ -281,6 +281,7 @@ Public Class ucIntrastat
                 cboCountryOfOrigin.Items.Clear()
                 cboCountryOfOrigin.Items.Add("<Select Yes or No>")
                 cboCountryOfOrigin.Items.Add("No")
+                cboCountryOfOrigin.Items.Add("Yes")
                 ' Index 1 is "No", which is the default answer; index 0 is only a prompt and fails
                 ' validation.
                 cboCountryOfOrigin.SelectedIndex = 1

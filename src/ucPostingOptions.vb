@@ -16,6 +16,7 @@ Public Class ucPostingOptions
     Public Overloads Sub Dispose()
         ' clean up our stuff
         mcSS = Nothing
+        MyBase.Dispose()
 
     End Sub
 
