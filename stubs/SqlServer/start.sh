@@ -46,7 +46,8 @@ stop_server() {
     if [ -f "$RUN/server.pid" ]; then
         local pid
         pid="$(cat "$RUN/server.pid")"
-        if kill -0 "$pid" 2>/dev/null; then
+        # only a stand-in of ours (the pid may have been reused since)
+        if kill -0 "$pid" 2>/dev/null && tr '\0' ' ' <"/proc/$pid/cmdline" 2>/dev/null | grep -q "SqlServerStandIn.dll serve"; then
             log "stopping stand-in (pid $pid)"
             kill "$pid" 2>/dev/null || true
             for _ in $(seq 1 50); do kill -0 "$pid" 2>/dev/null || break; sleep 0.1; done
