@@ -110,6 +110,10 @@ dotnet build "$RUN/src/SqlServerStandIn.vbproj" -c Release -o "$RUN/bin" -nologo
 
 # 4. (Re)start it in the background
 stop_server
+if (exec 3<>"/dev/tcp/127.0.0.1/$SQL_PORT") 2>/dev/null; then
+    echo "port $SQL_PORT is taken by another process (another stand-in with another FNX_SQL_RUN?); set FNX_SQL_PORT" >&2
+    exit 1
+fi
 log "starting the stand-in on 127.0.0.1:$SQL_PORT (log $RUN/server.log)"
 FNX_PG_CONNECTION="Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Password=postgres" \
     nohup dotnet "$RUN/bin/SqlServerStandIn.dll" serve --port "$SQL_PORT" >"$RUN/server.log" 2>&1 </dev/null 9>&- &
