@@ -332,7 +332,7 @@ Friend Class TdsConnection
             Dim more = False
             Do While r.Remaining > 0
                 Dim peek = msg.Payload(r.Pos)
-                If peek = &HFF OrElse peek = &H80 Then
+                If peek = &HFF Then   ' batch separator (TDS 7.2+)
                     r.U8() : more = True : Exit Do
                 End If
                 Dim pname = r.BVarChar()
