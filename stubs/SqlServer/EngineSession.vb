@@ -426,6 +426,11 @@ Partial Public Class EngineSession
         Dim ps As New List(Of NpgsqlParameter)
         tr.BindVar = MakeBinder(f, ps)
         Dim sql = "SELECT CASE WHEN " & tr.Translate(cond) & " THEN 1 ELSE 0 END"
+        ' IF @v IS [NOT] NULL: PostgreSQL cannot type an untyped string parameter there, so send it as text
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(sql, "\$(\d+)\s+IS\s+(NOT\s+)?NULL", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Dim p = ps(CInt(m.Groups(1).Value) - 1)
+            If p.NpgsqlDbType = NpgsqlDbType.Unknown Then p.NpgsqlDbType = NpgsqlDbType.Text
+        Next
         Using cmd As New NpgsqlCommand(sql, conn)
             cmd.Parameters.AddRange(ps.ToArray())
             Return Convert.ToInt32(cmd.ExecuteScalar()) = 1

@@ -85,4 +85,132 @@ Public Class P6JobsTests
         Assert.Equal("PD", CStr(Scalar("SELECT STATUS FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P6PO9'")).Trim)
     End Sub
 
+    Private Shared Sub NewDoc(docNo As String, docType As String, status As String, Optional ledger As String = Nothing, Optional account As String = Nothing)
+        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = @p0", docNo)
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = @p0", docNo)
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = @p0", docNo)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, LEDGER, ACCOUNT, DOCUMENT_DATE) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, '2026-03-10')",
+             Company, docNo, docType, status, ledger, account)
+    End Sub
+
+    Private Shared Sub NewItem(item As String)
+        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE ITEM_ID = @p0", item)
+        Exec("DELETE FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = @p0", item)
+        Exec("DELETE FROM DSDBA.BATCH_STOCK_BAL WHERE ITEM_ID = @p0", item)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE ITEM_ID = @p0", item)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STATUS, TOTAL_STOCK) VALUES (@p0, @p1, 'A', 0)", Company, item)
+    End Sub
+
+    Private Shared Sub Move(docNo As String, item As String, seq As Integer, location As String, qty As Double, Optional batch As String = Nothing)
+        Exec("INSERT INTO DSDBA.STOCK_TRANSACTIONS (COMPANY, DOCUMENT_NO, ITEM_ID, SEQUENCE_NO, STOCK_LOCATION, TRANSACTION_TYPE, REVERSE_TRANSACTION, QUANTITY, BATCH_NO, TRANSACTION_DATE) VALUES (@p0, @p1, @p2, @p3, @p4, 'RE', 'N', @p5, @p6, '2026-03-10')",
+             Company, docNo, item, seq, location, qty, batch)
+    End Sub
+
+    ' J35: a despatch whose transactions sum to minus the delivered quantity checks out; a cancelled one must net to nothing.
+    <Fact> Public Sub DespatchTransactionsCheckAgainstDelivered()
+        NewItem("P6T35")
+        NewDoc("P6DS35", "DS", "A")
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, DELIVERED_QUANTITY) VALUES (@p0, 'P6DS35', 'P6T35', 1, 10, 10)", Company)
+        Move("P6DS35", "P6T35", 1, "P6L35", -10)
+        Dim dl = Logon(), rows As Integer = 0
+        Assert.True(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35", "DS", False, rows))
+        Assert.Equal(1, rows)
+        Assert.False(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35", "DS", True, rows))
+        Exec("UPDATE DSDBA.STOCK_TRANSACTIONS SET QUANTITY = -6 WHERE DOCUMENT_NO = 'P6DS35'")
+        Assert.False(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35", "DS", False, rows))
+    End Sub
+
+    ' J35/J56: balances that differ from their transactions are reported; the balance procedure recalculates
+    ' them (location, batch and item total) so that nothing is unbalanced any more.
+    <Fact> Public Sub StockBalanceProcedureMakesBalancesMatchTransactions()
+        NewItem("P6SB56")
+        NewDoc("P6GR56", "GR", "A")
+        Move("P6GR56", "P6SB56", 1, "P6LA", 10, "B1")
+        Move("P6GR56", "P6SB56", 2, "P6LA", -3, "B1")
+        Move("P6GR56", "P6SB56", 3, "P6LB", 4)
+        Exec("INSERT INTO DSDBA.STOCK_BALANCE (COMPANY, ITEM_ID, STOCK_LOCATION, QUANTITY, LOCKED) VALUES (@p0, 'P6SB56', 'P6LA', 99, 'N')", Company)
+        Dim dl = Logon()
+        Dim before = clsTaltavelLookups.GetUnbalancedStockTotals(dl, "P6SB56")
+        Assert.Equal({"P6LA", "TOTAL"}, before.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("STOCK_LOCATION"))).OrderBy(Function(x) x).ToArray())
+        Assert.True(clsTaltavelSPs.UpdateStockBalance(dl, "P6GR56", -1, "Y", "Y", "GR", "N"))
+        Assert.Null(clsTaltavelLookups.GetUnbalancedStockTotals(dl, "P6SB56"))
+        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.BATCH_STOCK_BAL WHERE ITEM_ID = 'P6SB56' AND BATCH_NO = 'B1'")))
+        Assert.Equal(11.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE ITEM_ID = 'P6SB56'")))
+    End Sub
+
+    ' J56: the batch recalculation makes the missing balance rows and sums each location and batch; the
+    ' total counts free-stock locations only.
+    <Fact> Public Sub StockBalancesRecalculatedForAnItem()
+        NewItem("P6SBS")
+        NewDoc("P6GR57", "GR", "A")
+        Move("P6GR57", "P6SBS", 1, "P6LC", 7, "B2")
+        Move("P6GR57", "P6SBS", 2, "P6LD", 5)
+        Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = @p0 AND STOCK_LOCATION IN ('P6LC', 'P6LD')", Company)
+        Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, FREE_STOCK, STATUS) VALUES (@p0, 'P6LC', 'Free', 'Y', 'A'), (@p0, 'P6LD', 'Quarantine', 'N', 'A')", Company)
+        Dim dl = Logon(), result As Integer = 0
+        P5QuotationTests.CloseMessageBoxes(Sub() result = clsTaltavelSPs.UpdateStockBalances(dl, "P6", "P6SBS"))
+        Assert.Equal(1, result)
+        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LC'")))
+        Assert.Equal(5.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LD'")))
+        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.BATCH_STOCK_BAL WHERE ITEM_ID = 'P6SBS' AND BATCH_NO = 'B2'")))
+        P5QuotationTests.CloseMessageBoxes(Sub() clsTaltavelSPs.UpdateTotalStockFigure(dl, "P6", "P6SBS"))
+        Assert.Equal(7.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE ITEM_ID = 'P6SBS'")))
+    End Sub
+
+    ' J56: on-order figures from open sales, purchase and works orders; an unknown item or kind gives False.
+    <Fact> Public Sub OnOrderFiguresFromOpenOrders()
+        Dim item = "P6OO56"
+        NewItem(item)
+        Exec("DELETE FROM DSDBA.WORKS_ORDER_ALLOCS WHERE ITEM_ID = @p0", item)
+        For Each d In {"P6SO56|SO|AO", "P6PO56|PO|AO", "P6WO56|WO|A", "P6SX56|SO|ZZ"}
+            Dim a = d.Split("|"c)
+            NewDoc(a(0), a(1), a(2))
+        Next
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, DELIVERED_QUANTITY, OUTSTANDING_QTY, STATUS) VALUES " &
+             "(@p0, 'P6SO56', @p1, 1, 10, 3, 0, 'B'), (@p0, 'P6SX56', @p1, 1, 50, 0, 0, 'B'), (@p0, 'P6PO56', @p1, 1, 5, 0, 0, 'B'), (@p0, 'P6WO56', @p1, 1, 6, 0, 4, 'B')", Company, item)
+        Exec("INSERT INTO DSDBA.WORKS_ORDER_ALLOCS (COMPANY, DOCUMENT_NO, ITEM_ID, QUANTITY) VALUES (@p0, 'P6WO56', @p1, 2)", Company, item)
+        Dim dl = Logon()
+        For Each k In {"SO", "PO", "WO"}
+            Assert.True(clsTaltavelSPs.UpdateOnOrderFigs(dl, item, k))
+        Next
+        Dim r = Table("SELECT ON_ORDER_FROM_CUSTOMER, ON_ORDER_TO_SUPPLIER, ON_ORDER_WORKS, ALLOC_TO_WORKS FROM DSDBA.ITEMS WHERE ITEM_ID = @p0", item).Rows(0)
+        Assert.Equal({7.0, 5.0, 4.0, 2.0}, r.ItemArray.Select(Function(v) CDbl(v)).ToArray())
+        Assert.False(clsTaltavelSPs.UpdateOnOrderFigs(dl, "P6NOITEM", "SO"))
+        Assert.False(clsTaltavelSPs.UpdateOnOrderFigs(dl, item, "XX"))
+    End Sub
+
+    ' J56: credit limit, open debt and the value of open sales orders (less the order being checked).
+    <Fact> Public Sub CreditBalanceOfAnAccount()
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P6CL'")
+        Exec("DELETE FROM SQSDBA.D_DETAILS WHERE LEDGER = 'P6CL'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE, CREDITLIMIT) VALUES ('P6CL', 'P6CR', 'Credit Ltd', 500)")
+        Exec("INSERT INTO SQSDBA.D_DETAILS (LEDGER, ACCOUNT, COMPANYCODE, UNALLOCATED) VALUES ('P6CL', 'P6CR', @p0, 120), ('P6CL', 'P6CR', @p0, 30)", Company)
+        NewDoc("P6SO58", "SO", "AO", "P6CL", "P6CR")
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, DELIVERED_QUANTITY, HOME_NET_VALUE, VAT_VALUE, STATUS) VALUES (@p0, 'P6SO58', 'P6CI', 1, 10, 4, 100, 20, 'B')", Company)
+        Dim limit, debt, orders As Double
+        Assert.True(clsTaltavelSPs.GetCreditBalance(Logon(), "P6CL", "P6CR", "SO", "", 0, limit, debt, orders))
+        Assert.Equal({500.0, 150.0, 72.0}, {limit, debt, Math.Round(orders, 6)})
+        Assert.True(clsTaltavelSPs.GetCreditBalance(Logon(), "P6CL", "P6CR", "SO", "P6SO58", 0, limit, debt, orders))
+        Assert.Equal(0.0, orders)
+    End Sub
+
+    ' J59: the period value of each stock item is its stock in SKU units times the average price; a rerun replaces it.
+    <Fact> Public Sub StockPeriodValueFromBalances()
+        Dim dl = Logon()
+        dl.CompanyCode = "P6SV"
+        Exec("DELETE FROM DSDBA.STOCK_PERIOD_VALUE WHERE COMPANY = 'P6SV'")
+        Exec("DELETE FROM DSDBA.STOCK_BALANCE WHERE COMPANY = 'P6SV'")
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = 'P6SV'")
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = 'P6SV'")
+        Exec("DELETE FROM DSDBA.UNITS_OF_MEASURE WHERE UOM_CODE IN ('P6U12', 'P6U4')")
+        Exec("INSERT INTO DSDBA.UNITS_OF_MEASURE (UOM_CODE, DESCRIPTION, CONV_FACTOR) VALUES ('P6U12', 'Dozen', 12), ('P6U4', 'Four', 4)")
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, AVERAGE_PRICE, SKU_UNITS, PURCH_UOM) VALUES ('P6SV', 'P6SVI', 1.5, 'P6U12', 'P6U4'), ('P6SV', 'P6SVJ', 2, NULL, NULL)")
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE) VALUES ('P6SV', 'P6SVI', 'ST'), ('P6SV', 'P6SVJ', 'ST')")
+        Exec("INSERT INTO DSDBA.STOCK_BALANCE (COMPANY, ITEM_ID, STOCK_LOCATION, QUANTITY) VALUES ('P6SV', 'P6SVI', 'L1', 2), ('P6SV', 'P6SVI', 'L2', 2), ('P6SV', 'P6SVJ', 'L1', 5)")
+        Assert.Equal(2, clsTaltavelUpdates.UpdateStockPeriodValue(dl, "2026:03"))
+        Assert.Equal(2, clsTaltavelUpdates.UpdateStockPeriodValue(dl, "2026:03"))
+        Dim t = Table("SELECT ITEM_ID, VALUE FROM DSDBA.STOCK_PERIOD_VALUE WHERE COMPANY = 'P6SV' AND YEARCODE = '2026' AND PERIOD = '03' ORDER BY ITEM_ID")
+        Assert.Equal({18.0, 10.0}, t.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("VALUE"))).ToArray())
+    End Sub
+
 End Class
