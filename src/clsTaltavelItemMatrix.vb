@@ -240,8 +240,8 @@ Public Class clsTaltavelItemMatrix
     End Function
 
     ''' <summary>
-    ''' Returns the highest matrix code plus one, so 17 gives 18. An empty table or any error
-    ''' yields 0, because exceptions are swallowed and the function keeps its default. Uses its
+    ''' Returns the highest matrix code plus one, so 17 gives 18. An empty table gives 1 (0 marks
+    ''' a new matrix); any error yields 0, because exceptions are swallowed. Uses its
     ''' own connection, separate from Save's.
     ''' </summary>
     Private Function GetNextMatrixCode() As Integer
@@ -267,6 +267,7 @@ Public Class clsTaltavelItemMatrix
             adpLookup.SelectCommand = cmdToExecute
 
             adpLookup.Fill(dstLookup, "Lookup")
+            GetNextMatrixCode = 1
 
             If dstLookup.Tables(0).Rows.Count = 1 Then
 

@@ -1255,7 +1255,7 @@ Public Class ssDatabaseServices
             ssAddLogin = True
         Catch ex As Exception
             strError = ex.Message
-            If strError.ToUpper = "THE SERVER PRINCIPAL '" & strUserLogin.ToUpper & "' ALREADY EXISTS." Then
+            If strError.ToUpper Like "THE SERVER PRINCIPAL '" & strUserLogin.ToUpper & "' ALREADY EXISTS.*" Then
                 'compatible with earlier versions
                 'no action
                 ssAddLogin = True

@@ -1,6 +1,7 @@
-' P8 row classes and database services: jobs J100-J125 (a selection, one short test each), plus the
-' rules mended in these files (GetUDOSeq value, nominal save result, text-field label test, next
-' integer on an empty table, the MELRETIX connect string).
+' P8 row classes and database services: jobs J100-J125 (one short test each; J99's ClickOnce check
+' can't load under Mono, whose System.Deployment is empty), plus the rules mended in these files
+' (GetUDOSeq value, nominal save result, text-field label test, next integer on an empty table, the
+' MELRETIX connect string, the first matrix code on an empty table, a login that already exists).
 
 Public Class P8RowsAndServicesTests
 
@@ -148,6 +149,281 @@ Public Class P8RowsAndServicesTests
         Dim cbo As New ComboBox
         ssDatabaseServices.PopulateComboWithExistingValues(dl, cbo, "DSDBA.VAT", "CURRENCY", "CURRENCY LIKE 'T8%'")
         Assert.Equal({"T8A", "T8B"}, cbo.Items.Cast(Of Object).Select(Function(o) CStr(o)).Where(Function(x) x.StartsWith("T8")).OrderBy(Function(x) x).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub J101_PostingLog_SaveUpdatesTheOneRow_AndNeedsADate()
+        Exec("DELETE FROM PCSDBA.M_POSTING_LOG WHERE COMPANY = @p0 AND DOCUMENT_NO = 'T8DOC1'", Company)
+        Dim e As New clsPostingLogEntry With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "T8DOC1",
+            .PostingDate = #2024-03-05 10:30:00#, .Success = "N"}
+        Assert.True(e.Save(), e.ErrorMessage)
+        e.Success = "Y"
+        Assert.True(e.Save(), e.ErrorMessage)
+        Dim r As New clsPostingLogEntry With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "T8DOC1"}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("Y", r.Success)
+        Assert.Equal(#2024-03-05 10:30:00#, r.PostingDate)
+        Dim noDate As New clsPostingLogEntry With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "T8DOC2", .Success = "Y"}
+        Assert.False(noDate.Save())
+        Assert.Equal("The property for date field PostingDate cannot be null.", noDate.ErrorMessage)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J102_ModuleItem_NextSequenceInGroup_AndClassFilter()
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID LIKE 'T8MI%'", Company)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID LIKE 'T8MI%'", Company)
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, SEQUENCE_NO, GROUP_ID, DESCRIPTION) VALUES (@p0, 'T8MI1', 'T8M', 41, 8802, 'first')", Company)
+        Dim mi As New clsModuleItem With {.ConnectString = dl.ConnectString, .Company = Company, .ItemModule = "T8M", .ItemId = "T8MI2",
+            .GroupId = 8802, .Description = "P8 item", .Price = 2.5, .NominalMask = "4000"}
+        Assert.Equal("T8MI2", mi.Save())
+        Assert.Equal(42, CInt(Scalar("SELECT SEQUENCE_NO FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'T8MI2'", Company)))
+        Dim r As New clsModuleItem With {.ConnectString = dl.ConnectString, .Company = Company, .ItemModule = "T8M", .ItemId = "T8MI2"}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("4000", r.NominalMask)
+        Assert.Equal(42, r.SequenceNo)
+        ' the class filter needs the item's ITEMS row and a matching class
+        Assert.False(r.Retrieve("A%"))
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID) VALUES (@p0, 'T8MI2')", Company)
+        Exec("UPDATE DSDBA.MODULE_ITEMS SET ABC_CLASS = 'AX' WHERE COMPANY = @p0 AND ITEM_ID = 'T8MI2'", Company)
+        Assert.True(r.Retrieve("A%"), r.ErrorMessage)
+        Assert.False(r.Retrieve("B%"))
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J105_TextField_SaveRetrieve_AndItsLookups()
+        Exec("DELETE FROM DSDBA.TEXT_FIELDS WHERE TABLE_NAME = 'T8TF'")
+        Exec("DELETE FROM DSDBA.TEXT_FIELD_LOOKUPS WHERE TABLE_NAME = 'T8TF'")
+        Dim tf As New clsTaltavelTextField With {.ConnectString = dl.ConnectString, .TableName = "T8TF", .FieldName = "TEXT_FIELD_1",
+            .DocumentLabel = "T8LBL", .Displayed = "Y", .Heading = "Colour", .SortList = "Y", .DisplayType = "LB"}
+        Assert.True(tf.Save(), tf.ErrorMessage)
+        Dim r As New clsTaltavelTextField With {.ConnectString = dl.ConnectString, .TableName = "T8TF", .FieldName = "TEXT_FIELD_1", .DocumentLabel = "T8LBL"}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("Colour", r.Heading)
+        Assert.Equal("LB", r.DisplayType)
+        Assert.Null(r.GetLookups())
+        Exec("INSERT INTO DSDBA.TEXT_FIELD_LOOKUPS (TABLE_NAME, FIELD_NAME, DOCUMENT_LABEL, SEQNO, VALUE) VALUES ('T8TF', 'TEXT_FIELD_1', 'T8LBL', 1, 'Red')")
+        Assert.Equal("Red", CStr(r.GetLookups().Rows(0)("VALUE")))
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J106_AttributeAndEntry_InUseWhenAModuleItemRefersToThem()
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'T8ATT'", Company)
+        Exec("DELETE FROM DSDBA.ATTRIBUTE_ENTRIES WHERE ATTRIBUTE_CODE = 'T8COL'")
+        Exec("DELETE FROM DSDBA.ITEM_ATTRIBUTES WHERE ATTRIBUTE_CODE = 'T8COL'")
+        Dim a As New clsTaltavelItemAttribute With {.ConnectString = dl.ConnectString, .AttributeCode = "T8COL", .Description = "Colour"}
+        Assert.Equal("T8COL", a.Save())
+        Dim en As New clsTaltavelAttributeEntry With {.ConnectString = dl.ConnectString, .AttributeCode = "T8COL", .EntryCode = "RED", .Description = "Red"}
+        Assert.True(en.Save(), en.ErrorMessage)
+        Assert.False(a.AttrributeCodeInUse())
+        Assert.False(en.AttrributeEntryInUse(False))
+        ' referred to from the second attribute slot of a module item
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, DESCRIPTION, ATTRIBUTE_CODE_2, ENTRY_CODE_2) VALUES (@p0, 'T8ATT', 'T8M', 'x', 'T8COL', 'RED')", Company)
+        Assert.True(a.AttrributeCodeInUse())
+        Assert.True(en.AttrributeEntryInUse(False))
+        ' bartender mode looks only at document item attributes
+        Assert.False(en.AttrributeEntryInUse(True))
+        Dim r As New clsTaltavelAttributeEntry With {.ConnectString = dl.ConnectString, .AttributeCode = "T8COL", .EntryCode = "RED"}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("Red", r.Description)
+        Assert.Equal(1, r.Delete())
+        Assert.Equal(1, a.Delete())
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'T8ATT'", Company)
+    End Sub
+
+    <Fact>
+    Public Sub J107_Matrix_GetsNextCode_EntriesSequencedPerAttribute()
+        Exec("DELETE FROM DSDBA.ITEM_MATRICES WHERE DESCRIPTION = 'P8 matrix'")
+        Dim top As Object = Scalar("SELECT MAX(MATRIX_CODE) FROM DSDBA.ITEM_MATRICES")
+        Dim m As New clsTaltavelItemMatrix With {.ConnectString = dl.ConnectString, .Description = "P8 matrix", .FirstAttribute = "T8SIZE",
+            .LeftAttribute = "T8SIZE", .TopAttribute = "T8COL", .TopWidth = 3, .LeftWidth = 4}
+        Dim code As Integer = m.Save()
+        Assert.Equal(If(IsDBNull(top), 0, CInt(top)) + 1, code)
+        Dim r As New clsTaltavelItemMatrix With {.ConnectString = dl.ConnectString, .MatrixCode = code}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal(4, r.LeftWidth)
+
+        Dim e1 As New clsTaltavelMatrixEntry With {.ConnectString = dl.ConnectString, .MatrixCode = code, .AttributeCode = "T8SIZE", .EntryCode = "S"}
+        e1.SeqNo = 5
+        Assert.True(e1.Save(), e1.ErrorMessage)
+        Dim e2 As New clsTaltavelMatrixEntry With {.ConnectString = dl.ConnectString, .MatrixCode = code, .AttributeCode = "T8SIZE", .EntryCode = "M"}
+        Assert.Equal(6, e2.GetNextSequence())
+        ' entries of a group's module items that belong to this matrix are in use
+        Exec("DELETE FROM DSDBA.ITEM_GROUPS WHERE COMPANY = @p0 AND GROUP_ID = 8807", Company)
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'T8MX'", Company)
+        Exec("INSERT INTO DSDBA.ITEM_GROUPS (COMPANY, GROUP_ID, MODULE, MATRIX_CODE) VALUES (@p0, 8807, 'T8M', @p1)", Company, code)
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, GROUP_ID, DESCRIPTION, ATTRIBUTE_CODE_1, ENTRY_CODE_1) VALUES (@p0, 'T8MX', 'T8M', 8807, 'x', 'T8SIZE', 'S')", Company)
+        Assert.True(e1.EntryCodeInUse())
+        Assert.False(e2.EntryCodeInUse())
+        Assert.Equal(1, e1.Delete())
+        Assert.Equal(1, r.Delete())
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'T8MX'", Company)
+    End Sub
+
+    <Fact>
+    Public Sub J108_CurrentUsers_AddCheckCountAndClear()
+        Const App As String = "P8 Test App"
+        Exec("DELETE FROM DSDBA.CURRENT_USERS WHERE LOGON_APPLICATION = @p0", App)
+        Dim cu As New clsTaltavelCurrentUser With {.ConnectString = dl.ConnectString, .Userid = "T8U1", .LogonApplication = App,
+            .LogonTime = Now, .Computer = "PC1", .LogonSeq = 1}
+        Assert.Equal(0, cu.CheckExisting("PC1"))
+        Assert.True(cu.Add(), cu.ErrorMessage)
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.CURRENT_USERS WHERE LOGON_APPLICATION = @p0", App)))
+        Assert.Equal(1, cu.CheckExisting("PC1"))
+        Assert.Equal(2, cu.CheckExisting("PC2"))
+        Assert.Equal("PC1", cu.OtherComputer)
+        Dim other As New clsTaltavelCurrentUser With {.ConnectString = dl.ConnectString, .Userid = "T8U2", .LogonApplication = App,
+            .LogonTime = Now, .Computer = "PC2", .LogonSeq = 2}
+        Assert.True(other.Add(), other.ErrorMessage)
+        Assert.Equal(2S, cu.GetApplicationLogonCount())
+        Assert.True(cu.ClearAllForUser())
+        Assert.Equal(0, cu.CheckExisting("PC1"))
+        Assert.Equal(1S, cu.GetApplicationLogonCount())
+        Assert.True(other.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J109_Employee_NewGetsId_FoundByIdOrUser_DefaultBuyer()
+        Exec("DELETE FROM DSDBA.EMPLOYEES WHERE COMPANY = 'T8E'")
+        Dim e As New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .Company = "T8E", .Surname = "Tester", .Forenames = "Pat",
+            .Initials = "PT", .Title = "Mx", .Status = "A", .Timesheets = "N", .Userid = "T8EMP", .DefaultBuyer = "Y"}
+        Dim id As Integer = e.Save()
+        Assert.True(id > 0, e.ErrorMessage)
+        Dim byId As New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .EmployeeId = id}
+        Assert.True(byId.Retrieve(), byId.ErrorMessage)
+        Assert.Equal("Tester", byId.Surname)
+        Dim byUser As New clsTaltavelEmployee With {.ConnectString = dl.ConnectString}
+        Assert.True(byUser.Retrieve("T8EMP"), byUser.ErrorMessage)
+        Assert.Equal(id, byUser.EmployeeId)
+        Assert.Equal(id, byUser.GetDefaultBuyer())
+        ' a required field missing: 0, nothing saved
+        Assert.Equal(0, New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .Company = "T8E", .Surname = "No forenames"}.Save())
+        Assert.Equal(1, byId.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J110_EmployeeGroup_SaveReturnsNewId()
+        Exec("DELETE FROM DSDBA.EMPLOYEE_GROUPS WHERE COMPANY = 'T8E'")
+        Dim g As New clsTaltavelEmployeeGroup With {.ConnectString = dl.ConnectString, .Company = "T8E", .Description = "P8 group", .AutoAssign = "N"}
+        Dim id As Integer = g.Save()
+        Assert.True(id > 0, g.ErrorMessage)
+        Dim r As New clsTaltavelEmployeeGroup With {.ConnectString = dl.ConnectString, .GroupId = id}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("P8 group", r.Description)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J113_Project_SaveReturnsNewId()
+        Exec("DELETE FROM DSDBA.PROJECTS WHERE COMPANY = 'T8P'")
+        Dim p As New clsTaltavelProject With {.ConnectString = dl.ConnectString, .Company = "T8P", .Title = "P8 project", .ProjectLevel = 1,
+            .ProjectCode = "T8PRJ", .Status = "A", .Sublevels = "N", .StartDate = #2024-01-01#}
+        Dim id As Integer = p.Save()
+        Assert.True(id > 0, p.ErrorMessage)
+        Dim r As New clsTaltavelProject With {.ConnectString = dl.ConnectString, .ProjectId = id}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("T8PRJ", r.ProjectCode)
+        Assert.Equal(#2024-01-01#, r.StartDate)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J114_UDI_AccessRuleRoundTrips()
+        Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 8814")
+        Dim u As New clsTaltavelUDI With {.ConnectString = dl.ConnectString, .PrototypeNo = 8814, .InputMethod = "T8IM", .FieldName = "ORDER_REF", .AccessAllowed = "D"}
+        Assert.True(u.Save(), u.ErrorMessage)
+        u.AccessAllowed = "M"
+        Assert.True(u.Save(), u.ErrorMessage)
+        Dim r As New clsTaltavelUDI With {.ConnectString = dl.ConnectString, .PrototypeNo = 8814, .InputMethod = "T8IM", .FieldName = "ORDER_REF"}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("M", r.AccessAllowed)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J115_UDISetting_LaysOutComboAndHiddenField()
+        Exec("DELETE FROM DSDBA.TEXT_FIELDS WHERE TABLE_NAME = 'DOCUMENTS' AND DOCUMENT_LABEL = 'T8LBL'")
+        Exec("DELETE FROM DSDBA.TEXT_FIELD_LOOKUPS WHERE TABLE_NAME = 'DOCUMENTS' AND DOCUMENT_LABEL = 'T8LBL'")
+        Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 8815")
+        Exec("INSERT INTO DSDBA.TEXT_FIELDS (TABLE_NAME, FIELD_NAME, DOCUMENT_LABEL, DISPLAYED, HEADING, SORT_LIST, DISPLAY_TYPE) VALUES ('DOCUMENTS', 'TEXT_FIELD_1', 'T8LBL', 'Y', 'Colour', 'Y', 'LB')")
+        Exec("INSERT INTO DSDBA.TEXT_FIELD_LOOKUPS (TABLE_NAME, FIELD_NAME, DOCUMENT_LABEL, SEQNO, VALUE) VALUES ('DOCUMENTS', 'TEXT_FIELD_1', 'T8LBL', 1, 'Red'), ('DOCUMENTS', 'TEXT_FIELD_1', 'T8LBL', 2, 'Blue')")
+        Exec("INSERT INTO DSDBA.UDI (PROTOTYPE_NO, INPUT_METHOD, FIELD_NAME, ACCESS_ALLOWED) VALUES (8815, 'T8IM', 'TEXT_FIELD_1', 'M'), (8815, 'T8IM', 'ORDER_REF', 'N')")
+        Using f As New Form
+            Dim lbl1 As New Label, cbo As New ComboBox, lbl2 As New Label, txt As New TextBox
+            f.Controls.AddRange({lbl1, cbo, lbl2, txt})
+            Dim s1 As New clsTaltavelUDISetting With {.DatabaseLogon = dl, .DocumentLabel = "T8LBL", .PrototypeID = 8815, .InputMethod = "T8IM",
+                .FieldName = "TEXT_FIELD_1", .LabelControl = lbl1, .ComboControl = cbo, .TextControl = New TextBox, .ControlType = "Combo"}
+            s1.SetUpField("P8 Tests", False)
+            Assert.Equal("Colour", lbl1.Text)
+            Assert.Equal({"<Select an Entry>", "Blue", "Red"}, cbo.Items.Cast(Of DataRowView).Select(Function(v) CStr(v("VALUE"))).ToArray())
+            Assert.True(s1.FieldDisplayed)
+            Assert.True(s1.FieldMandatory)
+            Assert.Equal("Colour", s1.GetFieldHeading())
+            Dim s2 As New clsTaltavelUDISetting With {.DatabaseLogon = dl, .DocumentLabel = "T8LBL", .PrototypeID = 8815, .InputMethod = "T8IM",
+                .FieldName = "ORDER_REF", .LabelControl = lbl2, .TextControl = txt, .ControlType = "Text"}
+            s2.SetUpField("P8 Tests", False)
+            Assert.Equal("Order ref (hidden)", lbl2.Text)
+            Assert.False(s2.FieldDisplayed)
+            Assert.False(s2.FieldMandatory)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J117_UserGroupAccount_RoundTrips()
+        Exec("DELETE FROM DSDBA.USERGROUP_ACCOUNTS WHERE USERGROUP = 'TG8'")
+        Dim a As New clsTaltavelUserGroupAccount With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .Ledger = "SL", .Account = "T8ACC",
+            .Nominal = "4000", .ProgramModule = "T8M", .Company = Company}
+        Assert.True(a.Save(), a.ErrorMessage)
+        Dim r As New clsTaltavelUserGroupAccount With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .Ledger = "SL", .Account = "T8ACC",
+            .ProgramModule = "T8M", .Company = Company}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("4000", r.Nominal)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J118_UserGroupItemGroup_RoundTrips()
+        Exec("DELETE FROM DSDBA.USERGROUP_PGROUPS WHERE USERGROUP = 'TG8'")
+        Dim g As New clsTaltavelUserGroupItemGroup With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .GroupId = 8818, .ProgramModule = "T8M",
+            .Company = Company, .GroupAccess = "R"}
+        Assert.True(g.Save(), g.ErrorMessage)
+        Dim r As New clsTaltavelUserGroupItemGroup With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .GroupId = 8818}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("R", r.GroupAccess)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J119_UserPrototype_RoundTrips()
+        Exec("DELETE FROM DSDBA.USER_PROTOTYPES WHERE USERGROUP = 'TG8'")
+        Dim p As New clsTaltavelUserPrototype With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .PrototypeNo = 8819, .Maintain = "Y",
+            .AllowUse = "Y", .RefMandatory = "Y", .NominalMandatory = "N"}
+        Assert.True(p.Save(), p.ErrorMessage)
+        Dim r As New clsTaltavelUserPrototype With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .PrototypeNo = 8819}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal("Y", r.RefMandatory)
+        Assert.Equal("N", r.NominalMandatory)
+        Assert.Null(r.DeptMandatory)
+        Assert.Equal(1, r.Delete())
+    End Sub
+
+    <Fact>
+    Public Sub J124_LoginUserAndRole_CreatedAsSa_AlreadyExistsIsSuccess()
+        Dim err As String = ""
+        Dim sa As String = ssDatabaseServices.GetSAConnectString(dl, "standin")
+        Assert.True(ssDatabaseServices.ssAddLogin(err, dl, "p8b_login", "standin", False, "Pw-p8b1"), err)
+        Assert.True(ssDatabaseServices.ssAddLogin(err, dl, "p8b_login", "standin", False, "Pw-p8b1"), err)
+        Assert.True(ssDatabaseServices.ssLogonExists(dl, sa, "p8b_login"))
+        Assert.False(ssDatabaseServices.ssLogonExists(dl, sa, "p8b_no_such_login"))
+        Assert.True(ssDatabaseServices.ssAddUser(err, dl, "p8b_login", "standin", False), err)
+        Assert.True(ssDatabaseServices.ssAddUser(err, dl, "p8b_login", "standin", False), err)
+        Assert.True(ssDatabaseServices.ssUserExists(dl, sa, "p8b_login"))
+        Assert.True(ssDatabaseServices.ssCreateRole(err, dl, dl.Database, "p8b_role", "standin"), err)
+        Assert.True(ssDatabaseServices.ssCreateRole(err, dl, dl.Database, "p8b_role", "standin"), err)
+        Assert.True(ssDatabaseServices.ssUserExists(dl, sa, "p8b_role", dl.Database))
+        Assert.True(ssDatabaseServices.ssAddUserToRole(err, dl, dl.Database, "p8b_role", "p8b_login", "standin"), err)
     End Sub
 
 End Class
