@@ -213,4 +213,128 @@ Public Class P6JobsTests
         Assert.Equal({18.0, 10.0}, t.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("VALUE"))).ToArray())
     End Sub
 
+    ' J38: a nominal or account is in use only once something refers to it; the ledger's posting nominal wins
+    ' over its other nominals; account data reads one column of the account.
+    <Fact> Public Sub NominalAndAccountFacts()
+        Dim dl = Logon()
+        Exec("DELETE FROM DSDBA.NOMINALS WHERE NOMINAL LIKE 'P6N%'")
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P6NI'", Company)
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P6AU38'")
+        Exec("INSERT INTO DSDBA.NOMINALS (COMPANY, NOMINAL, TITLE) VALUES (@p0, 'P6N1', 'Sales')", Company)
+        Assert.True(clsTaltavelLookups.TaltavelNominalExists(dl, "P6N1"))
+        Assert.False(clsTaltavelLookups.TaltavelNominalExists(dl, "P6N2"))
+        Assert.False(clsTaltavelLookups.NominalInUse(dl, "P6N1"))
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, NOMINAL_MASK) VALUES (@p0, 'P6NI', 'P6', 'P6N1')", Company)
+        Assert.True(clsTaltavelLookups.NominalInUse(dl, "P6N1"))
+
+        Assert.False(clsTaltavelLookups.AccountInUse(dl, "P6ACU"))
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, L3_ACCOUNT) VALUES (@p0, 'P6AU38', 'P6NI', 1, 'P6ACU')", Company)
+        Assert.True(clsTaltavelLookups.AccountInUse(dl, "P6ACU"))
+
+        Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE LEDGER = 'P6NL'")
+        Exec("DELETE FROM DSDBA.POSTING_NOMINALS WHERE LEDGER = 'P6NL'")
+        Exec("INSERT INTO SQSDBA.M_NOMINAL (NOMINAL, COMPANYCODE, LEDGER, CURRENCY) VALUES ('P6N4000', @p0, 'P6NL', 'GBP'), ('P6N5000', @p0, 'P6NL', 'EUR')", Company)
+        Exec("INSERT INTO DSDBA.POSTING_NOMINALS (NOMINAL, COMPANY, LEDGER, MODULE) VALUES ('P6N5000', @p0, 'P6NL', 'SA')", Company)
+        Dim cur As String = ""
+        Assert.Equal("P6N5000", clsTaltavelLookups.GetNominalForLedger(dl, "P6NL", "SA", cur))
+        Assert.Equal("EUR", cur)
+        Assert.Equal("P6N4000", clsTaltavelLookups.GetNominalForLedger(dl, "P6NL", "PU", cur))
+        Assert.Equal("GBP", cur)
+
+        Exec("DELETE FROM DSDBA.ACCOUNTS WHERE COMPANY = @p0 AND ACCOUNT = 'P6ACD'", Company)
+        Exec("INSERT INTO DSDBA.ACCOUNTS (COMPANY, LEDGER, ACCOUNT, TITLE) VALUES (@p0, 'SL', 'P6ACD', 'Data Ltd')", Company)
+        Assert.Equal("Data Ltd", clsTaltavelLookups.GetAccountDataFromAccount(dl, "SL", "P6ACD", "TITLE"))
+        Assert.Equal("[blank]", clsTaltavelLookups.GetAccountDataFromAccount(dl, "SL", "P6ACD", "ADDRESS1"))
+        Assert.Equal("", clsTaltavelLookups.GetAccountDataFromAccount(dl, "SL", "P6NOACC", "TITLE"))
+    End Sub
+
+    ' J40: the posting set-up of a label and of a document, and the posting login from the PX settings.
+    <Fact> Public Sub PostingInformationAndPostUser()
+        Dim dl = Logon()
+        Exec("DELETE FROM DSDBA.POSTING_DOC_TYPES WHERE DOCUMENT_LABEL = 'P6IN' OR POSTING_DOC_TYPE = 'P6PI'")
+        Exec("DELETE FROM SQSDBA.M_DOCTYPE WHERE DOCTYPE = 'P6PI'")
+        Exec("INSERT INTO SQSDBA.M_DOCTYPE (DOCTYPE, RANGETYPE, TITLE) VALUES ('P6PI', 'A', 'P6 invoices')")
+        Exec("INSERT INTO DSDBA.POSTING_DOC_TYPES (POSTING_DOC_TYPE, FORCE_NUMBER, DOCUMENT_LABEL) VALUES ('P6PI', 'Y', 'P6IN')")
+        Dim info = clsTaltavelLookups.GetPostingInfo(dl, "", "P6IN")
+        Assert.Equal({"P6PI", "A"}, {info.PostingDocType, info.RangeType})
+        Assert.True(info.ForceMatch)
+        Assert.Equal("", clsTaltavelLookups.GetPostingInfo(dl, "", "P6XX").PostingDocType)
+
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE DOCUMENT_LABEL = 'P6IN'")
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_LABEL) VALUES (@p0, 'SI', 'P6IN')", Company)
+        Dim proto = CInt(Scalar("SELECT PROTOTYPE_NO FROM DSDBA.PROTOTYPES WHERE DOCUMENT_LABEL = 'P6IN'"))
+        Exec("INSERT INTO DSDBA.POSTING_DOC_TYPES (POSTING_DOC_TYPE, FORCE_NUMBER, REF_NO, REF_TYPE, DEFAULT_TYPE) VALUES ('P6PI', 'N', @p0, 'P', 'Y')", CStr(proto))
+        NewDoc("P6IN1001", "SI", "A")
+        Exec("UPDATE DSDBA.DOCUMENTS SET PROTOTYPE_NO = @p0, DEPARTMENT = 'D6', DIVISION = 'V6' WHERE DOCUMENT_NO = 'P6IN1001'", proto)
+        info = clsTaltavelLookups.GetPostingInfo(dl, "P6IN1001")
+        Assert.Equal({"P6PI", "A", "D6", "V6"}, {info.PostingDocType, info.RangeType, info.Department, info.Division})
+        Assert.False(info.ForceMatch)
+
+        Dim keyName = FenbeNix.Net.ssStrings.gcEncryptionKeyVariable
+        Dim oldKey = Environment.GetEnvironmentVariable(keyName)
+        Environment.SetEnvironmentVariable(keyName, "p6-test-key")
+        Try
+            dl.CompanyCode = "P6PX"
+            Exec("DELETE FROM PCSDBA.SYSTEM_SETTINGS WHERE COMPANY = 'P6PX'")
+            Exec("INSERT INTO PCSDBA.SYSTEM_SETTINGS (COMPANY, OVERWRITE_OUTPUT, POST_USER, POST_PASSWORD, POST_DATABASE, POST_SERVER) VALUES ('P6PX', 'N', 'poster', @p0, 'LEDGERDB', 'SRV1')",
+                 FenbeNix.Net.ssStrings.ssNetEncrypt("s3cret", "p6-test-key"))
+            Dim err As String = "x"
+            Dim details = clsTaltavelLookups.GetPostUser(dl, err, "PX", False)
+            Assert.Equal("", err)
+            Assert.Equal({"poster", "s3cret", "LEDGERDB", "SRV1"}, details)
+            Assert.Equal({"", "", "", ""}, clsTaltavelLookups.GetPostUser(dl, err, "LO", False))
+        Finally
+            Environment.SetEnvironmentVariable(keyName, oldKey)
+        End Try
+    End Sub
+
+    ' J44: UDI access falls back to the GRN entry; headings come from TEXT_FIELDS, unset ones read "Reference n".
+    <Fact> Public Sub FieldHeadingsAndUdiBehaviour()
+        Dim dl = Logon()
+        Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 96044")
+        Exec("INSERT INTO DSDBA.UDI (PROTOTYPE_NO, INPUT_METHOD, FIELD_NAME, ACCESS_ALLOWED) VALUES (96044, 'GRN', 'P6F', 'R'), (96044, 'SIMPLE', 'P6F', 'W')")
+        Assert.Equal("W", clsTaltavelLookups.GetUDIFieldBehaviour(dl, 96044, "P6F", True))
+        Assert.Equal("R", clsTaltavelLookups.GetUDIFieldBehaviour(dl, 96044, "P6F", False))
+        Assert.Equal("", clsTaltavelLookups.GetUDIFieldBehaviour(dl, 96044, "P6G", False))
+
+        Exec("DELETE FROM DSDBA.TEXT_FIELDS WHERE TABLE_NAME LIKE 'P6T%'")
+        Exec("INSERT INTO DSDBA.TEXT_FIELDS (TABLE_NAME, FIELD_NAME, DOCUMENT_LABEL, HEADING, DISPLAYED) VALUES " &
+             "('P6TDOC', 'REFERENCE_1', 'P6L1', 'Order ref', 'Y'), ('P6TDOC', 'REFERENCE_1', 'P6L2', 'Job no', 'Y'), " &
+             "('P6TACC', 'REFERENCE_1', '', 'Region', 'Y'), ('P6TACC', 'REFERENCE_2', '', NULL, 'Y')")
+        Assert.Equal("Job no", clsTaltavelLookups.GetTaltavelFieldHeader(dl, "P6TDOC", "REFERENCE_1", "P6L2"))
+        Assert.Equal("", clsTaltavelLookups.GetTaltavelFieldHeader(dl, "P6TDOC", "REFERENCE_1"))
+        Assert.Equal({"Region", "Reference 2"}, clsTaltavelLookups.GetAccountReferenceHeaders(dl, "P6TACC", True))
+    End Sub
+
+    ' J45: packaging types by level and code; quotation currency, clauses with their tags filled (or the
+    ' placeholder row) and comments without system ones.
+    <Fact> Public Sub PackagingAndQuotationLookups()
+        Dim dl = Logon()
+        Exec("DELETE FROM PCSDBA.M_PACKAGING_TYPES WHERE PACKAGING_LEVEL = 96")
+        Exec("INSERT INTO PCSDBA.M_PACKAGING_TYPES (DESCRIPTION, PACKAGING_LEVEL, PACKAGING_CODE) VALUES ('P6 Box', 96, 'P6BOX'), ('P6 Crate', 96, 'P6CRT')")
+        Dim box = CInt(Scalar("SELECT PACKAGING_TYPE_ID FROM PCSDBA.M_PACKAGING_TYPES WHERE PACKAGING_CODE = 'P6BOX'"))
+        Assert.Equal({"P6 Box", "P6 Crate"}, clsTaltavelLookups.GetPackagingTypes(dl, 96).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DESCRIPTION"))).ToArray())
+        Assert.Null(clsTaltavelLookups.GetPackagingTypes(dl, 97))
+        Assert.Equal(box, clsTaltavelLookups.GetPackagingIDFromCode(dl, "P6BOX", 96))
+        Assert.Equal(0, clsTaltavelLookups.GetPackagingIDFromCode(dl, "P6BOX", 97))
+
+        Exec("DELETE FROM PCSDBA.D_QUOTATION_CLAUSES WHERE QUOTATION_ID IN (SELECT QUOTATION_ID FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'P6Q1')")
+        Exec("DELETE FROM PCSDBA.D_QUOTATION_COMMENTS WHERE QUOTATION_ID IN (SELECT QUOTATION_ID FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'P6Q1')")
+        Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'P6Q1'")
+        Exec("DELETE FROM PCSDBA.M_QUOTE_CLAUSES WHERE CLAUSE_TITLE = 'P6 clause'")
+        Exec("INSERT INTO PCSDBA.M_QUOTATIONS (COMPANY, QUOTATION_NO, REVISION_NO, DOCUMENT_CURRENCY, MIN_ORDER_VALUE, VALIDITY_DAYS) VALUES (@p0, 'P6Q1', 1, 'EUR', 25, 30), (@p0, 'P6Q1', 2, 'EUR', 0, 0)", Company)
+        Exec("INSERT INTO PCSDBA.M_QUOTE_CLAUSES (CLAUSE_TEXT, CLAUSE_TITLE) VALUES ('Minimum order <<UKMOC>>, valid <<Validity>> days', 'P6 clause')")
+        Dim q = CInt(Scalar("SELECT QUOTATION_ID FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'P6Q1' AND REVISION_NO = 1"))
+        Exec("INSERT INTO PCSDBA.D_QUOTATION_CLAUSES (QUOTATION_ID, CLAUSE_SEQ, CLAUSE_ID) SELECT @p0, 1, CLAUSE_ID FROM PCSDBA.M_QUOTE_CLAUSES WHERE CLAUSE_TITLE = 'P6 clause'", q)
+        Exec("INSERT INTO PCSDBA.D_QUOTATION_COMMENTS (QUOTATION_ID, COMMENT_SEQ, COMMENT) VALUES (@p0, 1, 'SYS COMMENT created'), (@p0, 2, 'Call back Friday')", q)
+        Assert.Equal("EUR", clsTaltavelLookups.GetQuotationCurrency(dl, "P6Q1", 1))
+        Assert.Equal("", clsTaltavelLookups.GetQuotationCurrency(dl, "P6Q1", 3))
+        Assert.Equal("Minimum order 25.00, valid 30 days", CStr(clsTaltavelLookups.GetQuotationClauses(dl, "P6Q1", 1).Tables(0).Rows(0)("CLAUSE_TEXT")))
+        Dim none = clsTaltavelLookups.GetQuotationClauses(dl, "P6Q1", 2).Tables(0)
+        Assert.Equal(1, none.Rows.Count)
+        Assert.Equal("No additional clauses have been added to this quotation.", CStr(none.Rows(0)("CLAUSE_TEXT")))
+        Dim comments = clsTaltavelLookups.GetQuotationComments(dl, "P6Q1", 1, True).Tables(0)
+        Assert.Equal({"Call back Friday"}, comments.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("COMMENT"))).ToArray())
+    End Sub
+
 End Class
