@@ -127,4 +127,95 @@ Public Class P6PopulateTests
         Assert.Equal("", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1"}))
     End Sub
 
+    ' J49: departments of the company after '<Select Department>'; a lone department is preselected.
+    <Fact> Public Sub DepartmentComboPreselectsALoneDepartment()
+        Dim dl = Logon()
+        dl.CompanyCode = "P6DP"
+        Exec("DELETE FROM DSDBA.DEPARTMENTS WHERE COMPANY = 'P6DP'")
+        Exec("INSERT INTO DSDBA.DEPARTMENTS (COMPANY, DEPARTMENT, DESCRIPTION, STATUS) VALUES ('P6DP', 'D1', 'Sales', 'A')")
+        Dim cbo = OnForm(Of ComboBox)()
+        clsTaltavelPopulate.PopulateDepartmentCombo(dl, cbo, True, "Department", False)
+        Assert.Equal(2, cbo.Items.Count)
+        Assert.Equal("D1", CStr(cbo.SelectedValue))
+        Exec("INSERT INTO DSDBA.DEPARTMENTS (COMPANY, DEPARTMENT, DESCRIPTION, STATUS) VALUES ('P6DP', 'D2', 'Accounts', 'A')")
+        clsTaltavelPopulate.PopulateDepartmentCombo(dl, cbo, True, "Department", False)
+        Assert.Equal({"<Select Department>", "Accounts", "Sales"}, Enumerable.Range(0, cbo.Items.Count).Select(Function(i) cbo.GetItemText(cbo.Items(i))).ToArray())
+        Assert.Equal("XXXX", CStr(cbo.SelectedValue))
+    End Sub
+
+    ' J50: units of a group after '<Select Units>', by description.
+    <Fact> Public Sub UnitsComboListsTheGroupsUnits()
+        Exec("DELETE FROM DSDBA.UNITS_OF_MEASURE WHERE GROUP_CODE = 'P6G'")
+        Exec("INSERT INTO DSDBA.UNITS_OF_MEASURE (UOM_CODE, DESCRIPTION, GROUP_CODE) VALUES ('P6EA', 'Each', 'P6G'), ('P6BX', 'Box', 'P6G')")
+        Dim cbo = OnForm(Of ComboBox)()
+        clsTaltavelPopulate.PopulateUoMCombo(Logon(), cbo, True, "P6G")
+        Assert.Equal({"<Select Units>", "Box", "Each"}, Enumerable.Range(0, cbo.Items.Count).Select(Function(i) cbo.GetItemText(cbo.Items(i))).ToArray())
+        Assert.Equal("XXXX", CStr(cbo.SelectedValue))
+    End Sub
+
+    ' J52: the document list is cleared and filled with the label's documents in the status; the count is returned.
+    <Fact> Public Sub DocumentListShowsMatchingDocuments()
+        Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS = 'P6S'")
+        Exec("INSERT INTO DSDBA.DOC_STATUS (STATUS, DESCRIPTION) VALUES ('P6S', 'P6 open')")
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P6DL'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE) VALUES ('P6DL', 'P6DA', 'Doc Ltd')")
+        For Each d In {"P6DL901|P6S", "P6DL902|P6S", "P6DL903|ZZ"}
+            Dim a = d.Split("|"c)
+            Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = @p0", a(0))
+            Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = @p0", a(0))
+            Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, LEDGER, ACCOUNT, DOCUMENT_DATE) VALUES (@p0, @p1, 'SO', @p2, 'P6DL', 'P6DA', '2026-03-10')", Company, a(0), a(1))
+            Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY) VALUES (@p0, @p1, 'P6X', 1, 1)", Company, a(0))
+        Next
+        Dim lv = OnForm(Of ListView)()
+        lv.Items.Add("stale")
+        Assert.Equal(2, clsTaltavelPopulate.PopulateDocumentList(Logon(), False, "SO", "P6DL", "P6S", False, False, Nothing, Nothing, "", False, False, False, lv))
+        Assert.Equal({"P6DL901", "P6DL902"}, lv.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+        Assert.Equal("P6DA : Doc Ltd", lv.Items(0).SubItems(1).Text)
+        Dim lb = OnForm(Of ListBox)()
+        Assert.Equal(1, clsTaltavelPopulate.PopulateDocumentList(Logon(), False, "SO", "", "P6S", False, False, Nothing, Nothing, "", False, False, False, Nothing, lb, "P6DL902"))
+        Assert.Equal("P6DL902 : P6DA : Doc Ltd : <none> : P6 open", CStr(lb.Items(0)))
+    End Sub
+
+    ' J53: the account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
+    <Fact> Public Sub TurnoverListNetsCreditsAgainstInvoices()
+        Dim dl = Logon()
+        dl.CompanyCode = "P6TO"
+        Exec("DELETE FROM DSDBA.PERIOD WHERE COMPANY = 'P6TO'")
+        Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, COMPANY) VALUES ('Y26', NULL, '2026', '2026-12-31', 'P6TO'), ('Y26', '03', 'Mar', '2026-03-31', 'P6TO')")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = 'P6TO'")
+        For Each d In {"P6TSI1|SI|A|100", "P6TSC1|SC|A|30", "P6TSI2|SI|UA|500"}
+            Dim a = d.Split("|"c)
+            Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, LEDGER, ACCOUNT, DOCUMENT_DATE, HOME_NET_VALUE, DOCUMENT_NET_VALUE) VALUES ('P6TO', @p0, @p1, @p2, 'SL', 'P6TA', '2026-03-10', @p3, @p3)",
+                 a(0), a(1), a(2), CDbl(a(3)))
+        Next
+        Dim lv = OnForm(Of ListView)()
+        Assert.Equal(1, clsTaltavelPopulate.PopulateTurnoverList(dl, lv, "SL", "P6TA", "SA"))
+        Assert.Equal("Y26 (2026)", lv.Items(0).Text)
+        Assert.Equal("70.00", lv.Items(0).SubItems(1).Text)
+        Assert.Equal(0, clsTaltavelPopulate.PopulateTurnoverList(dl, lv, "SL", "P6TA", "PU"))
+        Assert.Equal(0, lv.Items.Count)
+    End Sub
+
+    ' J54: weekly cells become running balances of stock, demand and supply; the first week below zero is orange.
+    <Fact> Public Sub AvailabilityGridRunsWeeklyBalances()
+        Dim dl = Logon()
+        dl.CompanyCode = "P6AV"
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE COMPANY = 'P6AV'")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = 'P6AV'")
+        For Each d In {"P6AVSO|SO|AO|8|2026-03-11", "P6AVPO|PO|AO|10|2026-03-17"}
+            Dim a = d.Split("|"c)
+            Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, DOCUMENT_DATE) VALUES ('P6AV', @p0, @p1, @p2, '2026-03-01')", a(0), a(1), a(2))
+            Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, DELIVERED_QUANTITY, STATUS, DELIVERY_DATE) VALUES ('P6AV', @p0, 'P6AVI', 1, @p1, 0, 'B', @p2)",
+                 a(0), CDbl(a(3)), Date.Parse(a(4)))
+        Next
+        Dim dgv = OnForm(Of DataGridView)()
+        For c As Integer = 0 To 7 : dgv.Columns.Add("c" & c, "c" & c) : Next
+        dgv.AllowUserToAddRows = False
+        dgv.Rows.Add("", "P6AVI", "", "", 5, 0, 0, 0)
+        P5QuotationTests.CloseMessageBoxes(Sub() clsTaltavelPopulate.PopulateExistingAvailabilityGrid(dl, "P6", False, False, False, dgv, "", New Date(2026, 3, 2), New Date(2026, 3, 16), 7, "P6AV"))
+        Assert.Equal({5.0, -3.0, 7.0}, {5, 6, 7}.Select(Function(c) CDbl(dgv.Rows(0).Cells(c).Value)).ToArray())
+        Assert.Equal(Drawing.Color.Orange, dgv.Rows(0).Cells(6).Style.BackColor)
+        Assert.Equal(Drawing.Color.LightGreen, dgv.Rows(0).Cells(7).Style.BackColor)
+    End Sub
+
 End Class
