@@ -337,4 +337,21 @@ Public Class P6JobsTests
         Assert.Equal({"Call back Friday"}, comments.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("COMMENT"))).ToArray())
     End Sub
 
+    ' J40: authorised documents of posting labels dated from the cut-off: invoices and credits, or the stock documents.
+    <Fact> Public Sub UnpostedDocumentsByKind()
+        Exec("DELETE FROM DSDBA.POSTING_DOC_TYPES WHERE DOCUMENT_LABEL = 'P6UP'")
+        Exec("INSERT INTO DSDBA.POSTING_DOC_TYPES (POSTING_DOC_TYPE, DOCUMENT_LABEL) VALUES ('P6PI', 'P6UP')")
+        For Each d In {"P6UP1|SI|A", "P6UP2|GR|A", "P6UP3|SI|UA"}
+            Dim a = d.Split("|"c)
+            NewDoc(a(0), a(1), a(2))
+        Next
+        Dim err As String = "x"
+        Dim ours = Function(t As DataTable) t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DOCUMENT_NO"))).Where(Function(n) n.StartsWith("P6UP")).ToArray()
+        Assert.Equal({"P6UP1"}, ours(clsTaltavelLookups.GetUnpostedInvoicesAndCredits(Logon(), err, New Date(2026, 3, 1), False, False)))
+        Assert.Equal("", err)
+        Assert.Equal({"P6UP2"}, ours(clsTaltavelLookups.GetUnpostedInvoicesAndCredits(Logon(), err, New Date(2026, 3, 1), True, False)))
+        Assert.Empty(ours(clsTaltavelLookups.GetUnpostedInvoicesAndCredits(Logon(), err, New Date(2026, 3, 11), False, False)))
+        Assert.Empty(ours(clsTaltavelLookups.GetUnpostedInvoicesAndCredits(Logon(), err, New Date(2026, 3, 1), False, False, "P6UP3")))
+    End Sub
+
 End Class
