@@ -399,11 +399,12 @@ Public Class P4DocumentTests
         Dim bytes As Byte() = {1, 2, 3, 250}
         Dim o As New clsDocumentObject With {.ConnectString = dl.ConnectString, .DocumentNo = "P4D14", .Description = "Drawing",
             .ClassName = "Package", .EditAfterAuth = "N", .AutoPrint = "Y", .LinkFileName = "c:\d.pdf", .OleObject = bytes}
-        o.Save()
+        Assert.Equal(-1, o.Save())
         Dim r As New clsDocumentObject With {.ConnectString = dl.ConnectString, .DocumentNo = "P4D14", .Description = "Drawing"}
         Assert.True(r.Retrieve(), r.ErrorMessage)
         Assert.Equal(bytes, r.OleObject)
         Assert.Equal("Y", r.AutoPrint)
+        Assert.Equal("c:\d.pdf", r.LinkFileName)
 
         Dim io As New clsDocItemObject With {.ConnectString = dl.ConnectString, .DocumentNo = "P4D14", .ItemId = "ITEMA", .ReplicaItemSeq = 0,
             .Description = "Photo", .ClassName = "Package", .EditAfterAuth = "N", .LinkFileName = "p.jpg", .OleObject = bytes}
@@ -451,6 +452,7 @@ Public Class P4DocumentTests
         Assert.Equal(2.0, li.Quantity)
         li.Quantity = 3
         Assert.True(li.Save(), li.ErrorMessage)
+        Assert.Equal(3.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P4D17'")))
 
         Dim comps As New DataTable
         comps.Columns.Add("COMPONENT_ID") : comps.Columns.Add("SEQNO", GetType(Integer))
