@@ -688,7 +688,8 @@ NextPrefix:
 			If blnPrefixing Then
 				Exit While
 			End If
-			' The second pass runs the query once per prefix row.
+			' The second pass runs the query once per prefix row (none when no prefixes are stored).
+			If dsPrefClass Is Nothing Then Exit While
 			intNextStartSeq = dsPrefClass.Tables(0).Rows.Count
 			blnPrefixing = True
 		End While

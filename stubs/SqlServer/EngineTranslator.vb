@@ -434,7 +434,13 @@ Friend Class Translator
                       Return prefix & "(" & String.Join(",", parts) & ")"
                   End Function
         Select Case u
-            Case "ISNULL" : Return all("COALESCE")
+            Case "ISNULL"
+                ' ISNULL(column, 0) takes the column's type (a text column gives '0'): the number goes as an untyped literal
+                If args.Count = 2 AndAlso args(1).Item2 = args(1).Item1 + 1 AndAlso t(args(1).Item1).Kind = TokKind.Num AndAlso
+                        Enumerable.Range(args(0).Item1, args(0).Item2 - args(0).Item1).All(Function(j) t(j).Kind = TokKind.Ident OrElse t(j).Kind = TokKind.QIdent OrElse t(j).IsOp(".")) Then
+                    Return "COALESCE(" & A_(0) & "," & Lit(t(args(1).Item1).Text) & ")"
+                End If
+                Return all("COALESCE")
             Case "LEN" : Return all("tsql.len")
             Case "DATALENGTH" : Return "octet_length((" & A_(0) & ")::text)"
             Case "CHARINDEX" : Return all("tsql.charindex")
