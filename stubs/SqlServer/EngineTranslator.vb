@@ -290,6 +290,27 @@ Friend Class Translator
                                 If i < b AndAlso t(i).IsKw("PERCENT") Then i += 1
                                 If i < b AndAlso t(i).IsKw("WITH") AndAlso i + 1 < b AndAlso t(i + 1).IsKw("TIES") Then i += 2
                             End If
+                        Case "GROUP"
+                            If nxt Is Nothing OrElse Not nxt.IsKw("BY") Then sb.Append(" GROUP") : i += 1 : Continue While
+                            ' GROUP BY ISNULL(col, x): SQL Server lets a subquery use the grouped expression; PostgreSQL
+                            ' wants the column itself grouped, so it is added to the list as well
+                            Dim e = i + 1, d = 0
+                            While e < b AndAlso Not (d = 0 AndAlso t(e).IsKw("ORDER", "HAVING", "UNION", "EXCEPT", "INTERSECT", "OPTION"))
+                                If t(e).IsOp("(") Then d += 1
+                                If t(e).IsOp(")") Then d -= 1
+                                e += 1
+                            End While
+                            sb.Append(" GROUP").Append(Tr(i + 1, e))
+                            For q = i + 2 To e - 4
+                                If t(q).Kind = TokKind.Ident AndAlso t(q).Upper = "ISNULL" AndAlso t(q + 1).IsOp("(") Then
+                                    Dim c = q + 2
+                                    While c < e AndAlso (t(c).Kind = TokKind.Ident OrElse t(c).Kind = TokKind.QIdent OrElse t(c).IsOp("."))
+                                        c += 1
+                                    End While
+                                    If c > q + 2 AndAlso c < e AndAlso t(c).IsOp(",") Then sb.Append(" ,").Append(Tr(q + 2, c))
+                                End If
+                            Next
+                            i = e
                         Case "UNION", "EXCEPT", "INTERSECT"
                             If pendingLimit IsNot Nothing Then sb.Append(" LIMIT ").Append(pendingLimit) : pendingLimit = Nothing
                             sb.Append(" " & u) : i += 1
