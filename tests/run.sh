@@ -15,12 +15,14 @@ fi
 dotnet build "$root/tests/FenbeNix.Common.Tests/FenbeNix.Common.Tests.vbproj" -c Release -nologo -v q
 out="$root/tests/FenbeNix.Common.Tests/bin/Release/net48"
 runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48" -name xunit.console.exe | head -1)
+log="${FNX_SQL_RUN:-/tmp/fnx-sql}/tests.log"
+mkdir -p "$(dirname "$log")"
 set +e
-mono "$runner" "$out/FenbeNix.Common.Tests.dll" -noshadow -parallel none -noappdomain "$@" | tee /tmp/fnx-tests.log
+mono "$runner" "$out/FenbeNix.Common.Tests.dll" -noshadow -parallel none -noappdomain "$@" | tee "$log"
 rc=${PIPESTATUS[0]}
 set -e
 # the plain closing line: "N passed, N failed, N skipped"
-if line=$(grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*" /tmp/fnx-tests.log | tail -1); then
+if line=$(grep -o "Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*, Skipped: [0-9]*" "$log" | tail -1); then
   read -r total errors failed skipped <<<"$(echo "$line" | tr -dc '0-9 ')"
   echo "$((total - failed - skipped)) passed, $((failed + errors)) failed, $skipped skipped"
 fi
