@@ -18,7 +18,7 @@ runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9
 log="${FNX_SQL_RUN:-/tmp/fnx-sql}/tests.log"
 mkdir -p "$(dirname "$log")"
 set +e
-mono "$runner" "$out/FenbeNix.Common.Tests.dll" -noshadow -parallel none -noappdomain "$@" | tee "$log"
+timeout 3000 mono "$runner" "$out/FenbeNix.Common.Tests.dll" -noshadow -parallel none -noappdomain "$@" | tee "$log"
 rc=${PIPESTATUS[0]}
 set -e
 # the plain closing line: "N passed, N failed, N skipped"
