@@ -118,18 +118,23 @@ Public Class P10BusinessTests
 
     <Fact>
     Public Sub J206_Sftp_UploadAndDownload()
-        Dim port = StartSftpServer()
         Dim work = Path.Combine(Path.GetTempPath(), "fnx-sftp-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(work)
-        Dim local = Path.Combine(work, "order.csv")
-        File.WriteAllText(local, "a,b")
-        Dim s As New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = SftpUser, .FTPPassword = SftpPassword}
-        Assert.True(s.UploadViaRebexSFTP(local, SftpFolder & "/out"), s.ErrorMessage)
-        Assert.Equal("a,b", File.ReadAllText(SftpFolder & "/out/order.csv"))
-        Dim incoming = Path.Combine(work, "in")
-        Assert.True(s.DownloadViaRebexSFTP(incoming, SftpFolder & "/out"), s.ErrorMessage)
-        Assert.Equal("a,b", File.ReadAllText(Path.Combine(incoming, "order.csv")))
-        Assert.False(New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = SftpUser, .FTPPassword = "wrong"}.UploadViaRebexSFTP(local, SftpFolder))
+        Dim user = "fnx" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim folder = "/home/" & user
+        Try
+            Dim port = StartSftpServer(user, work)
+            Dim local = Path.Combine(work, "order.csv")
+            File.WriteAllText(local, "a,b")
+            Dim s As New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = user, .FTPPassword = SftpPassword}
+            Assert.True(s.UploadViaRebexSFTP(local, folder & "/out"), s.ErrorMessage)
+            Assert.Equal("a,b", File.ReadAllText(folder & "/out/order.csv"))
+            Dim incoming = Path.Combine(work, "in")
+            Assert.True(s.DownloadViaRebexSFTP(incoming, folder & "/out"), s.ErrorMessage)
+            Assert.Equal("a,b", File.ReadAllText(Path.Combine(incoming, "order.csv")))
+            Assert.False(New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = user, .FTPPassword = "wrong"}.UploadViaRebexSFTP(local, folder))
+        Finally
+            StopSftpServer(user, work)
+        End Try
     End Sub
 
     <Fact>
@@ -314,21 +319,33 @@ Public Class P10BusinessTests
         Assert.Equal("1 box = 12 each", r.UoMConversion)
     End Sub
 
-    Private Const SftpUser As String = "fnxsftp"
     Private Const SftpPassword As String = "Sftp-Test-1"
-    Private Const SftpFolder As String = "/home/fnxsftp"
 
-    ''' <summary>Makes the SFTP user and its folder and starts an OpenSSH server for it on 127.0.0.1:2222.</summary>
-    Private Shared Function StartSftpServer() As Integer
-        Dim script = "id " & SftpUser & " >/dev/null 2>&1 || useradd -m -s /bin/bash " & SftpUser & "; " &
-                     "echo '" & SftpUser & ":" & SftpPassword & "' | chpasswd; " &
-                     "mkdir -p " & SftpFolder & "/out /run/sshd; chown -R " & SftpUser & " " & SftpFolder & "; " &
-                     "printf 'Port 2222\nListenAddress 127.0.0.1\nHostKey /etc/ssh/ssh_host_ed25519_key\nPasswordAuthentication yes\nUsePAM yes\nPidFile /tmp/fnx-sshd.pid\nSubsystem sftp internal-sftp\n' > /tmp/fnx-sshd_config; " &
-                     "[ -f /etc/ssh/ssh_host_ed25519_key ] || ssh-keygen -A >/dev/null; " &
-                     "if ! (kill -0 $(cat /tmp/fnx-sshd.pid 2>/dev/null) 2>/dev/null); then /usr/sbin/sshd -f /tmp/fnx-sshd_config; sleep 1; fi"
+    ''' <summary>Makes an SFTP user with a folder "out" in its home and starts Debian's OpenSSH server for it on a
+    ''' free port of 127.0.0.1 (host keys made when the machine has none), its config and pid file in work.</summary>
+    Private Shared Function StartSftpServer(user As String, work As String) As Integer
+        Directory.CreateDirectory(work)
+        Dim free As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim port = CType(free.LocalEndpoint, System.Net.IPEndPoint).Port
+        free.Stop()
+        RunBash("useradd -m -s /bin/bash " & user & " && echo '" & user & ":" & SftpPassword & "' | chpasswd && " &
+                "mkdir -p /home/" & user & "/out /run/sshd && chown -R " & user & " /home/" & user & " && " &
+                "{ [ -f /etc/ssh/ssh_host_ed25519_key ] || ssh-keygen -A >/dev/null; } && " &
+                "printf 'Port " & port & "\nListenAddress 127.0.0.1\nHostKey /etc/ssh/ssh_host_ed25519_key\nPasswordAuthentication yes\nUsePAM yes\nAllowUsers " & user &
+                "\nPidFile " & work & "/sshd.pid\nSubsystem sftp internal-sftp\n' > " & work & "/sshd_config && " &
+                "/usr/sbin/sshd -f " & work & "/sshd_config && for i in $(seq 50); do [ -s " & work & "/sshd.pid ] && break; sleep 0.1; done")
+        Return port
+    End Function
+
+    ''' <summary>Stops that server (by its pid) and removes the user, its home and the work folder.</summary>
+    Private Shared Sub StopSftpServer(user As String, work As String)
+        RunBash("[ -s " & work & "/sshd.pid ] && kill $(cat " & work & "/sshd.pid); userdel -f -r " & user & " >/dev/null 2>&1; rm -rf " & work & "; true")
+    End Sub
+
+    Private Shared Sub RunBash(script As String)
         Using p = Process.Start(New ProcessStartInfo("bash", "-c """ & script & """") With {.UseShellExecute = False})
             p.WaitForExit()
         End Using
-        Return 2222
-    End Function
+    End Sub
 End Class
