@@ -13,7 +13,7 @@ Module Program
         dl.CompanyCode = ConfigurationManager.AppSettings("Company")
         dl.ConnectString = "Data Source=" & dl.Server & ";Initial Catalog=" & dl.Database & ";User Id=" & dl.UserName & ";Password=" & dl.Password & ";"
 
-        Dim nom As New clsTaltavelNominal With {.ConnectString = dl.ConnectString, .Company = dl.CompanyCode, .Nominal = "4000", .Title = "Sales", .Ledger = "NL"}
+        Dim nom As New clsTaltavelNominal With {.ConnectString = dl.ConnectString, .Company = dl.CompanyCode, .Nominal = "4000", .Title = "Sales", .Ledger = "NL", .NominalType = "P", .Inputallowed = "Y"}
         Console.WriteLine("Nominal 4000 saved: " & nom.Save() & If(nom.ErrorMessage <> "", " (" & nom.ErrorMessage & ")", ""))
         Dim nomRead As New clsTaltavelNominal With {.ConnectString = dl.ConnectString, .Company = dl.CompanyCode, .Nominal = "4000"}
         Console.WriteLine("Read back: " & nomRead.Retrieve() & ", title '" & nomRead.Title & "'")
