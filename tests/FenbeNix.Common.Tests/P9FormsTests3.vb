@@ -1,0 +1,323 @@
+' P9 (part 3): the search and selection dialogs, the document correctors and the library's user controls
+' (jobs J149-J166), opened as a calling program opens them: created with New, properties set, shown under
+' Xvfb, controls set as a user would, then what is saved or returned is checked.
+
+Public Class P9FormsTests3
+
+    ''' <summary>A logon of its own company (P9C), so the lists these dialogs load hold only this file's rows.</summary>
+    Private Shared Function P9CLogon() As clsDatabaseLogon
+        Dim dl As clsDatabaseLogon = Logon()
+        dl.CompanyCode = "P9C"
+        dl.AppAndVersion = {"", "", "P9 Tests", "", ""}
+        dl.UserName = "P9USER"
+        Return dl
+    End Function
+
+    Private Shared Sub SelectRow(lvw As ListView, text As String)
+        lvw.Items.Cast(Of ListViewItem).First(Function(i) i.Text = text).Selected = True
+    End Sub
+
+    <Fact>
+    Public Sub J149_SearchAccounts_ReturnsCodeOrCodeAndDescription_EmptyOnCancel()
+        Dim sql As String = "SELECT '100' AS CODE, 'Cash' AS DESCR UNION ALL SELECT '200', 'Bank'"
+        For Each incDesc As Boolean In {False, True}
+            Using frm As New frmSearchAccounts
+                frm.DatabaseLogon = P9CLogon()
+                frm.QueryString = sql
+                frm.ColumnHeadings = {"Account", "Name"}
+                frm.IncDescription = incDesc
+                ShowDialogWith(frm,
+                    Sub(f)
+                        Dim lvw As ListView = Ctl(Of ListView)(f, "lvwSearch")
+                        Assert.Equal("Name", lvw.Columns(1).Text)
+                        SelectRow(lvw, "200")
+                        Ctl(Of Button)(f, "btnOK").PerformClick()
+                    End Sub)
+                Assert.Equal(If(incDesc, "200|Bank", "200"), frm.ReturnString)
+            End Using
+        Next
+        Using frm As New frmSearchAccounts
+            frm.DatabaseLogon = P9CLogon()
+            frm.QueryString = sql
+            frm.ColumnHeadings = {"Account", "Name"}
+            ShowDialogWith(frm,
+                Sub(f)
+                    SelectRow(Ctl(Of ListView)(f, "lvwSearch"), "100")
+                    Ctl(Of Button)(f, "btnCancel").PerformClick()
+                End Sub)
+            Assert.Equal("", frm.ReturnString)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J150_SearchAndNext_SelectsFirstThenNextMatchingRow()
+        Using host As New Form, grid As New DataGridView
+            grid.AllowUserToAddRows = False
+            grid.SelectionMode = DataGridViewSelectionMode.FullRowSelect
+            grid.MultiSelect = False
+            grid.Columns.Add("c0", "Code")
+            grid.Columns.Add("c1", "Name")
+            For Each n As String In {"Apple", "Banana", "Apricot", "Cherry"}
+                grid.Rows.Add(n.Substring(0, 3).ToUpper, n)
+            Next
+            host.Controls.Add(grid)
+            ShowDialogWith(host,
+                Sub(h)
+                    Using frm As New frmSearchAndNext
+                        frm.GridToSearch = grid
+                        frm.GridCol = 1
+                        frm.FormCaption = "Find fruit"
+                        ShowDialogWith(frm,
+                            Sub(f)
+                                Assert.Equal("Find fruit", f.Text)
+                                Ctl(Of TextBox)(f, "txtFind").Text = "Ap"
+                                Ctl(Of Button)(f, "btnFind").PerformClick()
+                                Assert.True(grid.Rows(0).Selected)
+                                Ctl(Of Button)(f, "btnFindNext").PerformClick()
+                                Assert.True(grid.Rows(2).Selected)
+                            End Sub)
+                    End Using
+                End Sub)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J151_SearchItems_ReturnsChosenItem_InactiveOnlyWhenTicked()
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = 'P9C'")
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = 'P9C'")
+        For Each it In {({"P9BOLT", "A", "Steel bolt"}), ({"P9BOLTX", "I", "Old bolt"}), ({"P9NUT", "A", "Nut"})}
+            Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STATUS) VALUES ('P9C', @p0, @p1)", it(0), it(1))
+            Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, DESCRIPTION) VALUES ('P9C', @p0, 'SA', @p1)", it(0), it(2))
+        Next
+        Using frm As New frmSearchItems
+            frm.DatabaseLogon = P9CLogon()
+            frm.ProgramModule = "SA"
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim lvw As ListView = Ctl(Of ListView)(f, "lvwSearch")
+                    Ctl(Of TextBox)(f, "txtCriterion").Text = "p9bolt"
+                    Ctl(Of Button)(f, "btnSearch").PerformClick()
+                    Assert.Equal({"P9BOLT"}, lvw.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                    Ctl(Of CheckBox)(f, "chkIncInactive").Checked = True
+                    Ctl(Of Button)(f, "btnSearch").PerformClick()
+                    Assert.Equal(2, lvw.Items.Count)
+                    SelectRow(lvw, "P9BOLTX")
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("P9BOLTX", frm.SearchResult.strCode)
+            Assert.Equal("Old bolt", frm.SearchResult.strDescription)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J152_SearchListDouble_FiltersAndReturnsChosenRow()
+        Using frm As New frmSearchListDouble
+            frm.DatabaseLogon = P9CLogon()
+            frm.QueryString = "SELECT 'C1' AS CODE, 'Red paint' AS DESCR UNION ALL SELECT 'C2', 'Blue paint' UNION ALL SELECT 'C3', 'Red brick'"
+            frm.ColumnHeadings = {"Code", "Description"}
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim lvw As ListView = Ctl(Of ListView)(f, "lvwSearch")
+                    Assert.Equal(3, lvw.Items.Count)
+                    Ctl(Of TextBox)(f, "txtSearch").Text = "Red"
+                    Ctl(Of Button)(f, "btnFilter").PerformClick()
+                    Assert.Equal({"C3", "C1"}, lvw.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                    Ctl(Of TextBox)(f, "txtSearch").Text = "paint"
+                    Ctl(Of Button)(f, "btnSearch").PerformClick()
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("C1", frm.SearchResult.strCode)
+            Assert.Equal("Red paint", frm.SearchResult.strDescription)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J153_SearchListTriple_ReturnsIdCodeAndDescription_DatesDayFirst()
+        Using frm As New frmSearchListTriple
+            frm.DatabaseLogon = P9CLogon()
+            frm.QueryString = "SELECT 7 AS ID, 'Q7' AS CODE, CAST('2024-03-15' AS datetime) AS DUE UNION ALL SELECT 8, 'Q8', CAST('2024-04-01' AS datetime)"
+            frm.ColumnHeadings = {"ID", "Code", "Due"}
+            frm.SearchCode = True
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim lvw As ListView = Ctl(Of ListView)(f, "lvwSearch")
+                    Assert.Equal("15/03/2024", lvw.Items(0).SubItems(2).Text)
+                    Ctl(Of TextBox)(f, "txtSearch").Text = "q8"
+                    Ctl(Of Button)(f, "btnSearch").PerformClick()
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal(8, frm.SearchResult.intID)
+            Assert.Equal("Q8", frm.SearchResult.strCode)
+            Assert.Equal("01/04/2024", frm.SearchResult.strDescription)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J154_SelectDocTypeSelections_ListsTicked_ReturnsLabelAndTitle()
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = 'P9C'")
+        If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.DOC_TYPES WHERE DOCUMENT_TYPE IN ('SO', 'SI')")) < 2 Then
+            Exec("DELETE FROM DSDBA.DOC_TYPES WHERE DOCUMENT_TYPE IN ('SO', 'SI')")
+            Exec("INSERT INTO DSDBA.DOC_TYPES (MODULE, DOCUMENT_TYPE, DESCRIPTION) VALUES ('SA', 'SO', 'Sales Order'), ('SA', 'SI', 'Sales Invoice')")
+        End If
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE) VALUES ('P9C', 'SO', 'P9 Order', 'P9SO', 'T')")
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE) VALUES ('P9C', 'SI', 'P9 Invoice', 'P9SI', 'T')")
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE) VALUES ('P9C', 'SI', 'P9 Not template', 'P9NT', 'N')")
+        Using frm As New frmSelectDocTypeSelections
+            frm.DatabaseLogon = P9CLogon()
+            frm.ProgramModule = "SA"
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim lvw As ListView = Ctl(Of ListView)(f, "lvwSearch")
+                    Assert.Equal(2, lvw.Items.Count)
+                    Assert.False(Ctl(Of CheckBox)(f, "chkDebits").Enabled)
+                    Ctl(Of CheckBox)(f, "chkOrders").Checked = False
+                    Assert.Equal({"P9SI"}, lvw.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+                    lvw.Items(0).Selected = True
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("P9SI", frm.SearchResult.strCode)
+            Assert.Equal("P9 Invoice", frm.SearchResult.strDescription)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J155_SelectDocument_ListsTypeAndStatus_ShowsLines_ReturnsDoubleClickedDocument()
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE COMPANY = 'P9C'")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = 'P9C'")
+        Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS IN ('P9O', 'P9X')")
+        Exec("INSERT INTO DSDBA.DOC_STATUS (STATUS, DESCRIPTION) VALUES ('P9O', 'P9 open'), ('P9X', 'P9 closed')")
+        If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.UNITS_OF_MEASURE WHERE UOM_CODE = 'P9EA'")) = 0 Then
+            Exec("INSERT INTO DSDBA.UNITS_OF_MEASURE (UOM_CODE, SYMBOL, DESCRIPTION) VALUES ('P9EA', 'ea', 'Each')")
+        End If
+        For Each d In {({"P9SO1", "SO", "P9O", "Alpha Ltd"}), ({"P9SO2", "SO", "P9O", "Beta Ltd"}), ({"P9SO3", "SO", "P9X", "Gamma Ltd"}), ({"P9PO1", "PO", "P9O", "Delta Ltd"})}
+            Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, ACCOUNT_TITLE, DOCUMENT_DATE, REFERENCE_1) VALUES ('P9C', @p0, @p1, @p2, @p3, @p4, @p5)", d(0), d(1), d(2), d(3), New Date(2024, 2, 1), "R-" & d(0))
+        Next
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, DESCRIPTION, QUANTITY, UOM_CODE) VALUES ('P9C', 'P9SO2', 'P9WIDGET', 1, 'Widget', 4, 'P9EA')")
+        Using frm As New frmSelectDocument
+            frm.DatabaseLogon = P9CLogon()
+            frm.MyRegistryKey = "Software\FenbeNixP9Tests\SelectDocument"
+            frm.DocumentType = "SO"
+            frm.StatusesBracketed = "('P9O')"
+            frm.ExtraField1 = "REFERENCE_1"
+            frm.ExtraField1Alias = "Ref 1"
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim lvw As ListView = Ctl(Of ListView)(f, "lvwDocuments")
+                    Assert.Equal({"P9SO1", "P9SO2"}, lvw.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(t) t).ToArray())
+                    Dim so2 As ListViewItem = lvw.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "P9SO2")
+                    Assert.Equal("P9 open", so2.SubItems(3).Text)
+                    Assert.Equal("R-P9SO2", so2.SubItems(4).Text)
+                    so2.Selected = True
+                    Dim items As ListView = Ctl(Of ListView)(f, "lvwItems")
+                    Assert.Equal("P9WIDGET", items.Items(0).Text)
+                    Assert.Equal("ea", items.Items(0).SubItems(4).Text)
+                    GetType(ListView).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lvw, {EventArgs.Empty})
+                End Sub)
+            Assert.Equal("P9SO2", frm.DocumentNo)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J156_SelectHierarchicalKLK_ReturnsItemKey_EmptyForFolder_CanxOnCancel()
+        Exec("DELETE FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'P9KL'")
+        Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE, FOLDER) VALUES ('P9KL', 'FLD1', 'Fruit', 1)")
+        Dim fld As Integer = CInt(Scalar("SELECT ID FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'P9KL' AND KEYLISTKEY = 'FLD1'"))
+        Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE, FOLDER, PARENT_NODE_ID) VALUES ('P9KL', 'SUB1', 'Citrus', 1, @p0)", fld)
+        Dim subFld As Integer = CInt(Scalar("SELECT ID FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'P9KL' AND KEYLISTKEY = 'SUB1'"))
+        Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE, FOLDER, PARENT_NODE_ID) VALUES ('P9KL', 'APPLE', 'Apple', 0, @p0)", fld)
+        Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE, FOLDER, PARENT_NODE_ID) VALUES ('P9KL', 'LEMON', 'Lemon', 0, @p0)", subFld)
+        Using frm As New frmSelectHierarchicalKLK
+            frm.DatabaseLogon = P9CLogon()
+            frm.KeyList = "P9KL"
+            frm.ExistingSelection = "APPLE"
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim tv As TreeView = Ctl(Of TreeView)(f, "tvKeyListKeys")
+                    Assert.Equal("APPLE", tv.SelectedNode.Name)
+                    tv.SelectedNode = tv.Nodes(0).Nodes("FLD1").Nodes("SUB1").Nodes("LEMON")
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("LEMON", frm.ReturnKeyListKey)
+        End Using
+        Using frm As New frmSelectHierarchicalKLK
+            frm.DatabaseLogon = P9CLogon()
+            frm.KeyList = "P9KL"
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim tv As TreeView = Ctl(Of TreeView)(f, "tvKeyListKeys")
+                    tv.SelectedNode = tv.Nodes(0).Nodes("FLD1").Nodes("SUB1")
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("", frm.ReturnKeyListKey)
+        End Using
+        Using frm As New frmSelectHierarchicalKLK
+            frm.DatabaseLogon = P9CLogon()
+            frm.KeyList = "P9KL"
+            frm.ExistingSelection = "APPLE"
+            ShowDialogWith(frm, Sub(f) Ctl(Of Button)(f, "btnCancel").PerformClick())
+            Assert.Equal("CANX", frm.ReturnKeyListKey)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J157_ReopenOrCloseOrder_TickedClosedLineReopens_OpenLineCloses_HeaderFollows()
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P9CPO57', 'P9CSO57')")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO IN ('P9CPO57', 'P9CSO57')")
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, INVOICE_STATUS, DOCUMENT_DATE, CREATED_DATE, CREATOR, PROTOTYPE_NO, DOCUMENT_TITLE, DOCUMENT_CURRENCY) VALUES ('P9C', 'P9CPO57', 'PO', 'P9B', '', @p0, @p0, 'P9USER', 0, 'Order', 'GBP')", New Date(2024, 2, 1))
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, DESCRIPTION, QUANTITY, DELIVERED_QUANTITY, STATUS, COMPLETE) VALUES " &
+             "('P9C', 'P9CPO57', 'P9A', 1, 'A', 10, 10, 'D', 'Y'), ('P9C', 'P9CPO57', 'P9B', 2, 'B', 10, 3, 'P9B', 'N'), ('P9C', 'P9CPO57', 'P9C', 3, 'C', 5, 0, 'P9B', 'N')")
+        Using frm As New frmRepoenOrCloseOrder
+            frm.DatabaseLogon = P9CLogon()
+            frm.DocumentNo = "P9CPO57"
+            Dim seen As New List(Of String)
+            AutoCloseMessageBoxes(frm, seen)
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvItems")
+                    Assert.Equal(3, grid.Rows.Count)
+                    For Each r As DataGridViewRow In grid.Rows
+                        If CStr(r.Cells(0).Value) = "P9A" OrElse CStr(r.Cells(0).Value) = "P9B" Then r.Cells(7).Value = 1
+                    Next
+                    Ctl(Of RadioButton)(f, "rbPI").Checked = True
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.True(frm.ActionTaken)
+            Assert.Contains("All selected items were re-opened or closed!", seen)
+        End Using
+        Dim lines As DataTable = Table("SELECT ITEM_ID, STATUS, COMPLETE, INVOICE_STATUS FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P9CPO57' ORDER BY ITEM_ID")
+        Assert.Equal({"PD|N|PI", "D|Y|PI", "P9B|N|"}, lines.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("STATUS")) & "|" & CStr(r("COMPLETE")) & "|" & If(r("INVOICE_STATUS") Is DBNull.Value, "", CStr(r("INVOICE_STATUS")))).ToArray())
+        Dim head As DataRow = Table("SELECT STATUS, INVOICE_STATUS, MATCHED FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P9CPO57'").Rows(0)
+        Assert.Equal("PD", CStr(head("STATUS")))
+        Assert.Equal("PI", CStr(head("INVOICE_STATUS")))
+        Assert.Equal("N", CStr(head("MATCHED")))
+    End Sub
+
+    ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
+    Private Shared Sub Click(btn As Button)
+        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Closes each message box the next steps raise (OK/Yes), noting its text, so a test can go on past it; may be started before the form is shown (message boxes raised while it loads).</summary>
+    Private Shared Sub AutoCloseMessageBoxes(owner As Form, Optional seen As List(Of String) = Nothing)
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        Dim wasUp As Boolean = False
+        AddHandler t.Tick, Sub()
+                               For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If w IsNot owner AndAlso w.GetType().Name.Contains("MessageBox") Then
+                                       For Each fi In w.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                           If fi.FieldType Is GetType(String) Then
+                                               Console.WriteLine("P9C message box: " & CStr(fi.GetValue(w)))
+                                               If seen IsNot Nothing Then seen.Add(CStr(fi.GetValue(w)))
+                                           End If
+                                       Next
+                                       w.DialogResult = DialogResult.OK
+                                       w.Close()
+                                   End If
+                               Next
+                               If owner.Visible Then wasUp = True
+                               If owner.IsDisposed OrElse (wasUp AndAlso Not owner.Visible) Then t.Stop()
+                           End Sub
+        t.Start()
+    End Sub
+
+End Class
