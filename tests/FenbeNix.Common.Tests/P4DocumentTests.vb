@@ -333,13 +333,19 @@ Public Class P4DocumentTests
         MakeLine("P4D11", "P4BUY2", 0, 1, 10, lineNo:=2)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4BUY2'", Company)
         Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, BUYER) VALUES (@p0, 'P4BUY2', 43)", Company)
+        ' (a default buyer of our own only while this runs: other parts expect at most one)
+        Exec("DELETE FROM DSDBA.EMPLOYEES WHERE SURNAME = 'P4Buyer'")
         If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.EMPLOYEES WHERE DEFAULT_BUYER = 'Y'")) = 0 Then
             Exec("INSERT INTO DSDBA.EMPLOYEES (SURNAME, DEFAULT_BUYER) VALUES ('P4Buyer', 'Y')")
         End If
-        Dim defaultBuyer = CInt(Scalar("SELECT EMPLOYEE_ID FROM DSDBA.EMPLOYEES WHERE DEFAULT_BUYER = 'Y'"))
-        Exec("DELETE FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")
-        Assert.True(d.AddDocToBuyersDocs())
-        Assert.Equal(defaultBuyer, CInt(Scalar("SELECT BUYER FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")))
+        Try
+            Dim defaultBuyer = CInt(Scalar("SELECT EMPLOYEE_ID FROM DSDBA.EMPLOYEES WHERE DEFAULT_BUYER = 'Y'"))
+            Exec("DELETE FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")
+            Assert.True(d.AddDocToBuyersDocs())
+            Assert.Equal(defaultBuyer, CInt(Scalar("SELECT BUYER FROM DSDBA.BUYERS_DOCUMENTS WHERE DOCUMENT_NO = 'P4D11'")))
+        Finally
+            Exec("DELETE FROM DSDBA.EMPLOYEES WHERE SURNAME = 'P4Buyer'")
+        End Try
     End Sub
 
     <Fact>
