@@ -81,7 +81,13 @@ Public Module TestDb
                                End Try
                            End Sub
         t.Start()
-        Return frm.ShowDialog()
+        Try
+            Return frm.ShowDialog()
+        Finally
+            ' A dialog that closed before the tick must not leave its action to fire in a later test's dialog.
+            t.Stop()
+            t.Dispose()
+        End Try
     End Function
 
     ''' <summary>A control of a form or user control, found by name anywhere inside it.</summary>
