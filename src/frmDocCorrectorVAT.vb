@@ -199,6 +199,8 @@ Public Class frmDocCorrectorVAT
 			End If
 
 			' Save runs only after every rate row has been sent for update.
+			' Re-read first, so Save keeps the new VAT totals the updates wrote rather than the old ones held.
+			mcDoc.Retrieve(False, "")
 			If mcDoc.Save = False Then
 				MessageBox.Show("Could not save new VAT values for document " & mstrDocumentNo & ":" & vbNewLine & mcDoc.ErrorMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 				Exit Sub

@@ -292,12 +292,121 @@ Public Class P9FormsTests3
         Assert.Equal("N", CStr(head("MATCHED")))
     End Sub
 
+    ''' <summary>A document header as the correctors retrieve it (company P9C).</summary>
+    Private Shared Sub MakeP9CDoc(no As String, type As String, extraCols As String, extraVals As String)
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = @p0", no)
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = @p0", no)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, DOCUMENT_DATE, CREATED_DATE, CREATOR, PROTOTYPE_NO, DOCUMENT_TITLE, STATUS, ACCOUNT_TITLE, DOCUMENT_CURRENCY, DOCUMENT_EXCH_RATE, GOODS_OR_SERVICE, COMMITMENTS" & extraCols & ") " &
+             "VALUES ('P9C', @p0, @p1, @p2, @p2, 'P9USER', 959, 'P9 doc', 'P9B', 'P9 Customer', 'GBP', 1, 'G', 'N'" & extraVals & ")", no, type, New Date(2024, 3, 1))
+    End Sub
+
+    <Fact>
+    Public Sub J158_DocCorrector_SavesCheckedFinanceReference_RefusesUnknownOne()
+        MakeP9CDoc("P9CDC58", "SI", ", ACCOUNTING_DOC_NUM", ", 'INV.100'")
+        Exec("DELETE FROM SQSDBA.M_DOCUMENT WHERE COMPANYCODE = 'P9C'")
+        Exec("INSERT INTO SQSDBA.M_DOCUMENT (DOCTYPE, DOCNUM, COMPANYCODE) VALUES ('SINV', '1234', 'P9C')")
+        Using frm As New frmDocCorrector
+            frm.DatabaseLogon = P9CLogon()
+            frm.MyRegistryKey = "Software\FenbeNixP9Tests\DocCorrector"
+            frm.DocumentNo = "P9CDC58"
+            Dim seen As New List(Of String)
+            AutoCloseMessageBoxes(frm, seen)
+            ShowDialogWith(frm,
+                Sub(f)
+                    Assert.Equal("INV", Ctl(Of TextBox)(f, "txtDocType").Text)
+                    Assert.Equal("100", Ctl(Of TextBox)(f, "txtDocNum").Text)
+                    Ctl(Of TextBox)(f, "txtDocType").Text = "SINV"
+                    Ctl(Of TextBox)(f, "txtDocNum").Text = "999"
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                    Assert.True(f.Visible)
+                    Assert.Contains("Finance document SINV.999 doesn't exist!", seen)
+                    Ctl(Of TextBox)(f, "txtDocNum").Text = "1234"
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+        End Using
+        Assert.Equal("SINV.1234", CStr(Scalar("SELECT ACCOUNTING_DOC_NUM FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P9CDC58'")))
+    End Sub
+
+    <Fact>
+    Public Sub J159_DocCorrectorRefs_SavesHeaderAndRelatedGoodsDocument()
+        ' The calling program holds its system settings (department and division captions) in the library's globals.
+        If clsFenbeNixCommonGlobals.gcSS Is Nothing Then
+            clsFenbeNixCommonGlobals.gcSS = New clsSystemSettings
+            clsFenbeNixCommonGlobals.gcSS.SetDefaults()
+        End If
+        MakeP9CDoc("P9CDR59", "SI", ", REFERENCE, DELIVERY_DATE", ", 'old ref', '2024-03-05'")
+        MakeP9CDoc("P9CDS59", "DS", ", REFERENCE, DELIVERY_DATE", ", 'old ref', '2024-03-05'")
+        Exec("DELETE FROM DSDBA.DOCUMENT_XREF WHERE MATCH_NO = 959")
+        Exec("INSERT INTO DSDBA.DOCUMENT_XREF (MATCH_NO, DOCUMENT_NO, DOCUMENT_TYPE) VALUES (959, 'P9CDR59', 'SI'), (959, 'P9CDS59', 'DS')")
+        Using frm As New frmDocCorrectorRefs
+            frm.DatabaseLogon = P9CLogon()
+            frm.MyRegistryKey = "Software\FenbeNixP9Tests\DocCorrectorRefs"
+            frm.DocumentNo = "P9CDR59"
+            frm.UDIMethod = "STD"
+            Dim seen As New List(Of String)
+            AutoCloseMessageBoxes(frm, seen)
+            ShowDialogWith(frm,
+                Sub(f)
+                    Assert.Equal("P9 Customer", Ctl(Of TextBox)(f, "txtAccountTitle").Text)
+                    Assert.Equal("old ref", Ctl(Of TextBox)(f, "txtReference").Text)
+                    Ctl(Of TextBox)(f, "txtReference").Text = "P9 new ref"
+                    Ctl(Of CheckBox)(f, "chkHideWarnings").Checked = True
+                    Ctl(Of CheckBox)(f, "chkGoods").Checked = True
+                    Ctl(Of CheckBox)(f, "chkClose").Checked = True
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Contains("Document updated OK." & vbCrLf & "And 1 related goods documents updated successfully.", seen)
+        End Using
+        Assert.Equal("P9 new ref", CStr(Scalar("SELECT REFERENCE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P9CDR59'")))
+        Assert.Equal("P9 new ref", CStr(Scalar("SELECT REFERENCE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P9CDS59'")))
+    End Sub
+
+    <Fact>
+    Public Sub J160_DocCorrectorVAT_SavesNewVatAccountAndAmounts()
+        Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'P9V'")
+        Exec("INSERT INTO DSDBA.VAT_RATES (TAX_CODE, TAX_RATE, EFFECTIVE_FROM) VALUES ('P9V', 17.5, '2008-01-01'), ('P9V', 20, '2011-01-04')")
+        Exec("DELETE FROM SQSDBA.M_LEDGER WHERE LEDGER = 'P9X'")
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P9X'")
+        Exec("DELETE FROM SQSDBA.M_TAXACCOUNT WHERE LEDGER = 'P9X'")
+        Exec("INSERT INTO SQSDBA.M_LEDGER (LEDGER, TYPE, TITLE, COMPANYCODE) VALUES ('P9X', 'X', 'P9 VAT', 'P9C')")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE, COMPANYCODE) VALUES ('P9X', 'P9VAT20', 'Output VAT', 'P9C')")
+        Exec("INSERT INTO SQSDBA.M_TAXACCOUNT (LEDGER, ACCOUNT, STARTDATE, ENDDATE, TAXSTATUS, AUTOMATIC, COMPANYCODE) VALUES ('P9X', 'P9VAT20', '2011-01-04', '2099-12-31', 'O', 'Y', 'P9C')")
+        MakeP9CDoc("P9CDV60", "SI", ", VAT_CODE_RATE1, VAT_ACCOUNT_RATE1, VAT_TOTAL_RATE1, DOCUMENT_VAT_TOTAL_RATE1", ", 'P9V', 'P9VAT17', 17.5, 17.5")
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, DESCRIPTION, TAX_CODE, TAX_RATE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, VAT_VALUE, DOCUMENT_VAT_VALUE) " &
+             "VALUES ('P9C', 'P9CDV60', 'P9GOODS', 1, 'Goods', 'P9V', 17.5, 100, 100, 17.5, 17.5)")
+        Dim dl As clsDatabaseLogon = P9CLogon()
+        dl.DreamVersion = 1
+        Using frm As New frmDocCorrectorVAT
+            frm.DatabaseLogon = dl
+            frm.MyRegistryKey = "Software\FenbeNixP9Tests\DocCorrectorVAT"
+            frm.DocumentNo = "P9CDV60"
+            Dim seen As New List(Of String)
+            AutoCloseMessageBoxes(frm, seen)
+            ShowDialogWith(frm,
+                Sub(f)
+                    Assert.Equal("P9VAT17", Ctl(Of TextBox)(f, "txtVATAccount1").Text)
+                    Assert.Equal("100.00", Ctl(Of TextBox)(f, "txtGoodsValue1").Text)
+                    Ctl(Of Button)(f, "btnGetRate").PerformClick()
+                    Assert.Equal("P9VAT20", Ctl(Of TextBox)(f, "txtVATAccount1").Text)
+                    Assert.Equal("20.00%", Ctl(Of TextBox)(f, "txtNewVATRate1").Text)
+                    Ctl(Of Button)(f, "btnUpdateAC").PerformClick()
+                    Ctl(Of Button)(f, "btnUpdateRates").PerformClick()
+                    Assert.Equal("20.00", Ctl(Of TextBox)(f, "txtVATAmount1").Text)
+                End Sub)
+            Assert.Contains("VAT values updated for document P9CDV60.", seen)
+        End Using
+        Dim head As DataRow = Table("SELECT VAT_ACCOUNT_RATE1, VAT_TOTAL_RATE1 FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P9CDV60'").Rows(0)
+        Assert.Equal("P9VAT20", CStr(head("VAT_ACCOUNT_RATE1")))
+        Assert.Equal(20.0, CDbl(head("VAT_TOTAL_RATE1")))
+        Assert.Equal(20.0, CDbl(Scalar("SELECT VAT_VALUE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P9CDV60'")))
+    End Sub
+
     ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
     Private Shared Sub Click(btn As Button)
         GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
     End Sub
 
-    ''' <summary>Closes each message box the next steps raise (OK/Yes), noting its text, so a test can go on past it; may be started before the form is shown (message boxes raised while it loads).</summary>
+    ''' <summary>Closes each message box the next steps raise (OK, or Yes to a Yes/No question), noting its text, so a test can go on past it; may be started before the form is shown (message boxes raised while it loads).</summary>
     Private Shared Sub AutoCloseMessageBoxes(owner As Form, Optional seen As List(Of String) = Nothing)
         Dim t As New Windows.Forms.Timer With {.Interval = 200}
         Dim wasUp As Boolean = False
@@ -310,7 +419,11 @@ Public Class P9FormsTests3
                                                If seen IsNot Nothing Then seen.Add(CStr(fi.GetValue(w)))
                                            End If
                                        Next
-                                       w.DialogResult = DialogResult.OK
+                                       Dim answer As DialogResult = DialogResult.OK
+                                       For Each fi In w.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                           If fi.FieldType Is GetType(MessageBoxButtons) AndAlso CType(fi.GetValue(w), MessageBoxButtons) = MessageBoxButtons.YesNo Then answer = DialogResult.Yes
+                                       Next
+                                       w.DialogResult = answer
                                        w.Close()
                                    End If
                                Next
