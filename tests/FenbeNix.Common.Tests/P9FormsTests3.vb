@@ -401,6 +401,45 @@ Public Class P9FormsTests3
         Assert.Equal(20.0, CDbl(Scalar("SELECT VAT_VALUE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P9CDV60'")))
     End Sub
 
+    <Fact>
+    Public Sub J162_AttachmentTree_DoubleClickChooses_ClearAndSetSelections()
+        Exec("DELETE FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION LIKE 'P9C %'")
+        Exec("DELETE FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'P9C Terms'")
+        Exec("INSERT INTO PCSDBA.M_ATTACHMENT_GROUPS (DESCRIPTION, STATUS, DISPLAY_SEQ) VALUES ('P9C Terms', 'A', 1)")
+        Dim grp As Integer = CInt(Scalar("SELECT ATTACHMENT_GROUP_ID FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'P9C Terms'"))
+        Exec("INSERT INTO PCSDBA.M_ATTACHMENTS (ATTACHMENT_GROUP_ID, DESCRIPTION, STATUS) VALUES (@p0, 'P9C Returns', 'A'), (@p0, 'P9C Warranty', 'A'), (@p0, 'P9C Withdrawn', 'I')", grp)
+        Dim returnsId As Integer = CInt(Scalar("SELECT ATTACHMENT_ID FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION = 'P9C Returns'"))
+        Dim warrantyId As Integer = CInt(Scalar("SELECT ATTACHMENT_ID FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION = 'P9C Warranty'"))
+        Using host As New Form, uc As New ucAttachmentTree
+            host.Controls.Add(uc)
+            Dim selections As Integer = 0
+            AddHandler uc.ItemSelected, Sub() selections += 1
+            ShowDialogWith(host,
+                Sub(f)
+                    uc.PopulateTree(P9CLogon())
+                    Dim tv As TreeView = Ctl(Of TreeView)(uc, "tvItems")
+                    Dim group As TreeNode = tv.Nodes(0).Nodes("P9C Terms")
+                    Assert.Equal({"P9C Returns", "P9C Warranty"}, group.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+                    Assert.Equal({0}, uc.GetSelectedAttachments())
+                    group.Expand()
+                    selections = 0
+                    tv.SelectedNode = group.Nodes("P9C Warranty")
+                    Assert.Equal(1, selections)
+                    Assert.Equal(CStr(warrantyId), uc.AttachmentID)
+                    Assert.Equal("P9C Terms", uc.GroupName)
+                    GetType(TreeView).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tv, {EventArgs.Empty})
+                    Assert.Equal(Drawing.Color.LightGreen, group.Nodes("P9C Warranty").BackColor)
+                    Assert.Equal({warrantyId}, uc.GetSelectedAttachments())
+                    uc.ClearSelections()
+                    Assert.Equal({0}, uc.GetSelectedAttachments())
+                    Dim ds As New DataSet
+                    ds.Tables.Add(Table("SELECT ATTACHMENT_ID FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION = 'P9C Returns'"))
+                    Assert.True(uc.SetSelections(ds))
+                    Assert.Equal({returnsId}, uc.GetSelectedAttachments())
+                End Sub)
+        End Using
+    End Sub
+
     ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
     Private Shared Sub Click(btn As Button)
         GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
