@@ -440,6 +440,81 @@ Public Class P9FormsTests3
         End Using
     End Sub
 
+    <Fact>
+    Public Sub J165_Intrastat_UdiHidesDisablesAndEnforces_TermsFromPrototype()
+        Dim dl As clsDatabaseLogon = P9CLogon()
+        If clsFenbeNixCommonGlobals.gcUO Is Nothing Then clsFenbeNixCommonGlobals.gcUO = New clsFenbeNixUserOptions(dl)
+        Exec("DELETE FROM DSDBA.DELIVERY_MSGS WHERE MESSAGE = 'P9C Ex Works'")
+        Exec("INSERT INTO DSDBA.DELIVERY_MSGS (INTRASTAT_CODE, MESSAGE) VALUES ('EXW', 'P9C Ex Works')")
+        Dim terms As Integer = CInt(Scalar("SELECT MESSAGE_CODE FROM DSDBA.DELIVERY_MSGS WHERE MESSAGE = 'P9C Ex Works'"))
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = 'P9C' AND DOCUMENT_LABEL = 'P9IS'")
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, DELIVERY_TERMS) VALUES ('P9C', 'SI', 'P9 Intrastat', 'P9IS', @p0)", terms)
+        Dim proto As DataRow = Table("SELECT * FROM DSDBA.PROTOTYPES WHERE COMPANY = 'P9C' AND DOCUMENT_LABEL = 'P9IS'").Rows(0)
+        Dim pno As Integer = CInt(proto("PROTOTYPE_NO"))
+        Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = @p0", pno)
+        Exec("INSERT INTO DSDBA.UDI (PROTOTYPE_NO, INPUT_METHOD, FIELD_NAME, ACCESS_ALLOWED) VALUES (@p0, 'STD', 'DELIVERY_TERMS', 'M'), (@p0, 'STD', 'TRANSPORT', 'N'), (@p0, 'STD', 'TRANSACTION_TYPE', 'D')", pno)
+        Using host As New Form, uc As New ucIntrastat
+            host.Controls.Add(uc)
+            Dim seen As New List(Of String)
+            ShowDialogWith(host,
+                Sub(f)
+                    AutoCloseMessageBoxes(f, seen)
+                    uc.DatabaseLogon = dl
+                    uc.PrototypeID = pno
+                    uc.DocumentLabel = "P9IS"
+                    uc.Prepare()
+                    uc.SetUpIstatFields("STD", False, proto)
+                    uc.SetVisibility()
+                    Assert.False(Ctl(Of ComboBox)(uc, "cboTransport").Visible)
+                    Assert.False(Ctl(Of ComboBox)(uc, "cboTransactionType").Enabled)
+                    Assert.True(Ctl(Of ComboBox)(uc, "cboTerms").Visible)
+                    Assert.Equal(terms, CInt(uc.Terms))
+                    Assert.Equal(0, CInt(uc.Transport))
+                    Ctl(Of ComboBox)(uc, "cboTerms").SelectedIndex = 0
+                    Assert.False(uc.ValidateFields())
+                    Ctl(Of ComboBox)(uc, "cboTerms").SelectedValue = terms
+                    Assert.True(uc.ValidateFields())
+                End Sub)
+            Assert.Contains("You must enter something in the terms field.", seen)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J166_PostingOptions_ShowsSavedOptions_SavesNew_AdvancedOnlyForMelviza()
+        Dim dl As clsDatabaseLogon = P9CLogon()
+        ' The logon holds the licence details as Connect reads them from the database (none here: not a Melviza licence).
+        dl.LicenceDetails = New clsLicenceDetails With {.ConnectString = dl.ConnectString}
+        dl.LicenceDetails.Retrieve()
+        Using host As New Form, uc As New ucPostingOptions
+            host.Controls.Add(uc)
+            ShowDialogWith(host,
+                Sub(f)
+                    uc.Configure(dl, False)
+                    For Each name As String In {"chkAllowBeforePeriodStart", "chkAllowAfterPeriodEnd", "chkAllowAfterToday", "chkAllowClosedPeriods"}
+                        Ctl(Of CheckBox)(uc, name).Checked = True
+                    Next
+                    Ctl(Of CheckBox)(uc, "chkAllowAnyDate").Checked = False
+                    Assert.False(uc.PostingOptions.AllowAnyDate)
+                    Assert.False(CBool(uc.CanPostAllToSelectedPeriod))
+                End Sub)
+        End Using
+        Using host As New Form, uc As New ucPostingOptions
+            host.Controls.Add(uc)
+            ShowDialogWith(host,
+                Sub(f)
+                    uc.Configure(dl, False)
+                    Assert.True(Ctl(Of CheckBox)(uc, "chkAllowClosedPeriods").Checked)
+                    Assert.False(Ctl(Of CheckBox)(uc, "chkAllowAnyDate").Checked)
+                    Assert.False(Ctl(Of GroupBox)(uc, "gbOptionsAdvanced").Enabled)
+                    Ctl(Of CheckBox)(uc, "chkAllowAnyDate").Checked = True
+                    Dim po As clsPostingOptions = uc.PostingOptions
+                    Assert.True(po.AllowAnyDate)
+                    Assert.Equal(1, CInt(po.SLLines))
+                    Assert.True(CBool(uc.CanPostAllToSelectedPeriod))
+                End Sub)
+        End Using
+    End Sub
+
     ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
     Private Shared Sub Click(btn As Button)
         GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
