@@ -1,0 +1,231 @@
+' P7: ledger posting jobs (Dream through DrmExt.dll, MELRETIX through its .NET API) and the ledger
+' lookups, pick lists and masters, each from its own entry on rows the test makes.
+Public Class P7LedgerTests
+
+    Private Shared Function OnForm(Of T As {Control, New})() As T
+        Dim c As New T
+        Dim f As New Form
+        f.Controls.Add(c)
+        c.BindingContext = New BindingContext()
+        Return c
+    End Function
+
+    ''' <summary>Runs act while closing any message box it shows; returns the texts of the boxes closed.</summary>
+    Private Shared Function ClosingBoxes(act As Action) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                   shown.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+                                   f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            act()
+        Finally
+            t.Stop()
+        End Try
+        Return shown
+    End Function
+
+    ' J62/J63: DrmExt.dll is not installed here, so a connect reaches the DLL call and answers 0; an
+    ' unknown version answers -1 without a wrapper; orders exist from 3.4 on only.
+    <Fact> Public Sub J62_J63_DllConnectionByVersion()
+        Dim cx As New clsDreamExternalConnection With {.DreamServerName = "127.0.0.1", .DreamDatabaseName = "P7", .DreamUserName = "u", .DreamPassword = "p", .DreamCompany = Company}
+        cx.DreamVersion = 306
+        Assert.Equal(0, cx.ConnectExternal())
+        Assert.Equal(0, cx.StartInput())
+        Assert.False(cx.SetOptions(True, "GBP", New clsPostingOptions))
+        Assert.False(cx.StartDocument("", "DEFAULT", Today, 0, "", ""))
+        Assert.Equal("", cx.Post())
+        Assert.Equal(0, cx.OpenOrder())
+        cx.DreamVersion = 303
+        Assert.False(cx.StartOrder("PO", "DEFAULT"))
+        cx.DreamVersion = 299
+        Assert.Equal(-1, cx.ConnectExternal())
+        Assert.Equal(-1, cx.OpenOrder())
+        Assert.Equal("Unsupported version of Dream!", cx.GetVBErrorText())
+        For Each v In {300, 301, 302, 303, 304, 305}
+            cx.DreamVersion = v
+            Assert.Equal(0, cx.ConnectExternal())
+        Next
+    End Sub
+
+    ' J63: the items to allocate are counted from the query's rows; a bad query counts 0.
+    <Fact> Public Sub J63_CountItemsToAllocate()
+        Exec("DELETE FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7'")
+        Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, NOMINAL, ACCOUNT, VALUE, DETAILSTATUS) VALUES ('P7', '4000', 'A1', 10, 'O'), ('P7', '4000', 'A1', -10, 'O'), ('P7', '4000', 'A2', 5, 'P')")
+        Dim cx As New clsDreamExternalConnection
+        Assert.Equal(2, cx.CountItemsToAllocate(ConnectString(), "SELECT ID FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7' AND ACCOUNT = 'A1'"))
+        Assert.Equal(0, cx.CountItemsToAllocate(ConnectString(), "SELECT NOSUCHCOLUMN FROM SQSDBA.D_DETAILS"))
+        Assert.Equal(0.0, cx.CheckAllocationByQueryBalance(ConnectString(), "SELECT SUM(VALUE) FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7' AND ACCOUNT = 'A1'"))
+    End Sub
+
+    ' J65: a document not yet posted to the ledger only takes the new due date; True on that save.
+    <Fact> Public Sub J65_ChangeDueDateOfUnpostedDocument()
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, DOCUMENT_TITLE, GOODS_OR_SERVICE, COMMITMENTS, STATUS, DOCUMENT_DATE, CREATED_DATE, DUE_DATE) VALUES (@p0, 'P7SI1', 'SI', 'Sales invoice', 'G', 'N', 'A', '2026-01-01', '2026-01-01', '2026-01-31')", Company)
+        Dim ok As Boolean
+        Dim boxes = ClosingBoxes(Sub() ok = clsDreamExtDLLPosting.ChangeDreamDocument(Logon(306), "P7SI1", New Date(2026, 3, 31), IO.Path.GetTempFileName()))
+        Assert.True(ok, String.Join("|", boxes))
+        Assert.Equal(New Date(2026, 3, 31), CDate(Scalar("SELECT DUE_DATE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)))
+    End Sub
+
+    ' J67: no ledger program on this machine; versions read from the install folder names.
+    <Fact> Public Sub J67_LedgerInstallationAndVersion()
+        Assert.Equal("", clsDreamExtDLLPosting.GetDreamPath(True))
+        Assert.False(clsDreamExtDLLPosting.CanUserPostToDream(306, True, True, "Trader", "Trader 3", True))
+        Assert.Equal("3.6", clsDreamExtDLLPosting.GetDreamVersionStringFromPath("C:\Program Files\Unit4\Dream 3.6"))
+        Assert.Equal(305, clsDreamExtDLLPosting.GetDreamVersionNumberFromPath("C:\Program Files\CODA Plc\Dream 3.5"))
+        Assert.Equal("Not Found", clsDreamExtDLLPosting.GetDreamVersionStringFromPath(""))
+        Assert.Equal("3.0", clsDreamExtDLLPosting.GetDreamVersionStringFromNumber("300"))
+    End Sub
+
+    ' J68: the posted document's period is open exactly when its SQSACCESS is 0; admin groups always pass.
+    <Fact> Public Sub J68_PeriodSecurity()
+        Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('P7Y1', 'P7Y2')")
+        Exec("DELETE FROM SQSDBA.M_DOCUMENT WHERE DOCTYPE = 'P7J'")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PS1', 'P7PS2')", Company)
+        Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7Y1', '01', '2026-01-31', @p0, 0), ('P7Y2', '01', '2027-01-31', @p0, 3)", Company)
+        Exec("INSERT INTO SQSDBA.M_DOCUMENT (DOCTYPE, DOCNUM, COMPANYCODE, YEARCODE, PERIOD) VALUES ('P7J', 1, @p0, 'P7Y1', '01'), ('P7J', 2, @p0, 'P7Y2', '01')", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, ACCOUNTING_DOC_NUM) VALUES (@p0, 'P7PS1', 'SI', 'P7J.1'), (@p0, 'P7PS2', 'SI', 'P7J.2')", Company)
+        Dim dl = Logon(306)
+        dl.UserGroup = "CLERKS"
+        Assert.True(clsDreamExtDLLPosting.PeriodSecurityIsZero(dl, "P7PS1"))
+        Assert.False(clsDreamExtDLLPosting.PeriodSecurityIsZero(dl, "P7PS2"))
+        Assert.False(clsDreamExtDLLPosting.PeriodSecurityIsZero(dl, "P7NONE"))
+        dl.UserGroup = "PSFADMIN"
+        Assert.True(clsDreamExtDLLPosting.PeriodSecurityIsZero(dl, "P7PS2"))
+    End Sub
+
+    ' J73: one row per journal line with its user-field values; DafDataPresent finds a line's user field.
+    <Fact> Public Sub J73_JournalLinesAndUserFields()
+        Exec("DELETE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7JN')")
+        Exec("DELETE FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7JN'")
+        Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, DOCTYPE, DOCNUM, NOMINAL, ACCOUNT, VALUE, DESCRIPTION) VALUES (@p0, 'P7JN', 5, '4000', '', 100, 'Sales'), (@p0, 'P7JN', 5, '2200', '', -100, 'Control')", Company)
+        Dim id = CLng(Scalar("SELECT ID FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7JN' AND NOMINAL = '4000'"))
+        Exec("INSERT INTO SQSDBA.D_DETAIL_USERFIELDS (DETAIL_ID, USERFIELD_ID, USERFIELD_VALUE) VALUES (@p0, 71, '17.50')", id)
+        Dim dl = Logon(306)
+        Dim dt = clsMELRETIXLookups.GetJournalLineData(dl, "P7JN", 5, 71)
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.True(clsMELRETIXLookups.DafDataPresent(dl, id, 71))
+        Assert.False(clsMELRETIXLookups.DafDataPresent(dl, id, 72))
+    End Sub
+
+    ' J75: the one open default trantype (POPSOP 0 from 3.2), the doc type's reversal type.
+    <Fact> Public Sub J75_TranTypesAndReversal()
+        Exec("DELETE FROM SQSDBA.M_TRANTYPE WHERE TRANTYPETYPE = 'D'")
+        Exec("INSERT INTO SQSDBA.M_TRANTYPE (TRANTYPE, TRANTYPETYPE, USAGE, SQSACCESS, POPSOP, TITLE) VALUES ('P7STD', 'D', 'N', 0, 0, 'Standard'), ('P7POP', 'D', 'N', 0, 1, 'Orders')")
+        Exec("DELETE FROM SQSDBA.M_DOCTYPE WHERE DOCTYPE IN ('P7SI', 'P7SC')")
+        Exec("INSERT INTO SQSDBA.M_DOCTYPE (DOCTYPE, REVERSAL, TITLE) VALUES ('P7SI', 'P7SC', 'Sales invoice'), ('P7SC', 'P7SI', 'Sales credit')")
+        Dim dl = Logon(306)
+        Assert.Equal("P7STD", clsDreamLookups.GetDefaultTranType(dl))
+        Assert.Equal("P7SC", clsDreamLookups.GetDocTypeReversal(dl, "P7SI"))
+    End Sub
+
+    ' J76: a period's range runs from the day after this company's previous period end to its own end.
+    <Fact> Public Sub J76_PeriodRangeOfThisCompany()
+        Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE = 'P7PR'")
+        Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7PR', '01', '2031-01-31', @p0, 0), ('P7PR', '02', '2031-02-28', @p0, 0), ('P7PR', '01', '2031-02-14', 'P7X', 0)", Company)
+        Dim r = clsDreamLookups.GetDreamPeriodRange(Logon(306), "P7PR", "02")
+        Assert.Equal(New Date(2031, 2, 1), r.dtStartDate)
+        Assert.Equal(New Date(2031, 2, 28), r.dtEndDate)
+    End Sub
+
+    ' J77/J74: ledger facts and the currency master's title.
+    <Fact> Public Sub J77_NominalAndCurrencyFacts()
+        Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P7N1'")
+        Exec("INSERT INTO SQSDBA.M_NOMINAL (NOMINAL, COMPANYCODE, INPUTALLOWED, TITLE) VALUES ('P7N1', @p0, 'Y', 'P7 sales')", Company)
+        Exec("DELETE FROM SQSDBA.M_CURRENCY WHERE CURRENCY = 'P7C'")
+        Exec("INSERT INTO SQSDBA.M_CURRENCY (CURRENCY, TITLE, SYMBOL, NODP) VALUES ('P7C', 'Seven Crowns', 'C', 3)")
+        Dim dl = Logon(306)
+        Assert.True(clsDreamLookups.NominalExists(dl, "P7N1"))
+        Assert.False(clsDreamLookups.NominalExists(dl, "P7N2"))
+        Assert.Equal("P7 sales", clsDreamLookups.GetNominalTitle(dl, "P7N1"))
+        Assert.Equal("Seven Crowns", clsDreamLookups.GetCurrencyTitle(dl, "P7C"))
+        Assert.Equal("", clsDreamLookups.GetCurrencyTitle(dl, "P7Z"))
+    End Sub
+
+    ' J80: the keys of the chosen key list only; the index list with its <None> row.
+    <Fact> Public Sub J80_KeyListKeysAndIndexList()
+        Exec("DELETE FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST IN ('P7KL', 'P7KX')")
+        Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE) VALUES ('P7KL', 'B', 'Bee'), ('P7KL', 'A', 'Ay'), ('P7KX', 'C', 'Sea')")
+        Dim cbo = OnForm(Of ComboBox)()
+        clsDreamPopulate.PopulateKeyListKeyCombo(Logon(306), cbo, "P7KL")
+        Assert.Equal(2, cbo.Items.Count)
+        Assert.Equal("A", cbo.SelectedValue)
+        Exec("DELETE FROM SQSDBA.M_INDICES WHERE KEYNAME = 'P7IDX'")
+        Exec("INSERT INTO SQSDBA.M_INDICES (OBJECTID, FIELDID, FIELDVALUE, KEYNAME, TITLE) VALUES (1003, 2829, '', 'P7IDX', 'P7 index')")
+        Dim cboIdx = OnForm(Of ComboBox)()
+        clsDreamPopulate.PopulateDreamAllIndexCombo(Logon(306), cboIdx, blnJustIndexName:=True, blnIncNone:=True)
+        Assert.Equal("<Select Index>", cboIdx.Items(0))
+        Assert.Equal("<None>", cboIdx.Items(1))
+        Assert.Contains("P7IDX", cboIdx.Items.Cast(Of Object).Select(Function(o) CStr(o)))
+    End Sub
+
+    ' J81: a new name and address record takes the defaults for what is left blank.
+    <Fact> Public Sub J81_NameAndAddressRecord()
+        Exec("DELETE FROM SQSDBA.M_NAMEACCOUNT WHERE LEDGER = 'P7L' AND ACCOUNT = 'P7A'")
+        Dim na As New clsDreamNameAccount With {.DatabaseLogon = Logon(306), .Ledger = "P7L", .Account = "P7A", .Addressname = "Seven Ltd", .Address1 = "1 High St", .Posttown = "LEEDS"}
+        Assert.True(na.Save(), na.ErrorMessage)
+        Dim back As New clsDreamNameAccount With {.DatabaseLogon = Logon(306), .Ledger = "P7L", .Account = "P7A"}
+        Assert.True(back.Retrieve())
+        Assert.Equal("Seven Ltd", back.Addressname)
+        Assert.Equal("The Accountant", back.Contact)
+        Assert.Equal("Sirs", back.Salutation)
+        Assert.Equal("GB", back.Addressformat)
+        Assert.Equal(3, back.Sqsaccess)
+    End Sub
+
+    ' J82: a paylist header is read with its title, amount and currency.
+    <Fact> Public Sub J82_PaylistHeader()
+        Exec("DELETE FROM SQSDBA.M_PAYLIST WHERE PAYLIST = 'P7PL'")
+        Exec("INSERT INTO SQSDBA.M_PAYLIST (PAYLIST, TITLE, COMPANYCODE, DUEDATE, AMOUNT, CURRENCY, STATUS) VALUES ('P7PL', 'March run', @p0, '2026-03-31', 1234.5, 'GBP', 'O')", Company)
+        Dim pl As New clsDreamPaylist With {.ConnectString = ConnectString(), .Paylist = "P7PL"}
+        Assert.True(pl.Retrieve())
+        Assert.Equal("March run", pl.Title)
+        Assert.Equal(1234.5, pl.Amount)
+        Assert.Equal("GBP", pl.Currency)
+        Assert.Equal(New Date(2026, 3, 31), pl.Duedate)
+        Assert.False(New clsDreamPaylist With {.ConnectString = ConnectString(), .Paylist = "P7NONE"}.Retrieve())
+    End Sub
+
+    ' J83: both currency masters save (returning the code), read back and delete one row.
+    <Fact> Public Sub J83_CurrencyMasters()
+        Exec("DELETE FROM dbo.M_CURRENCY WHERE CURRENCY = 'P7D'")
+        Exec("DELETE FROM SQSDBA.M_CURRENCY WHERE CURRENCY = 'P7D'")
+        Dim m As New clsMELRETIXCurrency With {.ConnectString = ConnectString(), .Currency = "P7D", .Title = "Seven Dollars", .Symbol = "$", .Displaydecimals = 2, .Ratedecimals = 6}
+        Assert.Equal("P7D", m.Save())
+        Dim mb As New clsMELRETIXCurrency With {.ConnectString = ConnectString(), .Currency = "P7D"}
+        Assert.True(mb.Retrieve())
+        Assert.Equal("Seven Dollars", mb.Title)
+        Assert.Equal(1, mb.Delete())
+        Dim s As New clsSQSDBAonMELRETIXCurrency With {.ConnectString = ConnectString(), .Currency = "P7D", .Title = "Seven Dollars", .Symbol = "$", .Nodp = 2}
+        Assert.Equal("P7D", s.Save())
+        Dim sb As New clsSQSDBAonMELRETIXCurrency With {.ConnectString = ConnectString(), .Currency = "P7D"}
+        Assert.True(sb.Retrieve())
+        Assert.Equal(2, sb.Nodp)
+        Assert.Equal(1, sb.Delete())
+    End Sub
+
+    ' J84/J85: a new employee gets its identity; the lists show employees and production users.
+    <Fact> Public Sub J84_J85_EmployeesAndProductionUsers()
+        Exec("DELETE FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'Sevenson'")
+        Dim e As New clsMelviZaEmployee With {.ConnectString = ConnectString(), .EmployeeId = 0, .FirstName = "Sam", .Surname = "Sevenson", .Status = "A"}
+        Dim id = e.Save()
+        Assert.True(id > 0, e.ErrorMessage)
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM SSDBA.M_EMPLOYEE WHERE EMPLOYEE_ID = @p0 AND SURNAME = 'Sevenson'", id)))
+        Dim lst = OnForm(Of ListBox)()
+        clsMelvizaPopulate.PopulateEmployeeList(ConnectString(), lst, True, False)
+        Assert.Contains("Sam Sevenson", lst.Items.Cast(Of DataRowView).Select(Function(r) CStr(r("DESCRIPTION"))))
+        Exec("DELETE FROM SSDBA.M_PROD_SYSTEM_USER WHERE PERSON_NAME LIKE 'P7 %'")
+        Exec("INSERT INTO SSDBA.M_PROD_SYSTEM_USER (PERSON_NAME, STATUS) VALUES ('P7 Active', 'A'), ('P7 Gone', 'X')")
+        Dim users = OnForm(Of ListBox)()
+        clsMelvizaPopulate.PopulateProductionUsersList(ConnectString(), users, True)
+        Dim names = users.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToList()
+        Assert.Contains("P7 Active", names)
+        Assert.DoesNotContain("P7 Gone", names)
+    End Sub
+
+End Class
