@@ -441,6 +441,36 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
+    Public Sub J164_DynamicItemEntry_StandardItemSet_WithdrawnItemReported()
+        Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = 'P9C' AND ITEM_ID LIKE 'P9DYN%'")
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = 'P9C' AND ITEM_ID LIKE 'P9DYN%'")
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STATUS, SALES_UOM) VALUES ('P9C', 'P9DYN1', 'A', 'EA'), ('P9C', 'P9DYNW', 'W', 'EA')")
+        Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, DESCRIPTION) VALUES ('P9C', 'P9DYN1', 'SA', 'P9 panel'), ('P9C', 'P9DYNW', 'SA', 'P9 old panel')")
+        Using host As New Form, uc As New ucDynamicItemEntry
+            host.Controls.Add(uc)
+            Dim seen As New List(Of String)
+            ShowDialogWith(host,
+                Sub(f)
+                    AutoCloseMessageBoxes(f, seen)
+                    uc.DatabaseLogon = P9CLogon()
+                    uc.InitialiseControl()
+                    Ctl(Of CheckBox)(uc, "chkDKI").Checked = False
+                    Dim txt As TextBox = Ctl(Of TextBox)(uc, "txtGenericItemType")
+                    Dim leave As Reflection.MethodInfo = GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    txt.Text = "P9DYNW"
+                    leave.Invoke(txt, {EventArgs.Empty})
+                    Assert.Null(uc.StandardItem)
+                    txt.Text = "P9DYN1"
+                    leave.Invoke(txt, {EventArgs.Empty})
+                    Assert.True(uc.StandardMode)
+                    Assert.Equal("P9DYN1", uc.StandardItem.ItemId)
+                    Assert.Equal("A", uc.StandardItem.Status)
+                End Sub)
+            Assert.Contains("Item 'P9DYNW' is set as withdrawn!", seen)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J165_Intrastat_UdiHidesDisablesAndEnforces_TermsFromPrototype()
         Dim dl As clsDatabaseLogon = P9CLogon()
         If clsFenbeNixCommonGlobals.gcUO Is Nothing Then clsFenbeNixCommonGlobals.gcUO = New clsFenbeNixUserOptions(dl)
