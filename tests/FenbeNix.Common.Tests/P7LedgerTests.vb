@@ -228,4 +228,74 @@ Public Class P7LedgerTests
         Assert.DoesNotContain("P7 Gone", names)
     End Sub
 
+    ' The MELRETIX ledger's post user is read from the PX system settings of the company.
+    Private Shared Function MelretixPoster(dl As clsDatabaseLogon) As clsPSFAPIPosting
+        If CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.SYSTEM_SETTINGS WHERE COMPANY = @p0", Company)) = 0 Then
+            Exec("INSERT INTO PCSDBA.SYSTEM_SETTINGS (COMPANY) VALUES (@p0)", Company)
+        End If
+        Exec("UPDATE PCSDBA.SYSTEM_SETTINGS SET OVERWRITE_OUTPUT = ISNULL(OVERWRITE_OUTPUT, 'N'), POST_USER = 'P7POST', POST_DATABASE = 'P7LEDGER', POST_SERVER = '127.0.0.1' WHERE COMPANY = @p0", Company)
+        Dim pxss As New clsPXSystemSettings With {.DatabaseLogon = dl}
+        Assert.True(pxss.Retrieve(), pxss.ErrorMessage)
+        Return New clsPSFAPIPosting(dl, pxss, Nothing, True, IO.Path.GetTempFileName())
+    End Function
+
+    Private Shared Function Ledger() As MELRETIXNetObjects.IPSFNetAPI
+        Dim api As New MELRETIXNetObjects.MELRETIXNetAPI
+        Assert.True(api.Initialise("127.0.0.1", "P7LEDGER", Company, "P7POST", ""))
+        Return api
+    End Function
+
+    Private Shared Function JournalLines(ParamArray lines As Object()()) As DataTable
+        Dim dt As New DataTable
+        For Each c In {"NomCat", "Nominal", "Account", "Description", "VATCode", "UserField1", "UserField2", "UserField3"}
+            dt.Columns.Add(c, GetType(String))
+        Next
+        For Each c In {"Value", "UserValue", "VATValue"}
+            dt.Columns.Add(c, GetType(Double))
+        Next
+        For Each l In lines
+            dt.Rows.Add(l(0), l(1), l(2), l(3), "", "", "", "", l(4), 0, 0)
+        Next
+        Return dt
+    End Function
+
+    ' J72/J70: a journal is posted with its lines (reversed when asked), numbered by the ledger; then deleted.
+    <Fact> Public Sub J72_J70_PostAndDeleteJournal()
+        Dim dl = Logon(306)
+        Dim poster = MelretixPoster(dl)
+        Dim po As New clsPostingOptions With {.PXDocType = "P7JNL", .PXDocDate = New Date(2026, 2, 10)}
+        Dim ok As Boolean
+        ClosingBoxes(Sub() ok = poster.PostJournal(JournalLines({"", "4000", "", "Accrual", 125.0}, {"", "2200", "", "Accrual", -125.0}), True, po))
+        Assert.True(ok)
+        Assert.StartsWith("P7JNL.", po.DocumentNo)
+        Dim num = CInt(Mid(po.DocumentNo, 7))
+        Dim doc = Ledger().DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, "P7JNL", num, Nothing, Nothing)
+        Assert.Equal(MELRETIXNetObjects.DataStates.DataState_Load, doc.State)
+        Dim lines = doc.AssocList(MELRETIXNetObjects.DataTypes.DOCUMENT_DETAIL).Cast(Of MELRETIXNetObjects.IPSFNetDataItem).ToList()
+        Assert.Equal(2, lines.Count)
+        Assert.Equal(-125.0, CDbl(lines(0).Value("VALUE_HOME")))
+        Assert.Equal("2200", lines(1).Value("NOMINAL"))
+        Assert.True(poster.DeleteDocument("P7JNL", num))
+        Assert.Equal(MELRETIXNetObjects.DataStates.DataState_Deleted, Ledger().DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, "P7JNL", num, Nothing, Nothing).State)
+        Assert.False(poster.DeleteDocument("P7JNL", 999999))
+    End Sub
+
+    ' J71: an existing ledger account takes the given address; an unknown account is left alone.
+    <Fact> Public Sub J71_UpdateLedgerAccountAddress()
+        Dim api = Ledger()
+        Dim acc = api.NewDataItem(MELRETIXNetObjects.DataTypes.ACCOUNT)
+        acc.SetValue("LEDGER", "SL")
+        acc.SetValue("ACCOUNT", "P7CUST")
+        acc.SetValue("ADDRESS1", "Old Road")
+        Assert.Equal(MELRETIXNetObjects.MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success, api.UpdateData(acc))
+        Dim poster = MelretixPoster(Logon(306))
+        Dim a As New clsAddress With {.Ledger = "SL", .Account = "P7CUST", .AddressName = "Seven Ltd", .Address1 = "7 New Street", .PostTown = "YORK", .PostCode1 = "YO1", .PostCode2 = "7AA", .Email = "a@seven.test"}
+        Assert.Equal("P7CUST", poster.UpdateAccount(a))
+        Dim back = Ledger().DataItem(MELRETIXNetObjects.DataTypes.ACCOUNT, "SL", "P7CUST", Nothing, Nothing)
+        Assert.Equal("7 New Street", back.Value("ADDRESS1"))
+        Assert.Equal("a@seven.test", back.Value("EMAILADDRESS"))
+        a.Account = "P7NOSUCH"
+        Assert.Equal("", poster.UpdateAccount(a))
+    End Sub
+
 End Class
