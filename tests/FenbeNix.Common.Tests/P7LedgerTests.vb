@@ -72,6 +72,17 @@ Public Class P7LedgerTests
         Assert.Equal(New Date(2026, 3, 31), CDate(Scalar("SELECT DUE_DATE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)))
     End Sub
 
+    ' J64: without the ledger program folder a trading document is not posted and says why.
+    <Fact> Public Sub J64_PostWithoutLedgerProgram()
+        Dim poster As New clsDreamExtDLLPosting(Logon(306), True, IO.Path.GetTempFileName())
+        Dim ok As Boolean = True
+        Dim newDoc As String = ""
+        Dim msg = poster.PostCommercialDocumentToDream(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7SI1"})
+        Assert.False(ok)
+        Assert.Equal("Document P7SI1 failed to post - could not find Dream program folder!", msg)
+        Assert.Equal("", newDoc)
+    End Sub
+
     ' J67: no ledger program on this machine; versions read from the install folder names.
     <Fact> Public Sub J67_LedgerInstallationAndVersion()
         Assert.Equal("", clsDreamExtDLLPosting.GetDreamPath(True))
