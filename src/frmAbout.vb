@@ -44,7 +44,12 @@ Public Class frmAbout
     Private Sub PopulateSysInfo()
         ' Populate the system information box at the bottom of the form.
 
-        lblUpdateLocData.Text = clsSystemInfo.GetUpdateInfo
+        Try
+            lblUpdateLocData.Text = clsSystemInfo.GetUpdateInfo
+        Catch ex As TypeLoadException
+            ' No ClickOnce (System.Deployment) on this runtime, so not network deployed.
+            lblUpdateLocData.Text = "Can't do this in development mode."
+        End Try
         ' Shown as "name (version for platform)".
         lblWinVerData.Text = My.Computer.Info.OSFullName & " (" & My.Computer.Info.OSVersion & " for " & My.Computer.Info.OSPlatform & ")"
 

@@ -404,7 +404,8 @@ Friend Class TdsType
                 Return ((hi << 32) Or lo) / 10000D
             Case DATETIM8
                 Dim days = BitConverter.ToInt32(b, 0), ticks300 = BitConverter.ToUInt32(b, 4)
-                Return BaseDate1900.AddDays(days).AddTicks(CLng(Math.Round(ticks300 * 10000000.0R / 300.0R)))
+                ' to the millisecond, as SQL Server shows a datetime (.000/.003/.007), so it matches a value read back
+                Return BaseDate1900.AddDays(days).AddMilliseconds(Math.Round(ticks300 * 10.0R / 3.0R))
             Case DATETIM4
                 Return BaseDate1900.AddDays(BitConverter.ToUInt16(b, 0)).AddMinutes(BitConverter.ToUInt16(b, 2))
         End Select
