@@ -124,6 +124,32 @@ Public Class P7LedgerTests
         Assert.False(clsMELRETIXLookups.DafDataPresent(dl, id, 72))
     End Sub
 
+    ' J74: the ledger version, the user's group and levels, and the single company of the group with its currency.
+    <Fact> Public Sub J74_LedgerLogonFacts()
+        Exec("DELETE FROM SQSDBA.M_PARAMNUMS WHERE PARAMKEY = 0")
+        Exec("INSERT INTO SQSDBA.M_PARAMNUMS (PARAMKEY, PARAMVALUE) VALUES (0, 306)")
+        Exec("DELETE FROM SQSDBA.M_USER WHERE USERNID = 'P7USER'")
+        Exec("DELETE FROM SQSDBA.M_USERGROUP WHERE SQSUSERGROUP = 'P7CLERKS'")
+        Exec("DELETE FROM SQSDBA.M_COMPANY WHERE COMPANYCODE = 'P7CO'")
+        Exec("DELETE FROM SQSDBA.D_TABLEACCESS WHERE SQSUSERGROUP = 'P7CLERKS'")
+        Exec("DELETE FROM SQSDBA.M_CURRENCY WHERE CURRENCY = 'P7E'")
+        Exec("INSERT INTO SQSDBA.M_USER (USERNID, TITLE, EMAILADDRESS, SQSUSERGROUP) VALUES ('P7USER', 'Pat Seven', 'pat@seven.test', 'P7CLERKS')")
+        Exec("INSERT INTO SQSDBA.M_USERGROUP (SQSUSERGROUP, SQSACCESS, WRITEACCESS) VALUES ('P7CLERKS', 5, '4')")
+        Exec("INSERT INTO SQSDBA.M_COMPANY (COMPANYCODE, TITLE, CURRENCY, ACCESSID) VALUES ('P7CO', 'Seven Co', 'P7E', 170)")
+        Exec("INSERT INTO SQSDBA.D_TABLEACCESS (ACCESSID, SQSUSERGROUP, TABLEID) VALUES (170, 'P7CLERKS', '1074')")
+        Exec("INSERT INTO SQSDBA.M_CURRENCY (CURRENCY, TITLE, SYMBOL, NODP) VALUES ('P7E', 'Seven Euro', 'E', 2)")
+        Dim dd = clsDreamLookups.GetDreamData(ConnectString(), "P7USER", False)
+        Assert.Equal(306, dd.Version)
+        Assert.True(dd.UserInTable)
+        Assert.Equal("P7CLERKS", dd.UserGroupName)
+        Assert.Equal(5, dd.UserGroupReadLevel)
+        Assert.Equal(4, dd.UserGroupWriteLevel)
+        Assert.Equal(1, dd.UserGroupCompanyCount)
+        Assert.Equal("P7CO", dd.CompanyCode)
+        Assert.Equal("P7E", dd.HomeCurrency)
+        Assert.Equal("Seven Euro", dd.HomeCurrencyTitle)
+    End Sub
+
     ' J75: the one open default trantype (POPSOP 0 from 3.2), the doc type's reversal type.
     <Fact> Public Sub J75_TranTypesAndReversal()
         Exec("DELETE FROM SQSDBA.M_TRANTYPE WHERE TRANTYPETYPE = 'D'")
