@@ -83,6 +83,25 @@ Public Class P7LedgerTests
         Assert.Equal("", newDoc)
     End Sub
 
+    ' J64/J69 rule: a document's surcharges come in the order added, with sign, accounts and the master's name.
+    <Fact> Public Sub SurchargesOfADocument()
+        Exec("DELETE FROM PCSDBA.D_DOCUMENT_SURCHARGES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7SI'", Company)
+        Exec("DELETE FROM PCSDBA.M_SURCHARGES WHERE COMPANY = @p0 AND SURCHARGE_CODE = 'P7FUEL'", Company)
+        Exec("INSERT INTO PCSDBA.M_SURCHARGES (COMPANY, SURCHARGE_CODE, SURCHARGE_NAME) VALUES (@p0, 'P7FUEL', 'Fuel surcharge')", Company)
+        Exec("INSERT INTO PCSDBA.D_DOCUMENT_SURCHARGES (COMPANY, DOCUMENT_LABEL, DOCUMENT_NO, SURCHARGE_CODE, SURCHARGE_VALUE, IS_NEGATIVE, NOMINAL, ACCOUNT, ACCOUNT_2) VALUES (@p0, 'P7SI', 42, 'P7FUEL', 12.5, 0, 'v4100', 'n', 'm'), (@p0, 'P7SI', 42, 'P7DISC', 3, 1, '4200', '', '')", Company)
+        Dim col = clsSurchargeItemInformation.GetSurchargesForDocument(Logon(306), "P7SI000042")
+        Assert.Equal(2, col.Count)
+        Dim fuel As clsSurchargeItemInformation = col(1)
+        Assert.Equal("Fuel surcharge", fuel.strName)
+        Assert.Equal(12.5, fuel.dblValue)
+        Assert.Equal("v4100", fuel.strNom)
+        Assert.Equal("m", fuel.str2Acc)
+        Dim disc As clsSurchargeItemInformation = col(2)
+        Assert.Equal(1, disc.bytIsNegative)
+        Assert.Equal("P7DISC", disc.strName)
+        Assert.Equal(0, clsSurchargeItemInformation.GetSurchargesForDocument(Logon(306), "P7SIXX").Count)
+    End Sub
+
     ' J67: no ledger program on this machine; versions read from the install folder names.
     <Fact> Public Sub J67_LedgerInstallationAndVersion()
         Assert.Equal("", clsDreamExtDLLPosting.GetDreamPath(True))
