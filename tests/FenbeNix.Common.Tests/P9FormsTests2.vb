@@ -258,9 +258,9 @@ Public Class P9FormsTests2
                     Sub(f)
                         Click(Ctl(Of Button)(f, "btnAction"))
                         Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvMessages")
-                        Dim subjects As List(Of String) = grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow AndAlso CStr(r.Cells(2).Value).StartsWith("P9B")).Select(Function(r) CStr(r.Cells(2).Value)).OrderBy(Function(s) s).ToList()
-                        Assert.Equal(If(blnAdmin, {"P9B other", "P9B own", "P9B public"}, {"P9B own", "P9B public"}), subjects)
-                        Assert.Equal("Outlook", CStr(grid.Rows(0).Cells(1).Value))
+                        Dim rows As List(Of DataGridViewRow) = grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow AndAlso CStr(r.Cells(2).Value).StartsWith("P9B")).OrderBy(Function(r) CStr(r.Cells(2).Value)).ToList()
+                        Assert.Equal(If(blnAdmin, {"P9B other", "P9B own", "P9B public"}, {"P9B own", "P9B public"}), rows.Select(Function(r) CStr(r.Cells(2).Value)))
+                        Assert.All(rows, Sub(r) Assert.Equal("Outlook", CStr(r.Cells(1).Value)))
                     End Sub)
             End Using
         Next
@@ -284,6 +284,10 @@ Public Class P9FormsTests2
                     nr("REPORT_INDEX_LEDGER") = "SL"
                     nr("REPORT_INDEX_SECURITY") = 0
                     dt.Rows.Add(nr)
+                    ' rows other parts left without a security level: the user gives them zero, as the form asks
+                    For Each r As DataGridViewRow In grid.Rows
+                        If r.Cells(5).Value Is DBNull.Value Then r.Cells(5).Value = 0
+                    Next
                     AnswerMessageBoxes(f, DialogResult.OK, New List(Of String))
                     Ctl(Of Button)(f, "btnUpdate").PerformClick()
                     Assert.Contains(GridTable(Ctl(Of DataGridView)(f, "dgvData")).Rows.Cast(Of DataRow), Function(r) CStr(r("REPORT_INDEX_TITLE")) = "P9B Regions")
