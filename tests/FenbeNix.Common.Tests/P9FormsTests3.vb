@@ -407,7 +407,7 @@ Public Class P9FormsTests3
         Exec("DELETE FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'P9C Terms'")
         Exec("INSERT INTO PCSDBA.M_ATTACHMENT_GROUPS (DESCRIPTION, STATUS, DISPLAY_SEQ) VALUES ('P9C Terms', 'A', 1)")
         Dim grp As Integer = CInt(Scalar("SELECT ATTACHMENT_GROUP_ID FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'P9C Terms'"))
-        Exec("INSERT INTO PCSDBA.M_ATTACHMENTS (ATTACHMENT_GROUP_ID, DESCRIPTION, STATUS) VALUES (@p0, 'P9C Returns', 'A'), (@p0, 'P9C Warranty', 'A'), (@p0, 'P9C Withdrawn', 'I')", grp)
+        Exec("INSERT INTO PCSDBA.M_ATTACHMENTS (ATTACHMENT_GROUP_ID, DESCRIPTION, FILE_PATH, STATUS) VALUES (@p0, 'P9C Returns', '/tmp/P9C Returns.pdf', 'A'), (@p0, 'P9C Warranty', '/tmp/P9C Warranty.pdf', 'A'), (@p0, 'P9C Withdrawn', '/tmp/P9C Withdrawn.pdf', 'I')", grp)
         Dim returnsId As Integer = CInt(Scalar("SELECT ATTACHMENT_ID FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION = 'P9C Returns'"))
         Dim warrantyId As Integer = CInt(Scalar("SELECT ATTACHMENT_ID FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION = 'P9C Warranty'"))
         Using host As New Form, uc As New ucAttachmentTree
