@@ -54,7 +54,7 @@ CREATE TABLE SQSDBA.D_DETAILS (
     PAYLIST varchar(255) NULL,
     USERVALUE varchar(255) NULL,
     TAXTYPE varchar(255) NULL,
-    ID int NULL,
+    ID int IDENTITY(1,1) NOT NULL,
     USERFIELD2 varchar(255) NULL,
     USERFIELD3 varchar(255) NULL,
     YEARCODE varchar(20) NULL,
@@ -240,7 +240,9 @@ GO
 CREATE TABLE SQSDBA.M_DOCUMENT (
     DOCTYPE varchar(255) NULL,
     DOCNUM varchar(30) NULL,
-    COMPANYCODE varchar(10) NULL
+    COMPANYCODE varchar(10) NULL,
+    YEARCODE varchar(20) NULL,
+    PERIOD varchar(20) NULL
 )
 GO
 

@@ -82,7 +82,9 @@ GO
 CREATE TABLE DBO.M_DOCUMENT (
     DOCTYPE varchar(255) NULL,
     DOCNUM varchar(30) NULL,
-    COMPANYCODE varchar(10) NULL
+    COMPANYCODE varchar(10) NULL,
+    YEARCODE varchar(20) NULL,
+    PERIOD varchar(20) NULL
 )
 GO
 
