@@ -261,6 +261,25 @@ Public Class P9FormsTests2
                         Dim rows As List(Of DataGridViewRow) = grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow AndAlso CStr(r.Cells(2).Value).StartsWith("P9B")).OrderBy(Function(r) CStr(r.Cells(2).Value)).ToList()
                         Assert.Equal(If(blnAdmin, {"P9B other", "P9B own", "P9B public"}, {"P9B own", "P9B public"}), rows.Select(Function(r) CStr(r.Cells(2).Value)))
                         Assert.All(rows, Sub(r) Assert.Equal("Outlook", CStr(r.Cells(1).Value)))
+                        If Not blnAdmin Then
+                            ' double-click the body: it opens in Notepad (here a script on the PATH noting the file it is given)
+                            Dim strBin As String = IO.Path.Combine(IO.Path.GetTempPath(), "p9b-notepad-" & Guid.NewGuid().ToString("N"))
+                            IO.Directory.CreateDirectory(strBin)
+                            IO.File.WriteAllText(IO.Path.Combine(strBin, "notepad.exe"), "#!/bin/sh" & vbLf & "echo ""$1"" > """ & strBin & "/opened""" & vbLf)
+                            Shell("chmod +x """ & IO.Path.Combine(strBin, "notepad.exe") & """", AppWinStyle.Hide, True)
+                            Dim strPath As String = Environment.GetEnvironmentVariable("PATH")
+                            Environment.SetEnvironmentVariable("PATH", strBin & ":" & strPath)
+                            Try
+                                grid.CurrentCell = rows.First(Function(r) CStr(r.Cells(2).Value) = "P9B public").Cells(3)
+                                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {EventArgs.Empty})
+                                WaitFor(Function() IO.File.Exists(IO.Path.Combine(strBin, "opened")) AndAlso IO.File.ReadAllText(IO.Path.Combine(strBin, "opened")).EndsWith(vbLf), 10)
+                                Dim strOpened As String = IO.File.ReadAllText(IO.Path.Combine(strBin, "opened")).Trim()
+                                Assert.Equal("P9 body", IO.File.ReadAllText(strOpened))
+                            Finally
+                                Environment.SetEnvironmentVariable("PATH", strPath)
+                                IO.Directory.Delete(strBin, True)
+                            End Try
+                        End If
                     End Sub)
             End Using
         Next
