@@ -83,6 +83,30 @@ Public Class P7LedgerTests
         Assert.Equal("", newDoc)
     End Sub
 
+    ' J64/J67: the ledger program folder the code probes ("C:\Program Files\Unit4\Dream3.6", a folder
+    ' relative to the working folder on this system) is made in a scratch working folder; the ledger
+    ' 3.6 is then found, and a posting goes on into that folder to the DLL connect, which stops it here.
+    <Fact> Public Sub J64_PostReachesLedgerDll()
+        Dim home = IO.Directory.GetCurrentDirectory()
+        Dim scratch = IO.Path.Combine(IO.Path.GetTempPath(), "p7dream" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(IO.Path.Combine(scratch, "C:", "Program Files", "Unit4", "Dream3.6"))
+        Try
+            IO.Directory.SetCurrentDirectory(scratch)
+            Assert.Equal("C:\Program Files\Unit4\Dream3.6", clsDreamExtDLLPosting.GetDreamPath(True))
+            Assert.True(clsDreamExtDLLPosting.CanUserPostToDream(306, True, False, "Trader", "Trader 3", True))
+            Assert.False(clsDreamExtDLLPosting.CanUserPostToDream(305, True, False, "Trader", "Trader 3", True))
+            Dim poster As New clsDreamExtDLLPosting(Logon(306), True, IO.Path.GetTempFileName())
+            Dim ok As Boolean = True
+            Dim msg = poster.PostCommercialDocumentToDream(ok, "", New clsPostingOptions With {.DocumentNo = "P7SI1"})
+            Assert.False(ok)
+            Assert.Equal("Document P7SI1 failed to post - could not connect to Dream!", msg)
+            Assert.EndsWith("Dream3.6", IO.Directory.GetCurrentDirectory())
+        Finally
+            IO.Directory.SetCurrentDirectory(home)
+            IO.Directory.Delete(scratch, True)
+        End Try
+    End Sub
+
     ' J64/J69 rule: a document's surcharges come in the order added, with sign, accounts and the master's name.
     <Fact> Public Sub SurchargesOfADocument()
         Exec("DELETE FROM PCSDBA.D_DOCUMENT_SURCHARGES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7SI'", Company)
@@ -314,6 +338,48 @@ Public Class P7LedgerTests
         Next
         Return dt
     End Function
+
+    ' J69: a purchase invoice in euros and a stock transfer go to the ledger as new documents of the
+    ' given types and are marked posted; the invoice's home, nominal and account net values are first
+    ' set to its items' rounded home total (home-currency nominal and account).
+    <Fact> Public Sub J69_PostTradingAndStockDocuments()
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PI000001', 'P7ST000001')", Company)
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P7PI000001', 'P7ST000001')")
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PI'", Company)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P7WIDGET'", Company)
+        Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P7N2100'")
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'PL' AND ACCOUNT = 'P7SUPP'")
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE, AUTO_INCREMENT, GOODS_OR_SERVICE, START_RANGE, END_RANGE, AUTHORISED, COMMITMENTS) VALUES (@p0, 'PI', 'Purchase invoice', 'P7PI', 'P', 'Y', 'G', 1, 9, 'N', 'N')", Company)
+        Dim proto = CInt(Scalar("SELECT PROTOTYPE_NO FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PI'", Company))
+        Exec("INSERT INTO SQSDBA.M_NOMINAL (NOMINAL, COMPANYCODE, CURRENCY) VALUES ('P7N2100', @p0, '')", Company)
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, CURRENCY) VALUES ('PL', 'P7SUPP', '')")
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM) VALUES (@p0, 'P7WIDGET', 'Y')", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, PROTOTYPE_NO, NOMINAL, LEDGER, ACCOUNT, REFERENCE, DOCUMENT_CURRENCY, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, STATUS) VALUES " &
+             "(@p0, 'P7PI000001', 'PI', @p1, 'P7N2100', 'PL', 'P7SUPP', 'Widgets', 'EUR', 100.01, 120, 100.01, 100.01, 'A'), (@p0, 'P7ST000001', 'ST', @p1, NULL, NULL, NULL, 'Move', 'GBP', 40, 40, 40, 40, 'A')", Company, proto)
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, TAX_CODE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, VAT_VALUE, TRANSF_FROM_NOM) VALUES " &
+             "(@p0, 'P7PI000001', 'P7WIDGET', 0, 1, 'P7N5000', 'Widget', '', 100.0, 120, 100.0, 100.0, 0, NULL), (@p0, 'P7ST000001', 'P7WIDGET', 0, 1, 'P7N1001', 'Widget', '', 40, 40, 40, 40, 0, 'P7N1002')", Company)
+        Dim poster = MelretixPoster(Logon(306))
+        Dim ok As Boolean
+        Dim newDoc As String = ""
+        Dim msg = poster.PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PI000001", .PXDocType = "P7LPI", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        Assert.True(ok, msg)
+        Assert.StartsWith("P7LPI.", newDoc)
+        Assert.Equal("Document P7LPI.0 posted OK, as document " & newDoc & ".", msg)
+        Dim doc = Ledger().DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, "P7LPI", CInt(Mid(newDoc, 7)), Nothing, Nothing)
+        Assert.Equal(MELRETIXNetObjects.DataStates.DataState_Load, doc.State)
+        Assert.Equal(2, doc.AssocList(MELRETIXNetObjects.DataTypes.DOCUMENT_DETAIL).Cast(Of Object).Count())
+        Dim posted = Table("SELECT STATUS, ACCOUNTING_DOC_NUM, HOME_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7PI000001'", Company).Rows(0)
+        Assert.Equal("P", posted("STATUS"))
+        Assert.Equal(newDoc, posted("ACCOUNTING_DOC_NUM"))
+        Assert.Equal({100.0, 100.0, 100.0}, {CDbl(posted("HOME_NET_VALUE")), CDbl(posted("NOMINAL_NET_VALUE")), CDbl(posted("ACCOUNT_NET_VALUE"))})
+        msg = poster.PostStockDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7ST000001", .PXDocType = "P7LST", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        Assert.True(ok, msg)
+        Assert.Equal("Document P7LST.0 posted OK, as document " & newDoc & ".", msg)
+        Dim lines = Ledger().DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, "P7LST", CInt(Mid(newDoc, 7)), Nothing, Nothing).AssocList(MELRETIXNetObjects.DataTypes.DOCUMENT_DETAIL).Cast(Of MELRETIXNetObjects.IPSFNetDataItem).ToList()
+        Assert.Equal({"P7N1002", "P7N1001"}, lines.Select(Function(l) CStr(l.Value("NOMINAL"))))
+        Assert.Equal(0.0, lines.Sum(Function(l) CDbl(l.Value("VALUE_HOME"))))
+        Assert.Equal(newDoc, Scalar("SELECT ACCOUNTING_DOC_NUM FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7ST000001'", Company))
+    End Sub
 
     ' J72/J70: a journal is posted with its lines (reversed when asked), numbered by the ledger; then deleted.
     <Fact> Public Sub J72_J70_PostAndDeleteJournal()
