@@ -297,10 +297,23 @@ Public Class P8RowsAndServicesTests
         Dim byUser As New clsTaltavelEmployee With {.ConnectString = dl.ConnectString}
         Assert.True(byUser.Retrieve("T8EMP"), byUser.ErrorMessage)
         Assert.Equal(id, byUser.EmployeeId)
-        Assert.Equal(id, byUser.GetDefaultBuyer())
+        ' the one employee flagged default buyer; none when two are flagged (other parts' flags put back afterwards)
+        Dim others As DataTable = Table("SELECT EMPLOYEE_ID FROM DSDBA.EMPLOYEES WHERE DEFAULT_BUYER = 'Y' AND EMPLOYEE_ID <> @p0", id)
+        Try
+            Exec("UPDATE DSDBA.EMPLOYEES SET DEFAULT_BUYER = 'N' WHERE DEFAULT_BUYER = 'Y' AND EMPLOYEE_ID <> @p0", id)
+            Assert.Equal(id, byUser.GetDefaultBuyer())
+            Assert.True(New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .Company = "T8E", .Surname = "Second", .Forenames = "Sam",
+                .Initials = "SS", .Title = "Mx", .Status = "A", .Timesheets = "N", .DefaultBuyer = "Y"}.Save() > id)
+            Assert.Equal(0, byUser.GetDefaultBuyer())
+        Finally
+            For Each r As DataRow In others.Rows
+                Exec("UPDATE DSDBA.EMPLOYEES SET DEFAULT_BUYER = 'Y' WHERE EMPLOYEE_ID = @p0", r(0))
+            Next
+        End Try
         ' a required field missing: 0, nothing saved
         Assert.Equal(0, New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .Company = "T8E", .Surname = "No forenames"}.Save())
         Assert.Equal(1, byId.Delete())
+        Exec("DELETE FROM DSDBA.EMPLOYEES WHERE COMPANY = 'T8E'")
     End Sub
 
     <Fact>
