@@ -50,7 +50,7 @@ CREATE TABLE SQSDBA.D_DETAILS (
     LEDGER varchar(20) NULL,
     DETAILSTATUS varchar(255) NULL,
     TRANTYPE varchar(255) NULL,
-    ACCCURRENCY varchar(255) NULL,
+    ACCCURRENCY float NULL,
     PAYLIST varchar(255) NULL,
     USERVALUE varchar(255) NULL,
     TAXTYPE varchar(255) NULL,
@@ -132,7 +132,7 @@ GO
 
 CREATE TABLE SQSDBA.M_ABAL (
     BALANCE float NULL,
-    ACCCURRENCY varchar(255) NULL,
+    ACCCURRENCY float NULL,
     COMPANYCODE varchar(10) NULL,
     LEDGER varchar(20) NULL,
     ACCOUNT varchar(40) NULL

@@ -83,28 +83,45 @@ Public Class P7LedgerTests
         Assert.Equal("", newDoc)
     End Sub
 
-    ' J64/J67: the ledger program folder the code probes ("C:\Program Files\Unit4\Dream3.6", a folder
-    ' relative to the working folder on this system) is made in a scratch working folder; the ledger
-    ' 3.6 is then found, and a posting goes on into that folder to the DLL connect, which stops it here.
-    <Fact> Public Sub J64_PostReachesLedgerDll()
+    ''' <summary>Runs act in a scratch working folder holding the ledger 3.6 program folder the code probes
+    ''' ("C:\Program Files\Unit4\Dream3.6", a folder relative to the working folder on this system).</summary>
+    Private Shared Sub InLedgerFolder(act As Action)
         Dim home = IO.Directory.GetCurrentDirectory()
         Dim scratch = IO.Path.Combine(IO.Path.GetTempPath(), "p7dream" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(IO.Path.Combine(scratch, "C:", "Program Files", "Unit4", "Dream3.6"))
         Try
             IO.Directory.SetCurrentDirectory(scratch)
-            Assert.Equal("C:\Program Files\Unit4\Dream3.6", clsDreamExtDLLPosting.GetDreamPath(True))
-            Assert.True(clsDreamExtDLLPosting.CanUserPostToDream(306, True, False, "Trader", "Trader 3", True))
-            Assert.False(clsDreamExtDLLPosting.CanUserPostToDream(305, True, False, "Trader", "Trader 3", True))
-            Dim poster As New clsDreamExtDLLPosting(Logon(306), True, IO.Path.GetTempFileName())
-            Dim ok As Boolean = True
-            Dim msg = poster.PostCommercialDocumentToDream(ok, "", New clsPostingOptions With {.DocumentNo = "P7SI1"})
-            Assert.False(ok)
-            Assert.Equal("Document P7SI1 failed to post - could not connect to Dream!", msg)
-            Assert.EndsWith("Dream3.6", IO.Directory.GetCurrentDirectory())
+            act()
         Finally
             IO.Directory.SetCurrentDirectory(home)
             IO.Directory.Delete(scratch, True)
         End Try
+    End Sub
+
+    ' J64/J67: with the ledger 3.6 program folder found, a posting goes on into that folder to the
+    ' DLL connect, which stops it here.
+    <Fact> Public Sub J64_PostReachesLedgerDll()
+        InLedgerFolder(
+            Sub()
+                Assert.Equal("C:\Program Files\Unit4\Dream3.6", clsDreamExtDLLPosting.GetDreamPath(True))
+                Assert.True(clsDreamExtDLLPosting.CanUserPostToDream(306, True, False, "Trader", "Trader 3", True))
+                Assert.False(clsDreamExtDLLPosting.CanUserPostToDream(305, True, False, "Trader", "Trader 3", True))
+                Dim poster As New clsDreamExtDLLPosting(Logon(306), True, IO.Path.GetTempFileName())
+                Dim ok As Boolean = True
+                Dim msg = poster.PostCommercialDocumentToDream(ok, "", New clsPostingOptions With {.DocumentNo = "P7SI1"})
+                Assert.False(ok)
+                Assert.Equal("Document P7SI1 failed to post - could not connect to Dream!", msg)
+                Assert.EndsWith("Dream3.6", IO.Directory.GetCurrentDirectory())
+            End Sub)
+    End Sub
+
+    ' J66: a batch allocation needs the ledger program folder, then the DLL connect, which stops it here.
+    <Fact> Public Sub J66_AllocationByQueryStopsAtLedgerDll()
+        Dim ok As Boolean = True
+        Assert.Equal("Allocation failed - could not find Dream program folder!", clsDreamExtDLLPosting.CreateAllocationByQuery(ok, Logon(306), "SL", "P7CUST"))
+        Assert.False(ok)
+        InLedgerFolder(Sub() Assert.Equal("Allocation failed - could not connect to Dream!", clsDreamExtDLLPosting.CreateAllocationByQuery(ok, Logon(306), "SL", "P7CUST")))
+        Assert.False(ok)
     End Sub
 
     ' J64/J69 rule: a document's surcharges come in the order added, with sign, accounts and the master's name.
@@ -225,6 +242,94 @@ Public Class P7LedgerTests
         Assert.Equal("P7 sales", clsDreamLookups.GetNominalTitle(dl, "P7N1"))
         Assert.Equal("Seven Crowns", clsDreamLookups.GetCurrencyTitle(dl, "P7C"))
         Assert.Equal("", clsDreamLookups.GetCurrencyTitle(dl, "P7Z"))
+    End Sub
+
+    ' J76: a ledger year runs from the day after the previous year's end; this period is the first
+    ' that ends today or later.
+    <Fact> Public Sub J76_YearRangeAndThisPeriod()
+        Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('P7YA', 'P7YB', 'P7YT')")
+        Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7YA', NULL, '2098-12-31', @p0, 0), ('P7YB', NULL, '2099-12-31', @p0, 0), ('P7YT', '01', @p1, @p0, 0), ('P7YT', '02', @p2, @p0, 0)", Company, Today.AddDays(-1), Today)
+        Dim dl = Logon(306)
+        Dim y = clsDreamLookups.GetDreamYearRange(dl, "P7YB")
+        Assert.Equal(New Date(2099, 1, 1), y.dtStartDate)
+        Assert.Equal(New Date(2099, 12, 31), y.dtEndDate)
+        Dim p = clsDreamLookups.GetThisDreamPeriodRange(dl)
+        Assert.Equal(Today, p.dtStartDate)
+        Assert.Equal(Today, p.dtEndDate)
+    End Sub
+
+    ' J77: the next free account code after the highest of its three-letter stem; an account's access
+    ' level (-2 unknown or not input-allowed, -1 found so when any is asked); a nominal's ledger; a balance; a posted ledger document.
+    <Fact> Public Sub J77_AccountFactsAndNextCode()
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P7AL'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, INPUTALLOWED, SQSACCESS) VALUES ('P7AL', 'SEV001', 'Y', 3), ('P7AL', 'SEV007', 'N', 0)")
+        Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P7N3'")
+        Exec("INSERT INTO SQSDBA.M_NOMINAL (NOMINAL, COMPANYCODE, LEDGER) VALUES ('P7N3', @p0, 'P7AL')", Company)
+        Exec("DELETE FROM SQSDBA.M_ABAL WHERE LEDGER = 'P7AL'")
+        Exec("INSERT INTO SQSDBA.M_ABAL (BALANCE, ACCCURRENCY, COMPANYCODE, LEDGER, ACCOUNT) VALUES (123.456, 99.5, @p0, 'P7AL', 'SEV001')", Company)
+        Exec("DELETE FROM SQSDBA.M_DOCUMENT WHERE DOCTYPE = 'P7FD'")
+        Exec("INSERT INTO SQSDBA.M_DOCUMENT (DOCTYPE, DOCNUM, COMPANYCODE) VALUES ('P7FD', 12, @p0)", Company)
+        Dim dl = Logon(306)
+        Assert.Equal("SEV008", clsDreamLookups.GetAccountNumber(dl, "P7AL", "Sev'en & Co", "", "ABC123"))
+        Assert.Equal("NEW001", clsDreamLookups.GetAccountNumber(dl, "P7AL", "New Co", "", "ABC123"))
+        Assert.Equal(3S, clsDreamLookups.DreamAccountExists(dl, "P7AL", "SEV001"))
+        Assert.Equal(-2S, clsDreamLookups.DreamAccountExists(dl, "P7AL", "SEV007"))
+        Assert.Equal(-1S, clsDreamLookups.DreamAccountExists(dl, "P7AL", "SEV007", False))
+        Assert.Equal("P7AL", clsDreamLookups.GetLedgerFromNominal(dl, "P7N3", "", ""))
+        Assert.Equal(123.46, clsDreamLookups.GetAccountBalance(dl, "P7AL", "SEV001", False))
+        Assert.Equal(99.5, clsDreamLookups.GetAccountBalance(dl, "P7AL", "SEV001", True))
+        Assert.True(clsDreamLookups.FinanceDocumentExists(dl, "P7FD", 12))
+        Assert.False(clsDreamLookups.FinanceDocumentExists(dl, "P7FD", 13))
+    End Sub
+
+    ' J78: an open, input-allowed automatic VAT account can be posted to; a closed one moves to the
+    ' next open one ("ACCOUNT:START"); a date finds the open VAT account covering it.
+    <Fact> Public Sub J78_VatPeriods()
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P7VL'")
+        Exec("DELETE FROM SQSDBA.M_TAXACCOUNT WHERE LEDGER = 'P7VL'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, INPUTALLOWED) VALUES ('P7VL', 'Q1', 'Y'), ('P7VL', 'Q2', 'Y'), ('P7VL', 'Q3', 'Y')")
+        Exec("INSERT INTO SQSDBA.M_TAXACCOUNT (LEDGER, ACCOUNT, STARTDATE, ENDDATE, TAXSTATUS, AUTOMATIC) VALUES ('P7VL', 'Q1', '2026-01-01', '2026-03-31', 'C', 'Y'), ('P7VL', 'Q2', '2026-04-01', '2026-06-30', 'O', 'Y'), ('P7VL', 'Q3', '2026-07-01', '2026-09-30', 'O', 'N')")
+        Dim dl = Logon(306)
+        Assert.False(clsDreamLookups.CanPostToVATAccount(dl, "P7VL", "Q1"))
+        Assert.True(clsDreamLookups.CanPostToVATAccount(dl, "P7VL", "Q2"))
+        Assert.False(clsDreamLookups.CanPostToVATAccount(dl, "P7VL", "Q3"))
+        Assert.Equal("Q2:" & CStr(New Date(2026, 4, 1)), clsDreamLookups.GetNextVATPeriod(dl, "P7VL", "Q1", True))
+        Assert.Equal("NoFuturePeriods", clsDreamLookups.GetNextVATPeriod(dl, "P7VL", "Q3", True))
+        Assert.Equal("Q2", clsDreamLookups.GetVATPeriodForDate(dl, "P7VL", New Date(2026, 2, 10), False))
+        Assert.Equal("Q3", clsDreamLookups.GetVATPeriodForDate(dl, "P7VL", New Date(2026, 8, 1), False))
+        Assert.Equal("NoFuturePeriods", clsDreamLookups.GetVATPeriodForDate(dl, "P7VL", New Date(2026, 8, 1), True))
+    End Sub
+
+    ' J79: open items of the default trantype aged against a date; the paylist's accounts once each
+    ' with the factor's email; the paylist's lines as a remittance (values sign-flipped).
+    <Fact> Public Sub J79_AgedCreditorsPaylistAndRemittance()
+        Exec("DELETE FROM SQSDBA.D_DETAILS WHERE LEDGER = 'P7CR'")
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P7CR'")
+        Exec("DELETE FROM SQSDBA.M_NAMEACCOUNT WHERE LEDGER = 'P7CR'")
+        Exec("DELETE FROM SQSDBA.M_LEDGER WHERE LEDGER = 'P7CR'")
+        Exec("DELETE FROM SQSDBA.D_PAYLISTDET WHERE PAYLIST = 'P7PAY'")
+        Exec("DELETE FROM SQSDBA.D_NAMEBANKINFO WHERE LEDGER = 'P7CR'")
+        Exec("INSERT INTO SQSDBA.M_LEDGER (LEDGER, TYPE) VALUES ('P7CR', 'P')")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE) VALUES ('P7CR', 'P7S1', 'Supplier One'), ('P7CR', 'P7FAC', 'Factor')")
+        Exec("INSERT INTO SQSDBA.M_NAMEACCOUNT (LEDGER, ACCOUNT, ADDRESSNAME, EMAILADDRESS) VALUES ('P7CR', 'P7S1', 'Supplier One Ltd', 's1@p7.test'), ('P7CR', 'P7FAC', 'Factor Ltd', 'fac@p7.test')")
+        Exec("INSERT INTO SQSDBA.D_NAMEBANKINFO (LEDGER, ACCOUNT, FACTORLEDGER, FACTORACCOUNT) VALUES ('P7CR', 'P7S1', 'P7CR', 'P7FAC')")
+        Exec("INSERT INTO SQSDBA.D_PAYLISTDET (PAYLIST, LEDGER, ACCOUNT, COMPANYCODE) VALUES ('P7PAY', 'P7CR', 'P7S1', @p0), ('P7PAY', 'P7CR', 'P7S1', @p0)", Company)
+        Exec("INSERT INTO SQSDBA.D_DETAILS (LEDGER, ACCOUNT, COMPANYCODE, TRANTYPE, DETAILSTATUS, DOCTYPE, DOCNUM, DOCDATE, VALUE, PAYLIST, DESCRIPTION) VALUES " &
+             "('P7CR', 'P7S1', @p0, 'P7TT', 'O', 'P7PI', '1', '2026-03-05', -150, 'P7PAY', 'Inv 1'), ('P7CR', 'P7S1', @p0, 'P7TT', 'O', 'P7PI', '2', '2026-01-10', -40, NULL, 'Inv 2'), " &
+             "('P7CR', 'P7S1', @p0, 'P7TT', 'P', 'P7PI', '3', '2026-02-01', -50, 'P7PAY', 'Inv 3'), ('P7CR', 'P7S1', @p0, 'OTHER', 'O', 'P7PI', '4', '2026-02-01', -9, 'P7PAY', 'Inv 4')", Company)
+        Dim dl = Logon(306)
+        dl.DefaultTranType = "P7TT"
+        Dim aged = clsDreamLookups.GetAgedCreditors(dl, "P7CR", "2026/03/31", 3, False).Tables(0).Rows.Cast(Of DataRow)
+        Assert.Equal({"1M OVERDUE:", "CURRENT:"}, aged.Select(Function(r) CStr(r("CREDIT_CATEGORY"))))
+        Assert.Equal({-40.0, -150.0}, aged.Select(Function(r) CDbl(r("CREDITOR"))))
+        Dim accounts = clsDreamLookups.GetPayListAccounts(dl, "P7PAY", True, 0).Tables(0)
+        Assert.Equal(1, accounts.Rows.Count)
+        Assert.Equal("s1@p7.test", accounts.Rows(0)("EMAIL_ADDRESS"))
+        Assert.Equal("fac@p7.test", accounts.Rows(0)("FACTOR_EMAIL_ADDRESS"))
+        Assert.Equal("SIRS", accounts.Rows(0)("SALUTATION"))
+        Dim remit = clsDreamLookups.GetRemittanceDetails(dl, "P7PAY", True, 0).Tables(0).Rows.Cast(Of DataRow)
+        Assert.Equal({50.0, 150.0}, remit.Select(Function(r) CDbl(r("VALUE"))))
+        Assert.Null(clsDreamLookups.GetRemittanceDetails(dl, "P7NOPAY", True, 0))
     End Sub
 
     ' J80: the keys of the chosen key list only; the index list with its <None> row.
