@@ -484,6 +484,7 @@ Public Class P7LedgerTests
         Assert.Equal({"P7N1002", "P7N1001"}, lines.Select(Function(l) CStr(l.Value("NOMINAL"))))
         Assert.Equal(0.0, lines.Sum(Function(l) CDbl(l.Value("VALUE_HOME"))))
         Assert.Equal(newDoc, Scalar("SELECT ACCOUNTING_DOC_NUM FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7ST000001'", Company))
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
     End Sub
 
     ' J72/J70: a journal is posted with its lines (reversed when asked), numbered by the ledger; then deleted.
