@@ -359,17 +359,10 @@ Public Class P4DocumentTests
         clsFenbeNixCommonGlobals.gcPXSS = New clsPXSystemSettings
         dl.UserName = "tester"
 
-        ' A failing copy reports through message boxes: close any that come up so the run cannot hang.
-        Dim closer As New Timer With {.Interval = 500}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
+        ' A failing copy reports through message boxes: answer any that come up so the run cannot hang.
         Dim err As Short
-        Dim newNo = clsManageDocument.CopyDocument(dl, err, "P4SRC12", proto)
-        closer.Stop()
+        Dim newNo As String = ""
+        CloseMessageBoxes(Sub() newNo = clsManageDocument.CopyDocument(dl, err, "P4SRC12", proto))
 
         Assert.Equal("P4T200", newNo)
         Assert.Equal(1000, CInt(err))

@@ -266,19 +266,4 @@ Public Class P5QuotationTests
         Directory.Delete(root, True)
     End Sub
 
-    ''' <summary>Runs act while closing any message box it shows.</summary>
-    Friend Shared Sub CloseMessageBoxes(act As Action)
-        Dim t As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                   f.Close()
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            act()
-        Finally
-            t.Stop()
-        End Try
-    End Sub
 End Class

@@ -148,12 +148,12 @@ Public Class P6JobsTests
         Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = @p0 AND STOCK_LOCATION IN ('P6LC', 'P6LD')", Company)
         Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, FREE_STOCK, STATUS) VALUES (@p0, 'P6LC', 'Free', 'Y', 'A'), (@p0, 'P6LD', 'Quarantine', 'N', 'A')", Company)
         Dim dl = Logon(), result As Integer = 0
-        P5QuotationTests.CloseMessageBoxes(Sub() result = clsTaltavelSPs.UpdateStockBalances(dl, "P6", "P6SBS"))
+        CloseMessageBoxes(Sub() result = clsTaltavelSPs.UpdateStockBalances(dl, "P6", "P6SBS"))
         Assert.Equal(1, result)
         Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LC'")))
         Assert.Equal(5.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LD'")))
         Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.BATCH_STOCK_BAL WHERE ITEM_ID = 'P6SBS' AND BATCH_NO = 'B2'")))
-        P5QuotationTests.CloseMessageBoxes(Sub() clsTaltavelSPs.UpdateTotalStockFigure(dl, "P6", "P6SBS"))
+        CloseMessageBoxes(Sub() clsTaltavelSPs.UpdateTotalStockFigure(dl, "P6", "P6SBS"))
         Assert.Equal(7.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE ITEM_ID = 'P6SBS'")))
     End Sub
 

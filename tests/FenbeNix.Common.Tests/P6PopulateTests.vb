@@ -212,7 +212,7 @@ Public Class P6PopulateTests
         For c As Integer = 0 To 7 : dgv.Columns.Add("c" & c, "c" & c) : Next
         dgv.AllowUserToAddRows = False
         dgv.Rows.Add("", "P6AVI", "", "", 5, 0, 0, 0)
-        P5QuotationTests.CloseMessageBoxes(Sub() clsTaltavelPopulate.PopulateExistingAvailabilityGrid(dl, "P6", False, False, False, dgv, "", New Date(2026, 3, 2), New Date(2026, 3, 16), 7, "P6AV"))
+        CloseMessageBoxes(Sub() clsTaltavelPopulate.PopulateExistingAvailabilityGrid(dl, "P6", False, False, False, dgv, "", New Date(2026, 3, 2), New Date(2026, 3, 16), 7, "P6AV"))
         Assert.Equal({5.0, -3.0, 7.0}, {5, 6, 7}.Select(Function(c) CDbl(dgv.Rows(0).Cells(c).Value)).ToArray())
         Assert.Equal(Drawing.Color.Orange, dgv.Rows(0).Cells(6).Style.BackColor)
         Assert.Equal(Drawing.Color.LightGreen, dgv.Rows(0).Cells(7).Style.BackColor)

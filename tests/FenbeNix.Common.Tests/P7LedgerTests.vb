@@ -10,24 +10,6 @@ Public Class P7LedgerTests
         Return c
     End Function
 
-    ''' <summary>Runs act while closing any message box it shows; returns the texts of the boxes closed.</summary>
-    Private Shared Function ClosingBoxes(act As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        Dim t As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                   shown.Add(String.Join(" ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
-                                   f.Close()
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            act()
-        Finally
-            t.Stop()
-        End Try
-        Return shown
-    End Function
 
     ' J62/J63: DrmExt.dll is not installed here, so a connect reaches the DLL call and answers 0; an
     ' unknown version answers -1 without a wrapper; orders exist from 3.4 on only.
@@ -67,7 +49,7 @@ Public Class P7LedgerTests
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)
         Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, DOCUMENT_TITLE, GOODS_OR_SERVICE, COMMITMENTS, STATUS, DOCUMENT_DATE, CREATED_DATE, DUE_DATE) VALUES (@p0, 'P7SI1', 'SI', 'Sales invoice', 'G', 'N', 'A', '2026-01-01', '2026-01-01', '2026-01-31')", Company)
         Dim ok As Boolean
-        Dim boxes = ClosingBoxes(Sub() ok = clsDreamExtDLLPosting.ChangeDreamDocument(Logon(306), "P7SI1", New Date(2026, 3, 31), IO.Path.GetTempFileName()))
+        Dim boxes = CloseMessageBoxes(Sub() ok = clsDreamExtDLLPosting.ChangeDreamDocument(Logon(306), "P7SI1", New Date(2026, 3, 31), IO.Path.GetTempFileName()))
         Assert.True(ok, String.Join("|", boxes))
         Assert.Equal(New Date(2026, 3, 31), CDate(Scalar("SELECT DUE_DATE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)))
     End Sub
@@ -493,7 +475,7 @@ Public Class P7LedgerTests
         Dim poster = MelretixPoster(dl)
         Dim po As New clsPostingOptions With {.PXDocType = "P7JNL", .PXDocDate = New Date(2026, 2, 10)}
         Dim ok As Boolean
-        ClosingBoxes(Sub() ok = poster.PostJournal(JournalLines({"", "4000", "", "Accrual", 125.0}, {"", "2200", "", "Accrual", -125.0}), True, po))
+        CloseMessageBoxes(Sub() ok = poster.PostJournal(JournalLines({"", "4000", "", "Accrual", 125.0}, {"", "2200", "", "Accrual", -125.0}), True, po))
         Assert.True(ok)
         Assert.StartsWith("P7JNL.", po.DocumentNo)
         Dim num = CInt(Mid(po.DocumentNo, 7))

@@ -85,7 +85,7 @@ Public Class P9FormsTests
                     nr("PAYMENT_TERM_CODE") = "P960"
                     nr("PAYMENT_TERM") = "P9 60 days"
                     dt.Rows.Add(nr)
-                    AutoCloseMessageBoxes(f)
+                    AnswerMessageBoxes(f)
                     Ctl(Of Button)(f, "btnUpdate").PerformClick()
                 End Sub)
         End Using
@@ -129,7 +129,7 @@ Public Class P9FormsTests
                     Ctl(Of TextBox)(f, "txtFooter").Text = "P9 footer"
                     Ctl(Of CheckBox)(f, "chkDunning").Checked = True
                     Ctl(Of ComboBox)(f, "cboLanguage").SelectedValue = "en"
-                    AutoCloseMessageBoxes(f)
+                    AnswerMessageBoxes(f)
                     Click(Ctl(Of Button)(f, "btnAction"))
                     Dim lst As ListBox = Ctl(Of ListBox)(f, "lstMessages")
                     Assert.Contains(lst.Items.Cast(Of DataRowView), Function(r) CStr(r("MESSAGE_NAME")) = "P9 reminder")
@@ -159,7 +159,7 @@ Public Class P9FormsTests
                     Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvPeriods")
                     Assert.Equal(2, grid.Rows.Count)
                     grid.Rows(1).Cells(1).Value = "February 2091"
-                    AutoCloseMessageBoxes(f)
+                    AnswerMessageBoxes(f)
                     Ctl(Of Button)(f, "btnSave").PerformClick()
                 End Sub)
         End Using
@@ -230,7 +230,7 @@ Public Class P9FormsTests
             host.Controls.Add(uc)
             ShowDialogWith(host,
                 Sub(f)
-                    AutoCloseMessageBoxes(f)
+                    AnswerMessageBoxes(f)
                     uc.DatabaseLogon = dl
                     uc.PrototypeID = 9901
                     uc.DocumentLabel = "P9DL"
@@ -253,29 +253,6 @@ Public Class P9FormsTests
                     Assert.Equal(New Date(2024, 7, 1), uc.EndDate)
                 End Sub)
         End Using
-    End Sub
-
-    ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
-    Private Shared Sub Click(btn As Button)
-        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
-    End Sub
-
-    ''' <summary>Closes each message box the next steps raise (OK/Yes), so a test can go on past it.</summary>
-    Private Shared Sub AutoCloseMessageBoxes(owner As Form)
-        Dim t As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If w IsNot owner AndAlso w.GetType().Name.Contains("MessageBox") Then
-                                       For Each fi In w.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                           If fi.FieldType Is GetType(String) Then Console.WriteLine("P9 message box: " & CStr(fi.GetValue(w)))
-                                       Next
-                                       w.DialogResult = DialogResult.OK
-                                       w.Close()
-                                   End If
-                               Next
-                               If Not owner.Visible Then t.Stop()
-                           End Sub
-        t.Start()
     End Sub
 
 End Class

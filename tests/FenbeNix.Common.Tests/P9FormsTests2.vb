@@ -473,11 +473,6 @@ Public Class P9FormsTests2
         Return CInt(Scalar("SELECT REPORT_INDEX_ID FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE = @p0", strTitle))
     End Function
 
-    ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
-    Private Shared Sub Click(btn As Button)
-        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
-    End Sub
-
     ''' <summary>Raises a grid's CellClick as a mouse click on that cell does.</summary>
     Private Shared Sub RaiseCellClick(grid As DataGridView, intRow As Integer, intCol As Integer)
         GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(intCol, intRow)})
@@ -511,28 +506,6 @@ Public Class P9FormsTests2
                                End Try
                            End Sub
         tmr.Start()
-    End Sub
-
-    ''' <summary>Answers each message box the next steps raise with the given result (a Yes also closes an OK
-    ''' box), noting its text, so a test can go on past it.</summary>
-    Private Shared Sub AnswerMessageBoxes(owner As Form, answer As DialogResult, messages As List(Of String))
-        Dim t As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler t.Tick, Sub()
-                               For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If w IsNot owner AndAlso w.GetType().Name.Contains("MessageBox") Then
-                                       Dim texts As New List(Of String)
-                                       For Each fi In w.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                           If fi.FieldType Is GetType(String) AndAlso CStr(fi.GetValue(w)) <> "" Then texts.Add(CStr(fi.GetValue(w)))
-                                       Next
-                                       messages.Add(String.Join(" | ", texts))
-                                       Console.WriteLine("P9b message box: " & String.Join(" | ", texts))
-                                       w.DialogResult = answer
-                                       w.Close()
-                                   End If
-                               Next
-                               If Not owner.Visible Then t.Stop()
-                           End Sub
-        t.Start()
     End Sub
 
 End Class

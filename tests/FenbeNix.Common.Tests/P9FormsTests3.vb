@@ -270,7 +270,7 @@ Public Class P9FormsTests3
             frm.DatabaseLogon = P9CLogon()
             frm.DocumentNo = "P9CPO57"
             Dim seen As New List(Of String)
-            AutoCloseMessageBoxes(frm, seen)
+            AnswerMessageBoxes(frm, seen:=seen)
             ShowDialogWith(frm,
                 Sub(f)
                     Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvItems")
@@ -310,7 +310,7 @@ Public Class P9FormsTests3
             frm.MyRegistryKey = "Software\FenbeNixP9Tests\DocCorrector"
             frm.DocumentNo = "P9CDC58"
             Dim seen As New List(Of String)
-            AutoCloseMessageBoxes(frm, seen)
+            AnswerMessageBoxes(frm, seen:=seen)
             ShowDialogWith(frm,
                 Sub(f)
                     Assert.Equal("INV", Ctl(Of TextBox)(f, "txtDocType").Text)
@@ -344,7 +344,7 @@ Public Class P9FormsTests3
             frm.DocumentNo = "P9CDR59"
             frm.UDIMethod = "STD"
             Dim seen As New List(Of String)
-            AutoCloseMessageBoxes(frm, seen)
+            AnswerMessageBoxes(frm, seen:=seen)
             ShowDialogWith(frm,
                 Sub(f)
                     Assert.Equal("P9 Customer", Ctl(Of TextBox)(f, "txtAccountTitle").Text)
@@ -381,7 +381,7 @@ Public Class P9FormsTests3
             frm.MyRegistryKey = "Software\FenbeNixP9Tests\DocCorrectorVAT"
             frm.DocumentNo = "P9CDV60"
             Dim seen As New List(Of String)
-            AutoCloseMessageBoxes(frm, seen)
+            AnswerMessageBoxes(frm, seen:=seen)
             ShowDialogWith(frm,
                 Sub(f)
                     Assert.Equal("P9VAT17", Ctl(Of TextBox)(f, "txtVATAccount1").Text)
@@ -451,7 +451,7 @@ Public Class P9FormsTests3
             Dim seen As New List(Of String)
             ShowDialogWith(host,
                 Sub(f)
-                    AutoCloseMessageBoxes(f, seen)
+                    AnswerMessageBoxes(f, seen:=seen)
                     uc.DatabaseLogon = P9CLogon()
                     uc.InitialiseControl()
                     Ctl(Of CheckBox)(uc, "chkDKI").Checked = False
@@ -488,7 +488,7 @@ Public Class P9FormsTests3
             Dim seen As New List(Of String)
             ShowDialogWith(host,
                 Sub(f)
-                    AutoCloseMessageBoxes(f, seen)
+                    AnswerMessageBoxes(f, seen:=seen)
                     uc.DatabaseLogon = dl
                     uc.PrototypeID = pno
                     uc.DocumentLabel = "P9IS"
@@ -543,38 +543,6 @@ Public Class P9FormsTests3
                     Assert.True(CBool(uc.CanPostAllToSelectedPeriod))
                 End Sub)
         End Using
-    End Sub
-
-    ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
-    Private Shared Sub Click(btn As Button)
-        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
-    End Sub
-
-    ''' <summary>Closes each message box the next steps raise (OK, or Yes to a Yes/No question), noting its text, so a test can go on past it; may be started before the form is shown (message boxes raised while it loads).</summary>
-    Private Shared Sub AutoCloseMessageBoxes(owner As Form, Optional seen As List(Of String) = Nothing)
-        Dim t As New Windows.Forms.Timer With {.Interval = 200}
-        Dim wasUp As Boolean = False
-        AddHandler t.Tick, Sub()
-                               For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If w IsNot owner AndAlso w.GetType().Name.Contains("MessageBox") Then
-                                       For Each fi In w.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                           If fi.FieldType Is GetType(String) Then
-                                               Console.WriteLine("P9C message box: " & CStr(fi.GetValue(w)))
-                                               If seen IsNot Nothing Then seen.Add(CStr(fi.GetValue(w)))
-                                           End If
-                                       Next
-                                       Dim answer As DialogResult = DialogResult.OK
-                                       For Each fi In w.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                           If fi.FieldType Is GetType(MessageBoxButtons) AndAlso CType(fi.GetValue(w), MessageBoxButtons) = MessageBoxButtons.YesNo Then answer = DialogResult.Yes
-                                       Next
-                                       w.DialogResult = answer
-                                       w.Close()
-                                   End If
-                               Next
-                               If owner.Visible Then wasUp = True
-                               If owner.IsDisposed OrElse (wasUp AndAlso Not owner.Visible) Then t.Stop()
-                           End Sub
-        t.Start()
     End Sub
 
 End Class

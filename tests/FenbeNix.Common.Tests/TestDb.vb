@@ -90,6 +90,56 @@ Public Module TestDb
         End Try
     End Function
 
+    ''' <summary>From now until owner has been shown and closed, answers each message box that comes up (Yes to a
+    ''' Yes/No question when the answer is OK) and keeps its texts in seen; may start before owner is shown.</summary>
+    Public Sub AnswerMessageBoxes(owner As Form, Optional answer As DialogResult = DialogResult.OK, Optional seen As List(Of String) = Nothing)
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        Dim wasUp As Boolean = False
+        AddHandler t.Tick, Sub()
+                               AnswerOpenMessageBoxes(answer, seen)
+                               If owner.Visible Then wasUp = True
+                               If owner.IsDisposed OrElse (wasUp AndAlso Not owner.Visible) Then t.Stop()
+                           End Sub
+        t.Start()
+    End Sub
+
+    ''' <summary>Runs act while answering OK (or Yes) to each message box it shows; returns their texts.</summary>
+    Public Function CloseMessageBoxes(act As Action) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub() AnswerOpenMessageBoxes(DialogResult.OK, seen)
+        t.Start()
+        Try
+            act()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Return seen
+    End Function
+
+    Private Sub AnswerOpenMessageBoxes(answer As DialogResult, seen As List(Of String))
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        For Each w As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not w.GetType().Name.Contains("MessageBox") Then Continue For
+            Dim isYesNo As Boolean = False
+            For Each fi In w.GetType().GetFields(flags)
+                If fi.FieldType Is GetType(String) AndAlso CStr(fi.GetValue(w)) <> "" Then
+                    Console.WriteLine("message box: " & CStr(fi.GetValue(w)))
+                    If seen IsNot Nothing Then seen.Add(CStr(fi.GetValue(w)))
+                End If
+                If fi.FieldType Is GetType(MessageBoxButtons) AndAlso CType(fi.GetValue(w), MessageBoxButtons) = MessageBoxButtons.YesNo Then isYesNo = True
+            Next
+            w.DialogResult = If(isYesNo AndAlso answer = DialogResult.OK, DialogResult.Yes, answer)
+            w.Close()
+        Next
+    End Sub
+
+    ''' <summary>Clicks a button as the mouse does (raises Click even where PerformClick would not).</summary>
+    Public Sub Click(btn As Button)
+        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>A control of a form or user control, found by name anywhere inside it.</summary>
     Public Function Ctl(Of T As Control)(parent As Control, name As String) As T
         Return CType(parent.Controls.Find(name, True)(0), T)
