@@ -851,9 +851,9 @@ Public Class clsDream33
     ''' Each handle is 0 when nothing is open. One instance holds one handle of each kind, so
     ''' separate connections, inputs, accounts or allocations need separate instances.
     ''' </summary>
-    Private mintDBID As Integer
-    Private mintInputID As Integer
-    Private mintAccountID As Integer
+    Protected mintDBID As Integer
+    Protected mintInputID As Integer
+    Protected mintAccountID As Integer
     Private mintAllocID As Integer
     Private mstrDocType As String
     Public SqsDB As Integer
