@@ -45,43 +45,31 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetTaltavelSystemSetting(ByVal dl As clsDatabaseLogon, ByVal strSetting As String) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
         ' Only a plain column name can be read; anything else would change the statement.
         If strSetting = "" OrElse Not System.Text.RegularExpressions.Regex.IsMatch(strSetting, "^[A-Za-z0-9_]+$") Then
             Return ""
         End If
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT [" & strSetting & "]" & vbNewLine
+        strSQL &= " FROM DSDBA.SYSTEM_SETTINGS" & vbNewLine
+        strSQL &= " WHERE COMPANY = @Company"
+
+        ' An unknown column reads as an unset setting (LookupTable gives no rows).
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""))
 
         Try
-            strSQL = "SELECT [" & strSetting & "]" & vbNewLine
-            strSQL &= " FROM DSDBA.SYSTEM_SETTINGS" & vbNewLine
-            strSQL &= " WHERE COMPANY = @Company"
-
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                If Not ds.Tables(0).Rows(0).IsNull(0) Then
-                    strReturn = CStr(ds.Tables(0).Rows(0)(0))
+            If dt.Rows.Count > 0 Then
+                If Not dt.Rows(0).IsNull(0) Then
+                    strReturn = CStr(dt.Rows(0)(0))
                 End If
             End If
-
-            da = Nothing
-            ds = Nothing
         Catch ex As Exception
-            ' An unknown column reads as an unset setting.
+            ' The column may be of any type; one that can't be read as text is unset too.
             strReturn = ""
         End Try
-
-        cn.Close()
 
         Return strReturn
 
@@ -95,46 +83,29 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetDefaultSubLocation(ByVal dl As clsDatabaseLogon, ByVal strItemID As String, ByVal strLocation As String, ByVal blnActiveOnly As Boolean) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT TOP 1 SI.SUBLOCATION" & vbNewLine
+        strSQL &= " FROM DSDBA.STOCKLOCATION_ITEM SI" & vbNewLine
+        If blnActiveOnly Then
+            strSQL &= " INNER JOIN DSDBA.STOCK_LOCATIONS SL" & vbNewLine
+            strSQL &= " ON SL.COMPANY = SI.COMPANY" & vbNewLine
+            strSQL &= " AND SL.STOCK_LOCATION = SI.SUBLOCATION" & vbNewLine
+            strSQL &= " AND SL.STATUS = 'A'" & vbNewLine
+        End If
+        strSQL &= " WHERE SI.COMPANY = @Company" & vbNewLine
+        strSQL &= " AND SI.ITEM_ID = @ItemID" & vbNewLine
+        strSQL &= " AND SI.STOCK_LOCATION = @Location" & vbNewLine
+        strSQL &= " AND SI.SUBLOCATION IS NOT NULL"
 
-        Try
-            strSQL = "SELECT TOP 1 SI.SUBLOCATION" & vbNewLine
-            strSQL &= " FROM DSDBA.STOCKLOCATION_ITEM SI" & vbNewLine
-            If blnActiveOnly Then
-                strSQL &= " INNER JOIN DSDBA.STOCK_LOCATIONS SL" & vbNewLine
-                strSQL &= " ON SL.COMPANY = SI.COMPANY" & vbNewLine
-                strSQL &= " AND SL.STOCK_LOCATION = SI.SUBLOCATION" & vbNewLine
-                strSQL &= " AND SL.STATUS = 'A'" & vbNewLine
-            End If
-            strSQL &= " WHERE SI.COMPANY = @Company" & vbNewLine
-            strSQL &= " AND SI.ITEM_ID = @ItemID" & vbNewLine
-            strSQL &= " AND SI.STOCK_LOCATION = @Location" & vbNewLine
-            strSQL &= " AND SI.SUBLOCATION IS NOT NULL"
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""), _
+                                     "@ItemID", If(strItemID, ""), _
+                                     "@Location", If(strLocation, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            cmd.Parameters.AddWithValue("@ItemID", If(strItemID, ""))
-            cmd.Parameters.AddWithValue("@Location", If(strLocation, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                strReturn = CStr(ds.Tables(0).Rows(0)(0))
-            End If
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            strReturn = ""
-        End Try
-
-        cn.Close()
+        If dt.Rows.Count > 0 Then
+            strReturn = CStr(dt.Rows(0)(0))
+        End If
 
         Return strReturn
 
@@ -147,40 +118,23 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetReplacementNonDK(ByVal dl As clsDatabaseLogon, ByVal strItemID As String) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT TOP 1 REPLACE_ITEM_ID" & vbNewLine
+        strSQL &= " FROM DSDBA.REPLACEMENT_ITEMS" & vbNewLine
+        strSQL &= " WHERE COMPANY = @Company" & vbNewLine
+        strSQL &= " AND GENERATED_ITEM_ID = @ItemID" & vbNewLine
+        strSQL &= " AND REPLACE_WHEN IN ('A','N')" & vbNewLine
+        strSQL &= " AND REPLACE_ITEM_ID IS NOT NULL" & vbNewLine
+        strSQL &= " ORDER BY REPLACE_WHEN"
 
-        Try
-            strSQL = "SELECT TOP 1 REPLACE_ITEM_ID" & vbNewLine
-            strSQL &= " FROM DSDBA.REPLACEMENT_ITEMS" & vbNewLine
-            strSQL &= " WHERE COMPANY = @Company" & vbNewLine
-            strSQL &= " AND GENERATED_ITEM_ID = @ItemID" & vbNewLine
-            strSQL &= " AND REPLACE_WHEN IN ('A','N')" & vbNewLine
-            strSQL &= " AND REPLACE_ITEM_ID IS NOT NULL" & vbNewLine
-            strSQL &= " ORDER BY REPLACE_WHEN"
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""), _
+                                     "@ItemID", If(strItemID, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            cmd.Parameters.AddWithValue("@ItemID", If(strItemID, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                strReturn = CStr(ds.Tables(0).Rows(0)(0))
-            End If
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            strReturn = ""
-        End Try
-
-        cn.Close()
+        If dt.Rows.Count > 0 Then
+            strReturn = CStr(dt.Rows(0)(0))
+        End If
 
         Return strReturn
 
@@ -193,37 +147,20 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetItemAveragePrice(ByVal dl As clsDatabaseLogon, ByVal strItemID As String) As Double
 
         Dim dblReturn As Double = 0
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT ISNULL(AVERAGE_PRICE,0)" & vbNewLine
+        strSQL &= " FROM DSDBA.ITEMS" & vbNewLine
+        strSQL &= " WHERE COMPANY = @Company" & vbNewLine
+        strSQL &= " AND ITEM_ID = @ItemID"
 
-        Try
-            strSQL = "SELECT ISNULL(AVERAGE_PRICE,0)" & vbNewLine
-            strSQL &= " FROM DSDBA.ITEMS" & vbNewLine
-            strSQL &= " WHERE COMPANY = @Company" & vbNewLine
-            strSQL &= " AND ITEM_ID = @ItemID"
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""), _
+                                     "@ItemID", If(strItemID, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            cmd.Parameters.AddWithValue("@ItemID", If(strItemID, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                dblReturn = CDbl(ds.Tables(0).Rows(0)(0))
-            End If
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            dblReturn = 0
-        End Try
-
-        cn.Close()
+        If dt.Rows.Count > 0 Then
+            dblReturn = CDbl(dt.Rows(0)(0))
+        End If
 
         Return dblReturn
 
@@ -236,37 +173,20 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetModuleFromDocType(ByVal dl As clsDatabaseLogon, ByVal strDocType As String) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT MODULE" & vbNewLine
+        strSQL &= " FROM DSDBA.DOC_TYPES" & vbNewLine
+        strSQL &= " WHERE DOCUMENT_TYPE = @DocType"
 
-        Try
-            strSQL = "SELECT MODULE" & vbNewLine
-            strSQL &= " FROM DSDBA.DOC_TYPES" & vbNewLine
-            strSQL &= " WHERE DOCUMENT_TYPE = @DocType"
+        dt = LookupTable(dl, strSQL, "@DocType", If(strDocType, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@DocType", If(strDocType, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                If Not ds.Tables(0).Rows(0).IsNull(0) Then
-                    strReturn = Trim(CStr(ds.Tables(0).Rows(0)(0)))
-                End If
+        If dt.Rows.Count > 0 Then
+            If Not dt.Rows(0).IsNull(0) Then
+                strReturn = Trim(CStr(dt.Rows(0)(0)))
             End If
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            strReturn = ""
-        End Try
-
-        cn.Close()
+        End If
 
         Return strReturn
 
@@ -280,50 +200,33 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetYearAndPeriod(ByVal dl As clsDatabaseLogon, ByVal dtWhen As Date) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT TOP 1 YEARCODE + ':' + PERIOD" & vbNewLine
+        If dl.DreamVersion <> 0 Then
+            strSQL &= " FROM SQSDBA.M_PERIOD" & vbNewLine
+        Else
+            strSQL &= " FROM DSDBA.PERIOD" & vbNewLine
+        End If
+        strSQL &= " WHERE PERIODEND >= @When" & vbNewLine
+        strSQL &= " AND PERIOD IS NOT NULL" & vbNewLine
+        strSQL &= " AND PERIOD NOT IN ('R','00','13','14','15','98','99')" & vbNewLine
+        If dl.DreamVersion >= 300 Then
+            strSQL &= " AND COMPANYCODE = @Company" & vbNewLine
+        ElseIf dl.DreamVersion = 0 Then
+            strSQL &= " AND COMPANY = @Company" & vbNewLine
+        End If
+        strSQL &= " ORDER BY PERIODEND"
 
-        Try
-            strSQL = "SELECT TOP 1 YEARCODE + ':' + PERIOD" & vbNewLine
-            If dl.DreamVersion <> 0 Then
-                strSQL &= " FROM SQSDBA.M_PERIOD" & vbNewLine
-            Else
-                strSQL &= " FROM DSDBA.PERIOD" & vbNewLine
+        dt = LookupTable(dl, strSQL, "@When", dtWhen.Date, _
+                                     "@Company", If(dl.CompanyCode, ""))
+
+        If dt.Rows.Count > 0 Then
+            If Not dt.Rows(0).IsNull(0) Then
+                strReturn = CStr(dt.Rows(0)(0))
             End If
-            strSQL &= " WHERE PERIODEND >= @When" & vbNewLine
-            strSQL &= " AND PERIOD IS NOT NULL" & vbNewLine
-            strSQL &= " AND PERIOD NOT IN ('R','00','13','14','15','98','99')" & vbNewLine
-            If dl.DreamVersion >= 300 Then
-                strSQL &= " AND COMPANYCODE = @Company" & vbNewLine
-            ElseIf dl.DreamVersion = 0 Then
-                strSQL &= " AND COMPANY = @Company" & vbNewLine
-            End If
-            strSQL &= " ORDER BY PERIODEND"
-
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@When", dtWhen.Date)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                If Not ds.Tables(0).Rows(0).IsNull(0) Then
-                    strReturn = CStr(ds.Tables(0).Rows(0)(0))
-                End If
-            End If
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            strReturn = ""
-        End Try
-
-        cn.Close()
+        End If
 
         Return strReturn
 
@@ -336,47 +239,30 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetTaltavelStatusDescription(ByVal dl As clsDatabaseLogon, ByVal strDocumentNo As String, ByVal strVATCode As String) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT DS.DESCRIPTION" & vbNewLine
+        strSQL &= " FROM DSDBA.DOCUMENTS D" & vbNewLine
+        strSQL &= " INNER JOIN DSDBA.DOC_STATUS DS" & vbNewLine
+        strSQL &= " ON DS.STATUS = D.STATUS" & vbNewLine
+        strSQL &= " WHERE D.COMPANY = @Company" & vbNewLine
+        strSQL &= " AND D.DOCUMENT_NO = @DocumentNo" & vbNewLine
+        strSQL &= " AND EXISTS (SELECT 'x'" & vbNewLine
+        strSQL &= " FROM DSDBA.DOCUMENT_ITEMS DI" & vbNewLine
+        strSQL &= " WHERE DI.COMPANY = D.COMPANY" & vbNewLine
+        strSQL &= " AND DI.DOCUMENT_NO = D.DOCUMENT_NO" & vbNewLine
+        strSQL &= " AND DI.TAX_CODE = @VATCode)"
 
-        Try
-            strSQL = "SELECT DS.DESCRIPTION" & vbNewLine
-            strSQL &= " FROM DSDBA.DOCUMENTS D" & vbNewLine
-            strSQL &= " INNER JOIN DSDBA.DOC_STATUS DS" & vbNewLine
-            strSQL &= " ON DS.STATUS = D.STATUS" & vbNewLine
-            strSQL &= " WHERE D.COMPANY = @Company" & vbNewLine
-            strSQL &= " AND D.DOCUMENT_NO = @DocumentNo" & vbNewLine
-            strSQL &= " AND EXISTS (SELECT 'x'" & vbNewLine
-            strSQL &= " FROM DSDBA.DOCUMENT_ITEMS DI" & vbNewLine
-            strSQL &= " WHERE DI.COMPANY = D.COMPANY" & vbNewLine
-            strSQL &= " AND DI.DOCUMENT_NO = D.DOCUMENT_NO" & vbNewLine
-            strSQL &= " AND DI.TAX_CODE = @VATCode)"
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""), _
+                                     "@DocumentNo", If(strDocumentNo, ""), _
+                                     "@VATCode", If(strVATCode, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            cmd.Parameters.AddWithValue("@DocumentNo", If(strDocumentNo, ""))
-            cmd.Parameters.AddWithValue("@VATCode", If(strVATCode, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                If Not ds.Tables(0).Rows(0).IsNull(0) Then
-                    strReturn = CStr(ds.Tables(0).Rows(0)(0))
-                End If
+        If dt.Rows.Count > 0 Then
+            If Not dt.Rows(0).IsNull(0) Then
+                strReturn = CStr(dt.Rows(0)(0))
             End If
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            strReturn = ""
-        End Try
-
-        cn.Close()
+        End If
 
         Return strReturn
 
@@ -389,40 +275,23 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetDivisionListAsString(ByVal dl As clsDatabaseLogon) As String
 
         Dim strReturn As String = ""
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT DIVISION" & vbNewLine
+        strSQL &= " FROM DSDBA.DIVISIONS" & vbNewLine
+        strSQL &= " WHERE COMPANY = @Company" & vbNewLine
+        strSQL &= " AND LEN(DIVISION) = 1" & vbNewLine
+        strSQL &= " ORDER BY DIVISION"
 
-        Try
-            strSQL = "SELECT DIVISION" & vbNewLine
-            strSQL &= " FROM DSDBA.DIVISIONS" & vbNewLine
-            strSQL &= " WHERE COMPANY = @Company" & vbNewLine
-            strSQL &= " AND LEN(DIVISION) = 1" & vbNewLine
-            strSQL &= " ORDER BY DIVISION"
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            For Each dr As DataRow In ds.Tables(0).Rows
-                ' Characters that have a meaning inside a LIKE set are left out.
-                If InStr("[]^-%_'", CStr(dr(0))) = 0 Then
-                    strReturn &= CStr(dr(0))
-                End If
-            Next
-
-            da = Nothing
-            ds = Nothing
-        Catch ex As Exception
-            strReturn = ""
-        End Try
-
-        cn.Close()
+        For Each dr As DataRow In dt.Rows
+            ' Characters that have a meaning inside a LIKE set are left out.
+            If InStr("[]^-%_'", CStr(dr(0))) = 0 Then
+                strReturn &= CStr(dr(0))
+            End If
+        Next
 
         Return strReturn
 
@@ -439,36 +308,20 @@ Partial Public Class clsTaltavelLookups
     Public Shared Function GetDocumentReferencesAsDatarow(ByVal dl As clsDatabaseLogon, ByVal strDocumentNo As String) As DataRow
 
         Dim drReturn As DataRow = Nothing
-        Dim cn As New SqlConnection
         Dim strSQL As String
+        Dim dt As DataTable
 
-        cn.ConnectionString = dl.ConnectString
-        cn.Open()
+        strSQL = "SELECT *" & vbNewLine
+        strSQL &= " FROM DSDBA.DOCUMENTS" & vbNewLine
+        strSQL &= " WHERE COMPANY = @Company" & vbNewLine
+        strSQL &= " AND DOCUMENT_NO = @DocumentNo"
 
-        Try
-            strSQL = "SELECT *" & vbNewLine
-            strSQL &= " FROM DSDBA.DOCUMENTS" & vbNewLine
-            strSQL &= " WHERE COMPANY = @Company" & vbNewLine
-            strSQL &= " AND DOCUMENT_NO = @DocumentNo"
+        dt = LookupTable(dl, strSQL, "@Company", If(dl.CompanyCode, ""), _
+                                     "@DocumentNo", If(strDocumentNo, ""))
 
-            Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            cmd.Parameters.AddWithValue("@DocumentNo", If(strDocumentNo, ""))
-            Dim da As New SqlDataAdapter
-            Dim ds As New DataSet("dsLookup")
-            da.SelectCommand = cmd
-            da.Fill(ds, "Lookup")
-
-            If ds.Tables(0).Rows.Count > 0 Then
-                drReturn = ds.Tables(0).Rows(0)
-            End If
-
-            da = Nothing
-        Catch ex As Exception
-            drReturn = Nothing
-        End Try
-
-        cn.Close()
+        If dt.Rows.Count > 0 Then
+            drReturn = dt.Rows(0)
+        End If
 
         Return drReturn
 
@@ -482,11 +335,11 @@ Partial Public Class clsTaltavelLookups
     ''' </summary>
     Public Shared Function GetRelatedDocumentsAsDatatable(ByVal dl As clsDatabaseLogon, ByVal strDocumentNo As String, ByVal strDocTypes As String) As DataTable
 
-        Dim dtReturn As New DataTable("Lookup")
-        Dim cn As New SqlConnection
+        Dim dtReturn As DataTable
         Dim strSQL As String
         Dim strTypes() As String = Nothing
         Dim intType As Integer
+        Dim objParams As New List(Of Object)
 
         ' The list is taken apart into single codes, each sent as a parameter.
         strDocTypes = Replace(Replace(Replace(If(strDocTypes, ""), "(", ""), ")", ""), "'", "")
@@ -494,47 +347,83 @@ Partial Public Class clsTaltavelLookups
             strTypes = Split(strDocTypes, ",")
         End If
 
+        strSQL = "SELECT DISTINCT X1.DOCUMENT_NO," & vbNewLine
+        strSQL &= " X1.DOCUMENT_TYPE" & vbNewLine
+        strSQL &= " FROM DSDBA.DOCUMENT_XREF X1" & vbNewLine
+        strSQL &= " INNER JOIN DSDBA.DOCUMENTS D" & vbNewLine
+        strSQL &= " ON D.DOCUMENT_NO = X1.DOCUMENT_NO" & vbNewLine
+        strSQL &= " WHERE X1.MATCH_NO IN (SELECT X2.MATCH_NO" & vbNewLine
+        strSQL &= " FROM DSDBA.DOCUMENT_XREF X2" & vbNewLine
+        strSQL &= " WHERE X2.DOCUMENT_NO = @DocumentNo)" & vbNewLine
+        strSQL &= " AND X1.DOCUMENT_NO <> @DocumentNo" & vbNewLine
+        strSQL &= " AND D.COMPANY = @Company" & vbNewLine
+        If Not strTypes Is Nothing Then
+            strSQL &= " AND X1.DOCUMENT_TYPE IN ("
+            For intType = 0 To strTypes.Length - 1
+                If intType > 0 Then strSQL &= ","
+                strSQL &= "@Type" & intType
+            Next
+            strSQL &= ")" & vbNewLine
+        End If
+        strSQL &= " ORDER BY X1.DOCUMENT_NO"
+
+        objParams.Add("@DocumentNo") : objParams.Add(If(strDocumentNo, ""))
+        objParams.Add("@Company") : objParams.Add(If(dl.CompanyCode, ""))
+        If Not strTypes Is Nothing Then
+            For intType = 0 To strTypes.Length - 1
+                objParams.Add("@Type" & intType) : objParams.Add(Trim(strTypes(intType)))
+            Next
+        End If
+
+        dtReturn = LookupTable(dl, strSQL, objParams.ToArray())
+
+        If dtReturn.Columns.Count = 0 Then
+            ' The query failed: an empty table with the two columns.
+            dtReturn.Columns.Add("DOCUMENT_NO")
+            dtReturn.Columns.Add("DOCUMENT_TYPE")
+        Else
+            ' Handed out on its own, not inside the lookup's DataSet.
+            dtReturn.DataSet.Tables.Remove(dtReturn)
+        End If
+
+        Return dtReturn
+
+    End Function
+
+#End Region
+
+#Region "Lookup Helper"
+
+    ''' <summary>
+    ''' Runs strSQL on a new connection to dl.ConnectString and returns its rows, table "Lookup" of
+    ''' a DataSet "dsLookup". objNameValues holds parameter names each followed by its value, sent
+    ''' with AddWithValue. The connection is opened outside the Try, so a bad connection throws to
+    ''' the caller; a failing query gives an empty table "Lookup" without columns.
+    ''' </summary>
+    Private Shared Function LookupTable(ByVal dl As clsDatabaseLogon, ByVal strSQL As String, ByVal ParamArray objNameValues() As Object) As DataTable
+
+        Dim dtReturn As DataTable
+        Dim cn As New SqlConnection
+        Dim intParam As Integer
+
         cn.ConnectionString = dl.ConnectString
         cn.Open()
 
         Try
-            strSQL = "SELECT DISTINCT X1.DOCUMENT_NO," & vbNewLine
-            strSQL &= " X1.DOCUMENT_TYPE" & vbNewLine
-            strSQL &= " FROM DSDBA.DOCUMENT_XREF X1" & vbNewLine
-            strSQL &= " INNER JOIN DSDBA.DOCUMENTS D" & vbNewLine
-            strSQL &= " ON D.DOCUMENT_NO = X1.DOCUMENT_NO" & vbNewLine
-            strSQL &= " WHERE X1.MATCH_NO IN (SELECT X2.MATCH_NO" & vbNewLine
-            strSQL &= " FROM DSDBA.DOCUMENT_XREF X2" & vbNewLine
-            strSQL &= " WHERE X2.DOCUMENT_NO = @DocumentNo)" & vbNewLine
-            strSQL &= " AND X1.DOCUMENT_NO <> @DocumentNo" & vbNewLine
-            strSQL &= " AND D.COMPANY = @Company" & vbNewLine
-            If Not strTypes Is Nothing Then
-                strSQL &= " AND X1.DOCUMENT_TYPE IN ("
-                For intType = 0 To strTypes.Length - 1
-                    If intType > 0 Then strSQL &= ","
-                    strSQL &= "@Type" & intType
-                Next
-                strSQL &= ")" & vbNewLine
-            End If
-            strSQL &= " ORDER BY X1.DOCUMENT_NO"
-
             Dim cmd As New SqlCommand(strSQL, cn)
-            cmd.Parameters.AddWithValue("@DocumentNo", If(strDocumentNo, ""))
-            cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
-            If Not strTypes Is Nothing Then
-                For intType = 0 To strTypes.Length - 1
-                    cmd.Parameters.AddWithValue("@Type" & intType, Trim(strTypes(intType)))
-                Next
-            End If
+            For intParam = 0 To objNameValues.Length - 2 Step 2
+                cmd.Parameters.AddWithValue(CStr(objNameValues(intParam)), objNameValues(intParam + 1))
+            Next
             Dim da As New SqlDataAdapter
+            Dim ds As New DataSet("dsLookup")
             da.SelectCommand = cmd
-            da.Fill(dtReturn)
+            da.Fill(ds, "Lookup")
+
+            dtReturn = ds.Tables(0)
 
             da = Nothing
         Catch ex As Exception
             dtReturn = New DataTable("Lookup")
-            dtReturn.Columns.Add("DOCUMENT_NO")
-            dtReturn.Columns.Add("DOCUMENT_TYPE")
         End Try
 
         cn.Close()
