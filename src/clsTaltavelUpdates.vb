@@ -712,7 +712,6 @@ Public Class clsTaltavelUpdates
             strSQL = "IF NOT EXISTS (SELECT 'x'" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.STOCKLOCATION_ITEM" & vbNewLine
             strSQL = strSQL & " WHERE STOCK_LOCATION = @MainLoc" & vbNewLine
-            strSQL = strSQL & " AND SUBLOCATION = @SubLoc" & vbNewLine
             strSQL = strSQL & " AND ITEM_ID = @ItemID)" & vbNewLine
             strSQL = strSQL & " INSERT DSDBA.STOCKLOCATION_ITEM" & vbNewLine
             ' The INSERT has no column list, so it depends on the table's column order: item, main
@@ -721,12 +720,9 @@ Public Class clsTaltavelUpdates
             strSQL = strSQL & " SELECT @ItemID, @MainLoc, @Company, " _
                      & "@SubLoc, NULL, NULL, NULL, NULL, NULL, NULL" & vbNewLine
             strSQL = strSQL & " ELSE" & vbNewLine
-            ' This branch matches on the same sublocation it sets, so it rewrites SUBLOCATION with
-            ' the value it already holds. Only the insert branch changes data.
             strSQL = strSQL & " UPDATE DSDBA.STOCKLOCATION_ITEM" & vbNewLine
             strSQL = strSQL & " SET SUBLOCATION = @SubLoc" & vbNewLine
             strSQL = strSQL & " WHERE STOCK_LOCATION = @MainLoc" & vbNewLine
-            strSQL = strSQL & " AND SUBLOCATION = @SubLoc" & vbNewLine
             strSQL = strSQL & " AND ITEM_ID = @ItemID" & vbNewLine
             Dim command As New SqlClient.SqlCommand(strSQL, sqlConnection1)
             AddParameter(command, "@ItemID", strItemID)

@@ -77,7 +77,7 @@ Public Class P6LookupsTests
         Assert.Equal("AB", clsTaltavelLookups.GetDivisionListAsString(dl))
     End Sub
 
-    ' J37/J59: the default sub-location set for an item is read back; an inactive one only when allowed.
+    ' J37/J59: the default sub-location set for an item is read back; an inactive one only when allowed; a new one replaces it.
     <Fact> Public Sub DefaultSubLocationIsSetAndReadBack()
         Dim dl = Logon()
         Exec("DELETE FROM DSDBA.STOCKLOCATION_ITEM WHERE ITEM_ID = 'P6SUBITEM'")
@@ -87,6 +87,9 @@ Public Class P6LookupsTests
         Assert.Equal("P6SUB", clsTaltavelLookups.GetDefaultSubLocation(dl, "P6SUBITEM", "P6MAIN", False))
         Assert.Equal("", clsTaltavelLookups.GetDefaultSubLocation(dl, "P6SUBITEM", "P6MAIN", True))
         Assert.Equal("", clsTaltavelLookups.GetDefaultSubLocation(dl, "P6SUBITEM", "P6OTHER", False))
+        Assert.True(clsTaltavelUpdates.SetDefaultSubLocation(dl, "P6SUBITEM", "P6MAIN", "P6SUB2"))
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.STOCKLOCATION_ITEM WHERE ITEM_ID = 'P6SUBITEM'")))
+        Assert.Equal("P6SUB2", clsTaltavelLookups.GetDefaultSubLocation(dl, "P6SUBITEM", "P6MAIN", False))
     End Sub
 
     ' The period of a date is the first ordinary period ending on or after it.
