@@ -84,7 +84,7 @@ Public Class clsSFTP
             cSFTP.Connect(mstrFTPSiteURL, mintFTPPort)
             cSFTP.Login(mstrFTPUsername, mstrFTPPassword)
             cSFTP.ChangeDirectory(strRemoteFolder)
-            cSFTP.PutFile(strLocalFileAndPath, strRemoteFolder & "/" & strItemName)
+            cSFTP.PutFile(strLocalFileAndPath, strItemName)
             cSFTP.Disconnect()
             blnSuccess = True
         Catch erException As Exception

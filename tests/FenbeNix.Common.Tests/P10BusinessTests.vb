@@ -128,6 +128,8 @@ Public Class P10BusinessTests
             Dim s As New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = user, .FTPPassword = SftpPassword}
             Assert.True(s.UploadViaRebexSFTP(local, folder & "/out"), s.ErrorMessage)
             Assert.Equal("a,b", File.ReadAllText(folder & "/out/order.csv"))
+            Assert.True(s.UploadViaRebexSFTP(local), s.ErrorMessage)
+            Assert.Equal("a,b", File.ReadAllText(folder & "/order.csv"))
             Dim incoming = Path.Combine(work, "in")
             Assert.True(s.DownloadViaRebexSFTP(incoming, folder & "/out"), s.ErrorMessage)
             Assert.Equal("a,b", File.ReadAllText(Path.Combine(incoming, "order.csv")))
