@@ -742,7 +742,7 @@ Public Class clsDatabaseLogon
                     End If
                     If mblnWorkGroupFileRequired Then
                         mstrConnectString = mstrConnectString & _
-                                            "Jet OLEDBSystem database=" & _
+                                            "Jet OLEDB:System database=" & _
                                             mstrWorkgroupFile & _
                                             ";"
                     End If
