@@ -102,7 +102,7 @@ CREATE TABLE DSDBA.ACCOUNT_ITEMS (
     ACCOUNT varchar(40) NULL,
     ITEM_ID varchar(40) NULL,
     EFFECTIVE_FROM datetime NULL,
-    EFFECTIVE_TO varchar(255) NULL
+    EFFECTIVE_TO datetime NULL
 )
 GO
 

@@ -116,7 +116,7 @@ Public Class P6LookupsTests
         Assert.Equal("", clsTaltavelLookups.GetTaltavelStatusDescription(Logon(), "P6SI2", "P6X"))
     End Sub
 
-    ' J36: the account list price comes from the account's own price-list series only.
+    ' J36: the account list price comes from the account's own price-list series only; an account item price in force comes first.
     <Fact> Public Sub AccountListPriceUsesTheAccountsSeries()
         Exec("DELETE FROM DSDBA.PRICE_LIST_ITEMS WHERE ITEM_ID = 'P6PRICED'")
         Exec("DELETE FROM DSDBA.PRICE_LIST_HEADERS WHERE PRICE_LIST_ID IN (96001, 96002)")
@@ -130,6 +130,12 @@ Public Class P6LookupsTests
         Assert.Equal(8.0, clsTaltavelLookups.GetAccountListPrice(strDesc, Logon(), "P6PRICED", "GBP", "SL", "P6ACC"))
         Assert.Equal("Trade", strDesc)
         Assert.Equal(0.0, clsTaltavelLookups.GetAccountListPrice(strDesc, Logon(), "P6PRICED", "GBP", "SL", "P6NOACC"))
+        Exec("DELETE FROM DSDBA.ACCOUNT_ITEMS WHERE ACCOUNT = 'P6ACC'")
+        Exec("INSERT INTO DSDBA.ACCOUNT_ITEMS (LEDGER, ACCOUNT, ITEM_ID, ITEM_PRICE, EFFECTIVE_FROM, EFFECTIVE_TO) VALUES ('SL', 'P6ACC', 'P6PRICED', 7, '2020-01-01', NULL), " &
+             "('SL', 'P6ACC', 'P6AI2', 5, '2020-01-01', '2099-12-31'), ('SL', 'P6ACC', 'P6AI2', 9, '2021-01-01', '2022-12-31')")
+        Assert.Equal(7.0, clsTaltavelLookups.GetItemPrice(strDesc, Logon(), "P6PRICED", "SA", 0, "GBP", "SL", "P6ACC"))
+        Assert.Equal("AI", strDesc)
+        Assert.Equal(5.0, clsTaltavelLookups.GetItemPrice(strDesc, Logon(), "P6AI2", "SA", 0, "GBP", "SL", "P6ACC"))
     End Sub
 
     ' J42: a stock line is checked against its sub-location's stock (a plain slip: it was read as a batch).
