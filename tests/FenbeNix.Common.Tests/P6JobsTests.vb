@@ -43,7 +43,8 @@ Public Class P6JobsTests
         Assert.Equal("P6OR", CStr(cbo.SelectedValue))
     End Sub
 
-    ' J41/J55: the reports table row count, and the report picker with '<Select Report>' first (disabled when empty).
+    ' J41/J55: the reports table row count, and the report picker with '<Select Report>' first (disabled when empty);
+    ' the PCSDBA print types in use for a document type, a print file's path and the count by extension.
     <Fact> Public Sub ReportsPicker()
         Exec("DELETE FROM PCSDBA.EXCEL_REPORTS WHERE REPORT_SECTION = 'P6'")
         Dim cbo = OnForm(Of ComboBox)()
@@ -55,6 +56,13 @@ Public Class P6JobsTests
         Assert.Equal("XXX", CStr(cbo.SelectedValue))
         Assert.Equal(2, cbo.Items.Count)
         Assert.True(clsTaltavelLookups.ReportsTablePresentAndPopulated(Logon()) >= 1)
+        Exec("DELETE FROM PCSDBA.PRINT_TYPES WHERE DOCUMENT_TYPE = 'P6PT'")
+        Exec("INSERT INTO PCSDBA.PRINT_TYPES (SEQNO, COMPANY, DOCUMENT_TYPE, CURRENCY, UDO_FILENAME) VALUES (1, @p0, 'P6PT', 'N', 'INV.XLS'), (2, @p0, 'P6PT', 'Y', 'INV.RDLC')", Company)
+        Dim xls, ssrs, txt, word, other As Boolean
+        clsTaltavelLookups.GetPrintOptionsInUse(Logon(), "P6PT", xls, ssrs, txt, word, other)
+        Assert.Equal({True, True, False}, {xls, ssrs, txt})
+        Assert.Equal("INV.RDLC", clsTaltavelLookups.GetPrintFilePath(Logon(), "P6PT", 2, True))
+        Assert.Equal(1S, clsTaltavelLookups.CountPrintTypesForDocType(Logon(), "P6PT", "N", "XLS", True))
     End Sub
 
     ' J51: the item combo lists the module's active items after '<Select Item>' and returns the count (a plain slip: it returned 0).
