@@ -44,6 +44,7 @@ Public Class P6PopulateTests
     End Sub
 
     ' J48: a location combo lists the company's locations after '<Select Location>'; forced 'All' is selected by value.
+    ' Asked for standard batches, the batch combo lists the company's active ones after '<Select Batch>'.
     <Fact> Public Sub LocationComboSelectsAllLocationsWhenForced()
         Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = 'P6CO'")
         Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, GROUP_ITEM, PARENT_LOCATION, STATUS) VALUES ('P6CO', 'P6WH', 'Warehouse', 'Y', 'ROOT', 'A')")
@@ -55,6 +56,10 @@ Public Class P6PopulateTests
         Assert.Equal("ALL", CStr(cbo.SelectedValue))
         clsTaltavelPopulate.PopulateLocationCombo(dl, cbo, False)
         Assert.Equal("P6WH", CStr(cbo.SelectedValue))
+        Exec("DELETE FROM PCSDBA.M_STANDARD_BATCHES WHERE COMPANY = 'P6CO'")
+        Exec("INSERT INTO PCSDBA.M_STANDARD_BATCHES (COMPANY, BATCH_NO, ITEM_ID, STATUS) VALUES ('P6CO', 'SB2', 'P6X', 'A'), ('P6CO', 'SB1', 'P6Y', 'A'), ('P6CO', 'SB0', 'P6Y', 'I')")
+        clsTaltavelPopulate.PopulateBatchCombo(dl, "", True, "Batch", False, False, cbo, Nothing, "", False, "QC")
+        Assert.Equal({"<Select Batch>", "SB1", "SB2"}, Enumerable.Range(0, cbo.Items.Count).Select(Function(i) cbo.GetItemText(cbo.Items(i))).ToArray())
     End Sub
 
     ' Message masters: value MESSAGE_ID, text MESSAGE_NAME, sorted, filtered by type when asked.
