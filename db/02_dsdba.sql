@@ -498,7 +498,11 @@ GO
 CREATE TABLE DSDBA.DOCUMENT_COMMENTS (
     COMPANY varchar(10) NULL,
     DOCUMENT_NO varchar(30) NULL,
-    DOCUMENT_LABEL varchar(20) NULL
+    DOCUMENT_LABEL varchar(20) NULL,
+    COMMENT_TYPE varchar(255) NULL,
+    COMMENTS varchar(max) NULL,
+    COMMENT_DATE datetime NULL,
+    COMMENT_USER varchar(255) NULL
 )
 GO
 

@@ -159,6 +159,7 @@ Public Class P6PopulateTests
     End Sub
 
     ' J52: the document list is cleared and filled with the label's documents in the status; the count is returned.
+    ' The comments grid shows a document's (or a requirement's) comments by type, date, user and text.
     <Fact> Public Sub DocumentListShowsMatchingDocuments()
         Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS = 'P6S'")
         Exec("INSERT INTO DSDBA.DOC_STATUS (STATUS, DESCRIPTION) VALUES ('P6S', 'P6 open')")
@@ -179,6 +180,19 @@ Public Class P6PopulateTests
         Dim lb = OnForm(Of ListBox)()
         Assert.Equal(1, clsTaltavelPopulate.PopulateDocumentList(Logon(), False, "SO", "", "P6S", False, False, Nothing, Nothing, "", False, False, False, Nothing, lb, "P6DL902"))
         Assert.Equal("P6DL902 : P6DA : Doc Ltd : <none> : P6 open", CStr(lb.Items(0)))
+        Exec("DELETE FROM DSDBA.DOCUMENT_COMMENTS WHERE DOCUMENT_NO = 'P6DL901'")
+        Exec("INSERT INTO DSDBA.DOCUMENT_COMMENTS (COMPANY, DOCUMENT_NO, COMMENT_TYPE, COMMENTS, COMMENT_DATE, COMMENT_USER) VALUES " &
+             "(@p0, 'P6DL901', 'D', 'Call first', '2026-03-11 09:30', 'P6U'), (@p0, 'P6DL901', 'R', 'Chased', '2026-03-12 10:00', 'P6U')", Company)
+        Exec("DELETE FROM PCSDBA.D_REQUIREMENT_COMMENTS WHERE REQUIREMENT_ID = 96052")
+        Exec("INSERT INTO PCSDBA.D_REQUIREMENT_COMMENTS (COMPANY, REQUIREMENT_ID, COMMENT_TYPE, COMMENTS) VALUES (@p0, 96052, 'F', 'Fit rear')", Company)
+        Dim dgv = OnForm(Of DataGridView)()
+        dgv.AllowUserToAddRows = False
+        For c As Integer = 0 To 3 : dgv.Columns.Add("c" & c, "c" & c) : Next
+        Dim rows = Function() dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(x) CStr(x.Value)))).OrderBy(Function(x) x).ToArray()
+        clsTaltavelPopulate.PopulateCommentsGrid(Logon(), dgv, False, False, "", "", 0, 0, "P6DL901")
+        Assert.Equal({"Debt Recovery|12/03/2026 10:00|P6U|Chased", "General Comment|11/03/2026 09:30|P6U|Call first"}, rows())
+        clsTaltavelPopulate.PopulateCommentsGrid(Logon(), dgv, False, True, "", "", 0, 96052, "")
+        Assert.Equal({"Fitter's comments|||Fit rear"}, rows())
     End Sub
 
     ' J53: the account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
