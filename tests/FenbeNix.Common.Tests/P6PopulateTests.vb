@@ -196,6 +196,7 @@ Public Class P6PopulateTests
     End Sub
 
     ' J53: the account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
+    ' Its unpaid items show their performance date; one past the chase days is coloured salmon.
     <Fact> Public Sub TurnoverListNetsCreditsAgainstInvoices()
         Dim dl = Logon()
         dl.CompanyCode = "P6TO"
@@ -213,6 +214,17 @@ Public Class P6PopulateTests
         Assert.Equal("70.00", lv.Items(0).SubItems(1).Text)
         Assert.Equal(0, clsTaltavelPopulate.PopulateTurnoverList(dl, lv, "SL", "P6TA", "PU"))
         Assert.Equal(0, lv.Items.Count)
+        Exec("DELETE FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P6TO'")
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'SL' AND ACCOUNT = 'P6TA'")
+        Exec("DELETE FROM PCSDBA.D_DOCUMENT_ITEM_PACKAGE_DETAILS WHERE COMPANY = 'P6TO'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE) VALUES ('SL', 'P6TA', 'Turnover Ltd')")
+        Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, LEDGER, ACCOUNT, DOCTYPE, DOCNUM, DOCDATE, VALUE, DOCCURRENCY, DETAILSTATUS) VALUES " &
+             "('P6TO', 'SL', 'P6TA', 'SI', '1', '2026-03-10', 100, 'GBP', 'O'), ('P6TO', 'SL', 'P6TA', 'SI', '2', '2026-03-11', 50, 'GBP', 'O')")
+        Exec("INSERT INTO PCSDBA.D_DOCUMENT_ITEM_PACKAGE_DETAILS (COMPANY, DOCUMENT_NO, PERFORMANCE_DATE) VALUES ('P6TO', 'SI1', @p0), ('P6TO', 'SI2', @p1)", Date.Today.AddDays(-30), Date.Today)
+        Assert.Equal(2, clsTaltavelPopulate.PopulateUnpaidsListView(dl, lv, "SL", "P6TA", "", "GBP", "Doc", Nothing, True, 14))
+        Assert.Equal({"SI1", "SI2"}, lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        Assert.Equal(Date.Today.ToString("dd/MM/yyyy"), lv.Items(1).SubItems(8).Text)
+        Assert.Equal({Drawing.Color.Salmon, lv.BackColor}, {lv.Items(0).BackColor, lv.Items(1).BackColor})
     End Sub
 
     ' J54: weekly cells become running balances of stock, demand and supply; the first week below zero is orange.
