@@ -203,6 +203,7 @@ Public Class P6JobsTests
     End Sub
 
     ' J59: the period value of each stock item is its stock in SKU units times the average price; a rerun replaces it.
+    ' A stock take on a document sets its items' stock-take date.
     <Fact> Public Sub StockPeriodValueFromBalances()
         Dim dl = Logon()
         dl.CompanyCode = "P6SV"
@@ -219,6 +220,10 @@ Public Class P6JobsTests
         Assert.Equal(2, clsTaltavelUpdates.UpdateStockPeriodValue(dl, "2026:03"))
         Dim t = Table("SELECT ITEM_ID, VALUE FROM DSDBA.STOCK_PERIOD_VALUE WHERE COMPANY = 'P6SV' AND YEARCODE = '2026' AND PERIOD = '03' ORDER BY ITEM_ID")
         Assert.Equal({18.0, 10.0}, t.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("VALUE"))).ToArray())
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P6SVST'")
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, STATUS) VALUES ('P6SV', 'P6SVST', 'P6SVI', 1, 'A'), ('P6SV', 'P6SVST', 'P6SVJ', 2, 'A')")
+        Assert.True(clsTaltavelUpdates.SetStockTakeDateOnItems(dl, "P6SVST", New Date(2026, 3, 31)))
+        Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.ITEMS WHERE COMPANY = 'P6SV' AND LAST_STOCKTAKE = @p0", New Date(2026, 3, 31))))
     End Sub
 
     ' J38: a nominal or account is in use only once something refers to it; the ledger's posting nominal wins
