@@ -176,8 +176,8 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J137_ContactTypes_RenameSaved_SystemAndUsedTypesKept_UnusedDeleted()
-        Exec("DELETE FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID BETWEEN 9901 AND 9904")
+    Public Sub J137_ContactTypes_RenameAndNewSaved_SystemAndUsedTypesKept_UnusedDeleted()
+        Exec("DELETE FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID BETWEEN 9901 AND 9904 OR CONTACT_TYPE_NAME = 'P9 Phone'")
         Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'P9BQ1'")
         Exec("INSERT INTO PCSDBA.M_CONTACT_TYPES (CONTACT_TYPE_ID, CONTACT_TYPE_NAME, STATUS) VALUES (9901, 'P9 Email', 'A')")
         Exec("INSERT INTO PCSDBA.M_CONTACT_TYPES (CONTACT_TYPE_ID, CONTACT_TYPE_NAME, STATUS) VALUES (9902, 'P9 System', 'S')")
@@ -194,6 +194,8 @@ Public Class P9FormsTests2
                     grid.CurrentCell = rowOf(9901).Cells(1)
                     grid.CurrentCell.Value = "P9 E-mail"
                     grid.CurrentCell = rowOf(9904).Cells(1)
+                    grid.AllowUserToAddRows = False
+                    GridTable(grid).Rows.Add(DBNull.Value, "P9 Phone", "A")
                     AnswerMessageBoxes(f, DialogResult.Yes, messages)
                     Ctl(Of Button)(f, "btnUpdate").PerformClick()
                     Assert.Equal("P9 E-mail", CStr(rowOf(9901).Cells(1).Value))
@@ -210,6 +212,7 @@ Public Class P9FormsTests2
         Assert.Equal("P9 E-mail", CStr(Scalar("SELECT CONTACT_TYPE_NAME FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID = 9901")))
         Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID IN (9902, 9903)")))
         Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID = 9904")))
+        Assert.True(CInt(Scalar("SELECT CONTACT_TYPE_ID FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_NAME = 'P9 Phone'")) > 9904)
         Assert.Contains(messages, Function(m) m.Contains("can't delete system contact types"))
         Assert.Contains(messages, Function(m) m.Contains("it has been used"))
     End Sub
