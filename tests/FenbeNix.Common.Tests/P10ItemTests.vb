@@ -74,7 +74,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J172_DynamicItem_SpecialBomComponents()
+    Public Sub J172_DynamicItem_SpecialBomAndRuleBuiltComponents()
         MakeLocations()
         MakeStockItem("TSPC1", "Steel hinge", 40, 10, 2.5, 0.2)
         Exec("DELETE FROM DSDBA.COMPONENT_TYPES WHERE COMPONENT_ID = 'TCH'")
@@ -93,6 +93,31 @@ Public Class P10ItemTests
         Assert.Equal("Steel hinge", row("ITEM_DESC"))
         Assert.Equal("Hinges", row("COMP_DESC"))
         Assert.Equal(30.0, CDbl(row("FREE_ON_SITE")), 2)
+
+        ' Built by rule TR3: component 91 is its static stem plus element 3, component 92 the type's extra value plus element 3.
+        For Each t In {"GENERATION_RULES", "GENRULE_CONDITIONS", "GENRULE_COMPONENTS"}
+            Exec("DELETE FROM DSDBA." & t & " WHERE RULE_ID = 'TR3'")
+        Next
+        Exec("DELETE FROM DSDBA.ITEM_COMPONENTS WHERE COMPANY = @p0 AND ITEM_TYPE = 'TGE'", Company)
+        Exec("DELETE FROM DSDBA.COMPONENT_TYPES WHERE COMPONENT_ID IN ('91', '92')")
+        Exec("DELETE FROM DSDBA.EXTRA_VALUES WHERE EXTRA_VALUE_TYPE = 'TEV'")
+        Exec("DELETE FROM DSDBA.EXTRA_VALUE_TYPES WHERE EXTRA_VALUE_TYPE = 'TEV'")
+        Exec("INSERT INTO DSDBA.GENERATION_RULES (RULE_ID, COMPANY, RULE_SEQ, STATUS, DESCRIPTION) VALUES ('TR3', @p0, 3, 'A', 'Rule TR3')", Company)
+        Exec("INSERT INTO DSDBA.GENRULE_CONDITIONS (RULE_ID, CONDITION_ID, COMPANY, CONDITION_SEQ, CONDITION_TYPE, OPERATOR, CONDITION, LOGICAL) VALUES ('TR3', '1', @p0, 1, 'G', '=', 'TGE', 'A')", Company)
+        Exec("INSERT INTO DSDBA.GENRULE_COMPONENTS (RULE_ID, COMPONENT_ID, SECTION_SEQ, SECTION_TYPE, ELEMENT_TYPE, EXTRA_VALUE_TYPE, COMPANY) VALUES " &
+             "('TR3', '91', 1, 'S', NULL, NULL, @p0), ('TR3', '91', 2, 'E', '3', NULL, @p0), ('TR3', '92', 1, 'X', NULL, 'TEV', @p0), ('TR3', '92', 2, 'E', '3', NULL, @p0)", Company)
+        Exec("INSERT INTO DSDBA.ITEM_COMPONENTS (COMPANY, ITEM_TYPE, COMPONENT_ID, SEQNO, STEM_VALUE, QUANTITY) VALUES (@p0, 'TGE', '91', 1, 'TST', 2), (@p0, 'TGE', '92', 1, '', 1)", Company)
+        Exec("INSERT INTO DSDBA.COMPONENT_TYPES (COMPONENT_ID, COMPANY, DESCRIPTION, STATUS, DISPLAY_SEQ) VALUES ('91', @p0, 'Stems', 'A', 2), ('92', @p0, 'Sizes', 'A', 3)", Company)
+        Exec("INSERT INTO DSDBA.EXTRA_VALUE_TYPES (ELEMENT_TYPE, EXTRA_VALUE_TYPE, COMPANY, STATUS) VALUES (0, 'TEV', @p0, 'A')", Company)
+        Exec("INSERT INTO DSDBA.EXTRA_VALUES (ELEMENT_TYPE, EXTRA_VALUE_TYPE, ELEMENT_VALUE, COMPANY, EXTRA_VALUE) VALUES (0, 'TEV', 'TGE', @p0, 'TSV')", Company)
+        MakeStockItem("TST-X", "Stem X", 20, 5, 1, 0.1)
+        MakeStockItem("TSV-X", "Size X", 8, 0, 1, 0.1)
+        Dim ruleItem As New clsDynamicItem("N") With {.ConnectString = dl.ConnectString, .Company = Company, .SeparatorItem = "-", .SeparatorDesc = " "}
+        Assert.True(ruleItem.InitialiseFromDynamicID("TGE-X"))
+        Assert.Equal("TR3", ruleItem.RuleID)
+        Assert.True(ruleItem.GetItemComponents())
+        Assert.Equal(0, ruleItem.ComponentStatus)
+        Assert.Equal({"TST-X|15|A", "TSV-X|8|A"}, ruleItem.ItemComponents.Rows.Cast(Of DataRow).Select(Function(x) x("ITEM_ID") & "|" & x("FREE_ON_SITE") & "|" & x("STATUS")).ToArray())
     End Sub
 
     <Fact>
