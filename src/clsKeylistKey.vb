@@ -203,9 +203,7 @@ Public Class clsKeylistKey
                     mstrKeylisttext = drLookup("KEYLISTTEXT")
                 End If
 
-                ' ID, ParentNodeID and Folder are loaded only in MELRETIX mode. A NULL FOLDER raises an
-                ' error that is caught below, and Retrieve then returns False although the other
-                ' fields are already set.
+                ' ID, ParentNodeID and Folder are loaded only in MELRETIX mode.
                 If mblnMELRETIX = True Then
                     mintID = drLookup("ID")
                     If drLookup.IsNull("PARENT_NODE_ID") = False Then

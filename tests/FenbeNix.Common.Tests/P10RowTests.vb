@@ -141,7 +141,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J194_KeylistAndKey_IdFilledInMelretixMode()
+    Public Sub J194_KeylistAndKey_IdFilledAndFoundByIdInMelretixMode()
         Exec("DELETE FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'TKL'")
         Exec("DELETE FROM SQSDBA.M_KEYLIST WHERE KEYLIST = 'TKL'")
         Dim l As New clsKeylist With {.ConnectString = dl.ConnectString, .Keylist = "TKL", .Title = "Regions"}
@@ -149,6 +149,11 @@ Public Class P10RowTests
         Dim k As New clsKeylistKey With {.ConnectString = dl.ConnectString, .MELRETIX = True, .Keylist = "TKL", .Keylistkey = "NORTH", .Title = "North"}
         Assert.Equal("NORTH", k.Save())
         Assert.True(k.ID > 0)
+        Dim k2 As New clsKeylistKey With {.ConnectString = dl.ConnectString, .MELRETIX = True, .Keylist = "TKL", .Keylistkey = "SOUTH", .Title = "South"}
+        Assert.Equal("SOUTH", k2.Save())
+        Dim byId As New clsKeylistKey With {.ConnectString = dl.ConnectString, .MELRETIX = True, .ID = k.ID}
+        Assert.True(byId.Retrieve(), byId.ErrorMessage)
+        Assert.Equal("NORTH", byId.Keylistkey)
         Dim r As New clsKeylistKey With {.ConnectString = dl.ConnectString, .Keylist = "TKL", .Keylistkey = "NORTH"}
         Assert.True(r.Retrieve())
         Assert.Equal("North", r.Title)
