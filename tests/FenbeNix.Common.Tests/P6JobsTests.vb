@@ -43,7 +43,8 @@ Public Class P6JobsTests
         Assert.Equal("P6OR", CStr(cbo.SelectedValue))
     End Sub
 
-    ' J41/J55: the reports table row count, and the report picker with '<Select Report>' first (disabled when empty).
+    ' J41/J55: the reports table row count, and the report picker with '<Select Report>' first (disabled when empty);
+    ' the PCSDBA print types in use for a document type, a print file's path and the count by extension.
     <Fact> Public Sub ReportsPicker()
         Exec("DELETE FROM PCSDBA.EXCEL_REPORTS WHERE REPORT_SECTION = 'P6'")
         Dim cbo = OnForm(Of ComboBox)()
@@ -55,6 +56,13 @@ Public Class P6JobsTests
         Assert.Equal("XXX", CStr(cbo.SelectedValue))
         Assert.Equal(2, cbo.Items.Count)
         Assert.True(clsTaltavelLookups.ReportsTablePresentAndPopulated(Logon()) >= 1)
+        Exec("DELETE FROM PCSDBA.PRINT_TYPES WHERE DOCUMENT_TYPE = 'P6PT'")
+        Exec("INSERT INTO PCSDBA.PRINT_TYPES (SEQNO, COMPANY, DOCUMENT_TYPE, CURRENCY, UDO_FILENAME) VALUES (1, @p0, 'P6PT', 'N', 'INV.XLS'), (2, @p0, 'P6PT', 'Y', 'INV.RDLC')", Company)
+        Dim xls, ssrs, txt, word, other As Boolean
+        clsTaltavelLookups.GetPrintOptionsInUse(Logon(), "P6PT", xls, ssrs, txt, word, other)
+        Assert.Equal({True, True, False}, {xls, ssrs, txt})
+        Assert.Equal("INV.RDLC", clsTaltavelLookups.GetPrintFilePath(Logon(), "P6PT", 2, True))
+        Assert.Equal(1S, clsTaltavelLookups.CountPrintTypesForDocType(Logon(), "P6PT", "N", "XLS", True))
     End Sub
 
     ' J51: the item combo lists the module's active items after '<Select Item>' and returns the count (a plain slip: it returned 0).
@@ -195,6 +203,7 @@ Public Class P6JobsTests
     End Sub
 
     ' J59: the period value of each stock item is its stock in SKU units times the average price; a rerun replaces it.
+    ' A stock take on a document sets its items' stock-take date.
     <Fact> Public Sub StockPeriodValueFromBalances()
         Dim dl = Logon()
         dl.CompanyCode = "P6SV"
@@ -211,6 +220,10 @@ Public Class P6JobsTests
         Assert.Equal(2, clsTaltavelUpdates.UpdateStockPeriodValue(dl, "2026:03"))
         Dim t = Table("SELECT ITEM_ID, VALUE FROM DSDBA.STOCK_PERIOD_VALUE WHERE COMPANY = 'P6SV' AND YEARCODE = '2026' AND PERIOD = '03' ORDER BY ITEM_ID")
         Assert.Equal({18.0, 10.0}, t.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("VALUE"))).ToArray())
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P6SVST'")
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, STATUS) VALUES ('P6SV', 'P6SVST', 'P6SVI', 1, 'A'), ('P6SV', 'P6SVST', 'P6SVJ', 2, 'A')")
+        Assert.True(clsTaltavelUpdates.SetStockTakeDateOnItems(dl, "P6SVST", New Date(2026, 3, 31)))
+        Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.ITEMS WHERE COMPANY = 'P6SV' AND LAST_STOCKTAKE = @p0", New Date(2026, 3, 31))))
     End Sub
 
     ' J38: a nominal or account is in use only once something refers to it; the ledger's posting nominal wins

@@ -44,6 +44,7 @@ Public Class P6PopulateTests
     End Sub
 
     ' J48: a location combo lists the company's locations after '<Select Location>'; forced 'All' is selected by value.
+    ' Asked for standard batches, the batch combo lists the company's active ones after '<Select Batch>'.
     <Fact> Public Sub LocationComboSelectsAllLocationsWhenForced()
         Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = 'P6CO'")
         Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, GROUP_ITEM, PARENT_LOCATION, STATUS) VALUES ('P6CO', 'P6WH', 'Warehouse', 'Y', 'ROOT', 'A')")
@@ -55,6 +56,10 @@ Public Class P6PopulateTests
         Assert.Equal("ALL", CStr(cbo.SelectedValue))
         clsTaltavelPopulate.PopulateLocationCombo(dl, cbo, False)
         Assert.Equal("P6WH", CStr(cbo.SelectedValue))
+        Exec("DELETE FROM PCSDBA.M_STANDARD_BATCHES WHERE COMPANY = 'P6CO'")
+        Exec("INSERT INTO PCSDBA.M_STANDARD_BATCHES (COMPANY, BATCH_NO, ITEM_ID, STATUS) VALUES ('P6CO', 'SB2', 'P6X', 'A'), ('P6CO', 'SB1', 'P6Y', 'A'), ('P6CO', 'SB0', 'P6Y', 'I')")
+        clsTaltavelPopulate.PopulateBatchCombo(dl, "", True, "Batch", False, False, cbo, Nothing, "", False, "QC")
+        Assert.Equal({"<Select Batch>", "SB1", "SB2"}, Enumerable.Range(0, cbo.Items.Count).Select(Function(i) cbo.GetItemText(cbo.Items(i))).ToArray())
     End Sub
 
     ' Message masters: value MESSAGE_ID, text MESSAGE_NAME, sorted, filtered by type when asked.
@@ -154,6 +159,7 @@ Public Class P6PopulateTests
     End Sub
 
     ' J52: the document list is cleared and filled with the label's documents in the status; the count is returned.
+    ' The comments grid shows a document's (or a requirement's) comments by type, date, user and text.
     <Fact> Public Sub DocumentListShowsMatchingDocuments()
         Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS = 'P6S'")
         Exec("INSERT INTO DSDBA.DOC_STATUS (STATUS, DESCRIPTION) VALUES ('P6S', 'P6 open')")
@@ -174,9 +180,23 @@ Public Class P6PopulateTests
         Dim lb = OnForm(Of ListBox)()
         Assert.Equal(1, clsTaltavelPopulate.PopulateDocumentList(Logon(), False, "SO", "", "P6S", False, False, Nothing, Nothing, "", False, False, False, Nothing, lb, "P6DL902"))
         Assert.Equal("P6DL902 : P6DA : Doc Ltd : <none> : P6 open", CStr(lb.Items(0)))
+        Exec("DELETE FROM DSDBA.DOCUMENT_COMMENTS WHERE DOCUMENT_NO = 'P6DL901'")
+        Exec("INSERT INTO DSDBA.DOCUMENT_COMMENTS (COMPANY, DOCUMENT_NO, COMMENT_TYPE, COMMENTS, COMMENT_DATE, COMMENT_USER) VALUES " &
+             "(@p0, 'P6DL901', 'D', 'Call first', '2026-03-11 09:30', 'P6U'), (@p0, 'P6DL901', 'R', 'Chased', '2026-03-12 10:00', 'P6U')", Company)
+        Exec("DELETE FROM PCSDBA.D_REQUIREMENT_COMMENTS WHERE REQUIREMENT_ID = 96052")
+        Exec("INSERT INTO PCSDBA.D_REQUIREMENT_COMMENTS (COMPANY, REQUIREMENT_ID, COMMENT_TYPE, COMMENTS) VALUES (@p0, 96052, 'F', 'Fit rear')", Company)
+        Dim dgv = OnForm(Of DataGridView)()
+        dgv.AllowUserToAddRows = False
+        For c As Integer = 0 To 3 : dgv.Columns.Add("c" & c, "c" & c) : Next
+        Dim rows = Function() dgv.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(x) CStr(x.Value)))).OrderBy(Function(x) x).ToArray()
+        clsTaltavelPopulate.PopulateCommentsGrid(Logon(), dgv, False, False, "", "", 0, 0, "P6DL901")
+        Assert.Equal({"Debt Recovery|12/03/2026 10:00|P6U|Chased", "General Comment|11/03/2026 09:30|P6U|Call first"}, rows())
+        clsTaltavelPopulate.PopulateCommentsGrid(Logon(), dgv, False, True, "", "", 0, 96052, "")
+        Assert.Equal({"Fitter's comments|||Fit rear"}, rows())
     End Sub
 
     ' J53: the account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
+    ' Its unpaid items show their performance date; one past the chase days is coloured salmon.
     <Fact> Public Sub TurnoverListNetsCreditsAgainstInvoices()
         Dim dl = Logon()
         dl.CompanyCode = "P6TO"
@@ -194,6 +214,17 @@ Public Class P6PopulateTests
         Assert.Equal("70.00", lv.Items(0).SubItems(1).Text)
         Assert.Equal(0, clsTaltavelPopulate.PopulateTurnoverList(dl, lv, "SL", "P6TA", "PU"))
         Assert.Equal(0, lv.Items.Count)
+        Exec("DELETE FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P6TO'")
+        Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'SL' AND ACCOUNT = 'P6TA'")
+        Exec("DELETE FROM PCSDBA.D_DOCUMENT_ITEM_PACKAGE_DETAILS WHERE COMPANY = 'P6TO'")
+        Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE) VALUES ('SL', 'P6TA', 'Turnover Ltd')")
+        Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, LEDGER, ACCOUNT, DOCTYPE, DOCNUM, DOCDATE, VALUE, DOCCURRENCY, DETAILSTATUS) VALUES " &
+             "('P6TO', 'SL', 'P6TA', 'SI', '1', '2026-03-10', 100, 'GBP', 'O'), ('P6TO', 'SL', 'P6TA', 'SI', '2', '2026-03-11', 50, 'GBP', 'O')")
+        Exec("INSERT INTO PCSDBA.D_DOCUMENT_ITEM_PACKAGE_DETAILS (COMPANY, DOCUMENT_NO, PERFORMANCE_DATE) VALUES ('P6TO', 'SI1', @p0), ('P6TO', 'SI2', @p1)", Date.Today.AddDays(-30), Date.Today)
+        Assert.Equal(2, clsTaltavelPopulate.PopulateUnpaidsListView(dl, lv, "SL", "P6TA", "", "GBP", "Doc", Nothing, True, 14))
+        Assert.Equal({"SI1", "SI2"}, lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+        Assert.Equal(Date.Today.ToString("dd/MM/yyyy"), lv.Items(1).SubItems(8).Text)
+        Assert.Equal({Drawing.Color.Salmon, lv.BackColor}, {lv.Items(0).BackColor, lv.Items(1).BackColor})
     End Sub
 
     ' J54: weekly cells become running balances of stock, demand and supply; the first week below zero is orange.
