@@ -1,6 +1,7 @@
 ' Stand-in for Microsoft SQL Server (not the real product): entry point.
 '   SqlServerStandIn [serve] [--port N] [--pg "Host=...;Port=...;Username=...;Password=..."]
 '   SqlServerStandIn setup [--port N] [--database NAME] [--scripts DIR]
+'   SqlServerStandIn load [--port N] [--database NAME] --scripts FILE   (one more script into the database as it is)
 ' Settings not given on the command line come from FNX_SQL_PORT (14330), FNX_SQL_DATABASE (FNXTEST),
 ' FNX_PG_CONNECTION, or FNX_PG_HOST (127.0.0.1) / FNX_PG_PORT (55432) / FNX_PG_USER (postgres) / FNX_PG_PASSWORD.
 Imports System.Data.SqlClient
@@ -34,10 +35,10 @@ Public Module Program
                 Dim server As New TdsServer(port, pg)
                 server.Run()
                 Return 0
-            Case "setup"
-                Return RunSetup(port, Setting(opts, "database", "FNX_SQL_DATABASE", "FNXTEST"), Setting(opts, "scripts", "FNX_SQL_SCRIPTS", Nothing))
+            Case "setup", "load"
+                Return RunSetup(port, Setting(opts, "database", "FNX_SQL_DATABASE", "FNXTEST"), Setting(opts, "scripts", "FNX_SQL_SCRIPTS", Nothing), verb = "load")
             Case Else
-                Console.Error.WriteLine("usage: SqlServerStandIn [serve|setup] [--port N] [--pg CONN] [--database NAME] [--scripts DIR]")
+                Console.Error.WriteLine("usage: SqlServerStandIn [serve|setup|load] [--port N] [--pg CONN] [--database NAME] [--scripts DIR]")
                 Return 2
         End Select
     End Function
@@ -52,32 +53,34 @@ Public Module Program
         Return Env(envName, def)
     End Function
 
-    ''' <summary>As a SQL client: makes the database NAME empty, then runs db/*.sql in name order, batch by batch (GO lines).</summary>
-    Private Function RunSetup(port As Integer, database As String, scripts As String) As Integer
+    ''' <summary>As a SQL client: makes the database NAME empty (not when blnLoad), then runs db/*.sql (or the one file) in name order, batch by batch (GO lines).</summary>
+    Private Function RunSetup(port As Integer, database As String, scripts As String, blnLoad As Boolean) As Integer
         Dim server = "Data Source=127.0.0.1," & port & ";User Id=sa;Password=x;Pooling=false;Connect Timeout=30"
-        Try
-            Using cn As New SqlConnection(server & ";Initial Catalog=master")
-                cn.Open()
-                Try
-                    Exec(cn, "DROP DATABASE IF EXISTS [" & database & "]")
-                Catch ex As SqlException
+        If Not blnLoad Then
+            Try
+                Using cn As New SqlConnection(server & ";Initial Catalog=master")
+                    cn.Open()
                     Try
-                        Exec(cn, "DROP DATABASE [" & database & "]")
-                    Catch
+                        Exec(cn, "DROP DATABASE IF EXISTS [" & database & "]")
+                    Catch ex As SqlException
+                        Try
+                            Exec(cn, "DROP DATABASE [" & database & "]")
+                        Catch
+                        End Try
                     End Try
-                End Try
-                Exec(cn, "CREATE DATABASE [" & database & "]")
-            End Using
-        Catch ex As Exception
-            Console.Error.WriteLine("setup: cannot create database {0}: {1}", database, ex.Message)
-            Return 1
-        End Try
-        Console.WriteLine("setup: database {0} created (empty)", database)
-        If String.IsNullOrEmpty(scripts) OrElse Not Directory.Exists(scripts) Then
+                    Exec(cn, "CREATE DATABASE [" & database & "]")
+                End Using
+            Catch ex As Exception
+                Console.Error.WriteLine("setup: cannot create database {0}: {1}", database, ex.Message)
+                Return 1
+            End Try
+            Console.WriteLine("setup: database {0} created (empty)", database)
+        End If
+        If String.IsNullOrEmpty(scripts) OrElse Not (Directory.Exists(scripts) OrElse File.Exists(scripts)) Then
             Console.WriteLine("setup: no scripts folder{0}; nothing more to run", If(String.IsNullOrEmpty(scripts), "", " " & scripts))
             Return 0
         End If
-        Dim files = Directory.GetFiles(scripts, "*.sql").OrderBy(Function(f) Path.GetFileName(f), StringComparer.Ordinal).ToList()
+        Dim files = If(File.Exists(scripts), {scripts}, Directory.GetFiles(scripts, "*.sql")).OrderBy(Function(f) Path.GetFileName(f), StringComparer.Ordinal).ToList()
         Using cn As New SqlConnection(server & ";Initial Catalog=" & database)
             cn.Open()
             For Each f In files
