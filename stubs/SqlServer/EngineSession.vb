@@ -95,7 +95,11 @@ Partial Public Class EngineSession
         Me.userName = If(String.IsNullOrEmpty(userName), "sa", userName)
         If String.IsNullOrEmpty(database) Then database = "master"
         initialDatabase = database
-        OpenDatabase(database, True)
+        Try
+            OpenDatabase(database, False)
+        Catch ex As TSqlException When ex.Number = 911
+            Throw New TSqlException("Cannot open database """ & database & """ requested by the login. The login failed.", 4060)
+        End Try
     End Sub
 
     ' ------------------------------------------------------------------ connections

@@ -239,7 +239,7 @@ Friend Class TdsConnection
         Catch ex As Exception
             Dim number = If(TypeOf ex Is TSqlException, DirectCast(ex, TSqlException).Number, 4060)
             If number = 50000 Then number = 4060
-            WriteError(b, number, String.Format("Cannot open database ""{0}"" requested by the login. The login failed. ({1})", database, ex.Message), "", 11)
+            WriteError(b, number, If(number = 4060 AndAlso ex.Message.StartsWith("Cannot open database"), ex.Message, String.Format("Cannot open database ""{0}"" requested by the login. The login failed. ({1})", database, ex.Message)), "", 11)
             WriteDone(b, TOK_DONE, DONE_ERROR, 0, 0)
             Send(b)
             Console.Error.WriteLine("[spid {0}] login to {1} failed: {2}", _spid, database, ex.Message)

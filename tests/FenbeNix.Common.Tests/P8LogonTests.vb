@@ -110,6 +110,8 @@ Public Class P8LogonTests
                 Assert.Equal(0S, again.Connect(True))
                 Assert.Equal("T8B", again.CompanyCode)
                 Assert.Equal("TC8", again.HomeCurrency)
+                ' a database that the server does not have is refused
+                Assert.Equal(22S, SilentLogon("P8NODB86").Connect(True))
             End Sub)
     End Sub
 
