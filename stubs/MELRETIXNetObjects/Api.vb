@@ -1,6 +1,8 @@
 ' Stand-in for the MELRETIX ledger's .NET API (MELRETIXNetObjects): the logon object that posts data
-' items. The ledger cannot be had, so the items a program keeps with UpdateData live in memory for the
-' life of the process, where DataItem finds them again by their keys.
+' items. The ledger program cannot be had, so UpdateData writes a document's header, lines and line user
+' fields into the ledger's tables (SQSDBA.M_DOCUMENT, D_DETAILS, D_DETAIL_USERFIELDS: only the columns
+' FenbeNix.Common reads back) of the database that Initialise names, where DataItem finds it again; other
+' items live in memory for the life of the process, where DataItem finds them again by their keys.
 Namespace MELRETIXNetObjects
 
     Public Interface IPSFNetAPI
@@ -53,11 +55,12 @@ Namespace MELRETIXNetObjects
     Public Class MELRETIXNetAPI
         Implements IPSFNetAPI
 
-        ' What the ledger holds, for every logon of the process: company|type|key1|key2 -> item.
+        ' What the ledger holds but documents, for every logon of the process: company|type|key1|key2 -> item.
         Private Shared ReadOnly mdicKept As New Dictionary(Of String, PSFNetDataItem)(StringComparer.OrdinalIgnoreCase)
         Private Shared ReadOnly mobjLock As New Object
 
         Private mstrCompany As String = ""
+        Private mstrConnect As String = ""
         Private mblnLoggedOn As Boolean
         Private ReadOnly mcOptions As New MELRETIXOpts_Documents
         Private ReadOnly mcErrors As New MELRETIXErrors
@@ -89,6 +92,7 @@ Namespace MELRETIXNetObjects
                 End If
             Next
             mstrCompany = strCompany
+            mstrConnect = New SqlConnectionStringBuilder With {.DataSource = strServer, .InitialCatalog = strDatabase, .UserID = strUser, .Password = strPassword}.ConnectionString
             mblnLoggedOn = True
             Return True
         End Function
@@ -104,7 +108,10 @@ Namespace MELRETIXNetObjects
         Public Function DataItem(ByVal DataType As DataTypes, ByVal Key1 As Object, ByVal Key2 As Object, ByVal Key3 As Object, ByVal Key4 As Object) As IPSFNetDataItem Implements IPSFNetAPI.DataItem
             SyncLock mobjLock
                 Dim objKept As PSFNetDataItem = Nothing
-                If mdicKept.TryGetValue(KeyOf(DataType, Key1, Key2), objKept) Then
+                If DataType = DataTypes.DOCUMENT_HEADER Then
+                    objKept = ReadDocument(Key1, Key2)
+                    If objKept IsNot Nothing Then Return objKept
+                ElseIf mdicKept.TryGetValue(KeyOf(DataType, Key1, Key2), objKept) Then
                     Return objKept.Copy()
                 End If
             End SyncLock
@@ -116,8 +123,9 @@ Namespace MELRETIXNetObjects
         End Function
 
         ''' <summary>
-        ''' Keeps a new or changed item (a document header with its lines), numbering a new document
-        ''' from the last kept number of its type, or marks a kept item deleted.
+        ''' Writes a new or changed document (header, lines, line user fields) to the ledger's tables,
+        ''' numbering a new document from the last number of its type, or removes a document marked
+        ''' deleted; keeps any other item, or marks a kept one deleted.
         ''' </summary>
         Public Function UpdateData(ByVal Item As IPSFNetDataItem) As MELRETIXBusinessObjectBase.StatusUpdateResult Implements IPSFNetAPI.UpdateData
             mcErrors.Clear()
@@ -133,9 +141,12 @@ Namespace MELRETIXNetObjects
                         mcErrors.Add("The document type is missing.")
                         Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Failed
                     End If
-                    If Val(If(objItem.Value("DOCNUM"), 0)) = 0 Then
-                        objItem.SetValue("DOCNUM", NextDocumentNumber(CStr(objItem.Value("DOCTYPE"))))
-                    End If
+                    Try
+                        Return WriteDocument(objItem)
+                    Catch ex As Exception
+                        mcErrors.Add(ex.Message)
+                        Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Failed
+                    End Try
                 ElseIf CStr(If(objItem.Value(strKeys(0)), "")) = "" OrElse CStr(If(objItem.Value(strKeys(1)), "")) = "" Then
                     mcErrors.Add("The keys " & strKeys(0) & " and " & strKeys(1) & " are needed.")
                     Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Failed
@@ -151,15 +162,88 @@ Namespace MELRETIXNetObjects
             Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success
         End Function
 
-        Private Function NextDocumentNumber(ByVal strDocType As String) As Integer
-            Dim intLast As Integer = 0
-            Dim strPrefix = KeyOf(DataTypes.DOCUMENT_HEADER, strDocType, "")
-            For Each kv In mdicKept
-                If kv.Key.StartsWith(strPrefix, StringComparison.OrdinalIgnoreCase) Then
-                    intLast = Math.Max(intLast, CInt(Val(kv.Value.Value("DOCNUM"))))
+        ' Item fields of a document line and the SQSDBA.D_DETAILS columns that hold them.
+        Private Shared ReadOnly mstrLineFields As String() = {"NOMINAL", "ACCOUNT", "DESCRIPTION", "VALUE_HOME", "VALUE_USER", "TAX", "UF1", "UF2", "UF3"}
+        Private Shared ReadOnly mstrLineColumns As String() = {"NOMINAL", "ACCOUNT", "DESCRIPTION", "VALUE", "USERVALUE", "TAXTYPE", "USERFIELD1", "USERFIELD2", "USERFIELD3"}
+        Private Const DocumentWhere As String = " WHERE COMPANYCODE = @p0 AND DOCTYPE = @p1 AND DOCNUM = @p2"
+
+        ''' <summary>The document with its lines and their user fields from the ledger's tables; Nothing when they have none.</summary>
+        Private Function ReadDocument(ByVal Key1 As Object, ByVal Key2 As Object) As PSFNetDataItem
+            Dim objKeys As Object() = {mstrCompany, Convert.ToString(Key1).Trim, Convert.ToString(Key2).Trim}
+            Using cn As New SqlConnection(mstrConnect)
+                cn.Open()
+                If Query(cn, "SELECT DOCNUM FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys).Rows.Count = 0 Then Return Nothing
+                Dim objDoc As New PSFNetDataItem(DataTypes.DOCUMENT_HEADER)
+                objDoc.SetValue("DOCTYPE", Key1)
+                objDoc.SetValue("DOCNUM", Key2)
+                For Each drLine As DataRow In Query(cn, "SELECT ID, " & String.Join(", ", mstrLineColumns) & " FROM SQSDBA.D_DETAILS" & DocumentWhere & " ORDER BY ID", objKeys).Rows
+                    Dim objLine = objDoc.AssocList(DataTypes.DOCUMENT_DETAIL).AddNew()
+                    objLine.SetValue("ID", drLine("ID"))
+                    For i = 0 To mstrLineFields.Length - 1
+                        objLine.SetValue(mstrLineFields(i), drLine(mstrLineColumns(i)))
+                    Next
+                    For Each drField As DataRow In Query(cn, "SELECT USERFIELD_ID, USERFIELD_VALUE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID = @p0", drLine("ID")).Rows
+                        Dim objField = objLine.AssocList(DataTypes.DOCUMENT_USERFIELD).AddNew()
+                        objField.SetValue("USERFIELD_ID", drField(0))
+                        objField.SetValue("VALUE", drField(1))
+                    Next
+                Next
+                objDoc.Kept()
+                Return objDoc
+            End Using
+        End Function
+
+        ''' <summary>Writes the document to the ledger's tables; each new line takes the D_DETAILS identity as its ID.</summary>
+        Private Function WriteDocument(ByVal objDoc As PSFNetDataItem) As MELRETIXBusinessObjectBase.StatusUpdateResult
+            Using cn As New SqlConnection(mstrConnect)
+                cn.Open()
+                If Val(If(objDoc.Value("DOCNUM"), 0)) = 0 Then
+                    objDoc.SetValue("DOCNUM", CInt(Query(cn, "SELECT ISNULL(MAX(CAST(DOCNUM AS INT)), 0) + 1 FROM SQSDBA.M_DOCUMENT WHERE COMPANYCODE = @p0 AND DOCTYPE = @p1", mstrCompany, objDoc.Value("DOCTYPE")).Rows(0)(0)))
                 End If
-            Next
-            Return intLast + 1
+                Dim objKeys As Object() = {mstrCompany, Convert.ToString(objDoc.Value("DOCTYPE")).Trim, Convert.ToString(objDoc.Value("DOCNUM")).Trim}
+                Dim blnKept = Query(cn, "SELECT DOCNUM FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys).Rows.Count > 0
+                If objDoc.State = DataStates.DataState_Deleted Then
+                    If Not blnKept Then
+                        mcErrors.Add("Nothing to delete: " & KeyOf(DataTypes.DOCUMENT_HEADER, objKeys(1), objKeys(2)) & " is not in the ledger.")
+                        Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Failed
+                    End If
+                    Query(cn, "DELETE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS" & DocumentWhere & "); DELETE FROM SQSDBA.D_DETAILS" & DocumentWhere & "; DELETE FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys)
+                    Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success
+                End If
+                If Not blnKept Then Query(cn, "INSERT INTO SQSDBA.M_DOCUMENT (COMPANYCODE, DOCTYPE, DOCNUM) VALUES (@p0, @p1, @p2)", objKeys)
+                For Each objLine As PSFNetDataItem In objDoc.AssocList(DataTypes.DOCUMENT_DETAIL)
+                    Dim lstValues As New List(Of Object)(objKeys)
+                    For Each strField In mstrLineFields
+                        lstValues.Add(If(objLine.Value(strField), ""))
+                    Next
+                    If Val(If(objLine.Value("ID"), 0)) = 0 Then
+                        objLine.SetValue("ID", CInt(Query(cn, "INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, DOCTYPE, DOCNUM, " & String.Join(", ", mstrLineColumns) & ") VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11); SELECT SCOPE_IDENTITY()", lstValues.ToArray()).Rows(0)(0)))
+                    Else
+                        lstValues.Add(objLine.Value("ID"))
+                        Query(cn, "UPDATE SQSDBA.D_DETAILS SET NOMINAL = @p3, ACCOUNT = @p4, DESCRIPTION = @p5, VALUE = @p6, USERVALUE = @p7, TAXTYPE = @p8, USERFIELD1 = @p9, USERFIELD2 = @p10, USERFIELD3 = @p11 WHERE ID = @p12 AND COMPANYCODE = @p0 AND DOCTYPE = @p1 AND DOCNUM = @p2", lstValues.ToArray())
+                    End If
+                    Query(cn, "DELETE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID = @p0", objLine.Value("ID"))
+                    For Each objField As PSFNetDataItem In objLine.AssocList(DataTypes.DOCUMENT_USERFIELD)
+                        Query(cn, "INSERT INTO SQSDBA.D_DETAIL_USERFIELDS (DETAIL_ID, USERFIELD_ID, USERFIELD_VALUE) VALUES (@p0, @p1, @p2)", objLine.Value("ID"), objField.Value("USERFIELD_ID"), objField.Value("VALUE"))
+                    Next
+                Next
+            End Using
+            objDoc.Kept()
+            Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success
+        End Function
+
+        ''' <summary>Runs SQL with values as @p0, @p1, ...; the rows it returns.</summary>
+        Private Shared Function Query(ByVal cn As SqlConnection, ByVal strSql As String, ParamArray objValues() As Object) As DataTable
+            Dim dt As New DataTable
+            Using cmd As New SqlCommand(strSql, cn)
+                For i = 0 To objValues.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, If(objValues(i), DBNull.Value))
+                Next
+                Using da As New SqlDataAdapter(cmd)
+                    da.Fill(dt)
+                End Using
+            End Using
+            Return dt
         End Function
 
         Private Function KeyOf(ByVal DataType As DataTypes, ByVal Key1 As Object, ByVal Key2 As Object) As String

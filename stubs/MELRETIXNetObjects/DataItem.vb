@@ -91,7 +91,7 @@ Namespace MELRETIXNetObjects
             End Get
         End Property
 
-        ''' <summary>Numbers new lines and user fields and makes the values the original ones.</summary>
+        ''' <summary>Numbers new user fields (a document's lines have their D_DETAILS ID by now) and makes the values the original ones.</summary>
         Friend Sub Kept()
             If mState <> DataStates.DataState_Deleted Then mState = DataStates.DataState_Load
             For Each lst In mdicLists.Values

@@ -396,11 +396,11 @@ Public Class P7LedgerTests
     End Sub
 
     ' The MELRETIX ledger's post user is read from the PX system settings of the company.
-    Private Shared Function MelretixPoster(dl As clsDatabaseLogon) As clsPSFAPIPosting
+    Private Shared Function MelretixPoster(dl As clsDatabaseLogon, Optional rulesAbsent As String = "N") As clsPSFAPIPosting
         If CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.SYSTEM_SETTINGS WHERE COMPANY = @p0", Company)) = 0 Then
             Exec("INSERT INTO PCSDBA.SYSTEM_SETTINGS (COMPANY) VALUES (@p0)", Company)
         End If
-        Exec("UPDATE PCSDBA.SYSTEM_SETTINGS SET OVERWRITE_OUTPUT = ISNULL(OVERWRITE_OUTPUT, 'N'), POST_USER = 'P7POST', POST_DATABASE = 'P7LEDGER', POST_SERVER = '127.0.0.1' WHERE COMPANY = @p0", Company)
+        Exec("UPDATE PCSDBA.SYSTEM_SETTINGS SET OVERWRITE_OUTPUT = ISNULL(OVERWRITE_OUTPUT, 'N'), POST_USER = 'P7POST', POST_DATABASE = @p1, POST_SERVER = @p2, MELRETIX_RULES_ABSENT = @p3 WHERE COMPANY = @p0", Company, DatabaseName, "127.0.0.1," & Port, rulesAbsent)
         Dim pxss As New clsPXSystemSettings With {.DatabaseLogon = dl}
         Assert.True(pxss.Retrieve(), pxss.ErrorMessage)
         Return New clsPSFAPIPosting(dl, pxss, Nothing, True, IO.Path.GetTempFileName())
@@ -408,7 +408,7 @@ Public Class P7LedgerTests
 
     Private Shared Function Ledger() As MELRETIXNetObjects.IPSFNetAPI
         Dim api As New MELRETIXNetObjects.MELRETIXNetAPI
-        Assert.True(api.Initialise("127.0.0.1", "P7LEDGER", Company, "P7POST", ""))
+        Assert.True(api.Initialise("127.0.0.1," & Port, DatabaseName, Company, "P7POST", ""))
         Return api
     End Function
 
@@ -421,7 +421,7 @@ Public Class P7LedgerTests
             dt.Columns.Add(c, GetType(Double))
         Next
         For Each l In lines
-            dt.Rows.Add(l(0), l(1), l(2), l(3), "", "", "", "", l(4), 0, 0)
+            dt.Rows.Add(l(0), l(1), l(2), l(3), If(l.Length > 5, l(5), ""), "", "", "", l(4), 0, If(l.Length > 6, l(6), 0))
         Next
         Return dt
     End Function
@@ -469,13 +469,17 @@ Public Class P7LedgerTests
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
     End Sub
 
-    ' J72/J70: a journal is posted with its lines (reversed when asked), numbered by the ledger; then deleted.
+    ' J72/J70/J73/J77: a journal is posted with its lines (reversed when asked) and their VAT and description
+    ' user fields, numbered by the ledger and found by the ledger lookups; amended, its VAT user field changes
+    ' in place and a new line is added; then deleted.
     <Fact> Public Sub J72_J70_PostAndDeleteJournal()
+        Exec("DELETE FROM SQSDBA.M_USERFIELDS WHERE TITLE IN ('DAF_VAT Amount', 'DAF_Description')")
+        Exec("INSERT INTO SQSDBA.M_USERFIELDS (ID, TITLE) VALUES (71, 'DAF_VAT Amount'), (72, 'DAF_Description')")
         Dim dl = Logon(306)
-        Dim poster = MelretixPoster(dl)
+        Dim poster = MelretixPoster(dl, "Y")
         Dim po As New clsPostingOptions With {.PXDocType = "P7JNL", .PXDocDate = New Date(2026, 2, 10)}
         Dim ok As Boolean
-        CloseMessageBoxes(Sub() ok = poster.PostJournal(JournalLines({"", "4000", "", "Accrual", 125.0}, {"", "2200", "", "Accrual", -125.0}), True, po))
+        CloseMessageBoxes(Sub() ok = poster.PostJournal(JournalLines({"", "4000", "", "Accrual", 125.0, "S", 25.0}, {"VAT", "2200", "", "Accrual", -125.0}), True, po))
         Assert.True(ok)
         Assert.StartsWith("P7JNL.", po.DocumentNo)
         Dim num = CInt(Mid(po.DocumentNo, 7))
@@ -485,8 +489,27 @@ Public Class P7LedgerTests
         Assert.Equal(2, lines.Count)
         Assert.Equal(-125.0, CDbl(lines(0).Value("VALUE_HOME")))
         Assert.Equal("2200", lines(1).Value("NOMINAL"))
+        Assert.True(clsDreamLookups.FinanceDocumentExists(dl, "P7JNL", num))
+        ' the description user field stands as the event one; no line has the performance one (73)
+        Dim dt = clsMELRETIXLookups.GetJournalLineData(dl, "P7JNL", num, 71, 72, 73)
+        Dim sales = dt.Select("NOMINAL = '4000'")(0)
+        Assert.Equal({25.0, 0.0}, {CDbl(sales("VATValue")), CDbl(dt.Select("NOMINAL = '2200'")(0)("VATValue"))})
+        Assert.Equal({"Accrual", ""}, {CStr(sales("EventDAF")), CStr(sales("PerformanceDAF"))})
+
+        Dim id = CInt(sales("ID"))
+        sales("VATValue") = "30"
+        dt.Rows.Add("2210", "", "Extra", -5.0, "0", "S", "1", "", "", "", "", "", 0, "VAT")
+        po.PXDocNum = num
+        CloseMessageBoxes(Sub() ok = poster.UpdateJournal(dt, po))
+        Assert.True(ok)
+        Dim after = clsMELRETIXLookups.GetJournalLineData(dl, "P7JNL", num, 71)
+        Assert.Equal(3, after.Rows.Count)
+        Assert.Equal(30.0, CDbl(after.Select("ID = " & id)(0)("VATValue")))
+        Assert.Equal(1.0, CDbl(after.Select("NOMINAL = '2210'")(0)("VATValue")))
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM (SELECT DETAIL_ID FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7JNL' AND DOCNUM = @p0) GROUP BY DETAIL_ID, USERFIELD_ID HAVING COUNT(*) > 1) X", CStr(num))))
+
         Assert.True(poster.DeleteDocument("P7JNL", num))
-        Assert.Equal(MELRETIXNetObjects.DataStates.DataState_Deleted, Ledger().DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, "P7JNL", num, Nothing, Nothing).State)
+        Assert.False(clsDreamLookups.FinanceDocumentExists(dl, "P7JNL", num))
         Assert.False(poster.DeleteDocument("P7JNL", 999999))
     End Sub
 
