@@ -230,6 +230,7 @@ Public Class frmPaymentterms
 
             With dgvData
                 For irow = 0 To .Rows.Count - 1
+                    If .Rows(irow).IsNewRow Then Continue For
                     ' Set company ID so they don't have to
                     .Rows(irow).Cells(mgcCompany).Value = mdl.CompanyCode
 

@@ -66,7 +66,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J139_PaymentTerms_ListsOwnCompany_SavesNewTermWithCompanyAndStatusA()
+    Public Sub J139_PaymentTerms_ListsOwnCompany_SavesEditedAndNewTermWithCompanyAndStatusA()
         Exec("DELETE FROM DSDBA.PAYMENT_TERMS WHERE PAYMENT_TERM_CODE LIKE 'P9%'")
         Exec("INSERT INTO DSDBA.PAYMENT_TERMS (COMPANY, PAYMENT_TERM_CODE, PAYMENT_TERM, STATUS) VALUES ('T1', 'P930', 'P9 30 days', 'A')")
         Exec("INSERT INTO DSDBA.PAYMENT_TERMS (COMPANY, PAYMENT_TERM_CODE, PAYMENT_TERM, STATUS) VALUES ('ZZ', 'P9ZZ', 'P9 other company', 'A')")
@@ -75,11 +75,8 @@ Public Class P9FormsTests
             ShowDialogWith(frm,
                 Sub(f)
                     Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvData")
-                    ' Under Mono, btnUpdate's stamping of the grid's blank new-row placeholder throws
-                    ' (reported); the new term is entered as a committed row instead.
-                    grid.AllowUserToAddRows = False
                     Dim dt As DataTable = GridTable(grid)
-                    Assert.Contains(dt.Rows.Cast(Of DataRow), Function(r) CStr(r("PAYMENT_TERM_CODE")) = "P930")
+                    dt.Rows.Cast(Of DataRow).First(Function(r) CStr(r("PAYMENT_TERM_CODE")) = "P930")("PAYMENT_TERM") = "P9 thirty days"
                     Assert.DoesNotContain(dt.Rows.Cast(Of DataRow), Function(r) CStr(r("PAYMENT_TERM_CODE")) = "P9ZZ")
                     Dim nr As DataRow = dt.NewRow()
                     nr("PAYMENT_TERM_CODE") = "P960"
@@ -93,6 +90,7 @@ Public Class P9FormsTests
         Assert.Equal(1, saved.Rows.Count)
         Assert.Equal("T1", CStr(saved.Rows(0)("COMPANY")))
         Assert.Equal("A", CStr(saved.Rows(0)("STATUS")))
+        Assert.Equal("T1|P9 thirty days", String.Join("|", Table("SELECT COMPANY, PAYMENT_TERM FROM DSDBA.PAYMENT_TERMS WHERE PAYMENT_TERM_CODE = 'P930'").Rows(0).ItemArray))
     End Sub
 
     <Fact>
