@@ -257,6 +257,7 @@ Public Class frmReportingIndexes
             'data adapter picks up the changes, and makes any necessary record insertions
             'as well. You don't have to do this "manually".
             '-------------------------------------------------------------------------
+            dbsData.EndEdit()
             daData.Update(dsData)
 
 

@@ -286,34 +286,42 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J144_ReportingIndexes_NewIndexSavedWithStatusA()
-        Exec("DELETE FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE = 'P9B Regions'")
+    Public Sub J144_ReportingIndexes_TwoNewIndexesSavedWithStatusA()
+        Exec("DELETE FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE IN ('P9B Regions', 'P9B Sectors')")
         Using frm As New frmReportingIndexes With {.DatabaseLogon = P9Logon()}
             ShowDialogWith(frm,
                 Sub(f)
                     Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvData")
-                    ' as in P9FormsTests: the new row is entered as a committed row (the grid's blank
-                    ' new-row placeholder can't be stamped under Mono)
+                    ' new rows are added to the grid's table (under Mono, the grid's new-row placeholder
+                    ' takes the place of the last row added to an empty table)
                     grid.AllowUserToAddRows = False
                     Dim dt As DataTable = GridTable(grid)
-                    Dim nr As DataRow = dt.NewRow()
-                    nr("REPORT_INDEX_TYPE") = "REGANAL"
-                    nr("REPORT_INDEX_LEVEL") = 2
-                    nr("REPORT_INDEX_TITLE") = "P9B Regions"
-                    nr("REPORT_INDEX_LEDGER") = "SL"
-                    nr("REPORT_INDEX_SECURITY") = 0
-                    dt.Rows.Add(nr)
+                    For Each strTitle In {"P9B Regions", "P9B Sectors"}
+                        Dim nr As DataRow = dt.NewRow()
+                        nr("REPORT_INDEX_TYPE") = "REGANAL"
+                        nr("REPORT_INDEX_LEVEL") = 2
+                        nr("REPORT_INDEX_TITLE") = strTitle
+                        nr("REPORT_INDEX_LEDGER") = "SL"
+                        nr("REPORT_INDEX_SECURITY") = 0
+                        dt.Rows.Add(nr)
+                    Next
                     ' rows other parts left without a security level: the user gives them zero, as the form asks
                     For Each r As DataGridViewRow In grid.Rows
                         If r.Cells(5).Value Is DBNull.Value Then r.Cells(5).Value = 0
                     Next
+                    ' the user is still in the last row, which the grid holds in edit (Mono's grid doesn't begin it)
+                    grid.CurrentCell = grid.Rows(grid.Rows.Count - 1).Cells(3)
+                    CType(grid.CurrentRow.DataBoundItem, DataRowView).BeginEdit()
                     AnswerMessageBoxes(f, DialogResult.OK, New List(Of String))
                     Ctl(Of Button)(f, "btnUpdate").PerformClick()
                     Assert.Contains(GridTable(Ctl(Of DataGridView)(f, "dgvData")).Rows.Cast(Of DataRow), Function(r) CStr(r("REPORT_INDEX_TITLE")) = "P9B Regions")
                 End Sub)
         End Using
-        Dim row As DataRow = Table("SELECT * FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE = 'P9B Regions'").Rows(0)
-        Assert.Equal("REGANAL|2|SL|0|A", String.Join("|", row("REPORT_INDEX_TYPE"), row("REPORT_INDEX_LEVEL"), row("REPORT_INDEX_LEDGER"), row("REPORT_INDEX_SECURITY"), row("REPORT_INDEX_STATUS")))
+        Dim saved As DataTable = Table("SELECT * FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE IN ('P9B Regions', 'P9B Sectors')")
+        Assert.Equal(2, saved.Rows.Count)
+        For Each row As DataRow In saved.Rows
+            Assert.Equal("REGANAL|2|SL|0|A", String.Join("|", row("REPORT_INDEX_TYPE"), row("REPORT_INDEX_LEVEL"), row("REPORT_INDEX_LEDGER"), row("REPORT_INDEX_SECURITY"), row("REPORT_INDEX_STATUS")))
+        Next
     End Sub
 
     <Fact>
