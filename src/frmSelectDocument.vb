@@ -122,6 +122,15 @@ Public Class frmSelectDocument
 
     End Sub
 
+    Private Sub Me_TakeActionNow() Handles Me.TakeActionNow
+
+        ' Purpose   : OK button - close the form; FormClosing picks up the selected row, if any.
+
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.Close()
+
+    End Sub
+
     Private Sub cmsItemsComments_Click(sender As Object, e As EventArgs) Handles cmsItemsComments.Click
 
         ' Purpose   : Context menu option allowing user to view comments for the selected item.

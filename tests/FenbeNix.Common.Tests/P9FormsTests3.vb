@@ -181,7 +181,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J155_SelectDocument_ListsTypeAndStatus_ShowsLines_ReturnsDoubleClickedDocument()
+    Public Sub J155_SelectDocument_ListsTypeAndStatus_ShowsLines_ReturnsDoubleClickedOrOKedDocument()
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE COMPANY = 'P9C'")
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = 'P9C'")
         Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS IN ('P9O', 'P9X')")
@@ -215,6 +215,20 @@ Public Class P9FormsTests3
                 End Sub)
             Assert.Equal("P9SO2", frm.DocumentNo)
         End Using
+        For Each strPick In {"P9SO1", ""}
+            Using frm As New frmSelectDocument With {.DatabaseLogon = P9CLogon(), .MyRegistryKey = "Software\FenbeNixP9Tests\SelectDocument", .DocumentType = "SO", .StatusesBracketed = "('P9O')"}
+                Assert.Equal(DialogResult.OK, ShowDialogWith(frm,
+                    Sub(f)
+                        Dim lvw As ListView = Ctl(Of ListView)(f, "lvwDocuments")
+                        lvw.SelectedItems.Clear()
+                        If strPick <> "" Then lvw.Items.Cast(Of ListViewItem).First(Function(i) i.Text = strPick).Selected = True
+                        Dim btnOK As Button = Ctl(Of Button)(f, "btnAction")
+                        Assert.True(btnOK.Visible)
+                        Click(btnOK)
+                    End Sub))
+                Assert.Equal(strPick, frm.DocumentNo)
+            End Using
+        Next
     End Sub
 
     <Fact>
