@@ -172,7 +172,7 @@ Namespace MELRETIXNetObjects
             Dim objKeys As Object() = {mstrCompany, Convert.ToString(Key1).Trim, Convert.ToString(Key2).Trim}
             Using cn As New SqlConnection(mstrConnect)
                 cn.Open()
-                If Query(cn, "SELECT DOCNUM FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys).Rows.Count = 0 Then Return Nothing
+                If Not DocumentKept(cn, objKeys) Then Return Nothing
                 Dim objDoc As New PSFNetDataItem(DataTypes.DOCUMENT_HEADER)
                 objDoc.SetValue("DOCTYPE", Key1)
                 objDoc.SetValue("DOCNUM", Key2)
@@ -201,7 +201,7 @@ Namespace MELRETIXNetObjects
                     objDoc.SetValue("DOCNUM", CInt(Query(cn, "SELECT ISNULL(MAX(CAST(DOCNUM AS INT)), 0) + 1 FROM SQSDBA.M_DOCUMENT WHERE COMPANYCODE = @p0 AND DOCTYPE = @p1", mstrCompany, objDoc.Value("DOCTYPE")).Rows(0)(0)))
                 End If
                 Dim objKeys As Object() = {mstrCompany, Convert.ToString(objDoc.Value("DOCTYPE")).Trim, Convert.ToString(objDoc.Value("DOCNUM")).Trim}
-                Dim blnKept = Query(cn, "SELECT DOCNUM FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys).Rows.Count > 0
+                Dim blnKept = DocumentKept(cn, objKeys)
                 If objDoc.State = DataStates.DataState_Deleted Then
                     If Not blnKept Then
                         mcErrors.Add("Nothing to delete: " & KeyOf(DataTypes.DOCUMENT_HEADER, objKeys(1), objKeys(2)) & " is not in the ledger.")
@@ -217,10 +217,10 @@ Namespace MELRETIXNetObjects
                         lstValues.Add(If(objLine.Value(strField), ""))
                     Next
                     If Val(If(objLine.Value("ID"), 0)) = 0 Then
-                        objLine.SetValue("ID", CInt(Query(cn, "INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, DOCTYPE, DOCNUM, " & String.Join(", ", mstrLineColumns) & ") VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11); SELECT SCOPE_IDENTITY()", lstValues.ToArray()).Rows(0)(0)))
+                        objLine.SetValue("ID", CInt(Query(cn, "INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, DOCTYPE, DOCNUM, " & String.Join(", ", mstrLineColumns) & ") VALUES (@p0, @p1, @p2, " & String.Join(", ", mstrLineColumns.Select(Function(c, i) "@p" & (i + 3))) & "); SELECT SCOPE_IDENTITY()", lstValues.ToArray()).Rows(0)(0)))
                     Else
                         lstValues.Add(objLine.Value("ID"))
-                        Query(cn, "UPDATE SQSDBA.D_DETAILS SET NOMINAL = @p3, ACCOUNT = @p4, DESCRIPTION = @p5, VALUE = @p6, USERVALUE = @p7, TAXTYPE = @p8, USERFIELD1 = @p9, USERFIELD2 = @p10, USERFIELD3 = @p11 WHERE ID = @p12 AND COMPANYCODE = @p0 AND DOCTYPE = @p1 AND DOCNUM = @p2", lstValues.ToArray())
+                        Query(cn, "UPDATE SQSDBA.D_DETAILS SET " & String.Join(", ", mstrLineColumns.Select(Function(c, i) c & " = @p" & (i + 3))) & DocumentWhere & " AND ID = @p" & (mstrLineColumns.Length + 3), lstValues.ToArray())
                     End If
                     Query(cn, "DELETE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID = @p0", objLine.Value("ID"))
                     For Each objField As PSFNetDataItem In objLine.AssocList(DataTypes.DOCUMENT_USERFIELD)
@@ -230,6 +230,10 @@ Namespace MELRETIXNetObjects
             End Using
             objDoc.Kept()
             Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success
+        End Function
+
+        Private Shared Function DocumentKept(ByVal cn As SqlConnection, ByVal objKeys As Object()) As Boolean
+            Return Query(cn, "SELECT DOCNUM FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys).Rows.Count > 0
         End Function
 
         ''' <summary>Runs SQL with values as @p0, @p1, ...; the rows it returns.</summary>
