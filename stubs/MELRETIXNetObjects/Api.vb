@@ -172,10 +172,13 @@ Namespace MELRETIXNetObjects
             Dim objKeys As Object() = {mstrCompany, Convert.ToString(Key1).Trim, Convert.ToString(Key2).Trim}
             Using cn As New SqlConnection(mstrConnect)
                 cn.Open()
-                If Not DocumentKept(cn, objKeys) Then Return Nothing
+                Dim dtHeader = Query(cn, "SELECT YEARCODE, PERIOD FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys)
+                If dtHeader.Rows.Count = 0 Then Return Nothing
                 Dim objDoc As New PSFNetDataItem(DataTypes.DOCUMENT_HEADER)
                 objDoc.SetValue("DOCTYPE", Key1)
                 objDoc.SetValue("DOCNUM", Key2)
+                objDoc.SetValue("YEARCODE", If(IsDBNull(dtHeader.Rows(0)(0)), "", dtHeader.Rows(0)(0)))
+                objDoc.SetValue("PERIOD", If(IsDBNull(dtHeader.Rows(0)(1)), "", dtHeader.Rows(0)(1)))
                 For Each drLine As DataRow In Query(cn, "SELECT ID, " & String.Join(", ", mstrLineColumns) & " FROM SQSDBA.D_DETAILS" & DocumentWhere & " ORDER BY ID", objKeys).Rows
                     Dim objLine = objDoc.AssocList(DataTypes.DOCUMENT_DETAIL).AddNew()
                     objLine.SetValue("ID", drLine("ID"))
@@ -210,7 +213,12 @@ Namespace MELRETIXNetObjects
                     Query(cn, "DELETE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS" & DocumentWhere & "); DELETE FROM SQSDBA.D_DETAILS" & DocumentWhere & "; DELETE FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys)
                     Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success
                 End If
-                If Not blnKept Then Query(cn, "INSERT INTO SQSDBA.M_DOCUMENT (COMPANYCODE, DOCTYPE, DOCNUM) VALUES (@p0, @p1, @p2)", objKeys)
+                Dim objHeader As Object() = {objKeys(0), objKeys(1), objKeys(2), Convert.ToString(objDoc.Value("YEARCODE")), Convert.ToString(objDoc.Value("PERIOD"))}
+                If blnKept Then
+                    Query(cn, "UPDATE SQSDBA.M_DOCUMENT SET YEARCODE = @p3, PERIOD = @p4" & DocumentWhere, objHeader)
+                Else
+                    Query(cn, "INSERT INTO SQSDBA.M_DOCUMENT (COMPANYCODE, DOCTYPE, DOCNUM, YEARCODE, PERIOD) VALUES (@p0, @p1, @p2, @p3, @p4)", objHeader)
+                End If
                 For Each objLine As PSFNetDataItem In objDoc.AssocList(DataTypes.DOCUMENT_DETAIL)
                     Dim lstValues As New List(Of Object)(objKeys)
                     For Each strField In mstrLineFields
