@@ -172,13 +172,13 @@ Namespace MELRETIXNetObjects
             Dim objKeys As Object() = {mstrCompany, Convert.ToString(Key1).Trim, Convert.ToString(Key2).Trim}
             Using cn As New SqlConnection(mstrConnect)
                 cn.Open()
-                Dim dtHeader = Query(cn, "SELECT YEARCODE, PERIOD FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys)
-                If dtHeader.Rows.Count = 0 Then Return Nothing
+                Dim drHeader = DocumentHeader(cn, objKeys)
+                If drHeader Is Nothing Then Return Nothing
                 Dim objDoc As New PSFNetDataItem(DataTypes.DOCUMENT_HEADER)
                 objDoc.SetValue("DOCTYPE", Key1)
                 objDoc.SetValue("DOCNUM", Key2)
-                objDoc.SetValue("YEARCODE", If(IsDBNull(dtHeader.Rows(0)(0)), "", dtHeader.Rows(0)(0)))
-                objDoc.SetValue("PERIOD", If(IsDBNull(dtHeader.Rows(0)(1)), "", dtHeader.Rows(0)(1)))
+                objDoc.SetValue("YEARCODE", Convert.ToString(drHeader("YEARCODE")))
+                objDoc.SetValue("PERIOD", Convert.ToString(drHeader("PERIOD")))
                 For Each drLine As DataRow In Query(cn, "SELECT ID, " & String.Join(", ", mstrLineColumns) & " FROM SQSDBA.D_DETAILS" & DocumentWhere & " ORDER BY ID", objKeys).Rows
                     Dim objLine = objDoc.AssocList(DataTypes.DOCUMENT_DETAIL).AddNew()
                     objLine.SetValue("ID", drLine("ID"))
@@ -204,7 +204,7 @@ Namespace MELRETIXNetObjects
                     objDoc.SetValue("DOCNUM", CInt(Query(cn, "SELECT ISNULL(MAX(CAST(DOCNUM AS INT)), 0) + 1 FROM SQSDBA.M_DOCUMENT WHERE COMPANYCODE = @p0 AND DOCTYPE = @p1", mstrCompany, objDoc.Value("DOCTYPE")).Rows(0)(0)))
                 End If
                 Dim objKeys As Object() = {mstrCompany, Convert.ToString(objDoc.Value("DOCTYPE")).Trim, Convert.ToString(objDoc.Value("DOCNUM")).Trim}
-                Dim blnKept = DocumentKept(cn, objKeys)
+                Dim blnKept = DocumentHeader(cn, objKeys) IsNot Nothing
                 If objDoc.State = DataStates.DataState_Deleted Then
                     If Not blnKept Then
                         mcErrors.Add("Nothing to delete: " & KeyOf(DataTypes.DOCUMENT_HEADER, objKeys(1), objKeys(2)) & " is not in the ledger.")
@@ -240,8 +240,10 @@ Namespace MELRETIXNetObjects
             Return MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success
         End Function
 
-        Private Shared Function DocumentKept(ByVal cn As SqlConnection, ByVal objKeys As Object()) As Boolean
-            Return Query(cn, "SELECT DOCNUM FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys).Rows.Count > 0
+        ''' <summary>The document's SQSDBA.M_DOCUMENT row (YEARCODE, PERIOD); Nothing when the ledger does not hold it.</summary>
+        Private Shared Function DocumentHeader(ByVal cn As SqlConnection, ByVal objKeys As Object()) As DataRow
+            Dim dt = Query(cn, "SELECT YEARCODE, PERIOD FROM SQSDBA.M_DOCUMENT" & DocumentWhere, objKeys)
+            Return If(dt.Rows.Count > 0, dt.Rows(0), Nothing)
         End Function
 
         ''' <summary>Runs SQL with values as @p0, @p1, ...; the rows it returns.</summary>
