@@ -140,6 +140,8 @@ Public Class clsGenerationRuleComponent
 
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message
+		Finally
+			If p_oSQLConnection IsNot Nothing Then p_oSQLConnection.Dispose()
 		End Try
 
 		Save = blnSaved
@@ -212,6 +214,8 @@ Public Class clsGenerationRuleComponent
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message
 
+		Finally
+			If p_oSQLConnection IsNot Nothing Then p_oSQLConnection.Dispose()
 		End Try
 
 		Retrieve = blnFound
