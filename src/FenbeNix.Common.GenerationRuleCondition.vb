@@ -173,6 +173,8 @@ Public Class clsGenerationRuleCondition
 		Catch ex As Exception
 			' Only the exception text is kept; the exception itself is not rethrown.
 			mstrErrorMessage = ex.Message
+		Finally
+			If p_oSQLConnection IsNot Nothing Then p_oSQLConnection.Dispose()
 		End Try
 
 		Save = blnSaved
@@ -247,6 +249,8 @@ Public Class clsGenerationRuleCondition
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message
 
+		Finally
+			If p_oSQLConnection IsNot Nothing Then p_oSQLConnection.Dispose()
 		End Try
 
 		Retrieve = blnFound
