@@ -603,10 +603,14 @@ Public Class clsAccount
             objConnection.Close()
         Catch x As Exception
             ' Any exception, including a failed Open, ends up here. The message is kept for the
-            ' caller and Save returns False. The Using block has already disposed the connection.
+            ' caller and Save returns False. The Finally block closes the connection.
             mstrErrorMessage = x.Message
             If mblnTesting = True Then
                 Console.WriteLine(mstrErrorMessage)
+            End If
+        Finally
+            If objConnection IsNot Nothing Then
+                objConnection.Close()
             End If
         End Try
 
@@ -912,6 +916,10 @@ Public Class clsAccount
             mstrErrorMessage = x.Message
             If mblnTesting = True Then
                 Console.WriteLine(mstrErrorMessage)
+            End If
+        Finally
+            If objConnection IsNot Nothing Then
+                objConnection.Close()
             End If
         End Try
 
