@@ -190,10 +190,9 @@ Public Class clsAccountComment
 				' or Delete.
 				mstrCommentDateTime = Format(oDataRow("comment_date"), "yyyy-MM-dd HH:mm:ss.fff")
 				mstrUserid = CStr(oDataRow("userid"))
-				' A NULL in an optional column leaves the property holding its previous value
-				' rather than clearing it.
-				If Not oDataRow.IsNull("description") Then mstrDescription = CStr(oDataRow("description"))
-				If Not oDataRow.IsNull("comments") Then mstrComments = CStr(oDataRow("comments"))
+				' A NULL in an optional column clears the property to an empty string.
+				If Not oDataRow.IsNull("description") Then mstrDescription = CStr(oDataRow("description")) Else mstrDescription = ""
+				If Not oDataRow.IsNull("comments") Then mstrComments = CStr(oDataRow("comments")) Else mstrComments = ""
 				
 				Retrieve = True
 			End If
