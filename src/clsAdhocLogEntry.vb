@@ -37,6 +37,7 @@ Public Class clsAdhocLogEntry
         Dim mrowLogEntry As DataRow
         Dim mintInsertCount As Integer
         Dim mcmdNewID As SqlCommand
+        Dim mblnNewRow As Boolean = False
 
         Save = 0
 
@@ -66,6 +67,7 @@ Public Class clsAdhocLogEntry
                 If mdsInsert.Tables(0).Rows.Count = 0 Then
                     mrowLogEntry = mdsInsert.Tables(0).NewRow
                     mdsInsert.Tables(0).Rows.Add(mrowLogEntry)
+                    mblnNewRow = True
                 Else
                     mrowLogEntry = mdsInsert.Tables(0).Rows(0)
                 End If
@@ -138,10 +140,11 @@ Public Class clsAdhocLogEntry
 
                 If mintInsertCount = 1 Then
 
-                    ' Only an entry with EventId 0 takes the generated key. @@IDENTITY is read on
+                    ' An entry with EventId 0, or one whose EventId matched no row, takes the
+                    ' generated key. @@IDENTITY is read on
                     ' the same open connection straight after the insert, so this has to stay
                     ' inside the Using block.
-                    If mlngEventId = 0 Then
+                    If mlngEventId = 0 OrElse mblnNewRow Then
                         mcmdNewID = New SqlCommand
                         mcmdNewID.Connection = mcnDatabase
                         mcmdNewID.CommandText = "SELECT @@IDENTITY"
