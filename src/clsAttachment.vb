@@ -28,8 +28,7 @@ Public Class clsAttachment
     ' --------------------------------------------------------------
     ' Purpose: To save a row in PCSDBA.M_ATTACHMENT
     ' Returns: (Integer) AttachmentId of the saved row. If a row was
-    '          inserted and the AttachmentId property was equal to
-    '          zero, the newly generated AttachmentId.
+    '          inserted, the newly generated AttachmentId.
     '          Zero if an error occured.
     ' --------------------------------------------------------------
     Dim intReturn As Integer = 0
@@ -61,6 +60,7 @@ Public Class clsAttachment
       objDataAdapter.Fill(objDataSet, "Insert")
 
       Dim objDataRow As DataRow
+      Dim blnInserted As Boolean = False
 
       '# Create an SqlCommandBuilder variable. Do not create
       '# any DataAdapter commands at run time. Create them
@@ -76,6 +76,7 @@ Public Class clsAttachment
           '# Create a new record if needed
           objDataRow = objDataSet.Tables(0).NewRow()
           objDataSet.Tables(0).Rows.Add(objDataRow)
+          blnInserted = True
         Else
           '# Or use the existing one.
           objDataRow = objDataSet.Tables(0).Rows(0)
@@ -93,7 +94,7 @@ Public Class clsAttachment
         intRecordsAffected = objDataAdapter.Update(objDataSet, "Insert")
 
         If intRecordsAffected = 1 Then
-          If mintAttachmentId = 0 Then
+          If blnInserted Then
             '# Retrieve the last generated ID if the record was added
             '#  on this connection (Note: Must be the same connection)
             Dim objCommandGetId As New SqlCommand
