@@ -36,6 +36,7 @@ Public Class clsAttachmentGroup
             lstrSql = lstrSql & " FROM PCSDBA.M_ATTACHMENT_GROUPS" & vbNewLine
             lstrSql = lstrSql & " WHERE ATTACHMENT_GROUP_ID = " & mintAttachmentGroupId & vbNewLine
             Dim lintRowsAffected As Integer
+            Dim lblnNewRow As Boolean = False
             Dim lcmFenbenixData As New SqlClient.SqlCommand(lstrSql, lcnFENBENIX)
             Dim ldaFenbenixData As New SqlClient.SqlDataAdapter
             Dim ldsFenbenixData As New DataSet("dsInsert")
@@ -50,6 +51,7 @@ Public Class clsAttachmentGroup
 
             Using lcnFENBENIX
                 If ldsFenbenixData.Tables(0).Rows.Count = 0 Then
+                    lblnNewRow = True
                     ldrFenbenixData = ldsFenbenixData.Tables(0).NewRow()
                     ldsFenbenixData.Tables(0).Rows.Add(ldrFenbenixData)
                 Else
@@ -74,11 +76,11 @@ Public Class clsAttachmentGroup
 
                 lintRowsAffected = ldaFenbenixData.Update(ldsFenbenixData, "Insert")
 
-                ' The new identity is read only when exactly one row was written and the id
-                ' started at 0. For example, a new group with id 0 gets the identity value the
-                ' insert just created. An id that was already set is kept as it is.
+                ' The new identity is read only when exactly one row was written and that row
+                ' was inserted. For example, a new group gets the identity value the insert
+                ' just created. The id of an existing row that was updated is kept as it is.
                 If lintRowsAffected = 1 Then
-                    If mintAttachmentGroupId = 0 Then
+                    If lblnNewRow Then
                         ' This must run on the same open connection as the insert and before
                         ' End Using disposes it.
                         lcmFENBENIX = New SqlClient.SqlCommand
