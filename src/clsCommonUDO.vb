@@ -19,17 +19,21 @@ Public Class clsCommonUDO
                 ' "7.50".
                 dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<UKMOC>>", Format(dtIn.Rows(intCounter)("MIN_ORDER_VALUE"), "0.00"))
                 dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<UKCAP>>", Format(dtIn.Rows(intCounter)("CARRIAGE_VALUE"), "0.00"))
-                ' CStr of a DBNull raises an error. That error ends the loop silently for this row
-                ' and all following rows.
-                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<Mass>>", CStr(dtIn.Rows(intCounter)("MASS")))
-                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<Validity>>", CStr(dtIn.Rows(intCounter)("VALIDITY_DAYS")))
-                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<DespatchTime>>", CStr(dtIn.Rows(intCounter)("LEAD_TIME_TEXT")))
+                ' A DBNull in these columns fills the tag with an empty string.
+                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<Mass>>", NullToText(dtIn.Rows(intCounter)("MASS")))
+                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<Validity>>", NullToText(dtIn.Rows(intCounter)("VALIDITY_DAYS")))
+                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<DespatchTime>>", NullToText(dtIn.Rows(intCounter)("LEAD_TIME_TEXT")))
                 ' Gross weight is taken from the REFERENCE_6 column, not from MASS.
-                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<GrossWeight>>", CStr(dtIn.Rows(intCounter)("REFERENCE_6")))
+                dtIn.Rows(intCounter)("CLAUSE_TEXT") = Replace(dtIn.Rows(intCounter)("CLAUSE_TEXT"), "<<GrossWeight>>", NullToText(dtIn.Rows(intCounter)("REFERENCE_6")))
             Next intCounter
             ReplaceClauseTags = dtIn
         Catch erException As Exception
         End Try
+    End Function
+
+    Private Shared Function NullToText(ByVal objValue As Object) As String
+        If IsDBNull(objValue) Then Return ""
+        Return CStr(objValue)
     End Function
 
     ''' <summary>
