@@ -61,6 +61,7 @@ Public Class clsCountry
                 If dsInsert.Tables(0).Rows.Count = 0 Then
                     drInsert = dsInsert.Tables(0).NewRow
                     dsInsert.Tables(0).Rows.Add(drInsert)
+                    mintCountryId = 0
                 Else
                     drInsert = dsInsert.Tables(0).Rows(0)
                 End If
@@ -173,9 +174,11 @@ Public Class clsCountry
                 mstrShortCode = drLookup.Item("short_code")
                 mstrCountry = CStr(drLookup.Item("country"))
                 mstrCountryType = drLookup.Item("country_type")
-                ' A NULL Intrastat leaves the property at its earlier value.
+                ' A NULL Intrastat clears the property.
                 If Not (drLookup.IsNull("intrastat")) Then
                     mstrIntrastat = CStr(drLookup.Item("intrastat"))
+                Else
+                    mstrIntrastat = Nothing
                 End If
                 Retrieve = True
             End If
@@ -347,6 +350,8 @@ Public Class clsCountry
                 mstrCountryType = drLookup.Item("country_type")
                 If Not (drLookup.IsNull("intrastat")) Then
                     mstrIntrastat = drLookup.Item("intrastat")
+                Else
+                    mstrIntrastat = Nothing
                 End If
                 RetrieveFromCode = True
             End If
@@ -408,6 +413,8 @@ Public Class clsCountry
                 mstrCountryType = drLookup.Item("country_type")
                 If Not (drLookup.IsNull("intrastat")) Then
                     mstrIntrastat = drLookup.Item("intrastat")
+                Else
+                    mstrIntrastat = Nothing
                 End If
                 RetrieveFromCodeAndName = True
             End If
