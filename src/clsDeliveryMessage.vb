@@ -143,10 +143,11 @@ Public Class clsDeliveryMessage
                 drwLookup = dstLookup.Tables(0).Rows(0)
                 mshtMessageCode = drwLookup("message_code")
                 mstrMessage = drwLookup("message")
-                ' A NULL intrastat_code leaves IntrastatCode holding whatever it held before the
-                ' call.
+                ' A NULL intrastat_code sets IntrastatCode to Nothing.
                 If Not drwLookup.IsNull("intrastat_code") Then
                     mstrIntrastatCode = drwLookup("intrastat_code")
+                Else
+                    mstrIntrastatCode = Nothing
                 End If
                 Retrieve = True
             End If
