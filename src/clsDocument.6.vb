@@ -150,7 +150,7 @@ Partial Public Class clsDocument
             strSQL &= " FROM DSDBA.VAT_RATES" & vbNewLine
             strSQL &= " WHERE TAX_CODE = DI.TAX_CODE" & vbNewLine
             strSQL &= " AND TAX_RATE = DI.TAX_RATE" & vbNewLine
-            strSQL &= " AND EFFECTIVE_FROM <= '" & Format(dtEffectiveDate, "dd MMMM yyyy") & "'" & vbNewLine
+            strSQL &= " AND EFFECTIVE_FROM <= '" & ssDatesAndTimes.ssSQLDateString(dtEffectiveDate) & "'" & vbNewLine
             strSQL &= " ORDER BY EFFECTIVE_FROM DESC) AS TAX_CODE," & vbNewLine
             ' The loops below read these columns by position: 0 tax code, 1 VAT, 2 quantity, 3
             ' nominal, 4 home net, 5 document net, 6 account net, 7 nominal net, 8 document VAT, 9
@@ -177,6 +177,7 @@ Partial Public Class clsDocument
             strSQL = strSQL & " FROM DSDBA.DOCUMENT_ITEMS DI," & vbNewLine
             strSQL = strSQL & " DSDBA.VAT_NOMINALS VN" & vbNewLine
             strSQL = strSQL & " WHERE DI.DOCUMENT_NO = @DOCUMENT_NO" & vbNewLine
+            strSQL = strSQL & " AND DI.COMPANY = @COMPANY" & vbNewLine
             strSQL = strSQL & " AND DI.TAX_CODE = VN.TAX_CODE" & vbNewLine
             ' Sales-side types and TF match nominals with INPUTS 'N', and the listed purchase-side
             ' types match 'Y'. Any other type has no INPUTS filter, so a tax code with both kinds
@@ -197,6 +198,7 @@ Partial Public Class clsDocument
             strSQL = strSQL & " VN.NOMINAL" & vbNewLine
             cmbLookUp = New SqlClient.SqlCommand(strSQL, cnn1)
             cmbLookUp.Parameters.AddWithValue("@DOCUMENT_NO", If(mstrDocumentNo, ""))
+            cmbLookUp.Parameters.AddWithValue("@COMPANY", If(mstrCompany, ""))
             drLookUp = New SqlClient.SqlDataAdapter
             dsLookUp = New DataSet("dsLookup")
 
@@ -438,10 +440,12 @@ Partial Public Class clsDocument
             strSQL &= " SUM(ISNULL(DI.ACCOUNT_NET_VALUE,0))," & vbNewLine
             strSQL &= " SUM(ISNULL(DI.NOMINAL_NET_VALUE,0))" & vbNewLine
             strSQL &= " FROM DSDBA.DOCUMENT_ITEMS DI" & vbNewLine
-            strSQL &= " WHERE DI.DOCUMENT_NO = @DOCUMENT_NO"
+            strSQL &= " WHERE DI.DOCUMENT_NO = @DOCUMENT_NO" & vbNewLine
+            strSQL &= " AND DI.COMPANY = @COMPANY"
 
             cmbLookUp = New SqlClient.SqlCommand(strSQL, cnn1)
             cmbLookUp.Parameters.AddWithValue("@DOCUMENT_NO", If(mstrDocumentNo, ""))
+            cmbLookUp.Parameters.AddWithValue("@COMPANY", If(mstrCompany, ""))
             drLookUp = New SqlClient.SqlDataAdapter
             dsLookUp = New DataSet("dsLookup")
 
