@@ -128,6 +128,8 @@ Partial Public Class clsDocument
         cnGetItems.ConnectionString = mdl.ConnectString()
         cnGetItems.Open()
 
+        Try
+
         ' Five passes, one per line kind: CDELIVERY, IDELIVERY, DDELIVERY, DISCOUNT, then any item
         ' whose ID starts with INS. Only parent lines in status B are read.
         For i As Short = 0 To 4
@@ -236,7 +238,9 @@ Partial Public Class clsDocument
 
         Next
 
-        cnGetItems.Close()
+        Finally
+            cnGetItems.Close()
+        End Try
 
         clsItem = Nothing
 
