@@ -506,11 +506,12 @@ Partial Public Class clsDocument
                                                 Case Else
                                                     Return False
                                             End Select
+                                            dblQuantitySold = .Quantity
 
                                             Select Case mstrDocType
                                                 ' These types reduce the period balance below; GR,
-                                                ' IR and RE increase it.
-                                                Case "SR", "DS", "CR", "II", "IS"
+                                                ' IR, RE and CR increase it.
+                                                Case "SR", "DS", "II", "IS"
                                                     blnIsIn = True
                                                 Case Else
                                                     blnIsIn = False
@@ -551,21 +552,29 @@ Partial Public Class clsDocument
 
                                     Dim dblItemQuantity As Double
 
-                                    ' ST and TF use QUANTITY rather than the stocktake difference
-                                    ' or the transfer quantity. After a transfer, blnIsIn holds
-                                    ' the second leg's value, so the updates below apply to the
-                                    ' receiving sublocation.
+                                    ' ST uses the size of the stocktake difference, CR the quantity
+                                    ' posted, and TF uses QUANTITY rather than the transfer quantity.
+                                    ' After a transfer, blnIsIn holds the second leg's value, so the
+                                    ' period balance below applies to the receiving sublocation, and
+                                    ' the source sublocation is reduced separately.
                                     Select Case mstrDocType
-                                        Case "GR", "SR", "DS", "CR", "II", "IR", "IS", "RE"
+                                        Case "GR", "SR", "DS", "II", "IR", "IS", "RE"
                                             dblItemQuantity = dr("DELIVERED_QUANTITY")
+                                        Case "CR"
+                                            dblItemQuantity = dblQuantitySold
+                                        Case "ST"
+                                            dblItemQuantity = Math.Abs(dblQuantitySold)
                                         Case Else
                                             dblItemQuantity = dr("QUANTITY")
                                     End Select
 
                                     ' AVERAGE_PRICE and COST_OF_SALES were read when the result
                                     ' set was filled, so several rows for the same item all pass
-                                    ' the same starting values.
-                                    UpdateAveragePrice(mdl, blnIsIn, strITemId, dblItemQuantity, dr("PRICE"), dr("AVERAGE_PRICE"), dr("COST_OF_SALES"))
+                                    ' the same starting values. A customer return comes back at the
+                                    ' average price, so it is passed as an issue and leaves it as is.
+                                    If mstrDocType <> "TF" Then
+                                        UpdateAveragePrice(mdl, blnIsIn Or mstrDocType = "CR", strITemId, dblItemQuantity, dr("PRICE"), dr("AVERAGE_PRICE"), dr("COST_OF_SALES"))
+                                    End If
 
                                     '----------------------------------------------------------------------------
                                     ' UPDATE AVERAGE COST of SALES on PRICE PERIODS
@@ -642,6 +651,24 @@ Partial Public Class clsDocument
                                         Windows.Forms.MessageBox.Show(objStockPeriodBal.ErrorMessage)
                                     End If
 
+                                    If mstrDocType = "TF" Then
+                                        objStockPeriodBal = New clsStockPeriodBal()
+                                        objStockPeriodBal.ConnectString = mdl.ConnectString
+                                        objStockPeriodBal.Company = mdl.CompanyCode
+                                        objStockPeriodBal.StockLocation = dr("TRANSF_FROM_SUBLOC")
+                                        objStockPeriodBal.ItemId = strITemId
+                                        objStockPeriodBal.Yearcode = ssLeftOfChar(strYearAndPeriod, ":")
+                                        objStockPeriodBal.Period = ssRightOfChar(strYearAndPeriod, ":")
+                                        If Not objStockPeriodBal.Retrieve() Then
+                                            objStockPeriodBal.Quantity = GetOpeningSPB(mdl, dr("TRANSF_FROM_SUBLOC"), Date.Today, strITemId) - dblItemQuantity
+                                        Else
+                                            objStockPeriodBal.Quantity -= dblItemQuantity
+                                        End If
+                                        If Not objStockPeriodBal.Save() Then
+                                            Windows.Forms.MessageBox.Show(objStockPeriodBal.ErrorMessage)
+                                        End If
+                                    End If
+
                                 End If
 
                             End If 'Update_Item
@@ -654,19 +681,20 @@ Partial Public Class clsDocument
                         CreateStockTransactions = True
 
                     Catch ex As Exception
-                        ' An exception in the row loop is shown only in test mode, and execution
-                        ' continues past this block.
+                        ' An exception in the row loop is shown in test mode and then passed on
+                        ' to the outer handler.
                         If mdl.TestMode Then
                             Windows.Forms.MessageBox.Show("Error creating stock transactions: " & ex.Message)
                         End If
+                        Throw
 
                     End Try
 
                     objDA = Nothing
                     objDS = Nothing
 
-                    ' The connection is closed only on this path; the early Return statements
-                    ' leave it open.
+                    ' The connection is also closed in the Finally block below, which covers the
+                    ' early Return statements.
                     objConn.Close()
 
 
@@ -683,6 +711,8 @@ Partial Public Class clsDocument
             If mdl.TestMode Then
                 Windows.Forms.MessageBox.Show(mstrErrorMessage)
             End If
+        Finally
+            objConn.Close()
         End Try
 
 
