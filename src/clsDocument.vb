@@ -238,28 +238,6 @@ Partial Public Class clsDocument
         sqlConnect.Open()
         Try
 
-            'We first delete any existing document with the same number as this order
-            If mstrDocumentNo <> "" Then
-                'JPD20040629 Fault 9380 - If in transaction screens application variable is set and leave header
-                If mblnForceUpdateNotNew Then
-                    ' Any delete here runs before the template checks below. A call that then
-                    ' fails with 1090 or 1010 has already removed the existing document. In
-                    ' forced-update mode, the existing document is deleted only when the
-                    ' caller asks to leave the header; otherwise nothing is deleted here.
-                    If blnLeaveDocumentHeader Then
-                        DeleteDocument(False, True)
-                    End If
-                Else
-                    ' A number passed in means the document number scheme is in use, so that
-                    ' delete routine is used instead of the standard one.
-                    If intUseDocumentNo = 0 Then
-                        DeleteDocument(False, False)
-                    Else
-                        Call DeleteSeafoodDocument(True, False)
-                    End If
-                End If
-            End If
-
             'Created as OK
             mstrImportStatus = "OK"
             ' Starts as OK/1000; each failure branch below overwrites both values before
@@ -275,6 +253,7 @@ Partial Public Class clsDocument
                 'Must pass in either a prototype_no OR template label
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1090
+                sqlConnect.Close()
                 Exit Sub
             End If
 
@@ -309,20 +288,20 @@ Partial Public Class clsDocument
             strSQL = strSQL & " FROM DSDBA.PROTOTYPES PT," & vbCrLf
             strSQL = strSQL & " DSDBA.DOC_TYPES DT" & vbCrLf
             strSQL = strSQL & " WHERE PT.DOCUMENT_TYPE = DT.DOCUMENT_TYPE" & vbCrLf
-            ' With no label, the query filters by prototype number only. With number -1, it
+            ' With no label, the query filters by prototype number only. With a label, it
             ' filters by label and by TEMPLATE_PROTOTYPE = 'T'. The 1090 check above
-            ' guarantees a label is present in that case.
+            ' guarantees one of the two is given.
             If strTemplateLabel = "" Then       'If using prototype_no  then add the 'AND PT.PROTOTYPE_NO'
                 strSQL = strSQL & " AND PT.PROTOTYPE_NO = " & mintPrototype
             End If
 
-            If intPrototypeNo = -1 Then         'If using in IMPORT then add in additional info
+            If strTemplateLabel <> "" Then         'If using in IMPORT then add in additional info
                 strSQL = strSQL & " AND PT.DOCUMENT_LABEL = @document_label" & vbCrLf
                 strSQL = strSQL & " AND PT.TEMPLATE_PROTOTYPE = 'T'"
             End If
 
             sqlCommand = New SqlCommand(strSQL, sqlConnect)
-            If intPrototypeNo = -1 Then
+            If strTemplateLabel <> "" Then
                 ' Nothing is turned into "" so the parameter always carries a value; a
                 ' parameter added with Nothing is not sent to SQL Server.
                 sqlCommand.Parameters.AddWithValue("@document_label", If(strTemplateLabel, ""))
@@ -345,7 +324,29 @@ Partial Public Class clsDocument
             If sqlDataSet.Tables(0).Rows.Count = 0 Then
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1010
+                sqlConnect.Close()
                 Exit Sub
+            End If
+
+            'We delete any existing document with the same number as this order
+            If mstrDocumentNo <> "" Then
+                'JPD20040629 Fault 9380 - If in transaction screens application variable is set and leave header
+                If mblnForceUpdateNotNew Then
+                    ' Any delete here runs only after the template checks above have passed. In
+                    ' forced-update mode, the existing document is deleted only when the
+                    ' caller asks to leave the header; otherwise nothing is deleted here.
+                    If blnLeaveDocumentHeader Then
+                        DeleteDocument(False, True)
+                    End If
+                Else
+                    ' A number passed in means the document number scheme is in use, so that
+                    ' delete routine is used instead of the standard one.
+                    If intUseDocumentNo = 0 Then
+                        DeleteDocument(False, False)
+                    Else
+                        Call DeleteSeafoodDocument(True, False)
+                    End If
+                End If
             End If
 
             ' Only the first row is used; the query has no ORDER BY, so if several templates
@@ -392,7 +393,7 @@ Partial Public Class clsDocument
                 End If
             End If
             ' In label mode, the prototype number comes from the matched template row.
-            If intPrototypeNo = -1 Then
+            If strTemplateLabel <> "" Then
                 mintPrototype = sqlRow.Item("prototype_no")
             End If
             sqlDataAdapter = Nothing
@@ -448,6 +449,7 @@ Partial Public Class clsDocument
 
         sqlConnect.Open()
         Try
+            mstrErrorMessage = ""
             ' Only the existence of a row matters, so a constant is selected. Any status
             ' counts here, cancelled 'ZZ' included, unlike the duplicate checks.
             strSQL = "SELECT 'x'" & vbNewLine
@@ -471,6 +473,10 @@ Partial Public Class clsDocument
             sqlDataSet = Nothing
 
         Catch ex As Exception
+            mstrErrorMessage = "(clsDocument.AlreadyExists) " & ex.Message
+            If mdl.TestMode Then
+                System.Windows.Forms.MessageBox.Show(mstrErrorMessage)
+            End If
         End Try
         sqlConnect.Close()
         Return blnReturn
@@ -594,6 +600,7 @@ Partial Public Class clsDocument
             If mstrParentDoc = "" Then                  'SC20070723 - fault 175
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1050
+                sqlConnect.Close()
                 Exit Sub
             End If
 
@@ -640,9 +647,11 @@ Partial Public Class clsDocument
             strSQL = strSQL & " INVOICE_STATUS"                  '42
             strSQL = strSQL & " FROM DSDBA.DOCUMENTS"
             strSQL = strSQL & " WHERE DOCUMENT_NO = @document_no"
+            strSQL = strSQL & " AND COMPANY = @company"
 
             sqlCommand = New SqlCommand(strSQL, sqlConnect)
             sqlCommand.Parameters.AddWithValue("@document_no", mstrParentDoc)
+            sqlCommand.Parameters.AddWithValue("@company", If(mstrCompany, ""))
             sqlDataAdapter = New SqlDataAdapter(sqlCommand)
             sqlDataSet = New DataSet("dsLookup")
             sqlDataAdapter.SelectCommand = sqlCommand
@@ -651,6 +660,7 @@ Partial Public Class clsDocument
                 'JPD20040622 Fault 9989 - return code = 1060 if can't find parent doc
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1060
+                sqlConnect.Close()
                 Exit Sub
             End If
             sqlRow = sqlDataSet.Tables(0).Rows(0)
@@ -662,6 +672,7 @@ Partial Public Class clsDocument
                 If sqlRow.Item(41) = "ZZ" Then
                     mstrImportStatus = "Failed"
                     mintReturnCode = 1071
+                    sqlConnect.Close()
                     Exit Sub
                 End If
             End If
@@ -679,6 +690,7 @@ Partial Public Class clsDocument
                             If sqlRow.Item(42) = "IV" Then
                                 mstrImportStatus = "Failed"
                                 mintReturnCode = 1075
+                                sqlConnect.Close()
                                 Exit Sub
                             End If
                         End If
