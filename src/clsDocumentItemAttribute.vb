@@ -316,7 +316,7 @@ Public Class clsDocumentItemAttribute
 					mstrEntryCode = drLookup("ENTRY_CODE")
 					' The description comes from the subquery against DSDBA.ATTRIBUTE_ENTRIES and
 					' is read only when ENTRY_CODE is not NULL.
-					mstrEntryCodeDescription = drLookup("ENTRY_CODE_DESCRIPTION")
+					mstrEntryCodeDescription = drLookup("ENTRY_CODE_DESCRIPTION").ToString()
 				Else
 					mstrEntryCode = ""
 					mstrEntryCodeDescription = ""
@@ -490,9 +490,9 @@ Public Class clsDocumentItemAttribute
 				cmdToExecute.Parameters.AddWithValue("@DOCUMENT_NO", If(strToDocument, ""))
 				cmdToExecute.Parameters.AddWithValue("@ITEM_ID", drGet("ITEM_ID").ToString())
 				cmdToExecute.Parameters.AddWithValue("@ATTRIBUTE_CODE", drGet("ATTRIBUTE_CODE").ToString())
-				' ToString turns a NULL ENTRY_CODE into an empty string, so a NULL in the source
-				' arrives as an empty string in the target.
-				cmdToExecute.Parameters.AddWithValue("@ENTRY_CODE", drGet("ENTRY_CODE").ToString())
+				' The ENTRY_CODE value is passed as read, so a NULL in the source
+				' arrives as NULL in the target.
+				cmdToExecute.Parameters.AddWithValue("@ENTRY_CODE", drGet("ENTRY_CODE"))
 				' Each INSERT commits on its own. An exception ends the loop, and the rows already
 				' inserted stay in the target.
 				cmdToExecute.ExecuteNonQuery()
