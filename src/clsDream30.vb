@@ -1288,12 +1288,12 @@ Public Class clsDream30
         Try
 
             ' A document number of 0 means "take the next number". It is read from the input
-            ' handle before SqsStartDocumentType is called for strDocumentType in this call.
+            ' handle after SqsStartDocumentType is called for strDocumentType in this call.
+            If SqsStartDocumentType(mintInputID, strDocumentType) = False Then Exit Function
             If intDocumentNumber = 0 Then
                 intDocumentNumber = SqsGetDocumentNumber(mintInputID)
             End If
 
-            If SqsStartDocumentType(mintInputID, strDocumentType) = False Then Exit Function
             If SqsStartDocument(mintInputID, intDocumentNumber) = False Then Exit Function
             If SqsSetItem(mintInputID, QC_DOCDATE, Format(dtDocumentDate, "dd.MM.yyyy")) = False Then
                 Exit Function
@@ -1683,6 +1683,9 @@ Public Class clsDream30
 
             'Only pass values if they have been entered
             If strAddressFormat <> "" Then
+                If SqsSetAccountItem(mintAccountID, QC_ADDRESSFORMAT, strAddressFormat) = False Then
+                    Exit Function
+                End If
             End If
             ' Optional items are written only when non-empty, so an empty argument can never clear
             ' a field through this method.
@@ -1732,8 +1735,14 @@ Public Class clsDream30
                 End If
             End If
             If strTaxCtryCode <> "" Then
+                If SqsSetAccountItem(mintAccountID, QC_TAXCTRYCODE, strTaxCtryCode) = False Then
+                    Exit Function
+                End If
             End If
             If strTaxNumber <> "" Then
+                If SqsSetAccountItem(mintAccountID, QC_TAXNUMBER, strTaxNumber) = False Then
+                    Exit Function
+                End If
             End If
             If strPhone <> "" Then
                 If SqsSetAccountItem(mintAccountID, QC_TELEPHONE, strPhone) = False Then
