@@ -1067,8 +1067,8 @@ Public Class clsDream31
         Try
             ' A number of zero is replaced by the one SqsGetDocumentNumber returns, and that
             ' number is then passed to SqsStartDocument.
-            If intDocumentNumber = 0 Then intDocumentNumber = SqsGetDocumentNumber(mintInputID)
             If SqsStartDocumentType(mintInputID, strDocumentType) = False Then Return False
+            If intDocumentNumber = 0 Then intDocumentNumber = SqsGetDocumentNumber(mintInputID)
 
 
 
@@ -1310,6 +1310,7 @@ Public Class clsDream31
 
 
             If strAddressFormat <> "" Then
+                If SqsSetAccountItem(mintAccountID, QC_ADDRESSFORMAT, strAddressFormat) = False Then Return False
             End If
             If strPrename <> "" Then
                 If SqsSetAccountItem(mintAccountID, QC_PRENAME, strPrename) = False Then Return False
@@ -1339,8 +1340,10 @@ Public Class clsDream31
                 If SqsSetAccountItem(mintAccountID, QC_SALUTATION, strSalutation) = False Then Return False
             End If
             If strTaxCtryCode <> "" Then
+                If SqsSetAccountItem(mintAccountID, QC_TAXCTRYCODE, strTaxCtryCode) = False Then Return False
             End If
             If strTaxNumber <> "" Then
+                If SqsSetAccountItem(mintAccountID, QC_TAXNUMBER, strTaxNumber) = False Then Return False
             End If
             If strPhone <> "" Then
                 If SqsSetAccountItem(mintAccountID, QC_TELEPHONE, strPhone) = False Then Return False
