@@ -1036,16 +1036,29 @@ Public Class clsDream32
 		mintDBID = 0
 
         ' SqsInitDBProc must run before SqsConnectDB. ssDisConnect undoes it with SqsEndDBProc
-        ' after the disconnect.
+        ' after the disconnect; a failed connect undoes it here.
+        Dim blnInit As Boolean = False
         Try
             ''Init API object
             SqsInitDBProc()
+            blnInit = True
 
             ''Connect to database
             mintDBID = SqsConnectDB(strServerName, strDBName, strUserName, strUserPassword, strUserCompany)
 
-        Catch ex As Exception
+            If mintDBID = 0 Then
+                blnInit = False
+                SqsEndDBProc()
+            End If
 
+        Catch ex As Exception
+            If blnInit Then
+                Try
+                    SqsEndDBProc()
+                Catch exEnd As Exception
+
+                End Try
+            End If
         End Try
 
         ''Return the DB ID
@@ -1057,6 +1070,8 @@ Public Class clsDream32
         Dim blnReturn As Boolean = False
 
         Try
+            ' A failed connect has already ended the init in ssConnect.
+            If mintDBID = 0 Then Return False
             ' The result reflects only the disconnect. SqsEndDBProc's result is not checked.
             blnReturn = SqsDisconnectDB(mintDBID)
             SqsEndDBProc()
@@ -1262,14 +1277,14 @@ Public Class clsDream32
 		mstrDocType = strDocumentType
 
 		Try
-			''Get the document number from API
-			If intDocumentNumber = 0 Then
-				intDocumentNumber = SqsGetDocumentNumber(mintInputID)
-			End If
-
 			''Try to select the doctype
 			If SqsStartDocumentType(mintInputID, strDocumentType) = False Then
 				Return False
+			End If
+
+			''Get the document number from API
+			If intDocumentNumber = 0 Then
+				intDocumentNumber = SqsGetDocumentNumber(mintInputID)
 			End If
 			' The number (given or fetched) must be started before the header items below are set.
 			If SqsStartDocument(mintInputID, intDocumentNumber) = False Then
@@ -1624,7 +1639,9 @@ Public Class clsDream32
 				Return False
 			End If
 			If strAddressFormat <> "" Then
-
+				If SqsSetAccountItem(mintAccountID, QC_ADDRESSFORMAT, strAddressFormat) = False Then
+					Return False
+				End If
 			End If
 
 			If strPrename <> "" Then
@@ -1673,10 +1690,14 @@ Public Class clsDream32
 				End If
 			End If
 			If strTaxCtryCode <> "" Then
-
+				If SqsSetAccountItem(mintAccountID, QC_TAXCTRYCODE, strTaxCtryCode) = False Then
+					Return False
+				End If
 			End If
 			If strTaxNumber <> "" Then
-
+				If SqsSetAccountItem(mintAccountID, QC_TAXNUMBER, strTaxNumber) = False Then
+					Return False
+				End If
 			End If
 			If strPhone <> "" Then
 				If SqsSetAccountItem(mintAccountID, 2109, strPhone) = False Then
