@@ -451,12 +451,12 @@ Public Class clsDream33
         mstrDocType = strDocumentType
 
         Try
+            If Not SqsStartDocumentType(mintInputID, strDocumentType) Then Exit Function
+
             ' Zero asks the library for a document number; any other value is used as given.
             If intDocumentNumber = 0 Then
                 intDocumentNumber = SqsGetDocumentNumber(mintInputID)
             End If
-
-            If Not SqsStartDocumentType(mintInputID, strDocumentType) Then Exit Function
 
             If Not SqsStartDocument(mintInputID, intDocumentNumber) Then Exit Function
 
@@ -752,6 +752,7 @@ Public Class clsDream33
             ' UCase follows the current culture's casing rules; the town is stored in upper case
             ' whatever the caller passed.
             If Not SqsSetAccountItem(mintAccountID, QC_POSTTOWN, UCase(strPostTown)) Then Exit Function
+            If Not SqsSetAccountItem(mintAccountID, QC_ADDRESSFORMAT, strAddressFormat) Then Exit Function
 
             If Not SqsSetAccountItem(mintAccountID, QC_PRENAME, strPrename) Then Exit Function
 
@@ -764,6 +765,8 @@ Public Class clsDream33
             If Not SqsSetAccountItem(mintAccountID, QC_POSTCODE2, strPostCode2) Then Exit Function
             If Not SqsSetAccountItem(mintAccountID, QC_CONTACT, strContact) Then Exit Function
             If Not SqsSetAccountItem(mintAccountID, QC_SALUTATION, strSalutation) Then Exit Function
+            If Not SqsSetAccountItem(mintAccountID, QC_TAXCTRYCODE, strTaxCtryCode) Then Exit Function
+            If Not SqsSetAccountItem(mintAccountID, QC_TAXNUMBER, strTaxNumber) Then Exit Function
 
             If Not SqsSetAccountItem(mintAccountID, QC_TELEPHONE, strPhone) Then Exit Function
 
