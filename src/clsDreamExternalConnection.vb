@@ -851,8 +851,8 @@ Public Class clsDreamExternalConnection
         cnADONetConnection = New SqlConnection
         cnADONetConnection.ConnectionString = strConnectstring
         cnADONetConnection.Open()
-        ' Any exception while filling the DataSet is caught and the count stays 0, the same
-        ' result as a query that matches no rows.
+        ' Any exception while filling the DataSet closes the connection and is passed on to
+        ' the caller.
         Try
             'To read data we need a command object and a data adapter to fill a DataSet.
             Dim cmSelect As New SqlClient.SqlCommand(strQuery, cnADONetConnection)
@@ -871,6 +871,8 @@ Public Class clsDreamExternalConnection
             daDataAdapter = Nothing
             dsData = Nothing
         Catch objException As Exception
+            cnADONetConnection.Close()
+            Throw
         End Try
         ' The connection is closed on both the success path and the caught-exception path. It
         ' stays open only if Open itself succeeded and Close then throws.
@@ -882,7 +884,8 @@ Public Class clsDreamExternalConnection
 
 
     ''' <summary>
-    ''' Returns -1 when the query returns no rows or when filling the DataSet throws. Returns 0
+    ''' Returns -1 when the query returns no rows. An error while filling the DataSet reaches the
+    ''' caller. Returns 0
     ''' when the first column of the first row rounds to zero at four decimal places. Otherwise
     ''' it returns that value unrounded. Only the first row and first column are read.
     ''' </summary>
@@ -894,7 +897,7 @@ Public Class clsDreamExternalConnection
         cnADONetConnection = New SqlConnection
         cnADONetConnection.ConnectionString = strConnectstring
         ' Open is outside the Try, so a bad connection string or an unreachable server throws
-        ' to the caller. Errors after this point are caught, so Close still runs.
+        ' to the caller. Errors after this point close the connection and then reach the caller.
         cnADONetConnection.Open()
         Try
             'To read data we need a command object and a data adapter to fill a DataSet.
@@ -911,8 +914,7 @@ Public Class clsDreamExternalConnection
                     ' The rounding only decides whether the balance counts as zero. For
                     ' example, 0.00003 rounds to 0 and returns 0, while 0.0002 is returned as
                     ' 0.0002 and 12.345678 is returned as 12.345678. A value that cannot be
-                    ' converted to a number throws here, is caught, and leaves the result at
-                    ' -1.
+                    ' converted to a number throws here, and the error reaches the caller.
                     If Math.Round(dsData.Tables(0).Rows(0).Item(0), 4) = 0 Then
                         dblCount = 0
                     Else
@@ -924,6 +926,8 @@ Public Class clsDreamExternalConnection
             daDataAdapter = Nothing
             dsData = Nothing
         Catch objException As Exception
+            cnADONetConnection.Close()
+            Throw
         End Try
         cnADONetConnection.Close()
 
