@@ -52,9 +52,9 @@ Public Class clsDreamNameAccount
     Public Function Save() As Boolean
 
         Save = False
+        Dim cnUpdate As New SqlClient.SqlConnection
         Try
             Dim strSql As String
-            Dim cnUpdate As New SqlClient.SqlConnection
             cnUpdate.ConnectionString = mdl.ConnectString
             cnUpdate.Open()
             strSql = "SELECT *" & vbNewLine
@@ -291,6 +291,7 @@ Public Class clsDreamNameAccount
             ' Errors never propagate from Save. The caller must check for a False result and then
             ' read ErrorMessage.
             mstrErrorMessage = ex.Message
+            cnUpdate.Dispose()
         End Try
 
     End Function
@@ -301,9 +302,9 @@ Public Class clsDreamNameAccount
     Public Function Retrieve(Optional blnUseP2View As Boolean = False) As Boolean
 
         Retrieve = False
+        Dim cnLookup As New SqlClient.SqlConnection
         Try
             Dim strSQL As String
-            Dim cnLookup As New SqlClient.SqlConnection
             cnLookup.ConnectionString = mdl.ConnectString
             cnLookup.Open()
             strSQL = "SELECT *" & vbNewLine
@@ -443,6 +444,7 @@ Public Class clsDreamNameAccount
             cnLookup.Close()
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            cnLookup.Dispose()
         End Try
 
     End Function
