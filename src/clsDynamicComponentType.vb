@@ -19,8 +19,8 @@ Public Class clsDynamicComponentType
     ''' </summary>
     Public Function Save() As Boolean
         Save = False
+        Dim myConnection As New SqlConnection
         Try
-            Dim myConnection As New SqlConnection
             myConnection.ConnectionString = mstrConnection
             myConnection.Open()
             Dim sSQL As String
@@ -99,6 +99,8 @@ Public Class clsDynamicComponentType
         Catch e As Exception
             ' Any database or conversion error lands here and Save keeps its initial False.
             mstrErrorMessage = e.Message()
+        Finally
+            myConnection.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -107,8 +109,8 @@ Public Class clsDynamicComponentType
     ''' </summary>
     Public Function Retrieve() As Boolean
         Retrieve = False
+        Dim myConnection As New SqlConnection
         Try
-            Dim myConnection As New SqlConnection
             myConnection.ConnectionString = mstrConnection
             myConnection.Open()
             Dim sSQL As String
@@ -141,6 +143,8 @@ Public Class clsDynamicComponentType
             myConnection.Close()
         Catch e As Exception
             mstrErrorMessage = e.Message()
+        Finally
+            myConnection.Dispose()
         End Try
     End Function
 
