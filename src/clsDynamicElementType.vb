@@ -23,8 +23,8 @@ Public Class clsDynamicElementType
     ''' </summary>
     Public Function Save() As Boolean
         Save = False
+        Dim myConnection As New SqlConnection
         Try
-            Dim myConnection As New SqlConnection
             myConnection.ConnectionString = mstrConnection
             myConnection.Open()
             Dim sSQL As String
@@ -137,6 +137,8 @@ Public Class clsDynamicElementType
         Catch e As Exception
             ' Save keeps its initial False here.
             mstrErrorMessage = e.Message()
+        Finally
+            myConnection.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -145,8 +147,8 @@ Public Class clsDynamicElementType
     ''' </summary>
     Public Function Retrieve() As Boolean
         Retrieve = False
+        Dim myConnection As New SqlConnection
         Try
-            Dim myConnection As New SqlConnection
             myConnection.ConnectionString = mstrConnection
             myConnection.Open()
             Dim sSQL As String
@@ -183,6 +185,8 @@ Public Class clsDynamicElementType
             myConnection.Close()
         Catch e As Exception
             mstrErrorMessage = e.Message()
+        Finally
+            myConnection.Dispose()
         End Try
     End Function
 
