@@ -20,8 +20,8 @@ Public Class clsDynamicElementValue
     ''' </summary>
     Public Function Save() As Boolean
         Save = False
+        Dim myConnection As New SqlConnection
         Try
-            Dim myConnection As New SqlConnection
             myConnection.ConnectionString = mstrConnection
             myConnection.Open()
             Dim sSQL As String
@@ -109,6 +109,7 @@ Public Class clsDynamicElementValue
         Catch e As Exception
             ' Save keeps its initial False here.
             mstrErrorMessage = e.Message()
+            myConnection.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -117,8 +118,8 @@ Public Class clsDynamicElementValue
     ''' </summary>
     Public Function Retrieve() As Boolean
         Retrieve = False
+        Dim myConnection As New SqlConnection
         Try
-            Dim myConnection As New SqlConnection
             myConnection.ConnectionString = mstrConnection
             myConnection.Open()
             Dim sSQL As String
@@ -154,6 +155,7 @@ Public Class clsDynamicElementValue
             myConnection.Close()
         Catch e As Exception
             mstrErrorMessage = e.Message()
+            myConnection.Dispose()
         End Try
     End Function
 
