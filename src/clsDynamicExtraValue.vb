@@ -23,11 +23,11 @@ Public Class clsDynamicExtraValue
     Public Function Save() As Boolean
 
         Dim blnReturn As Boolean = False
+        Dim dbConnection As SqlClient.SqlConnection = New SqlClient.SqlConnection
         Try
 
             Dim sql As String
 
-            Dim dbConnection As SqlClient.SqlConnection = New SqlClient.SqlConnection
             'used with SqlClient
             dbConnection.ConnectionString = mstrConnection
 
@@ -130,6 +130,7 @@ Public Class clsDynamicExtraValue
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            dbConnection.Dispose()
         End Try
 
         Return blnReturn
@@ -142,10 +143,10 @@ Public Class clsDynamicExtraValue
     Public Function Retrieve() As Boolean
 
         Dim blnReturn As Boolean = False
+        Dim dbConnection As SqlConnection = New SqlClient.SqlConnection
         Try
 
             Dim sql As String
-            Dim dbConnection As SqlConnection = New SqlClient.SqlConnection
             'used with SqlClient
             dbConnection.ConnectionString = mstrConnection
 
@@ -200,6 +201,7 @@ Public Class clsDynamicExtraValue
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            dbConnection.Dispose()
         End Try
 
         Return blnReturn
