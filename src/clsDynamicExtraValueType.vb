@@ -22,10 +22,10 @@ Public Class clsDynamicExtraValueType
     Public Function Save() As Boolean
 
         Dim blnReturn As Boolean = False
+        Dim dbConnection As SqlClient.SqlConnection = Nothing
         Try
             Dim sql As String
 
-            Dim dbConnection As SqlClient.SqlConnection
             'used with SqlClient
             dbConnection = New SqlClient.SqlConnection
             dbConnection.ConnectionString = mstrConnection
@@ -135,6 +135,7 @@ Public Class clsDynamicExtraValueType
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If dbConnection IsNot Nothing Then dbConnection.Dispose()
         End Try
 
         Return blnReturn
@@ -147,10 +148,10 @@ Public Class clsDynamicExtraValueType
     Public Function Retrieve() As Boolean
 
         Dim blnReturn As Boolean = False
+        Dim dbConnection As SqlClient.SqlConnection = Nothing
         Try
             Dim sql As String
 
-            Dim dbConnection As SqlClient.SqlConnection
             'used with SqlClient
             dbConnection = New SqlClient.SqlConnection
             dbConnection.ConnectionString = mstrConnection
@@ -204,6 +205,7 @@ Public Class clsDynamicExtraValueType
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If dbConnection IsNot Nothing Then dbConnection.Dispose()
         End Try
 
         Return blnReturn
