@@ -389,6 +389,7 @@ Public Class clsDynamicItem
             End With
             objSpecialItem = Nothing
         Catch ex As Exception
+            If conn IsNot Nothing Then conn.Close()
 
         End Try
 
@@ -747,6 +748,7 @@ Public Class clsDynamicItem
             blnOK = True
 
         Catch ex As Exception
+            If conn IsNot Nothing Then conn.Close()
 
         End Try
 
@@ -1347,6 +1349,7 @@ Public Class clsDynamicItem
 
 
         Catch ex As Exception
+            If conn IsNot Nothing Then conn.Close()
 
         End Try
 
@@ -1385,6 +1388,7 @@ Public Class clsDynamicItem
         conn.ConnectionString = mstrConnectString
         conn.Open()
 
+        Try
         strSQL = "SELECT GRC.SECTION_SEQ," & vbCrLf
         strSQL = strSQL & " ISNULL(GRC.SECTION_TYPE,'') AS SECTION_TYPE," & vbCrLf
         strSQL = strSQL & " ISNULL(GRC.ELEMENT_TYPE,'') AS ELEMENT_TYPE," & vbCrLf
@@ -1453,7 +1457,9 @@ Public Class clsDynamicItem
 
         da = Nothing
         ds = Nothing
-        conn.Close()
+        Finally
+            conn.Close()
+        End Try
 
         Return strResult
 
@@ -1544,6 +1550,7 @@ Public Class clsDynamicItem
         conn.ConnectionString = mstrConnectString
         conn.Open()
 
+        Try
         Dim strSQL As String = "SELECT REPLACE_ITEM_ID," & vbCrLf
         strSQL = strSQL & " REPLACE_WHEN" & vbCrLf
         strSQL = strSQL & " FROM DSDBA.REPLACEMENT_ITEMS" & vbCrLf
@@ -1621,7 +1628,9 @@ Public Class clsDynamicItem
 
         da = Nothing
         ds = Nothing
-        conn.Close()
+        Finally
+            conn.Close()
+        End Try
 
         Return strReturn
 
@@ -1870,7 +1879,8 @@ Public Class clsDynamicItem
             dsLookup = Nothing
 
         Catch ex As Exception
-
+            conn.Close()
+            Throw
 
         End Try
 
