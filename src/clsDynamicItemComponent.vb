@@ -29,6 +29,7 @@ Public Class clsDynamicItemComponent
             dbConnection = New SqlClient.SqlConnection
             dbConnection.ConnectionString = mstrConnection
 
+            Using (dbConnection)
             dbConnection.Open()
 
             sql = "SELECT *" & vbCrLf
@@ -126,6 +127,7 @@ Public Class clsDynamicItemComponent
 
             'close connection
             dbConnection.Close()
+            End Using
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
@@ -149,6 +151,7 @@ Public Class clsDynamicItemComponent
             dbConnection = New SqlClient.SqlConnection
             dbConnection.ConnectionString = mstrConnection
 
+            Using (dbConnection)
             dbConnection.Open()
 
             sql = "SELECT *" & vbCrLf
@@ -197,6 +200,7 @@ Public Class clsDynamicItemComponent
 
             'close connection
             dbConnection.Close()
+            End Using
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
