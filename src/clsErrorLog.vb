@@ -31,13 +31,14 @@ Public Class clsErrorLog
         Dim lstrSelect As String
         Dim llngReturn As Integer
         Dim myConnectionString As String
-        Dim myConnection As SqlConnection
+        Dim myConnection As SqlConnection = Nothing
         Dim myCommand As SqlCommand
         Dim myDataAdapter As SqlDataAdapter
         Dim myDataSet As DataSet
         Dim myCommandBuilder As SqlCommandBuilder
         Dim myDataRow As DataRow
         Dim myLastID As SqlCommand
+        Dim blnNewRow As Boolean = False
 
 
         Try
@@ -71,6 +72,7 @@ Public Class clsErrorLog
                     'Create a record
                     myDataRow = myDataSet.Tables(0).NewRow
                     myDataSet.Tables(0).Rows.Add(myDataRow)
+                    blnNewRow = True
 
                 Else
 
@@ -131,8 +133,8 @@ Public Class clsErrorLog
                 llngReturn = myDataAdapter.Update(myDataSet, "Insert")
 
                 If llngReturn = 1 Then
-                    ' A nonzero ErrorId is returned as given. Only 0 asks for the new identity.
-                    If ErrorId = 0 Then
+                    ' Only a row that was inserted asks for the new identity.
+                    If blnNewRow Then
                         myLastID = New SqlCommand
                         myLastID.Connection = myConnection
                         ' @@IDENTITY gives the last identity value made on this connection in any
@@ -159,6 +161,8 @@ Public Class clsErrorLog
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
 
     End Function
@@ -166,7 +170,7 @@ Public Class clsErrorLog
     Public Function Retrieve() As Boolean
         Dim lstrSelect As String
         Dim myConnectionString As String
-        Dim myConnection As SqlConnection
+        Dim myConnection As SqlConnection = Nothing
         Dim myCommand As SqlCommand
         Dim myDataAdapter As SqlDataAdapter
         Dim myDataSet As DataSet
@@ -219,6 +223,8 @@ Public Class clsErrorLog
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
 
     End Function
