@@ -54,6 +54,7 @@ Public Class clsErrorMessage
 
         End With
 
+        frmM.Dispose()
         frmM = Nothing
 
     End Sub
