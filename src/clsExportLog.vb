@@ -39,11 +39,15 @@ Public Class clsExportLog
         Dim row As DataRow
         Dim iRows As Integer
         Dim cb As SqlClient.SqlCommandBuilder
+        Dim blnNewRow As Boolean = False
 
         Save = 0
 
         Try
             sCon = New SqlClient.SqlConnection(mdl.ConnectString)
+            ' The connection is disposed at End Using, also on the early exits for a missing
+            ' field.
+            Using sCon
             sCon.Open()
 
             sSQL = "SELECT *" & vbNewLine
@@ -67,13 +71,11 @@ Public Class clsExportLog
             'Create a CommandBuilder to generate commands automatically.
             cb = New SqlClient.SqlCommandBuilder(da)
 
-            ' The connection is disposed at End Using, also on the early exits for a missing
-            ' field.
-            Using sCon
                 'The table will be empty so we have to add a new row.
                 If ds.Tables(0).Rows.Count = 0 Then
                     row = ds.Tables(0).NewRow
                     ds.Tables(0).Rows.Add(row)
+                    blnNewRow = True
                 Else
                     row = ds.Tables(0).Rows(0)
                 End If
@@ -139,10 +141,9 @@ Public Class clsExportLog
                 iRows = da.Update(ds, "Insert")
 
                 If iRows = 1 Then
-                    ' The id is fetched only when ExportId was 0, and kept, so a second Save
-                    ' updates that row instead of adding another. A nonzero ExportId matching no
-                    ' row still inserts, and returns that ExportId.
-                    If ExportId = 0 Then
+                    ' The id is fetched whenever a row was inserted, and kept, so a second Save
+                    ' updates that row instead of adding another.
+                    If blnNewRow Then
                         cmd = New SqlClient.SqlCommand
                         cmd.Connection = sCon
                         cmd.CommandText = "SELECT @@IDENTITY"
@@ -228,6 +229,8 @@ Public Class clsExportLog
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
+            If sCon IsNot Nothing Then sCon.Close()
         End Try
 
     End Function
