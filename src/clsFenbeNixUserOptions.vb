@@ -91,10 +91,10 @@ Public Class clsFenbeNixUserOptions
         ' The company default is worked out before the registry read, so GetDefaultOption runs on
         ' every load even when the key already exists.
         mstrRef1Alias = ssGetSetting(mdl.LogonProgram, "Options", "Ref1 Alias", clsCompanyDefaults.GetDefaultOption(mdl, "Ref1 Alias"))
-        ' These two options share one company-wide global as their default, so a new user gets the
-        ' same value for both.
+        ' Default Subloc To None takes its default from a company-wide global. Use First Subloc
+        ' defaults to off, so a new user never gets both enabled.
         mblnDefaultSubLocsToNone = ssGetSetting(mdl.LogonProgram, "Options", "Default Subloc To None", clsFenbeNixCommonGlobals.gblnCompanySetSubLocToNone)
-        mblnUseFirstSubLoc = ssGetSetting(mdl.LogonProgram, "Options", "Use First Subloc", clsFenbeNixCommonGlobals.gblnCompanySetSubLocToNone)
+        mblnUseFirstSubLoc = ssGetSetting(mdl.LogonProgram, "Options", "Use First Subloc", False)
         mblnIssuePosBals = Convert.ToBoolean(ssGetSetting(mdl.LogonProgram, "Options", "Restrict Issues to Positive Bals", True))
         mblnAlwaysAuthST = Convert.ToBoolean(ssGetSetting(mdl.LogonProgram, "Options", "Always Authorise Stock Docs", clsFenbeNixCommonGlobals.gblnCompanyAlwaysAuthST))
         mblnAccountComboIsDDL = Convert.ToBoolean(ssGetSetting(mdl.LogonProgram, "Options", "Account Combo Is DDL", clsFenbeNixCommonGlobals.gblnCompanyAccountComboIsDDL))
@@ -160,9 +160,9 @@ Public Class clsFenbeNixUserOptions
         mstrSuffix = ssGetSetting(mdl.LogonProgram, "Options", "Excel File Suffix", "")
 
         ' Addresses on either of the two older domains move to the current domain. The match
-        ' ignores case, but the replacements cover only the all-upper and all-lower spellings.
+        ' ignores case, and so do the replacements.
         If mstrMyEmail.ToUpper.Contains("@EPLR.CO.UK") Then
-            mstrMyEmail = Replace(mstrMyEmail, "@EPLR.CO.UK", "@renvodex.co.uk")
+            mstrMyEmail = Replace(mstrMyEmail, "@EPLR.CO.UK", "@renvodex.co.uk", 1, -1, CompareMethod.Text)
             mstrMyEmail = Replace(mstrMyEmail, "@eplr.co.uk", "@renvodex.co.uk")
             ' The new address is written back at once, so the next load finds nothing to migrate.
             ' No other option is saved here.
@@ -172,7 +172,7 @@ Public Class clsFenbeNixUserOptions
         ' This runs after the first migration on the already updated value, so an address needs
         ' only one of the two blocks.
         If mstrMyEmail.ToUpper.Contains("@BRIBEZA.CO.UK") Then
-            mstrMyEmail = Replace(mstrMyEmail, "@BRIBEZA.CO.UK", "@renvodex.co.uk")
+            mstrMyEmail = Replace(mstrMyEmail, "@BRIBEZA.CO.UK", "@renvodex.co.uk", 1, -1, CompareMethod.Text)
             mstrMyEmail = Replace(mstrMyEmail, "@bribeza.co.uk", "@renvodex.co.uk")
             ssSaveSetting(mdl.LogonProgram, "Options", "My Email Address", mstrMyEmail)
         End If
