@@ -21,10 +21,10 @@ Public Class clsGenerationRule
     Public Function Save() As Boolean
 
         Dim blnReturn As Boolean = False
+        Dim dbConnection As SqlClient.SqlConnection = Nothing
         Try
             Dim sql As String
 
-            Dim dbConnection As SqlClient.SqlConnection
             'used with SqlClient
             dbConnection = New SqlClient.SqlConnection
             dbConnection.ConnectionString = mstrConnection
@@ -123,6 +123,7 @@ Public Class clsGenerationRule
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If dbConnection IsNot Nothing Then dbConnection.Dispose()
         End Try
 
         Return blnReturn
@@ -148,6 +149,7 @@ Public Class clsGenerationRule
             sql += " FROM DSDBA.generation_rules" & vbCrLf
             sql += " WHERE rule_id = @rule_id" & vbCrLf
 
+            Using (dbConnection)
             Dim da As SqlClient.SqlDataAdapter
             Dim ds As DataSet
             Dim dr As DataRow
@@ -183,6 +185,7 @@ Public Class clsGenerationRule
 
             'close connection
             dbConnection.Close()
+            End Using
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
