@@ -42,6 +42,7 @@ Public Class clsGenericItem
     ''' </summary>
     Public Function Save() As Boolean
         Save = False
+        Dim sqlConnection As System.Data.SqlClient.SqlConnection = Nothing
         Try
             Dim iUpdateCount As Integer
             Dim sSQL As String
@@ -50,7 +51,6 @@ Public Class clsGenericItem
             Dim sqlobUpdate As System.Data.SqlClient.SqlCommandBuilder
             Dim dsInsert As DataSet
             Dim drInsert As DataRow
-            Dim sqlConnection As System.Data.SqlClient.SqlConnection
             sqlConnection = New System.Data.SqlClient.SqlConnection
             sqlConnection.ConnectionString = Me.ConnectString
             sqlConnection.Open()
@@ -227,6 +227,7 @@ Public Class clsGenericItem
             sqlConnection.Close()
         Catch e As Exception
             mstrErrorMessage = e.Message
+            If sqlConnection IsNot Nothing Then sqlConnection.Close()
         End Try
     End Function
 
@@ -237,6 +238,7 @@ Public Class clsGenericItem
     ''' </summary>
     Public Function Copy(ByVal strToNewItemType As String) As Boolean
         Copy = False
+        Dim sqlConnection As System.Data.SqlClient.SqlConnection = Nothing
         Try
             Dim iCounter As Integer
             Dim iUpdateCount As Integer
@@ -247,7 +249,6 @@ Public Class clsGenericItem
             Dim dsLookup As DataSet
             Dim drLookup As DataRow
             Dim drInsert As DataRow
-            Dim sqlConnection As System.Data.SqlClient.SqlConnection
             sqlConnection = New System.Data.SqlClient.SqlConnection
             sqlConnection.ConnectionString = Me.ConnectString
             sqlConnection.Open()
@@ -289,6 +290,7 @@ Public Class clsGenericItem
             sqlConnection.Close()
         Catch e As Exception
             mstrErrorMessage = e.Message
+            If sqlConnection IsNot Nothing Then sqlConnection.Close()
         End Try
     End Function
 
@@ -399,6 +401,7 @@ Public Class clsGenericItem
 
         Catch e As Exception
             mstrErrorMessage = e.Message
+            If sqlConnection IsNot Nothing Then sqlConnection.Close()
 
         End Try
 
@@ -448,9 +451,17 @@ Public Class clsGenericItem
                 mstrUomCode = drLookup("UOM_CODE")
                 mstrUomGroup = drLookup("UOM_GROUP")
                 mstrNominalMask = drLookup("NOMINAL_MASK")
-                ' A NULL column leaves the field's current value unchanged rather than clearing
-                ' it. A reused instance can therefore keep an earlier value, which a later Save
-                ' would write back.
+                ' A NULL column leaves the field as Nothing, so no value from an earlier item is
+                ' kept.
+                mstrAccountMask = Nothing
+                mstrPaNominalMask = Nothing
+                mstrPaAccountMask = Nothing
+                mstrCosNominalMask = Nothing
+                mstrCosAccountMask = Nothing
+                mstrCommodityCode = Nothing
+                mstrTextField1 = Nothing
+                mstrTextField2 = Nothing
+                mstrTextField3 = Nothing
                 If Not drLookup.IsNull("ACCOUNT_MASK") Then
                     mstrAccountMask = drLookup("ACCOUNT_MASK")
                 End If
@@ -485,6 +496,7 @@ Public Class clsGenericItem
             sqlConnection.Close()
         Catch e As Exception
             mstrErrorMessage = e.Message
+            If sqlConnection IsNot Nothing Then sqlConnection.Close()
         End Try
     End Function
 
