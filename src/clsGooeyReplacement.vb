@@ -97,6 +97,8 @@ Public Class clsGooeyReplacement
 
         Catch ex As Exception
 
+        Finally
+            cnSQL.Dispose()
         End Try
 
         Return blnReturn
