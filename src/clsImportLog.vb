@@ -40,6 +40,7 @@ Public Class clsImportLog
         Dim row As DataRow
         Dim iRows As Integer
         Dim cb As SqlClient.SqlCommandBuilder
+        Dim blnNewRow As Boolean = False
 
         Save = 0
 
@@ -75,6 +76,7 @@ Public Class clsImportLog
                 If ds.Tables(0).Rows.Count = 0 Then
                     row = ds.Tables(0).NewRow
                     ds.Tables(0).Rows.Add(row)
+                    blnNewRow = True
                 Else
                     row = ds.Tables(0).Rows(0)
                 End If
@@ -140,10 +142,9 @@ Public Class clsImportLog
                 iRows = da.Update(ds, "Insert")
 
                 If iRows = 1 Then
-                    ' The id is fetched only when ImportId was 0, and kept, so a second Save
-                    ' updates that row instead of adding another. A nonzero ImportId matching no
-                    ' row still inserts, and returns that ImportId.
-                    If ImportId = 0 Then
+                    ' The id is fetched whenever a row was inserted, and kept, so a second Save
+                    ' updates that row instead of adding another.
+                    If blnNewRow Then
                         cmd = New SqlClient.SqlCommand
                         cmd.Connection = sCon
                         cmd.CommandText = "SELECT @@IDENTITY"
@@ -163,6 +164,7 @@ Public Class clsImportLog
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If sCon IsNot Nothing Then sCon.Close()
         End Try
 
     End Function
@@ -229,6 +231,7 @@ Public Class clsImportLog
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If sCon IsNot Nothing Then sCon.Close()
         End Try
 
     End Function
