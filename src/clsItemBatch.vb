@@ -24,7 +24,7 @@ Public Class clsItemBatch
 	Public Function Save() As Boolean
 
 		Dim strSQL As String
-		Dim cnInsert As SqlConnection
+		Dim cnInsert As SqlConnection = Nothing
 		Dim cmInsert As SqlCommand
 		Dim adInsert As SqlDataAdapter
 		Dim dsInsert As DataSet
@@ -134,6 +134,8 @@ Public Class clsItemBatch
 
 		Catch excError As Exception
 			mstrErrorMessage = excError.Message
+		Finally
+			If cnInsert IsNot Nothing Then cnInsert.Dispose()
 		End Try
 
 	End Function
@@ -145,7 +147,7 @@ Public Class clsItemBatch
 	Public Function Retrieve() As Boolean
 
 		Dim strSQL As String
-		Dim cnLookup As SqlConnection
+		Dim cnLookup As SqlConnection = Nothing
 		Dim cmLookup As SqlCommand
 		Dim adLookup As SqlDataAdapter
 		Dim dsLookup As DataSet
@@ -183,8 +185,7 @@ Public Class clsItemBatch
 				mstrBatchNo = drRow.Item("batch_no")
 				mstrStatus = drRow.Item("status")
 
-				' A NULL comment becomes "", whereas a NULL secondary batch number leaves the
-				' previous value in place.
+				' A NULL comment or a NULL secondary batch number becomes "".
 				If drRow.IsNull("comments") Then
 					mstrComments = ""
 				Else
@@ -194,6 +195,8 @@ Public Class clsItemBatch
 				Try
 					If drRow.IsNull("secondary_batch_no") = False Then
 						mstrSecondaryBatchNo = drRow.Item("secondary_batch_no")
+					Else
+						mstrSecondaryBatchNo = ""
 					End If
 				Catch excError As Exception
 					' Do Nothing, secondary_batch_no is an old field.
@@ -209,6 +212,8 @@ Public Class clsItemBatch
 
 		Catch excError As Exception
 			mstrErrorMessage = excError.Message
+		Finally
+			If cnLookup IsNot Nothing Then cnLookup.Dispose()
 		End Try
 
 	End Function
