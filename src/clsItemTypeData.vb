@@ -42,8 +42,8 @@ Public Class clsItemTypeData
 		Dim conn As New SqlClient.SqlConnection
 
 		conn.ConnectionString = mstrConnection
-		conn.Open()
 		Try
+			conn.Open()
 			strSQL = "SELECT *" & vbCrLf
 			strSQL = strSQL & " FROM PCSDBA.M_ITEM_TYPE_DATA" & vbCrLf
 			strSQL = strSQL & " WHERE ITEM_TYPE_GROUP_ID = " & CStr(mintItemTypeGroupId) & vbCrLf
@@ -52,6 +52,7 @@ Public Class clsItemTypeData
 			Dim dsData As New DataSet("dsInsert")
 			Dim rowData As DataRow
 			Dim intNewRowID As Integer
+			Dim blnNewRow As Boolean
 
 			sdadData.SelectCommand = cmd
 			sdadData.Fill(dsData, "Insert")
@@ -64,6 +65,7 @@ Public Class clsItemTypeData
 				' An empty result means the row is new, so Update below performs an insert instead
 				' of an update.
 				If dsData.Tables(0).Rows.Count = 0 Then
+					blnNewRow = True
 					rowData = dsData.Tables(0).NewRow
 					dsData.Tables(0).Rows.Add(rowData)
 				Else
@@ -131,9 +133,9 @@ Public Class clsItemTypeData
 				intNewRowID = sdadData.Update(dsData, "Insert")
 
 				' Update returns the number of rows written. The new id is read only after exactly
-				' one row was inserted for a record that had no id yet.
+				' one row was inserted for a record that had no row yet.
 				If intNewRowID = 1 Then
-					If mintItemTypeGroupId = 0 Then
+					If blnNewRow Then
 						sql = New SqlClient.SqlCommand
 						sql.Connection = conn
 						' This runs on the same connection as the insert, because @@IDENTITY is
@@ -164,8 +166,8 @@ Public Class clsItemTypeData
 		Dim conn As New SqlClient.SqlConnection
 
 		conn.ConnectionString = mstrConnection
-		conn.Open()
 		Try
+			conn.Open()
 			strSQL = "SELECT *" & vbCrLf
 			strSQL = strSQL & " FROM PCSDBA.M_ITEM_TYPE_DATA" & vbCrLf
 			strSQL = strSQL & " WHERE ITEM_TYPE_GROUP_ID = " & CStr(mintItemTypeGroupId) & vbCrLf
@@ -183,20 +185,27 @@ Public Class clsItemTypeData
 				mstrCompany = rowData("COMPANY")
 				mstrDKI = rowData("DYNAMIC_ITEM")
 				mstrItemType = rowData("ITEM_TYPE")
-				' A NULL column leaves the field's previous value unchanged instead of clearing
-				' it.
+				' A NULL column clears the field's previous value.
 				If Not rowData.IsNull("ELEMENT_1") Then
 					mstrElement1 = rowData("ELEMENT_1")
+				Else
+					mstrElement1 = Nothing
 				End If
 				If Not rowData.IsNull("ELEMENT_2") Then
 					mstrElement2 = rowData("ELEMENT_2")
+				Else
+					mstrElement2 = Nothing
 				End If
 				If Not rowData.IsNull("ELEMENT_3") Then
 					mstrElement3 = rowData("ELEMENT_3")
+				Else
+					mstrElement3 = Nothing
 				End If
 				mintTestSeq = rowData("TEST_SEQ")
 				If Not rowData.IsNull("BAG_TYPE") Then
 					mstrBagType = rowData("BAG_TYPE")
+				Else
+					mstrBagType = Nothing
 				End If
 				mintInnerPackagingTypeId = rowData("INNER_PACKAGING_TYPE_ID")
 				mintPerCarton = rowData("PER_CARTON")
@@ -227,8 +236,8 @@ Public Class clsItemTypeData
 		Dim conn As New SqlClient.SqlConnection
 
 		conn.ConnectionString = mstrConnection
-		conn.Open()
 		Try
+			conn.Open()
 			strSQL = "DELETE" & vbCrLf
 			strSQL = strSQL & " FROM PCSDBA.M_ITEM_TYPE_DATA" & vbCrLf
 			strSQL = strSQL & " WHERE ITEM_TYPE_GROUP_ID = " & CStr(mintItemTypeGroupId) & vbCrLf
@@ -502,6 +511,7 @@ Public Class clsItemTypeData
 		Dim conn As New SqlClient.SqlConnection
 
 		conn.ConnectionString = dl.ConnectString
+		Try
 		conn.Open()
 
 		'First, get a list of Item Type Suffixes
@@ -552,7 +562,7 @@ Public Class clsItemTypeData
 				' ITEM_TYPE "AB[0-9]" keeps "AB", and LEFT("AB12",2) = "AB" matches. A leading '^'
 				' on the stored type and a plain prefix LIKE are also accepted.
 				If blnFirstCharFilter Then
-					strSQL = strSQL & " AND(" & vbCrLf
+					strSQL = strSQL & " AND((" & vbCrLf
 					strSQL = strSQL & " CASE CHARINDEX('[',ITEM_TYPE,1) WHEN 0 THEN ITEM_TYPE" & vbCrLf
 					strSQL = strSQL & " ELSE LEFT(ITEM_TYPE,CHARINDEX('[',ITEM_TYPE,1)-1)" & vbCrLf
 					strSQL = strSQL & " END = LEFT(@SEARCH,len(CASE CHARINDEX('[',ITEM_TYPE,1) WHEN 0 THEN ITEM_TYPE" & vbCrLf
@@ -578,7 +588,7 @@ Public Class clsItemTypeData
 					strSQL = strSQL & " )" & vbCrLf
 					strSQL = strSQL & " OR(" & vbCrLf
 					strSQL = strSQL & " ITEM_TYPE LIKE '^' + @SEARCH + '%'"
-					strSQL = strSQL & " )" & vbCrLf
+					strSQL = strSQL & " ))" & vbCrLf
 					' Longer literal parts sort first, so more specific item types are tested
 					' before general ones, then by TEST_SEQ.
 					strSQL = strSQL & " ORDER BY LEN(CASE CHARINDEX('[',ITEM_TYPE,1) WHEN 0 THEN ITEM_TYPE" & vbCrLf
@@ -693,7 +703,6 @@ NextPrefix:
 			intNextStartSeq = dsPrefClass.Tables(0).Rows.Count
 			blnPrefixing = True
 		End While
-		Try
 		Catch Excep As Exception
 			If dl.TestMode Then
 				MessageBox.Show("Testing Error:" & vbCrLf & Excep.Message, "clsItemTypeGroup:MatchItemTypeToGroup", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
