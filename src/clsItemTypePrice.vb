@@ -33,11 +33,12 @@ Public Class clsItemTypePrice
 		Dim strSQL As String
 		Dim objConnection As New SqlConnection
 		Dim intCount As Integer
+		Dim blnNewRow As Boolean = False
 
 		objConnection.ConnectionString = mstrConnection
-		objConnection.Open()
 
 		Try
+			objConnection.Open()
 
 			strSQL = ""
 			strSQL = strSQL & "SELECT *" & vbNewLine
@@ -60,6 +61,7 @@ Public Class clsItemTypePrice
 			Using objUpdate As SqlConnection = objConnection
 
 				If objDataSet.Tables(0).Rows.Count = 0 Then
+					blnNewRow = True
 					objRow = objDataSet.Tables(0).NewRow
 					objDataSet.Tables(0).Rows.Add(objRow)
 				Else
@@ -81,8 +83,7 @@ Public Class clsItemTypePrice
 					mstrErrorMessage = "The property for string field ItemType cannot be null."
 					Return intReturn
 				End If
-				' Empty optional fields are stored as NULL. Retrieve skips NULL columns, so the
-				' property keeps whatever value the object already had.
+				' Empty optional fields are stored as NULL. Retrieve reads them back as Nothing.
 				If Me.Material <> "" Then
 					objRow("MATERIAL") = Me.Material
 				Else
@@ -107,10 +108,10 @@ Public Class clsItemTypePrice
 				objRow("BASE_PRICE") = Me.BasePrice
 
 				' Update returns the number of rows written. The identity is read only for a new
-				' row, which is when the id is still 0.
+				' row, which is when no row had the current id.
 				intCount = objAdapter.Update(objDataSet, "Insert")
 				If intCount = 1 Then
-					If Me.ItemTypeGroupId = 0 Then
+					If blnNewRow = True Then
 						Dim objCmd As New SqlCommand
 						objCmd.Connection = objConnection
 						' This runs on the same open connection as the insert, so it returns the
@@ -140,8 +141,8 @@ Public Class clsItemTypePrice
 
 
 	''' <summary>
-	''' True only when exactly one row matches. NULL optional columns leave the matching properties
-	''' unchanged.
+	''' True only when exactly one row matches. NULL optional columns set the matching properties
+	''' to Nothing.
 	''' </summary>
 	Public Function Retrieve() As Boolean
 
@@ -150,9 +151,9 @@ Public Class clsItemTypePrice
 		Dim objConnection As New SqlConnection
 
 		objConnection.ConnectionString = mstrConnection
-		objConnection.Open()
 
 		Try
+			objConnection.Open()
 
 			strSQL = ""
 			strSQL = strSQL & "SELECT *" & vbNewLine
@@ -174,15 +175,23 @@ Public Class clsItemTypePrice
 				Me.ItemType = CType(objRow("ITEM_TYPE"), String)
 				If objRow.IsNull("MATERIAL") = False Then
 					Me.Material = CType(objRow("MATERIAL"), String)
+				Else
+					Me.Material = Nothing
 				End If
 				If objRow.IsNull("ELEMENT_1") = False Then
 					Me.Element1 = CType(objRow("ELEMENT_1"), String)
+				Else
+					Me.Element1 = Nothing
 				End If
 				If objRow.IsNull("ELEMENT_2") = False Then
 					Me.Element2 = CType(objRow("ELEMENT_2"), String)
+				Else
+					Me.Element2 = Nothing
 				End If
 				If objRow.IsNull("ELEMENT_3") = False Then
 					Me.Element3 = CType(objRow("ELEMENT_3"), String)
+				Else
+					Me.Element3 = Nothing
 				End If
 				Me.TestSeq = CType(objRow("TEST_SEQ"), Integer)
 				Me.BasePrice = CType(objRow("BASE_PRICE"), Double)
@@ -216,9 +225,9 @@ Public Class clsItemTypePrice
 		Dim objConnection As New SqlConnection
 
 		objConnection.ConnectionString = mstrConnection
-		objConnection.Open()
 
 		Try
+			objConnection.Open()
 
 			strSQL = ""
 			strSQL = strSQL & "DELETE" & vbNewLine
@@ -509,7 +518,7 @@ Public Class clsItemTypePrice
 													If strItemIDParts(0) Like Replace(strDBItemTypePortion, "?", strMaterials(intMaterialIndex), 1, -1, CompareMethod.Binary) Then
 														' The price is taken only when the material that
 														' makes the pattern fit is also the row's MATERIAL.
-														If strMaterials(intMaterialIndex) = objRow("MATERIAL") Then
+														If strMaterials(intMaterialIndex) = objRow("MATERIAL").ToString() Then
 															dblReturn = objRow("BASE_PRICE")
 															' The base price is passed through the pricing
 															' rules. The same price list, item id and filter
