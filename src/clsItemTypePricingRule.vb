@@ -30,11 +30,12 @@ Public Class clsItemTypePricingRule
 		Dim strSQL As String
 		Dim objConnection As New SqlConnection
 		Dim intCount As Integer
+		Dim blnNewRow As Boolean = False
 
 		objConnection.ConnectionString = mstrConnection
-		objConnection.Open()
 
 		Try
+			objConnection.Open()
 
 			strSQL = ""
 			strSQL = strSQL & "SELECT *" & vbNewLine
@@ -57,6 +58,7 @@ Public Class clsItemTypePricingRule
 			Using objUpdate As SqlConnection = objConnection
 
 				If objDataSet.Tables(0).Rows.Count = 0 Then
+					blnNewRow = True
 					objRow = objDataSet.Tables(0).NewRow
 					objDataSet.Tables(0).Rows.Add(objRow)
 				Else
@@ -93,16 +95,16 @@ Public Class clsItemTypePricingRule
 				If Me.CodeReplace <> "" Then
 					objRow("CODE_REPLACE") = Me.CodeReplace
 				Else
-					' An empty replacement is stored as NULL. Retrieve then leaves CodeReplace
-					' unchanged, so a reused object keeps its earlier value.
+					' An empty replacement is stored as NULL. Retrieve then sets CodeReplace
+					' to Nothing.
 					objRow("CODE_REPLACE") = DBNull.Value
 				End If
 				objRow("UPLIFT") = Me.Uplift
 
 				intCount = objAdapter.Update(objDataSet, "Insert")
-				' The identity is read back only for a new row, which is when the id is still 0.
+				' The identity is read back only for a new row, which is when no row had the current id.
 				If intCount = 1 Then
-					If Me.ItemTypePricingRuleId = 0 Then
+					If blnNewRow = True Then
 						Dim objCmd As New SqlCommand
 						objCmd.Connection = objConnection
 						' This runs on the connection that performed the insert, so it returns
@@ -132,7 +134,7 @@ Public Class clsItemTypePricingRule
 
 
 	''' <summary>
-	''' True only when exactly one row matches. A NULL CODE_REPLACE leaves CodeReplace unchanged.
+	''' True only when exactly one row matches. A NULL CODE_REPLACE sets CodeReplace to Nothing.
 	''' </summary>
 	Public Function Retrieve() As Boolean
 
@@ -141,9 +143,9 @@ Public Class clsItemTypePricingRule
 		Dim objConnection As New SqlConnection
 
 		objConnection.ConnectionString = mstrConnection
-		objConnection.Open()
 
 		Try
+			objConnection.Open()
 
 			strSQL = ""
 			strSQL = strSQL & "SELECT *" & vbNewLine
@@ -169,6 +171,8 @@ Public Class clsItemTypePricingRule
 				Me.CodeFind = CType(objRow("CODE_FIND"), String)
 				If objRow.IsNull("CODE_REPLACE") = False Then
 					Me.CodeReplace = CType(objRow("CODE_REPLACE"), String)
+				Else
+					Me.CodeReplace = Nothing
 				End If
 				Me.Uplift = CType(objRow("UPLIFT"), Double)
 				blnReturn = True
@@ -201,9 +205,9 @@ Public Class clsItemTypePricingRule
 		Dim objConnection As New SqlConnection
 
 		objConnection.ConnectionString = mstrConnection
-		objConnection.Open()
 
 		Try
+			objConnection.Open()
 
 			strSQL = ""
 			strSQL = strSQL & "DELETE" & vbNewLine
