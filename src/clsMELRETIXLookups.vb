@@ -63,6 +63,8 @@ Public Class clsMELRETIXLookups
     Catch ex As Exception
       ''an error occurred
 
+    Finally
+      cnLookup.Dispose()
     End Try
 
     Return blnReturn
@@ -163,6 +165,8 @@ Public Class clsMELRETIXLookups
     Catch ex As Exception
       ''an error occurred
 
+    Finally
+      cnLookup.Dispose()
     End Try
 
     Return dt
