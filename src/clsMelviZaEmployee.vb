@@ -97,7 +97,8 @@ Public Class clsMelviZaEmployee
 
       ' A row added here has state Added, so Update issues an INSERT; an existing row is written
       ' as an UPDATE.
-      If dsInsert.Tables(0).Rows.Count = 0 Then
+      Dim blnNew As Boolean = (dsInsert.Tables(0).Rows.Count = 0)
+      If blnNew Then
         ''need to add a new blank dataset row
         drInsert = dsInsert.Tables(0).NewRow
         dsInsert.Tables(0).Rows.Add(drInsert)
@@ -209,9 +210,9 @@ Public Class clsMelviZaEmployee
       ''success
       ''now get the ID back
       If lngRows = 1 Then
-        ' Only a new record with EmployeeId 0 needs its generated id; an update keeps the id it
+        ' Only an inserted record needs its generated id; an update keeps the id it
         ' was loaded or set with.
-        If mintEmployeeId = Nothing Then
+        If blnNew Then
           Dim cmdNewID As New SqlCommand
           cmdNewID.Connection = cnInsert
           ' @@IDENTITY is per session, so it has to run on cnInsert straight after the INSERT, not
@@ -222,7 +223,7 @@ Public Class clsMelviZaEmployee
       End If
 
     End Using
-    ' For an update this is the id that was passed in; after an insert with EmployeeId 0 it is the
+    ' For an update this is the id that was passed in; after an insert it is the
     ' new identity.
     lngReturn = mintEmployeeId
     daInsert = Nothing
@@ -282,25 +283,24 @@ Public Class clsMelviZaEmployee
       ''found it
       With dsRetrieve.Tables(0).Rows(0)
         mintEmployeeId = CType(.Item("EMPLOYEE_ID"), Int32)
-        ' A NULL column leaves the field's current value, so loading into an object used before
-        ' can keep its earlier values.
-        If Not .IsNull("TRADER_LOGON") Then mstrTraderLogon = CType(.Item("TRADER_LOGON"), String)
-        If Not .IsNull("TRADER_EMPLOYEE_ID") Then mintTraderEmployeeId = CType(.Item("TRADER_EMPLOYEE_ID"), Int32)
-        If Not .IsNull("EMAIL") Then mstrEmail = CType(.Item("EMAIL"), String)
-        If Not .IsNull("MOBILE") Then mstrMobile = CType(.Item("MOBILE"), String)
-        If Not .IsNull("TITLE") Then mstrTitle = CType(.Item("TITLE"), String)
-        If Not .IsNull("FIRST_NAME") Then mstrFirstName = CType(.Item("FIRST_NAME"), String)
-        If Not .IsNull("MID_INIT") Then mstrMidInit = CType(.Item("MID_INIT"), String)
-        If Not .IsNull("SURNAME") Then mstrSurname = CType(.Item("SURNAME"), String)
-        If Not .IsNull("ADDRESS1") Then mstrAddress1 = CType(.Item("ADDRESS1"), String)
-        If Not .IsNull("ADDRESS2") Then mstrAddress2 = CType(.Item("ADDRESS2"), String)
-        If Not .IsNull("ADDRESS3") Then mstrAddress3 = CType(.Item("ADDRESS3"), String)
-        If Not .IsNull("POSTTOWN") Then mstrPosttown = CType(.Item("POSTTOWN"), String)
-        If Not .IsNull("COUNTY") Then mstrCounty = CType(.Item("COUNTY"), String)
-        If Not .IsNull("POSTCODE") Then mstrPostcode = CType(.Item("POSTCODE"), String)
-        If Not .IsNull("COUNTRY") Then mstrCountry = CType(.Item("COUNTRY"), String)
-        If Not .IsNull("TELEPHONE") Then mstrTelephone = CType(.Item("TELEPHONE"), String)
-        If Not .IsNull("SALUTATION") Then mstrSalutation = CType(.Item("SALUTATION"), String)
+        ' A NULL column clears the field, so an object used before keeps none of its earlier values.
+        If Not .IsNull("TRADER_LOGON") Then mstrTraderLogon = CType(.Item("TRADER_LOGON"), String) Else mstrTraderLogon = Nothing
+        If Not .IsNull("TRADER_EMPLOYEE_ID") Then mintTraderEmployeeId = CType(.Item("TRADER_EMPLOYEE_ID"), Int32) Else mintTraderEmployeeId = Nothing
+        If Not .IsNull("EMAIL") Then mstrEmail = CType(.Item("EMAIL"), String) Else mstrEmail = Nothing
+        If Not .IsNull("MOBILE") Then mstrMobile = CType(.Item("MOBILE"), String) Else mstrMobile = Nothing
+        If Not .IsNull("TITLE") Then mstrTitle = CType(.Item("TITLE"), String) Else mstrTitle = Nothing
+        If Not .IsNull("FIRST_NAME") Then mstrFirstName = CType(.Item("FIRST_NAME"), String) Else mstrFirstName = Nothing
+        If Not .IsNull("MID_INIT") Then mstrMidInit = CType(.Item("MID_INIT"), String) Else mstrMidInit = Nothing
+        If Not .IsNull("SURNAME") Then mstrSurname = CType(.Item("SURNAME"), String) Else mstrSurname = Nothing
+        If Not .IsNull("ADDRESS1") Then mstrAddress1 = CType(.Item("ADDRESS1"), String) Else mstrAddress1 = Nothing
+        If Not .IsNull("ADDRESS2") Then mstrAddress2 = CType(.Item("ADDRESS2"), String) Else mstrAddress2 = Nothing
+        If Not .IsNull("ADDRESS3") Then mstrAddress3 = CType(.Item("ADDRESS3"), String) Else mstrAddress3 = Nothing
+        If Not .IsNull("POSTTOWN") Then mstrPosttown = CType(.Item("POSTTOWN"), String) Else mstrPosttown = Nothing
+        If Not .IsNull("COUNTY") Then mstrCounty = CType(.Item("COUNTY"), String) Else mstrCounty = Nothing
+        If Not .IsNull("POSTCODE") Then mstrPostcode = CType(.Item("POSTCODE"), String) Else mstrPostcode = Nothing
+        If Not .IsNull("COUNTRY") Then mstrCountry = CType(.Item("COUNTRY"), String) Else mstrCountry = Nothing
+        If Not .IsNull("TELEPHONE") Then mstrTelephone = CType(.Item("TELEPHONE"), String) Else mstrTelephone = Nothing
+        If Not .IsNull("SALUTATION") Then mstrSalutation = CType(.Item("SALUTATION"), String) Else mstrSalutation = Nothing
         ' STATUS has no null check: a NULL there raises an InvalidCastException, caught below, so
         ' Retrieve returns False after the fields above were already overwritten.
         mstrStatus = CType(.Item("STATUS"), String)
