@@ -46,6 +46,7 @@ Public Class clsMelvizaPopulate
 			dsLookup = Nothing
 
 		Catch ex As Exception
+			MessageBox.Show("Error populating production users list." & vbCrLf & ex.Message, "clsMelvizaPopulate", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 		End Try
 
 		cnnLookup.Close()
@@ -96,6 +97,7 @@ Public Class clsMelvizaPopulate
 			dsLookup = Nothing
 
 		Catch ex As Exception
+			MessageBox.Show("Error populating employee list." & vbCrLf & ex.Message, "clsMelvizaPopulate", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 		End Try
 
 		cnnLookup.Close()
