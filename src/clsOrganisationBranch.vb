@@ -31,6 +31,7 @@ Public Class clsOrganisationBranch
         Dim objCommand As SqlClient.SqlCommand
         Dim lintRows As Integer
         Dim lintReturnValue As Integer = 0
+        Dim lblnNewRow As Boolean = False
 
         objConnection.ConnectionString = mstrConnection
         ' The connection is opened outside the Try, so a bad connection string or an unreachable
@@ -58,9 +59,10 @@ Public Class clsOrganisationBranch
             Using objConnection
 
                 ' No matching row means insert. A BranchId of 0 matches nothing, so a new branch
-                ' gets a new row. A nonzero id with no matching row also inserts, but the new id
-                ' is not read back below.
+                ' gets a new row. A nonzero id with no matching row also inserts, and the new id
+                ' is read back below.
                 If objSQLDataSet.Tables(0).Rows.Count = 0 Then
+                    lblnNewRow = True
                     objDataRow = objSQLDataSet.Tables(0).NewRow
                     objSQLDataSet.Tables(0).Rows.Add(objDataRow)
                 Else
@@ -172,7 +174,7 @@ Public Class clsOrganisationBranch
                 ' changed. The new id is read only when exactly one row was written.
                 lintRows = objSQLDataAdapter.Update(objSQLDataSet, "Insert")
                 If lintRows = 1 Then
-                    If mintBranchId = 0 Then
+                    If lblnNewRow Then
                         objCommand = New SqlClient.SqlCommand
                         objCommand.Connection = objConnection
                         'select the value just inserted
@@ -232,21 +234,21 @@ Public Class clsOrganisationBranch
                 mstrBranchName = CType(objDataRow("BRANCH_NAME"), String)
                 mintOrganisationId = CType(objDataRow("ORGANISATION_ID"), Integer)
 
-                ' A NULL column leaves its field unchanged rather than resetting it. Reusing one
-                ' instance for another branch can therefore keep the earlier branch's values.
-                If Not objDataRow.IsNull("ADDRESSNAME") Then mstrAddressname = CType(objDataRow("ADDRESSNAME"), String)
-                If Not objDataRow.IsNull("ADDRESS1") Then mstrAddress1 = CType(objDataRow("ADDRESS1"), String)
-                If Not objDataRow.IsNull("ADDRESS2") Then mstrAddress2 = CType(objDataRow("ADDRESS2"), String)
-                If Not objDataRow.IsNull("ADDRESS3") Then mstrAddress3 = CType(objDataRow("ADDRESS3"), String)
-                If Not objDataRow.IsNull("POSTTOWN") Then mstrPosttown = CType(objDataRow("POSTTOWN"), String)
-                If Not objDataRow.IsNull("COUNTY") Then mstrCounty = CType(objDataRow("COUNTY"), String)
-                If Not objDataRow.IsNull("POSTCODE") Then mstrPostcode = CType(objDataRow("POSTCODE"), String)
-                If Not objDataRow.IsNull("COUNTRY") Then mstrCountry = CType(objDataRow("COUNTRY"), String)
-                If Not objDataRow.IsNull("CONTACT") Then mstrContact = CType(objDataRow("CONTACT"), String)
-                If Not objDataRow.IsNull("TELEPHONE") Then mstrTelephone = CType(objDataRow("TELEPHONE"), String)
-                If Not objDataRow.IsNull("EMAIL") Then mstrEmail = CType(objDataRow("EMAIL"), String)
-                If Not objDataRow.IsNull("NOTES") Then mstrNotes = CType(objDataRow("NOTES"), String)
-                If Not objDataRow.IsNull("BRANCH_CODE") Then mstrBranchCode = CType(objDataRow("BRANCH_CODE"), String)
+                ' A NULL column resets its field to its initial empty value, so reusing one
+                ' instance for another branch does not keep the earlier branch's values.
+                If Not objDataRow.IsNull("ADDRESSNAME") Then mstrAddressname = CType(objDataRow("ADDRESSNAME"), String) Else mstrAddressname = ""
+                If Not objDataRow.IsNull("ADDRESS1") Then mstrAddress1 = CType(objDataRow("ADDRESS1"), String) Else mstrAddress1 = ""
+                If Not objDataRow.IsNull("ADDRESS2") Then mstrAddress2 = CType(objDataRow("ADDRESS2"), String) Else mstrAddress2 = ""
+                If Not objDataRow.IsNull("ADDRESS3") Then mstrAddress3 = CType(objDataRow("ADDRESS3"), String) Else mstrAddress3 = ""
+                If Not objDataRow.IsNull("POSTTOWN") Then mstrPosttown = CType(objDataRow("POSTTOWN"), String) Else mstrPosttown = ""
+                If Not objDataRow.IsNull("COUNTY") Then mstrCounty = CType(objDataRow("COUNTY"), String) Else mstrCounty = ""
+                If Not objDataRow.IsNull("POSTCODE") Then mstrPostcode = CType(objDataRow("POSTCODE"), String) Else mstrPostcode = ""
+                If Not objDataRow.IsNull("COUNTRY") Then mstrCountry = CType(objDataRow("COUNTRY"), String) Else mstrCountry = ""
+                If Not objDataRow.IsNull("CONTACT") Then mstrContact = CType(objDataRow("CONTACT"), String) Else mstrContact = ""
+                If Not objDataRow.IsNull("TELEPHONE") Then mstrTelephone = CType(objDataRow("TELEPHONE"), String) Else mstrTelephone = ""
+                If Not objDataRow.IsNull("EMAIL") Then mstrEmail = CType(objDataRow("EMAIL"), String) Else mstrEmail = ""
+                If Not objDataRow.IsNull("NOTES") Then mstrNotes = CType(objDataRow("NOTES"), String) Else mstrNotes = Nothing
+                If Not objDataRow.IsNull("BRANCH_CODE") Then mstrBranchCode = CType(objDataRow("BRANCH_CODE"), String) Else mstrBranchCode = Nothing
                 mstrBranchStatus = CType(objDataRow("BRANCH_STATUS"), String)
                 lblnReturnValue = True
             End If
