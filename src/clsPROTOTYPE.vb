@@ -100,12 +100,12 @@ Public Class clsPrototype
         ' Nothing in an Integer function is 0. Every early exit and every caught error therefore
         ' returns 0.
         Save = Nothing
+        Dim connSQL As New SqlClient.SqlConnection
         Try
 
             Dim cmdToExecute As SqlClient.SqlCommand
             Dim intResult As Integer
 
-            Dim connSQL As New SqlClient.SqlConnection
             connSQL.ConnectionString = mstrConnection
             ' The connection is opened inside the Try block. A bad connection string or an
             ' unreachable server ends up in ErrorMessage, not with the caller.
@@ -675,6 +675,7 @@ Public Class clsPrototype
             ' Errors from opening, filling, building or updating all land here, and Save returns
             ' 0. ErrorMessage is overwritten, not appended to.
             mstrErrorMessage = ex.Message
+            connSQL.Dispose()
 
         End Try
 
