@@ -32,6 +32,7 @@ Public Class clsPRWTask
 		Dim objRow As DataRow
 		Dim intRowsAffected As Integer
 		Dim intID As Integer = 0
+		Dim blnNewRow As Boolean = False
 
 		Dim objConnection As New SqlConnection
 
@@ -65,6 +66,7 @@ Public Class clsPRWTask
 				'test value of key field(s) to see if row exists
 				If dsInsert.Tables(0).Rows.Count = 0 Then
 					'row doesn't exist - create new row in dataset for sql to insert
+					blnNewRow = True
 					objRow = dsInsert.Tables(0).NewRow()
 					dsInsert.Tables(0).Rows.Add(objRow)
 				Else 'row exists
@@ -81,7 +83,7 @@ Public Class clsPRWTask
 
 				If intRowsAffected = 1 Then
 					'get identity of inserted row
-					If mintTaskId = 0 Then
+					If blnNewRow Then
 						Dim objSelect As New SqlCommand
 						objSelect.Connection = objConnection
 						' Runs on the same open connection as the Update, because @@IDENTITY is
@@ -114,7 +116,7 @@ Public Class clsPRWTask
 	End Function
 
 	''' <summary>
-	''' Loads the row for TaskId. A NULL TASK_NAME leaves the current name in place. Returns False
+	''' Loads the row for TaskId. A NULL TASK_NAME clears the current name. Returns False
 	''' when no row matches.
 	''' </summary>
 	Public Function Retrieve() As Boolean
@@ -153,7 +155,7 @@ Public Class clsPRWTask
 				objRow = dsLookup.Tables(0).Rows(0)
 
 				mintTaskId = objRow("TASK_ID")
-				If Not objRow.IsNull("TASK_NAME") Then mstrTaskName = objRow("TASK_NAME")
+				If Not objRow.IsNull("TASK_NAME") Then mstrTaskName = objRow("TASK_NAME") Else mstrTaskName = Nothing
 
 				blnOK = True
 
