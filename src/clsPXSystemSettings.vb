@@ -115,7 +115,7 @@ Public Class clsPXSystemSettings
         Dim blnReturn As Boolean = False
 
         Dim strSQL As String
-        Dim sqcSystemSettings As SqlConnection
+        Dim sqcSystemSettings As SqlConnection = Nothing
         Dim sdaSystemSettings As SqlDataAdapter
         Dim sdsSystemSettings As DataSet
         Dim sdrSystemSettings As DataRow
@@ -519,6 +519,8 @@ Public Class clsPXSystemSettings
             ' blocks, or updating ends up here. Save returns False, and ErrorMessage holds the
             ' exception text.
             mstrErrorMessage = ex.Message
+        Finally
+            If sqcSystemSettings IsNot Nothing Then sqcSystemSettings.Dispose()
         End Try
 
         ' This is True only when Update ran without throwing.
@@ -606,9 +608,9 @@ Public Class clsPXSystemSettings
 
         ' Only the database work is guarded. The defaults above are already in place if this
         ' block fails.
+        Dim sqcSystemSettings As SqlConnection = Nothing
         Try
 
-            Dim sqcSystemSettings As SqlConnection
             Dim sdaSystemSettings As SqlDataAdapter
             Dim sdsSystemSettings As DataSet
             Dim sdrSystemSettings As DataRow
@@ -775,6 +777,8 @@ Public Class clsPXSystemSettings
             ' Connection, query or conversion failures end up here. Retrieve returns False,
             ' and the properties keep the defaults plus any values read before the failure.
             mstrErrorMessage = ex.Message
+        Finally
+            If sqcSystemSettings IsNot Nothing Then sqcSystemSettings.Dispose()
         End Try
 
         ' This is True only when exactly one row was found and the fields before the guarded
