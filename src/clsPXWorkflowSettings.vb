@@ -200,8 +200,8 @@ Public Class clsPXWorkflowSettings
 				' USE_BY_DEFAULT_MONTHS is skipped as well.
 				Try
 					If mstrUseBartender <> "" Then drP21("USE_BARTENDER") = mstrUseBartender Else drP21("USE_BARTENDER") = System.DBNull.Value
-					' Zero or a negative number is stored as NULL. Retrieve then leaves the
-					' field unchanged.
+					' Zero or a negative number is stored as NULL. Retrieve then reads it
+					' back as 0.
 					If mintUseByDefaultMonths > 0 Then drP21("USE_BY_DEFAULT_MONTHS") = mintUseByDefaultMonths Else drP21("USE_BY_DEFAULT_MONTHS") = System.DBNull.Value
 				Catch ex As Exception
 
@@ -221,6 +221,7 @@ Public Class clsPXWorkflowSettings
 		Catch ex As Exception
 			' Every failure ends here. The exception text is kept and False is returned.
 			mstrErrorMessage = ex.Message
+			If cnP21 IsNot Nothing Then cnP21.Dispose()
 
 		End Try
 
@@ -246,8 +247,8 @@ Public Class clsPXWorkflowSettings
 			blnReturn = False
 
 			' Defaults apply even when the read fails, so a False result still leaves these
-			' values. UseElectronicTrading, UseQuarantineStock, UseBartender and
-			' UseByDefaultMonths are not reset here and keep whatever they held before.
+			' values. UseElectronicTrading, UseQuarantineStock and UseBartender are cleared
+			' and UseByDefaultMonths is set to 0.
 			mstrB2BMethod = "XREF"
 			mstrUseDeliveryOrders = "N"
 			mstrUseMaintItems = "N"
@@ -278,6 +279,10 @@ Public Class clsPXWorkflowSettings
 			mstrUseProduction = "N"
 			mstrUseSCM = "N"
 			mstrReverseCreditTemplate = ""
+			mstrUseElectronicTrading = ""
+			mstrUseQuarantineStock = ""
+			mstrUseBartender = ""
+			mintUseByDefaultMonths = 0
 
 			'Open the database connection...
 			cnP21 = New SqlConnection
@@ -399,6 +404,7 @@ Public Class clsPXWorkflowSettings
 			' The exception text is kept and False is returned, with fields holding whatever
 			' was set before the failure.
 			mstrErrorMessage = ex.Message
+			If cnP21 IsNot Nothing Then cnP21.Dispose()
 
 		End Try
 
