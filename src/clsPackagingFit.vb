@@ -47,6 +47,7 @@ Public Class clsPackagingFit
             Dim dsSave As New DataSet("dsInsert")
             Dim intResult As Integer
             Dim drSave As DataRow
+            Dim blnInserted As Boolean = False
 
             ' The command builder below derives the INSERT and UPDATE from this select, so the
             ' select must keep returning the key column.
@@ -60,6 +61,7 @@ Public Class clsPackagingFit
                 ' with no row adds a new row for Update to insert.
                 If dsSave.Tables(0).Rows.Count = 0 Then
                     drSave = dsSave.Tables(0).NewRow
+                    blnInserted = True
                     dsSave.Tables(0).Rows.Add(drSave)
                 Else
                     drSave = dsSave.Tables(0).Rows(0)
@@ -72,9 +74,9 @@ Public Class clsPackagingFit
                 intResult = daSave.Update(dsSave, "Insert")
                 ' Get any newly generated record ID
                 If intResult = 1 Then
-                    ' Only an id of 0 reads back the generated id. @@IDENTITY is per session, so
+                    ' Any inserted row reads back the generated id. @@IDENTITY is per session, so
                     ' it must run on this connection before the Using block disposes it.
-                    If mintPackagingFitId = 0 Then
+                    If blnInserted Then
                         Dim cmdNew As New SqlCommand
                         cmdNew.Connection = cnDB
                         cmdNew.CommandText = "SELECT @@IDENTITY"
