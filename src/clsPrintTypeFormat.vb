@@ -28,6 +28,7 @@ Public Class clsPrintTypeFormat
         Dim objDS As DataSet
         Dim objBuilder As SqlCommandBuilder
         Dim objRow As DataRow
+        Dim blnInsert As Boolean = False
         Save = 0
         objCon = New SqlConnection With {
             .ConnectionString = mstrConnection
@@ -54,6 +55,7 @@ Public Class clsPrintTypeFormat
             Using objTrans As SqlConnection = objCon
                 If objDS.Tables(0).Rows.Count = 0 Then
                     'insert mode
+                    blnInsert = True
                     objRow = objDS.Tables(0).NewRow
                     objDS.Tables(0).Rows.Add(objRow)
                 Else
@@ -105,9 +107,8 @@ Public Class clsPrintTypeFormat
                 'If no errors generated - commit whole update
                 intCount = objAdapter.Update(objDS, "Insert")
                 If intCount = 1 Then
-                    ' Only a zero id triggers the read-back. An update, or an insert with an
-                    ' explicit nonzero id, keeps FormatId as given.
-                    If mintFormatId = 0 Then
+                    ' Every insert reads the new id back. An update keeps FormatId as given.
+                    If blnInsert Then
                         'Insert mode - get last id
                         Dim objIDCmd As New SqlCommand
                         With objIDCmd
@@ -171,16 +172,21 @@ Public Class clsPrintTypeFormat
                 If Not blnPX Then
                     mstrShuffleBlanks = CStr(objRow.Item("shuffle_blanks"))
                 End If
-                ' NULL in these optional columns leaves the matching property unchanged rather
-                ' than setting it to empty.
+                ' NULL in these optional columns sets the matching property to Nothing.
                 If Not objRow.IsNull("newline") Then
                     mstrNewline = CStr(objRow.Item("newline"))
+                Else
+                    mstrNewline = Nothing
                 End If
                 If Not objRow.IsNull("TagPrefix") Then
                     mstrTagPrefix = CStr(objRow.Item("TagPrefix"))
+                Else
+                    mstrTagPrefix = Nothing
                 End If
                 If Not objRow.IsNull("TagSuffix") Then
                     mstrTagSuffix = CStr(objRow.Item("TagSuffix"))
+                Else
+                    mstrTagSuffix = Nothing
                 End If
                 blnOK = True
             End If
