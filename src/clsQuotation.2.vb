@@ -22,6 +22,7 @@ Partial Public Class clsQuotation
         Dim intRowCount As Integer
         Dim sqlRet As SqlClient.SqlCommand
         Dim dsInsert As DataSet
+        Dim blnNewRow As Boolean
 
         ' The connection is opened outside the Try. A failure to open is thrown to the caller
         ' rather than turned into a return of 0 with an error message.
@@ -56,6 +57,7 @@ Partial Public Class clsQuotation
                 If dsInsert.Tables(0).Rows.Count = 0 Then
                     drInsert = dsInsert.Tables(0).NewRow()
                     dsInsert.Tables(0).Rows.Add(drInsert)
+                    blnNewRow = True
                 Else
                     drInsert = dsInsert.Tables(0).Rows(0)
                 End If
@@ -723,7 +725,7 @@ Partial Public Class clsQuotation
                     ' mintQuotationId = 0 the SELECT finds no row and Update inserts one. If the
                     ' database assigns 1234, mintQuotationId becomes 1234, so a later Save on this
                     ' object updates that row instead of inserting again.
-                    If mintQuotationId = 0 Then
+                    If blnNewRow Then
                         sqlRet = New SqlCommand
                         sqlRet.Connection = conn
                         ' @@IDENTITY is read on the same open connection because it reports the
