@@ -432,8 +432,8 @@ Partial Public Class clsQuotation
     ' Create a new QuotationItem and assign the current Row 
     Public Sub AddItem(ByRef introw As Int16, blnIsBoQ As Boolean)
 
-        ' Any exception is swallowed without setting a status or return code. A caller cannot tell
-        ' from this method whether the line was added.
+        ' Any exception sets mstrImportStatus to "Failed" and keeps the error text in
+        ' mstrErrorMessage, so a caller can tell whether the line was added.
         Try
             Dim clsQuotationItem As New clsQuotationItem(2, blnIsBoQ)
 
@@ -451,6 +451,8 @@ Partial Public Class clsQuotation
             End If
 
         Catch excError As Exception
+            mstrImportStatus = "Failed"
+            mstrErrorMessage = excError.Message
         End Try
 
     End Sub
