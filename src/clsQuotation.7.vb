@@ -401,6 +401,8 @@ TidyUpAndExit:
 
         Catch excep As Exception
             MessageBox.Show(("An error occurred retrieving the quotation from the " & "database:" & vbNewLine & excep.Message), "clsQuotation.LoadFromDatabase", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Finally
+            cnT.Close()
         End Try
 
         ' Return
@@ -718,8 +720,8 @@ TidyUpAndExit:
                 strSQL = strSQL & vbNewLine & " AND T.TAXSTATUS = 'O'"
                 strSQL = strSQL & vbNewLine & " AND T.AUTOMATIC = 'Y'"
                 ' Only tax accounts whose end date is on or after the document date qualify. The
-                ' date is sent as text with the month written out.
-                strSQL = strSQL & vbNewLine & " AND T.ENDDATE >= '" & Format(dtDocDate, "dd MMMM yyyy") & "'"
+                ' date is sent as yyyyMMdd text.
+                strSQL = strSQL & vbNewLine & " AND T.ENDDATE >= '" & ssDatesAndTimes.ssSQLDateString(dtDocDate) & "'"
                 strSQL = strSQL & vbNewLine & " ORDER BY MIN(T.STARTDATE)"
 
             Else
@@ -783,7 +785,7 @@ TidyUpAndExit:
             If mdl.DreamVersion <> 0 Then
                 strSQL = "SELECT TOP 1 YEARCODE + ':' + PERIOD"
                 strSQL = strSQL & " FROM SQSDBA.M_PERIOD"
-                strSQL = strSQL & " WHERE PERIODEND >= '" & Format(dtWhen, "dd MMM yyyy") & "'"
+                strSQL = strSQL & " WHERE PERIODEND >= '" & ssDatesAndTimes.ssSQLDateString(dtWhen) & "'"
                 strSQL = strSQL & " AND PERIOD IS NOT NULL"
                 ' Periods coded R, 00, 13, 14, 15, 98 and 99 are never selected, even when they
                 ' end first.
@@ -797,7 +799,7 @@ TidyUpAndExit:
             Else
                 strSQL = "SELECT TOP 1 YEARCODE + ':' + PERIOD"
                 strSQL = strSQL & " FROM DSDBA.PERIOD"
-                strSQL = strSQL & " WHERE PERIODEND >= '" & Format(dtWhen, "dd MMM yyyy") & "'"
+                strSQL = strSQL & " WHERE PERIODEND >= '" & ssDatesAndTimes.ssSQLDateString(dtWhen) & "'"
                 strSQL = strSQL & " AND PERIOD IS NOT NULL"
                 strSQL = strSQL & " AND PERIOD NOT IN ('R','00','13','14','15','98','99')"
                 strSQL = strSQL & " ORDER BY PERIODEND"
