@@ -118,12 +118,14 @@ Public Class clsQuotationAttachment
             Dim custCB As SqlCommandBuilder = New SqlCommandBuilder(daChargeTo)
             Dim insCommand As SqlCommand
             Dim intRecAffected As Integer
+            Dim blnInserted As Boolean = False
 
             ' Ending this block disposes the connection.
             Using mcnPackages
                 If dstChargeTo.Tables(0).Rows.Count = 0 Then
                     drChargeTo = dstChargeTo.Tables(0).NewRow
                     dstChargeTo.Tables(0).Rows.Add(drChargeTo)
+                    blnInserted = True
                 Else
                     drChargeTo = dstChargeTo.Tables(0).Rows(0)
                 End If
@@ -146,7 +148,7 @@ Public Class clsQuotationAttachment
                 ' The identity is read only after a single-row insert. It must use the same
                 ' connection as the Update, because @@IDENTITY is tracked per connection.
                 If intRecAffected = 1 Then
-                    If mintQuotationAttachmentId = 0 Then
+                    If blnInserted Then
                         insCommand = New SqlCommand
                         insCommand.Connection = mcnPackages
                         insCommand.CommandText = "SELECT @@IDENTITY"
