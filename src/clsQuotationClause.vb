@@ -118,11 +118,13 @@ Public Class clsQuotationClause
             Dim custCB As SqlCommandBuilder = New SqlCommandBuilder(daChargeTo)
             Dim insCommand As SqlCommand
             Dim intRecAffected As Integer
+            Dim blnNewRow As Boolean = False
 
             Using mcnPackages
                 If dstChargeTo.Tables(0).Rows.Count = 0 Then
                     drChargeTo = dstChargeTo.Tables(0).NewRow
                     dstChargeTo.Tables(0).Rows.Add(drChargeTo)
+                    blnNewRow = True
                 Else
                     drChargeTo = dstChargeTo.Tables(0).Rows(0)
                 End If
@@ -140,7 +142,7 @@ Public Class clsQuotationClause
                 ' The identity is read only after a single-row insert. It must use the same
                 ' connection as the Update, because @@IDENTITY is tracked per connection.
                 If intRecAffected = 1 Then
-                    If mintQuotationClauseId = 0 Then
+                    If blnNewRow Then
                         insCommand = New SqlCommand
                         insCommand.Connection = mcnPackages
                         insCommand.CommandText = "SELECT @@IDENTITY"
