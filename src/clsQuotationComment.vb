@@ -55,6 +55,7 @@ Public Class clsQuotationComment
             Dim scbSQL As New SqlCommandBuilder(sdaSQL)
 
             Dim intCount As Integer
+            Dim blnNewRow As Boolean = False
             Dim scmSQLIdentity As SqlCommand
             ' Leaving this block, including through Exit Function, disposes cnSQL.
             Using cnSQL
@@ -63,6 +64,7 @@ Public Class clsQuotationComment
                 If dstSQL.Tables(0).Rows.Count = 0 Then
                     drwSQL = dstSQL.Tables(0).NewRow
                     dstSQL.Tables(0).Rows.Add(drwSQL)
+                    blnNewRow = True
                 Else
                     drwSQL = dstSQL.Tables(0).Rows(0)
                 End If
@@ -94,10 +96,10 @@ Public Class clsQuotationComment
 
                 intCount = sdaSQL.Update(dstSQL, "Insert")
                 If intCount = 1 Then
-                    ' The generated ID is read only for a new record whose ID was still 0.
+                    ' The generated ID is read whenever a new row was inserted.
                     ' @@IDENTITY is read on this same, still open connection, so it reflects this
                     ' session's insert.
-                    If mintQuotationCommentId = Nothing Then
+                    If blnNewRow Then
                         scmSQLIdentity = New SqlCommand
                         scmSQLIdentity.Connection = cnSQL
                         scmSQLIdentity.CommandText = "SELECT @@IDENTITY"
