@@ -52,12 +52,14 @@ Public Class clsQuoteClause
             Dim scbSQL As New SqlCommandBuilder(sdaSQL)
 
             Dim intCount As Integer
+            Dim blnInserted As Boolean = False
             Dim scmSQLIdentity As SqlCommand
             Using cnSQL
 
                 If dstSQL.Tables(0).Rows.Count = 0 Then
                     drwSQL = dstSQL.Tables(0).NewRow
                     dstSQL.Tables(0).Rows.Add(drwSQL)
+                    blnInserted = True
                 Else
                     drwSQL = dstSQL.Tables(0).Rows(0)
                 End If
@@ -88,9 +90,9 @@ Public Class clsQuoteClause
 
                 intCount = sdaSQL.Update(dstSQL, "Insert")
                 If intCount = 1 Then
-                    ' Only a fresh insert with ClauseId still 0 reads @@IDENTITY. It runs on the
+                    ' Only a fresh insert reads @@IDENTITY. It runs on the
                     ' insert's own connection, so it sees that session's value.
-                    If mintClauseId = Nothing Then
+                    If blnInserted Then
                         scmSQLIdentity = New SqlCommand
                         scmSQLIdentity.Connection = cnSQL
                         scmSQLIdentity.CommandText = "SELECT @@IDENTITY"
