@@ -234,9 +234,11 @@ Public Class clsQuotingUpdates
 
           '# Set the display sequence to that given
           objAttachmentGroup.DisplaySeq = intLinkOrder
-          ' A failed update of an existing group is not reported, and its files are still
+          ' A failed update of an existing group is reported, and its files are still
           ' processed under its id.
           If objAttachmentGroup.Save() = 0 Then
+
+            MessageBox.Show("Could not update attachment group " & fdir.Name & ":" & vbNewLine & objAttachmentGroup.ErrorMessage, gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
           End If
 
