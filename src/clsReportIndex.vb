@@ -13,6 +13,7 @@ Public Class clsReportIndex
 
         Dim cmdNew As SqlCommand
         Dim lngInsertCount As Integer
+        Dim blnNewRow As Boolean
         Dim strSQL As String
         Dim cnLocal As New SqlConnection
         cnLocal.ConnectionString = mstrConnection
@@ -45,6 +46,7 @@ Public Class clsReportIndex
                 If dsLocal.Tables(0).Rows.Count = 0 Then
                     dtrNew = dsLocal.Tables(0).NewRow
                     dsLocal.Tables(0).Rows.Add(dtrNew)
+                    blnNewRow = True
                 Else
                     dtrNew = dsLocal.Tables(0).Rows(0)
                 End If
@@ -100,7 +102,7 @@ Public Class clsReportIndex
                 If lngInsertCount = 1 Then
                     ' Only a new row needs its id fetched. @@IDENTITY is per connection, so it
                     ' must run on the connection that did the insert.
-                    If mintReportIndexId = 0 Then
+                    If blnNewRow Then
                         cmdNew = New SqlCommand
                         cmdNew.Connection = cnLocal
                         cmdNew.CommandText = "SELECT @@IDENTITY"
