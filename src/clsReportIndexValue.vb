@@ -55,6 +55,7 @@ Public Class clsReportIndexValue
 			Dim dsRecord As New DataSet("dsInsert")
 			Dim drRecord As DataRow
 			Dim intCount As Integer
+			Dim blnNew As Boolean = False
 
 			SqlCmd = New SqlCommand(strSQL, cnDatabase)
 			SqlDA.SelectCommand = SqlCmd
@@ -69,6 +70,7 @@ Public Class clsReportIndexValue
 
 				If dsRecord.Tables(0).Rows.Count = 0 Then
 					drRecord = dsRecord.Tables(0).NewRow
+					blnNew = True
 					dsRecord.Tables(0).Rows.Add(drRecord)
 				Else
 					drRecord = dsRecord.Tables(0).Rows(0)
@@ -114,7 +116,7 @@ Public Class clsReportIndexValue
 				If intCount = 1 Then
 					' Only an insert reads the identity. It is read on the same connection because
 					' @@IDENTITY is per session.
-					If mintReportIndexValueId = 0 Then
+					If blnNew Then
 						cmdTemp = New SqlCommand
 						cmdTemp.Connection = cnDatabase
 						cmdTemp.CommandText = "SELECT @@IDENTITY"
