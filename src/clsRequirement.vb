@@ -743,7 +743,7 @@ Public Class clsRequirement
 	End Function
 
 	''' <summary>
-	''' Shared, so it can number a batch without an instance. It has no Try, so database errors go
+	''' Shared, so it can number a batch without an instance. It has no Catch, so database errors go
 	''' to the caller.
 	''' </summary>
 	Public Shared Function GetNextRequirementBatch(ByVal dl As clsDatabaseLogon) As Integer
@@ -764,6 +764,7 @@ Public Class clsRequirement
 		conDN = New SqlConnection
 		conDN.ConnectionString = dl.ConnectString
 		conDN.Open()
+		Try
 		' ISNULL makes an empty table return 0, so the first batch is 1. If the highest batch is
 		' 41, the result is 42.
 		strSelect = "SELECT ISNULL(MAX(REQUIREMENT_BATCH),0) AS MAX_NO" & vbNewLine
@@ -781,7 +782,9 @@ Public Class clsRequirement
 			adpDN = Nothing
 			dsDN = Nothing
 		End With
+		Finally
 		conDN.Close()
+		End Try
 	End Function
 	''' <summary>
 	''' This must be set before Save, SaveBlankRequirement, Retrieve, Delete or
