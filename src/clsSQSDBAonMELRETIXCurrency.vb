@@ -90,8 +90,8 @@ Public Class clsSQSDBAonMELRETIXCurrency
                 ' NULL.
                 drSave.Item("SQSACCESS") = mintSqsaccess
 
-                ' Retrieve leaves Symbol unchanged when the column is NULL, so on a reused object
-                ' an earlier symbol stays after loading a row without one.
+                ' Retrieve sets Symbol to "" when the column is NULL, so a row loaded without a
+                ' symbol is saved back with NULL.
                 If mstrSymbol <> "" Then
                     drSave.Item("SYMBOL") = mstrSymbol
                 Else
@@ -168,6 +168,8 @@ Public Class clsSQSDBAonMELRETIXCurrency
                 mintSqsaccess = CInt(drSelect("SQSACCESS"))
                 If Not drSelect.IsNull("SYMBOL") Then
                     mstrSymbol = CStr(drSelect("SYMBOL"))
+                Else
+                    mstrSymbol = ""
                 End If
                 ' CShort throws for a value outside -32768 to 32767. The error is caught and
                 ' Retrieve returns False.
