@@ -144,7 +144,7 @@ Public Class clsSpecialItem
         RetrieveComponent = False
 
         Try
-            Dim cnl As New SqlConnection
+            Using cnl As New SqlConnection
             cnl.ConnectionString = mstrConnection
             cnl.Open()
 
@@ -192,6 +192,7 @@ Public Class clsSpecialItem
             oAdapter = Nothing
             oData = Nothing
             cnl.Close()
+            End Using
         Catch excError As Exception
             mstrErrorMessage = excError.Message
         End Try
@@ -205,7 +206,7 @@ Public Class clsSpecialItem
         RetrieveMatchingRows = Nothing
 
         Try
-            Dim cnl As New SqlConnection
+            Using cnl As New SqlConnection
             cnl.ConnectionString = mstrConnection
             cnl.Open()
 
@@ -234,6 +235,7 @@ Public Class clsSpecialItem
             oAdapter = Nothing
             oData = Nothing
             cnl.Close()
+            End Using
         Catch excError As Exception
             mstrErrorMessage = excError.Message
         End Try
@@ -496,7 +498,7 @@ Public Class clsSpecialItem
         DeleteComponent = False
 
         Try
-            Dim cnl As New SqlConnection
+            Using cnl As New SqlConnection
             cnl.ConnectionString = mstrConnection
             cnl.Open()
 
@@ -519,6 +521,7 @@ Public Class clsSpecialItem
             DeleteComponent = True
 
             cnl.Close()
+            End Using
 
         Catch excError As Exception
             mstrErrorMessage = excError.Message
