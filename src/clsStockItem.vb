@@ -39,7 +39,7 @@ Public Class clsStockItem
             Dim dsQuery As DataSet
             Dim drRow As DataRow
 
-            Dim cnSQL As New SqlConnection
+            Using cnSQL As New SqlConnection
             cnSQL.ConnectionString = mstrConnectString
             cnSQL.Open()
 
@@ -124,6 +124,7 @@ Public Class clsStockItem
             dsQuery = Nothing
 
             cnSQL.Close()
+            End Using
 
         Catch ex As Exception
 
@@ -149,7 +150,7 @@ Public Class clsStockItem
             Dim daQuery As SqlDataAdapter
             Dim dsQuery As DataSet
 
-            Dim cnSQL As New SqlConnection
+            Using cnSQL As New SqlConnection
             cnSQL.ConnectionString = mstrConnectString
             cnSQL.Open()
 
@@ -172,6 +173,7 @@ Public Class clsStockItem
             dsQuery = Nothing
 
             cnSQL.Close()
+            End Using
 
         Catch ex As Exception
 
