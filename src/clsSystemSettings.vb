@@ -861,6 +861,7 @@ Public Class clsSystemSettings
             ' Exceptions are not rethrown. The caller has to check the returned Boolean and
             ' read ErrorMessage. Nothing is written unless Update itself ran.
             mstrErrorMessage = ex.Message
+            If sqlConn IsNot Nothing Then sqlConn.Dispose()
         End Try
 
         Return blnOK
@@ -1312,6 +1313,7 @@ Public Class clsSystemSettings
             ' The message is kept for the caller and False is returned. Fields already
             ' assigned before the failing column keep their new values.
             mstrErrorMessage = ex.Message
+            If sqlConn IsNot Nothing Then sqlConn.Dispose()
         End Try
 
         Return blnOK
