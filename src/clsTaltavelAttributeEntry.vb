@@ -22,10 +22,10 @@ Public Class clsTaltavelAttributeEntry
         Dim inti As Integer
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "SELECT *" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.ATTRIBUTE_ENTRIES" & vbNewLine
@@ -116,10 +116,10 @@ Public Class clsTaltavelAttributeEntry
     
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "SELECT *" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.ATTRIBUTE_ENTRIES" & vbNewLine
@@ -171,10 +171,10 @@ Public Class clsTaltavelAttributeEntry
         Dim intRecordCount As Integer = 0
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             ' Check if bartender mode is set, if yes, select the correct table
             If blnBartenderMode =  True Then
@@ -255,10 +255,10 @@ Public Class clsTaltavelAttributeEntry
 
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "DELETE" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.ATTRIBUTE_ENTRIES" & vbNewLine
