@@ -213,11 +213,11 @@ Public Class clsTaltavelCurrentUser
     Public Function Add() As Boolean
         Dim blnAddAll As Boolean
         blnAddAll = False
+        Dim cnTaltavelGeneric As New SqlClient.SqlConnection
 
         Try
             Dim strSQL As String
 
-            Dim cnTaltavelGeneric As New SqlClient.SqlConnection
             cnTaltavelGeneric.ConnectionString = mstrConnection
             cnTaltavelGeneric.Open()
 
@@ -317,6 +317,7 @@ Public Class clsTaltavelCurrentUser
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            cnTaltavelGeneric.Close()
         End Try
 
         Return blnAddAll
@@ -522,10 +523,10 @@ Public Class clsTaltavelCurrentUser
     ''' </summary>
     Public Function Retrieve() As Boolean
         Retrieve = False
+        Dim cnTaltavelGeneric As New SqlClient.SqlConnection
 
         Try
             Dim strSQL As String
-            Dim cnTaltavelGeneric As New SqlClient.SqlConnection
 
             cnTaltavelGeneric.ConnectionString = mstrConnection
             cnTaltavelGeneric.Open()
@@ -592,6 +593,7 @@ Public Class clsTaltavelCurrentUser
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            cnTaltavelGeneric.Close()
         End Try
 
     End Function
