@@ -1433,6 +1433,7 @@ Public Class clsTaltavelDocument
             ' any field of this object, so the same values can be saved again once the cause is
             ' dealt with.
             mstrErrorMessage = exc.Message
+            If cnTemp IsNot Nothing Then cnTemp.Close()
         End Try
 
     End Function
@@ -2001,6 +2002,12 @@ Public Class clsTaltavelDocument
                 Catch excPaymentTermCode As Exception
                 End Try
                 Try
+                    If Not drwSelected.IsNull("repeating_document") Then
+                        mstrRepeatingDocument = drwSelected.Item("repeating_document")
+                    End If
+                Catch excRepeat As Exception
+                End Try
+                Try
                     If Not drwSelected.IsNull("meter_document") Then
                         mstrMeterDocument = drwSelected.Item("meter_document")
                     End If
@@ -2163,6 +2170,7 @@ Public Class clsTaltavelDocument
             ' Catches failures in the open, the fill or an unguarded column read. Retrieve stays
             ' False, and fields already assigned keep their new values.
             mstrErrorMessage = exc.Message
+            If cnTemp IsNot Nothing Then cnTemp.Close()
         End Try
     End Function
 
