@@ -1039,6 +1039,7 @@ Public Class clsTaltavelDocumentItem
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+            cnSave.Dispose()
         End Try
 
     End Function
@@ -1060,9 +1061,9 @@ Public Class clsTaltavelDocumentItem
 
         'Assume failure.
         Retrieve = False
+        Dim cnLookup As New SqlConnection
         Try
             'Create a connection
-            Dim cnLookup As New SqlConnection
             cnLookup.ConnectionString = mstrConnection
             cnLookup.Open()
             'Build the SQL string
@@ -1346,6 +1347,7 @@ Public Class clsTaltavelDocumentItem
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+            cnLookup.Dispose()
         End Try
 
     End Function
@@ -1364,9 +1366,9 @@ Public Class clsTaltavelDocumentItem
         Dim drLookup As DataRow             'SQL data row
         'Default
         GetDocumentType = ""
+        Dim cnLookup As New SqlConnection
         Try
             'Create a connection
-            Dim cnLookup As New SqlConnection
             cnLookup.ConnectionString = mstrConnection
             cnLookup.Open()
             'Build the SQL string
@@ -1398,6 +1400,7 @@ Public Class clsTaltavelDocumentItem
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+            cnLookup.Dispose()
         End Try
 
     End Function
@@ -1445,6 +1448,7 @@ Public Class clsTaltavelDocumentItem
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+            cnDelete.Dispose()
         End Try
 
     End Function
@@ -1492,6 +1496,7 @@ Public Class clsTaltavelDocumentItem
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+            cnDelete.Dispose()
         End Try
 
     End Function
