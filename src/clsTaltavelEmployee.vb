@@ -55,6 +55,7 @@ Public Class clsTaltavelEmployee
 		Dim cbUpdate As SqlCommandBuilder
 		Dim intRecordsAffected As Integer
 		Dim cmIdentity As SqlCommand
+		Dim blnNewRow As Boolean = False
 
 		Save = 0
 
@@ -88,6 +89,7 @@ Public Class clsTaltavelEmployee
 				If dsInsert.Tables(0).Rows.Count = 0 Then
 					drRow = dsInsert.Tables(0).NewRow
 					dsInsert.Tables(0).Rows.Add(drRow)
+					blnNewRow = True
 				Else
 					drRow = dsInsert.Tables(0).Rows(0)
 				End If
@@ -267,7 +269,7 @@ Public Class clsTaltavelEmployee
 					' identity value generated on this connection, so it has to run on
 					' cnInsert right after Update. An existing record keeps the id it was
 					' saved with.
-					If mintEmployeeId = 0 Then
+					If blnNewRow Then
 						cmIdentity = New SqlCommand
 						cmIdentity.Connection = cnInsert
 						cmIdentity.CommandText = "SELECT @@IDENTITY"
@@ -351,9 +353,24 @@ Public Class clsTaltavelEmployee
 				mstrStatus = drRow.Item("status")
 				mstrTimesheets = drRow.Item("timesheets")
 
-				' A NULL in an optional column leaves the field's previous value in place
-				' instead of clearing it. Reusing one object for several lookups can therefore
-				' carry values over between them.
+				' A NULL in an optional column clears the field, so reusing one object for
+				' several lookups does not carry values over between them.
+				mstrUserid = Nothing
+				mstrChargeRateStd = Nothing
+				mstrChargeRateOt1 = Nothing
+				mstrChargeRateOt2 = Nothing
+				mstrDepartment = Nothing
+				mdblStandardHours = 0
+				mstrStockLocation = Nothing
+				mstrJobCode = Nothing
+				mstrDefaultBuyer = Nothing
+				mstrAllLocations = Nothing
+				mstrEmail = Nothing
+				mstrPhone1 = Nothing
+				mstrPhone2 = Nothing
+				mstrNotes = Nothing
+				mstrOffice = Nothing
+				mstrEnableOtherTrays = Nothing
 				If drRow.IsNull("userid") = False Then
 					mstrUserid = drRow.Item("userid")
 				End If
@@ -684,7 +701,7 @@ Public Class clsTaltavelEmployee
 	End Property
 
 	''' <summary>
-	''' Save stores 0 as NULL, and a NULL read by Retrieve leaves this value unchanged.
+	''' Save stores 0 as NULL, and a NULL read by Retrieve sets this value to 0.
 	''' </summary>
 	Public Property StandardHours() As Double
 		Get
