@@ -23,10 +23,10 @@ Public Class clsTaltavelItemAttribute
         Dim inti As Integer
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "SELECT *" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.ITEM_ATTRIBUTES" & vbNewLine
@@ -107,10 +107,10 @@ Public Class clsTaltavelItemAttribute
     
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "SELECT *" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.ITEM_ATTRIBUTES" & vbNewLine
@@ -158,10 +158,10 @@ Public Class clsTaltavelItemAttribute
         Dim intRecordCount As Integer = 0
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "SELECT COUNT(*)" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.MODULE_ITEMS" & vbNewLine
@@ -218,10 +218,10 @@ Public Class clsTaltavelItemAttribute
 
         Dim strSQL As String
         Dim sqlConnect As New SqlConnection
-        sqlConnect.ConnectionString = mstrConnection
-        sqlConnect.Open()
 
         Try
+            sqlConnect.ConnectionString = mstrConnection
+            sqlConnect.Open()
 
             strSQL = "DELETE" & vbNewLine
             strSQL = strSQL & " FROM DSDBA.ITEM_ATTRIBUTES" & vbNewLine
