@@ -244,6 +244,8 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         Catch ex As Exception
 
+        Finally
+            objCon.Close()
         End Try
 
         Return blnOK
@@ -286,6 +288,8 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         Catch ex As Exception
 
+        Finally
+            objCon.Close()
         End Try
 
         Return blnOK
@@ -326,6 +330,8 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         Catch ex As Exception
 
+        Finally
+            objCon.Close()
         End Try
 
         Return intCount
@@ -370,6 +376,8 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         Catch ex As Exception
 
+        Finally
+            objCon.Close()
         End Try
 
         Return dblQty
@@ -411,6 +419,8 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         Catch ex As Exception
 
+        Finally
+            objCon.Close()
         End Try
 
         Return dblQty
@@ -444,17 +454,20 @@ Partial Public Class clsTaltavelLookups
         objAdapter = New SqlDataAdapter()
         objDS = New DataSet("dsLookup")
         objAdapter.SelectCommand = objCommand
-        objAdapter.Fill(objDS, "Lookup")
-        If objDS.Tables(0).Rows.Count > 0 Then
-            objDR = objDS.Tables(0).Rows(0)
-            If Not objDR.IsNull(0) Then
-                objDreamDocument.strDocumentType = ssStrings.ssLeftOfChar(objDR(0), ".")
-                objDreamDocument.intDocumentNumber = Convert.ToInt32(ssStrings.ssRightOfChar(objDR(0), "."))
+        Try
+            objAdapter.Fill(objDS, "Lookup")
+            If objDS.Tables(0).Rows.Count > 0 Then
+                objDR = objDS.Tables(0).Rows(0)
+                If Not objDR.IsNull(0) Then
+                    objDreamDocument.strDocumentType = ssStrings.ssLeftOfChar(objDR(0), ".")
+                    objDreamDocument.intDocumentNumber = Convert.ToInt32(ssStrings.ssRightOfChar(objDR(0), "."))
+                End If
             End If
-        End If
-        objAdapter = Nothing
-        objDS = Nothing
-        objCon.Close()
+            objAdapter = Nothing
+            objDS = Nothing
+        Finally
+            objCon.Close()
+        End Try
 
         Return objDreamDocument
     End Function
@@ -522,16 +535,19 @@ Partial Public Class clsTaltavelLookups
         objAdapter = New SqlDataAdapter()
         objDS = New DataSet("dsLookup")
         objAdapter.SelectCommand = objCommand
-        objAdapter.Fill(objDS, "Lookup")
-        If objDS.Tables(0).Rows.Count > 0 Then
-            objDR = objDS.Tables(0).Rows(0)
-            strContact = Convert.ToString(objDR(0))
-        Else
-            strContact = ""
-        End If
-        objAdapter = Nothing
-        objDS = Nothing
-        objCon.Close()
+        Try
+            objAdapter.Fill(objDS, "Lookup")
+            If objDS.Tables(0).Rows.Count > 0 Then
+                objDR = objDS.Tables(0).Rows(0)
+                strContact = Convert.ToString(objDR(0))
+            Else
+                strContact = ""
+            End If
+            objAdapter = Nothing
+            objDS = Nothing
+        Finally
+            objCon.Close()
+        End Try
 
         Return strContact
     End Function
@@ -560,16 +576,19 @@ Partial Public Class clsTaltavelLookups
         objAdapter = New SqlDataAdapter()
         objDS = New DataSet("dsLookup")
         objAdapter.SelectCommand = objCommand
-        objAdapter.Fill(objDS, "Lookup")
-        If objDS.Tables(0).Rows.Count > 0 Then
-            objDR = objDS.Tables(0).Rows(0)
-            strContact = Convert.ToString(objDR(0))
-        Else
-            strContact = 0.0
-        End If
-        objAdapter = Nothing
-        objDS = Nothing
-        objCon.Close()
+        Try
+            objAdapter.Fill(objDS, "Lookup")
+            If objDS.Tables(0).Rows.Count > 0 Then
+                objDR = objDS.Tables(0).Rows(0)
+                strContact = If(objDR.IsNull(0), 0.0, Convert.ToDouble(objDR(0)))
+            Else
+                strContact = 0.0
+            End If
+            objAdapter = Nothing
+            objDS = Nothing
+        Finally
+            objCon.Close()
+        End Try
 
         Return strContact
     End Function
@@ -602,16 +621,19 @@ Partial Public Class clsTaltavelLookups
         objAdapter = New SqlDataAdapter()
         objDS = New DataSet("dsLookup")
         objAdapter.SelectCommand = objCommand
-        objAdapter.Fill(objDS, "Lookup")
-        If objDS.Tables(0).Rows.Count > 0 Then
-            objDR = objDS.Tables(0).Rows(0)
-            strContact = Convert.ToString(objDR(0))
-        Else
-            strContact = ""
-        End If
-        objAdapter = Nothing
-        objDS = Nothing
-        objCon.Close()
+        Try
+            objAdapter.Fill(objDS, "Lookup")
+            If objDS.Tables(0).Rows.Count > 0 Then
+                objDR = objDS.Tables(0).Rows(0)
+                strContact = Convert.ToString(objDR(0))
+            Else
+                strContact = ""
+            End If
+            objAdapter = Nothing
+            objDS = Nothing
+        Finally
+            objCon.Close()
+        End Try
 
         Return strContact
     End Function
@@ -713,6 +735,7 @@ Partial Public Class clsTaltavelLookups
             SQL = "SELECT TOP 1 DOCUMENT_DATE" & vbNewLine
             SQL = SQL & " FROM DSDBA.DOCUMENTS" & vbNewLine
             SQL = SQL & " WHERE PARENT_DOCUMENT_NO = @OrigDoc" & vbNewLine
+            SQL = SQL & " AND DOCUMENT_DATE = (SELECT MAX(DOCUMENT_DATE) FROM DSDBA.DOCUMENTS WHERE PARENT_DOCUMENT_NO = @OrigDoc)" & vbNewLine
             SQL = SQL & " UNION" & vbNewLine
             SQL = SQL & " SELECT TOP 1 D.DOCUMENT_DATE" & vbNewLine
             SQL = SQL & " FROM DSDBA.DOCUMENT_XREF X" & vbNewLine
