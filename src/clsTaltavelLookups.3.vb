@@ -90,11 +90,23 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " SUM(DI.DELIVERED_QUANTITY)"
             strSql = strSql & vbCrLf
-            strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS ST"
+            strSql = strSql & " FROM (SELECT COMPANY, DOCUMENT_NO, ITEM_ID, SUM(QUANTITY) AS QUANTITY"
+            strSql = strSql & vbCrLf
+            strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
+            strSql = strSql & vbCrLf
+            strSql = strSql & " WHERE DOCUMENT_NO = @DocumentNo AND COMPANY = @CompanyCode"
+            strSql = strSql & vbCrLf
+            strSql = strSql & " GROUP BY COMPANY, DOCUMENT_NO, ITEM_ID) ST"
             strSql = strSql & vbCrLf
             ' The inner join drops transactions whose item has no matching document item row, so
             ' they count in neither sum.
-            strSql = strSql & " INNER JOIN DSDBA.DOCUMENT_ITEMS DI"
+            strSql = strSql & " INNER JOIN (SELECT COMPANY, DOCUMENT_NO, ITEM_ID, SUM(DELIVERED_QUANTITY) AS DELIVERED_QUANTITY"
+            strSql = strSql & vbCrLf
+            strSql = strSql & " FROM DSDBA.DOCUMENT_ITEMS"
+            strSql = strSql & vbCrLf
+            strSql = strSql & " WHERE DOCUMENT_NO = @DocumentNo AND COMPANY = @CompanyCode"
+            strSql = strSql & vbCrLf
+            strSql = strSql & " GROUP BY COMPANY, DOCUMENT_NO, ITEM_ID) DI"
             strSql = strSql & vbCrLf
             strSql = strSql & " ON DI.COMPANY = ST.COMPANY"
             strSql = strSql & vbCrLf
@@ -158,11 +170,11 @@ Partial Public Class clsTaltavelLookups
             daTransactions = Nothing
             dsTransactions = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return blnReturn
     End Function
@@ -215,11 +227,11 @@ Partial Public Class clsTaltavelLookups
             daThisDocument = Nothing
             dsThisDocument = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dsReturn
     End Function
@@ -275,11 +287,11 @@ Partial Public Class clsTaltavelLookups
             daBalances = Nothing
             dsBalances = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dsReturn
     End Function
@@ -338,11 +350,11 @@ Partial Public Class clsTaltavelLookups
             daBalances = Nothing
             dsBalances = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dblReturn
     End Function
@@ -383,11 +395,11 @@ Partial Public Class clsTaltavelLookups
             daTransactions = Nothing
             dsTransactions = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dsReturn
     End Function
@@ -434,11 +446,11 @@ Partial Public Class clsTaltavelLookups
             daTransactions = Nothing
             dsTransactions = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dsReturn
     End Function
@@ -504,11 +516,11 @@ Partial Public Class clsTaltavelLookups
             daTransactions = Nothing
             dsTransactions = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dsReturn
     End Function
@@ -537,7 +549,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE ITEM_ID = BSB.ITEM_ID"
+            strSql = strSql & " WHERE COMPANY = BSB.COMPANY AND ITEM_ID = BSB.ITEM_ID"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND STOCK_LOCATION = BSB.STOCK_LOCATION"
             strSql = strSql & vbCrLf
@@ -555,7 +567,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE ITEM_ID = BSB.ITEM_ID"
+            strSql = strSql & " WHERE COMPANY = BSB.COMPANY AND ITEM_ID = BSB.ITEM_ID"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND STOCK_LOCATION = BSB.STOCK_LOCATION"
             strSql = strSql & vbCrLf
@@ -569,7 +581,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE ITEM_ID = SB.ITEM_ID"
+            strSql = strSql & " WHERE COMPANY = SB.COMPANY AND ITEM_ID = SB.ITEM_ID"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND STOCK_LOCATION = SB.STOCK_LOCATION), 0))"
             strSql = strSql & vbCrLf
@@ -583,7 +595,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE ITEM_ID = SB.ITEM_ID"
+            strSql = strSql & " WHERE COMPANY = SB.COMPANY AND ITEM_ID = SB.ITEM_ID"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND STOCK_LOCATION = SB.STOCK_LOCATION), 0)) <> SB.QUANTITY"
             strSql = strSql & vbCrLf
@@ -595,7 +607,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE ITEM_ID = I.ITEM_ID), 0))"
+            strSql = strSql & " WHERE COMPANY = I.COMPANY AND ITEM_ID = I.ITEM_ID), 0))"
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.ITEMS I"
             strSql = strSql & vbCrLf
@@ -607,7 +619,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " FROM DSDBA.STOCK_TRANSACTIONS"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE ITEM_ID = I.ITEM_ID), 0)) <> I.TOTAL_STOCK"
+            strSql = strSql & " WHERE COMPANY = I.COMPANY AND ITEM_ID = I.ITEM_ID), 0)) <> I.TOTAL_STOCK"
             Dim cmdUnbalanced As SqlClient.SqlCommand
             cmdUnbalanced = New SqlClient.SqlCommand(strSql, conn)
             AddLookupParameter(cmdUnbalanced, "@CompanyCode", dl.CompanyCode)
@@ -624,11 +636,11 @@ Partial Public Class clsTaltavelLookups
             daUnbalanced = Nothing
             dsUnbalanced = Nothing
 
-            conn.Close()
-
         Catch ex As Exception
 
         End Try
+
+        conn.Close()
 
         Return dsReturn
     End Function
@@ -659,7 +671,7 @@ Partial Public Class clsTaltavelLookups
             strSql = strSql & vbCrLf
             strSql = strSql & " AND DI.DOCUMENT_NO = D.DOCUMENT_NO"
             strSql = strSql & vbCrLf
-            strSql = strSql & " WHERE D.DOCUMENT_TYPE = @DocumentType"
+            strSql = strSql & " WHERE D.COMPANY = @CompanyCode AND D.DOCUMENT_TYPE = @DocumentType"
             strSql = strSql & vbCrLf
             strSql = strSql & " AND D.DOCUMENT_NO = @DocumentNo"
             strSql = strSql & vbCrLf
@@ -669,6 +681,7 @@ Partial Public Class clsTaltavelLookups
 
             Dim cmdPrice As SqlClient.SqlCommand
             cmdPrice = New SqlClient.SqlCommand(strSql, conn)
+            AddLookupParameter(cmdPrice, "@CompanyCode", dl.CompanyCode)
             AddLookupParameter(cmdPrice, "@DocumentType", strParentDocumentType)
             AddLookupParameter(cmdPrice, "@DocumentNo", strParentDocumentNo)
             AddLookupParameter(cmdPrice, "@ItemID", strItemID)
@@ -817,7 +830,7 @@ Partial Public Class clsTaltavelLookups
             daPrice.SelectCommand = cmdPrice
             daPrice.Fill(dsPrice, "Lookup")
 
-            If dsPrice.Tables(0).Rows.Count = 1 Then
+            If dsPrice.Tables(0).Rows.Count = 1 AndAlso Not dsPrice.Tables(0).Rows(0).IsNull(0) Then
                 Dim drPrice As DataRow
                 drPrice = dsPrice.Tables(0).Rows(0)
                 dblReturn = drPrice(0)
@@ -826,10 +839,11 @@ Partial Public Class clsTaltavelLookups
             daPrice = Nothing
             dsPrice = Nothing
         Catch ex As Exception
-
+            Throw
+        Finally
+            conn.Close()
         End Try
 
-        conn.Close()
         Return dblReturn
     End Function
 
