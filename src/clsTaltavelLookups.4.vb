@@ -459,10 +459,10 @@ Partial Public Class clsTaltavelLookups
             daLookup = Nothing
             dsLookup = Nothing
 
-            cn.Close()
-
         Catch exSQL As Exception
         End Try
+
+        cn.Close()
 
         Return dblTotalStock
 
@@ -536,10 +536,10 @@ Partial Public Class clsTaltavelLookups
             daLookup = Nothing
             dsLookup = Nothing
 
-            cn.Close()
-
         Catch exSQL As Exception
         End Try
+
+        cn.Close()
 
         Return dblTotalStock
 
@@ -607,10 +607,10 @@ Partial Public Class clsTaltavelLookups
             daLookup = Nothing
             dsLookup = Nothing
 
-            cn.Close()
-
         Catch exSQL As Exception
         End Try
+
+        cn.Close()
 
         Return dblTotalStock
 
@@ -675,10 +675,10 @@ Partial Public Class clsTaltavelLookups
             daLookup = Nothing
             dsLookup = Nothing
 
-            cn.Close()
-
         Catch exSQL As Exception
         End Try
+
+        cn.Close()
 
         Return dblTotalStock
 
@@ -722,7 +722,7 @@ Partial Public Class clsTaltavelLookups
             strSQL = strSQL & " FROM SQSDBA.M_PERIOD" & vbCrLf
             ' The date is written into the SQL as text in this fixed format rather than passed as
             ' a parameter, so the server must be able to read it.
-            strSQL = strSQL & " WHERE PERIODEND >= '" & Format(dtDate, "dd MMMM yyyy") & "'" & vbCrLf
+            strSQL = strSQL & " WHERE PERIODEND >= '" & dtDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'" & vbCrLf
             strSQL = strSQL & " AND PERIOD IS NOT NULL" & vbCrLf
             strSQL = strSQL & " AND PERIOD NOT IN ('R','00','13','98','99')" & vbCrLf
             strSQL = strSQL & " ORDER BY PERIODEND)" & vbCrLf
@@ -889,10 +889,11 @@ Partial Public Class clsTaltavelLookups
             ' Standard stock transactions query
             strSQL = "SELECT TOP 1 ST.YEARCODE + '.' + ST.PERIOD" & vbCrLf
             strSQL = strSQL & " FROM DSDBA.STOCK_TRANSACTIONS ST" & vbCrLf
-            strSQL = strSQL & " WHERE ST.ITEM_ID = @ItemID" & vbCrLf
+            strSQL = strSQL & " WHERE ST.COMPANY = @CompanyCode AND ST.ITEM_ID = @ItemID" & vbCrLf
             strSQL = strSQL & " ORDER BY ST.TRANSACTION_DATE"
 
             cmToRun = New SqlCommand(strSQL, cn)
+            cmToRun.Parameters.AddWithValue("@CompanyCode", If(dl.CompanyCode, ""))
             cmToRun.Parameters.AddWithValue("@ItemID", If(strItem, ""))
             daLookup = New SqlDataAdapter
             dsLookup = New DataSet
