@@ -164,11 +164,10 @@ Partial Public Class clsTaltavelLookups
                 ' VAT and Control accounts are held on the ledger.
                 If objDataRow.IsNull(0) Then
                     ' Check for external nominal.
-                    strType = objDataRow(1)
+                    strType = If(objDataRow.IsNull(1), "", CStr(objDataRow(1)))
 
                     ' Only 'E' and 'Y' mark an external nominal; any other value is Normal. A null
-                    ' EXTERNALALLOC cannot be assigned to the String above, so that case ends in
-                    ' the Catch with a blank result.
+                    ' EXTERNALALLOC is read as "" and so gives Normal.
                     If strType = "E" _
                     OrElse strType = "Y" Then
                         strNominalCategory = "External"
@@ -209,7 +208,7 @@ Partial Public Class clsTaltavelLookups
     End Function
 
     ''' <summary>
-    ''' strCurrency is written only when a row is found. With no row or an error it keeps the
+    ''' strCurrency is written only when a row is found. With no row it keeps the
     ''' caller's value, and a null currency becomes "".
     ''' </summary>
     Public Shared Function GetNominalForLedger(ByVal dl As clsDatabaseLogon, ByVal strLedger As String, ByVal strModule As String, ByRef strCurrency As String) As String
@@ -294,7 +293,8 @@ Partial Public Class clsTaltavelLookups
             objDataSet = Nothing
 
         Catch e As Exception
-
+            objSQLConnection.Close()
+            Throw
         End Try
 
         'Tidy up
@@ -305,8 +305,8 @@ Partial Public Class clsTaltavelLookups
     End Function
 
     ''' <summary>
-    ''' Returns Nothing, not an empty array, when the ledger has no nominals or the query fails, so
-    ''' callers must test for Nothing before reading Length.
+    ''' Returns Nothing, not an empty array, when the ledger has no nominals, so callers must test
+    ''' for Nothing before reading Length.
     ''' </summary>
     Public Shared Function GetNominalsForLedger(ByVal dl As clsDatabaseLogon, ByVal strLedger As String) As String()
         ' Purpose : Return all nominals for the given ledger in the current CF Ex Code.
@@ -364,7 +364,8 @@ Partial Public Class clsTaltavelLookups
             objDataSet = Nothing
 
         Catch e As Exception
-
+            objSQLConnection.Close()
+            Throw
         End Try
 
         'Tidy up
@@ -430,7 +431,8 @@ Partial Public Class clsTaltavelLookups
             objDataSet = Nothing
 
         Catch e As Exception
-
+            objSQLConnection.Close()
+            Throw
         End Try
 
         'Tidy up
@@ -648,7 +650,8 @@ Partial Public Class clsTaltavelLookups
             objDataSet = Nothing
 
         Catch e As Exception
-
+            objSQLConnection.Close()
+            Throw
         End Try
 
         'Tidy up
@@ -1004,7 +1007,8 @@ Partial Public Class clsTaltavelLookups
             objDataSet = Nothing
 
         Catch e As Exception
-
+            objSQLConnection.Close()
+            Throw
         End Try
 
         'Tidy up
@@ -1016,7 +1020,7 @@ Partial Public Class clsTaltavelLookups
 
     ''' <summary>
     ''' Returns the chosen account column for the account held on the document, or "" when no row
-    ''' matches. There is no Try here, so a SQL error, for example a strWhat that names no column,
+    ''' matches. There is no Catch here, so a SQL error, for example a strWhat that names no column,
     ''' reaches the caller.
     ''' </summary>
     Public Shared Function GetAccountDataFromDocument(ByVal dl As clsDatabaseLogon, ByVal strDocument As String, ByVal strWhat As String, Optional ByVal blnDreamNameAccount As Boolean = False, Optional ByVal blnForceTaltavelAccount As Boolean = False, Optional ByVal strSeafoodCurrency As String = "") As String
@@ -1079,6 +1083,7 @@ Partial Public Class clsTaltavelLookups
         strSQL += " AND D.COMPANY = @Company"
         strSQL += " AND D.DOCUMENT_NO = @Document"
 
+        Try
         ' Create the SQL Command object.
         objSQLCommand = New SqlCommand(strSQL, objSQLConnection)
         objSQLCommand.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
@@ -1105,7 +1110,9 @@ Partial Public Class clsTaltavelLookups
         ' Close and destroy the Data Adapter and Dataset objects.
         objSQLAdapter = Nothing
         objDataSet = Nothing
+        Finally
         objSQLConnection.Close()
+        End Try
         Return strAccountData
 
     End Function
