@@ -80,7 +80,7 @@ Partial Public Class clsTaltavelLookups
 
         Dim strSQL As String
 
-        Dim sqlConn As New SqlClient.SqlConnection
+        Using sqlConn As New SqlClient.SqlConnection
         sqlConn.ConnectionString = dl.ConnectString
         sqlConn.Open()
 
@@ -185,6 +185,7 @@ Partial Public Class clsTaltavelLookups
         da = Nothing
         ds = Nothing
         sqlConn.Close()
+        End Using
 
     End Sub
 
@@ -202,7 +203,7 @@ Partial Public Class clsTaltavelLookups
         '22/4/2010 CP66 - changes to handle requirements
 
         Dim intCount As Short = 0
-        Dim sqlConn As New SqlClient.SqlConnection
+        Using sqlConn As New SqlClient.SqlConnection
         Dim strSQL As String
 
         strSQL = "SELECT COUNT(*)" & vbCrLf
@@ -259,6 +260,7 @@ Partial Public Class clsTaltavelLookups
         da = Nothing
         ds = Nothing
         sqlConn.Close()
+        End Using
 
         Return intCount
 
@@ -269,7 +271,7 @@ Partial Public Class clsTaltavelLookups
         Dim strDocFolder As String = ""
         Dim strSQL As String
 
-        Dim sqlConn As New SqlClient.SqlConnection
+        Using sqlConn As New SqlClient.SqlConnection
         sqlConn.ConnectionString = dl.ConnectString
         sqlConn.Open()
 
@@ -301,12 +303,13 @@ Partial Public Class clsTaltavelLookups
         ' Returns "" when no row matches. Otherwise it returns the UDO_FILENAME of the first row.
         If ds.Tables(0).Rows.Count > 0 Then
             dr = ds.Tables(0).Rows(0)
-            strDocFolder = dr(0)
+            strDocFolder = dr(0).ToString()
         End If
 
         da = Nothing
         ds = Nothing
         sqlConn.Close()
+        End Using
 
         Return strDocFolder
 
@@ -317,7 +320,7 @@ Partial Public Class clsTaltavelLookups
         'used by auto print process
         Dim ds As DataSet = Nothing
 
-        Dim sqlConn As New SqlClient.SqlConnection
+        Using sqlConn As New SqlClient.SqlConnection
         sqlConn.ConnectionString = dl.ConnectString
         sqlConn.Open()
 
@@ -355,6 +358,7 @@ Partial Public Class clsTaltavelLookups
         ' value.
         ds = Nothing
         sqlConn.Close()
+        End Using
 
     End Function
 
@@ -364,7 +368,7 @@ Partial Public Class clsTaltavelLookups
 
         Dim strSQL As String
 
-        Dim sqlConn As New SqlClient.SqlConnection
+        Using sqlConn As New SqlClient.SqlConnection
         sqlConn.ConnectionString = dl.ConnectString
         sqlConn.Open()
 
@@ -404,6 +408,7 @@ Partial Public Class clsTaltavelLookups
         da = Nothing
         ds = Nothing
         sqlConn.Close()
+        End Using
 
         Return dr
 
@@ -643,7 +648,7 @@ Partial Public Class clsTaltavelLookups
             ' InStr searches the whole string, so the partner code counts wherever it appears. For
             ' example, a 13-character value with "PI" at positions 4-5 returns 2 if "PC" occurs
             ' anywhere in it.
-            If Len(strTypes) = 13 And InStr(1, strTypes, strLine2) > 0 Then
+            If Len(strTypes) = 13 And strLine2 <> "" And InStr(1, strTypes, strLine2) > 0 Then
                 Return 2
             End If
 
