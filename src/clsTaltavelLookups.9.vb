@@ -79,9 +79,10 @@ Partial Public Class clsTaltavelLookups
             p_intRows = DsLookup.Tables(0).Rows.Count
             sqlDataAdapter1 = Nothing
             DsLookup = Nothing
-            sqlConnection1.Close()
         Catch ex As Exception
             Dim exc As Exception = ex
+        Finally
+            sqlConnection1.Close()
         End Try
 
         Return p_intRows
@@ -118,7 +119,7 @@ Partial Public Class clsTaltavelLookups
         Return p_strCode
     End Function
     ''' <summary>
-    ''' Returns Nothing, not an empty table, when the level has no packaging types. There is no Try,
+    ''' Returns Nothing, not an empty table, when the level has no packaging types. There is no Catch,
     ''' so database errors reach the caller. Columns are CODE and DESCRIPTION, ordered by ID.
     ''' </summary>
     Public Shared Function GetPackagingTypes(ByVal dl As clsDatabaseLogon, _
@@ -130,6 +131,7 @@ Partial Public Class clsTaltavelLookups
         sqlConnection1.ConnectionString = dl.ConnectString
         sqlConnection1.Open()
 
+        Try
         strSQL = "SELECT PACKAGING_TYPE_ID AS CODE," & vbCrLf
         strSQL = strSQL & " DESCRIPTION" & vbCrLf
         strSQL = strSQL & " FROM PCSDBA.M_PACKAGING_TYPES" & vbCrLf
@@ -150,7 +152,9 @@ Partial Public Class clsTaltavelLookups
         sqlDataAdapter1 = Nothing
         DsLookup = Nothing
 
+        Finally
         sqlConnection1.Close()
+        End Try
 
         Return p_Table
     End Function
@@ -167,6 +171,7 @@ Partial Public Class clsTaltavelLookups
         sqlConnection1.ConnectionString = dl.ConnectString
         sqlConnection1.Open()
 
+        Try
         strSQL = "SELECT PACKAGING_TYPE_ID" & vbCrLf
         strSQL = strSQL & " FROM PCSDBA.M_PACKAGING_TYPES" & vbCrLf
         strSQL = strSQL & " WHERE PACKAGING_CODE = @Code" & vbCrLf
@@ -187,7 +192,9 @@ Partial Public Class clsTaltavelLookups
         sqlDataAdapter1 = Nothing
         DsLookup = Nothing
 
+        Finally
         sqlConnection1.Close()
+        End Try
 
         Return p_ID
     End Function
