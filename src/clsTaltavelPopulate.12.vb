@@ -503,7 +503,7 @@ Partial Public Class clsTaltavelPopulate
         ' A Date left as Nothing is the minimum date, so the cutoff applies only when a date was
         ' passed. It includes documents from midnight of that day.
         If dtSearchCutoff > Nothing Then
-            strSQL &= " AND D.DOCUMENT_DATE >= '" & Format(dtSearchCutoff, "dd MMMM yyyy") & " 00:00AM'" & vbNewLine
+            strSQL &= " AND D.DOCUMENT_DATE >= '" & dtSearchCutoff.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'" & vbNewLine
         End If
         strSQL &= " GROUP BY P.YEARCODE," & vbNewLine
         strSQL &= " P.TITLE" & vbNewLine
@@ -517,7 +517,12 @@ Partial Public Class clsTaltavelPopulate
         Dim dsLookup As New DataSet("dsLookup")
 
         daLookup.SelectCommand = cmdLookup
-        daLookup.Fill(dsLookup, "Lookup")
+        Try
+            daLookup.Fill(dsLookup, "Lookup")
+        Catch
+            currConn.Close()
+            Throw
+        End Try
 
         If dsLookup.Tables(0).Rows.Count > 0 Then
             GetTurnover = dsLookup
