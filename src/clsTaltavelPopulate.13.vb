@@ -87,6 +87,7 @@ Partial Public Class clsTaltavelPopulate
 		dsLookup = Nothing
 
 		objSQLConnection.ConnectionString = dl.ConnectString
+		Try
 		objSQLConnection.Open()
 
 		strSQL = "SELECT DISTINCT A.LEDGER AS LEDGER," & vbNewLine
@@ -226,7 +227,9 @@ Partial Public Class clsTaltavelPopulate
 		objDataAdapter = Nothing
 		dsLookup = Nothing
 
-		objSQLConnection.Close()
+		Finally
+			objSQLConnection.Close()
+		End Try
 
 	End Function
 	''' <summary>
@@ -299,6 +302,7 @@ Partial Public Class clsTaltavelPopulate
 		dsLookup = Nothing
 
 		objSQLConnection.ConnectionString = dl.ConnectString
+		Try
 		objSQLConnection.Open()
 
 		strSQL = "SELECT D.ACCOUNT," & vbNewLine
@@ -371,10 +375,9 @@ Partial Public Class clsTaltavelPopulate
 			strSQL = strSQL & " AND D.NOMINAL = @Nominal" & vbNewLine
 		End If
 
-		' A cutoff is applied only when it is later than Date.MinValue. The month name comes from
-		' Format under the current culture, so the server must be able to parse it.
+		' A cutoff is applied only when it is later than Date.MinValue.
 		If dtSearchCutoff > Nothing Then
-			strSQL = strSQL & " AND D.DOCDATE >= '" & Format(dtSearchCutoff, "dd MMMM yyyy") & " 00:00AM'" & vbNewLine
+			strSQL = strSQL & " AND D.DOCDATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtSearchCutoff) & "'" & vbNewLine
 		End If
 
 		Select Case strOrderBy
@@ -425,7 +428,9 @@ Partial Public Class clsTaltavelPopulate
 		objDataAdapter = Nothing
 		dsLookup = Nothing
 
-		objSQLConnection.Close()
+		Finally
+			objSQLConnection.Close()
+		End Try
 
 	End Function
 	''' <summary>
@@ -499,6 +504,7 @@ Partial Public Class clsTaltavelPopulate
 		dsLookup = Nothing
 
 		objSQLConnection.ConnectionString = dl.ConnectString
+		Try
 		objSQLConnection.Open()
 
 		strSQL = "SELECT DISTINCT A.LEDGER AS LEDGER," & vbNewLine
@@ -552,7 +558,9 @@ Partial Public Class clsTaltavelPopulate
 		objDataAdapter = Nothing
 		dsLookup = Nothing
 
-		objSQLConnection.Close()
+		Finally
+			objSQLConnection.Close()
+		End Try
 
 	End Function
 	''' <summary>
