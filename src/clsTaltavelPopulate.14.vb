@@ -70,6 +70,7 @@ Partial Public Class clsTaltavelPopulate
             oDs = Nothing
             oCn.Close()
         Catch ex As Exception
+            oCn.Close()
             ctlToPop.SelectedIndex = -1
             ctlToPop.Enabled = False
         End Try
@@ -291,7 +292,12 @@ Partial Public Class clsTaltavelPopulate
         Dim oDa As New SqlDataAdapter
         Dim oDs As New DataSet("dsLookup")
         oDa.SelectCommand = oCmd
-        Dim intResult As Integer = oDa.Fill(oDs, "Lookup")
+        Try
+            Dim intResult As Integer = oDa.Fill(oDs, "Lookup")
+        Catch ex As Exception
+            oCn.Close()
+            Throw
+        End Try
         ' intNoItems counts the synthetic rows, so one extra row means exactly one real
         ' sublocation. Example: with All and None allowed, intNoItems is 3 and 4 rows means a
         ' single location.
