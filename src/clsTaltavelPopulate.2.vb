@@ -22,8 +22,7 @@ Partial Public Class clsTaltavelPopulate
         cn.ConnectionString = dl.ConnectString
         cn.Open()
 
-        ' A failing query is swallowed before DataSource is reset, so the control keeps whatever
-        ' list it had before the call.
+        ' A failing query is swallowed and the control's previous list is cleared.
         Try
             strSQL = "SELECT DOCUMENT_LABEL AS CODE,"
             strSQL = strSQL & vbNewLine
@@ -62,6 +61,7 @@ Partial Public Class clsTaltavelPopulate
             ds = Nothing
 
         Catch ex As Exception
+            ctlToPop.DataSource = Nothing
         End Try
 
         cn.Close()
@@ -105,6 +105,7 @@ Partial Public Class clsTaltavelPopulate
         ctlToPop.DataSource = Nothing
         cn.ConnectionString = dl.ConnectString
         cn.Open()
+        Try
 
         strSQL = "SELECT P.PROTOTYPE_NO," & vbNewLine
         strSQL = strSQL & " P.DOCUMENT_LABEL," & vbNewLine
@@ -195,6 +196,7 @@ Partial Public Class clsTaltavelPopulate
         ' so on a shared BindingContext their selections move together.
         If blnTwoCbos = True Then
             'Second combo must be populated with same data
+            ctlToPop2.DataSource = Nothing
             ctlToPop2.Items.Clear()
             ctlToPop2.DataSource = ds.Tables(0)
             ctlToPop2.ValueMember = "PROTOTYPE_NO"
@@ -203,7 +205,9 @@ Partial Public Class clsTaltavelPopulate
 
         sda = Nothing
         ds = Nothing
-        cn.Close()
+        Finally
+            cn.Close()
+        End Try
         ' Index 0 always exists because the placeholder row is always unioned in.
         ctlToPop.SelectedIndex = 0
         If blnTwoCbos = True Then
@@ -254,6 +258,7 @@ Partial Public Class clsTaltavelPopulate
 
         cn.ConnectionString = dl.ConnectString
         cn.Open()
+        Try
 
         strSQL = "SELECT P.PROTOTYPE_NO," & vbNewLine
         strSQL = strSQL & " P.DOCUMENT_LABEL," & vbNewLine
@@ -322,6 +327,7 @@ Partial Public Class clsTaltavelPopulate
 
         If blnTwoCbos = True Then
             'Second combo must be populated with same data
+            ctlToPop2.DataSource = Nothing
             ctlToPop2.Items.Clear()
             ctlToPop2.DataSource = ds.Tables(0)
             ctlToPop2.ValueMember = "PROTOTYPE_NO"
@@ -334,7 +340,9 @@ Partial Public Class clsTaltavelPopulate
 
         sda = Nothing
         ds = Nothing
-        cn.Close()
+        Finally
+            cn.Close()
+        End Try
         ctlToPop.SelectedIndex = 0
         ' With blnNoPreselect the second combo's selection is not reset here.
         If blnNoPreselect = False Then
