@@ -16,7 +16,7 @@ Partial Public Class clsTaltavelPopulate
     Public Shared Function GetDepartmentsDataTable(dl As clsDatabaseLogon, Optional ByVal blnActiveOnly As Boolean = False, Optional blnWithStatus As Boolean = False) As DataTable
         Dim dtaLookup As DataTable = Nothing
 
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         conLookup.ConnectionString = dl.ConnectString
         conLookup.Open()
 
@@ -60,6 +60,7 @@ Partial Public Class clsTaltavelPopulate
         dstLookup = Nothing
 
         conLookup.Close()
+        End Using
         Return dtaLookup
 
     End Function
@@ -72,7 +73,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="blnBlank">to pre-add a blank Department</param>
     ''' <remarks>Populates with CODE + DESCRIPTION</remarks>
     Public Shared Sub PopulateDepartmentList(dl As clsDatabaseLogon, ctlToPop As ListBox, ByVal blnBlank As Boolean)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         conLookup.ConnectionString = dl.ConnectString
         conLookup.Open()
 
@@ -112,10 +113,11 @@ Partial Public Class clsTaltavelPopulate
 
         conLookup.Close()
 
-        ' This needs at least one item, either the blank line or a department, because index 0
-        ' must exist.
-        ctlToPop.SelectedIndex = 0
+        ' Index 0 is selected only when there is at least one item, either the blank line or a
+        ' department.
+        If ctlToPop.Items.Count > 0 Then ctlToPop.SelectedIndex = 0
 
+        End Using
     End Sub
 
     ''' <summary>
@@ -144,7 +146,7 @@ Partial Public Class clsTaltavelPopulate
                                               Optional ByVal strRestrictForMaskSuffix As String = "",
                                               Optional blnSkipPreselect As Boolean = False)
 
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String
         Dim intSeq As Short = 0
         Dim blnOneOnList As Boolean = False
@@ -211,7 +213,7 @@ Partial Public Class clsTaltavelPopulate
 
         If blnTwoCbos Then
 
-            ctlToPop2.Items.Clear()
+            ctlToPop2.DataSource = Nothing
             ctlToPop2.DataSource = dstLookup.Tables(0)
             ctlToPop2.ValueMember = "DEPARTMENT"
             ctlToPop2.DisplayMember = "DESCRIPTION"
@@ -257,6 +259,7 @@ Partial Public Class clsTaltavelPopulate
             End If
         End Try
 
+        End Using
     End Sub
 
 #End Region
@@ -271,7 +274,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="strName">division caption to use with <Select </=name> when finished</param>
     ''' <remarks>Populates with CODE + DESCRIPTION</remarks>
     Public Shared Sub PopulateDivisionCombo(dl As clsDatabaseLogon, ctlToPop As ComboBox, blnSelect As Boolean, strName As String)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         conLookup.ConnectionString = dl.ConnectString
         conLookup.Open()
 
@@ -314,6 +317,7 @@ Partial Public Class clsTaltavelPopulate
             ctlToPop.SelectedIndex = -1
         End Try
 
+        End Using
     End Sub
 
     ''' <summary>
@@ -323,7 +327,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="ctlToPop">combo-box Control</param>
     ''' <remarks>Populates with CODE + TITLE</remarks>
     Public Shared Sub PopulateTaltavelBudgetCombo(dl As clsDatabaseLogon, ctlToPop As ComboBox)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         conLookup.ConnectionString = dl.ConnectString
         conLookup.Open()
 
@@ -365,6 +369,7 @@ Partial Public Class clsTaltavelPopulate
             ctlToPop.SelectedIndex = -1
         End Try
 
+        End Using
     End Sub
 
 #End Region
@@ -379,7 +384,7 @@ Partial Public Class clsTaltavelPopulate
     Public Shared Function GetCurrencyDatatable(dl As clsDatabaseLogon) As DataTable
         Dim dtaLookup As DataTable = Nothing
 
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String = ""
         Dim intSeq As Short = 0
         Dim blnOneOnList As Boolean = False
@@ -422,6 +427,7 @@ Partial Public Class clsTaltavelPopulate
 
         conLookup.Close()
 
+        End Using
         Return dtaLookup
 
     End Function
@@ -437,7 +443,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="intMaxLen">Optional max length</param>
     ''' <remarks>Populates with CODE + DESCRIPTION</remarks>
     Public Shared Sub PopulateCurrencyCombo(dl As clsDatabaseLogon, ctlToPop As ComboBox, ByVal blnCodeAndTitle As Boolean, Optional ByVal blnExcDNY As Boolean = False, Optional ByVal intMaxLen As Short = 0)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String = ""
         Dim intSeq As Short = 0
         Dim blnOneOnList As Boolean = False
@@ -478,9 +484,9 @@ Partial Public Class clsTaltavelPopulate
             Else
                 sqlLookup &= " WHERE"
             End If
-            ' This matches the exact length, not a maximum: with intMaxLen 3, a 4-character code
-            ' is left out. intMaxLen is a Short, so only an integer is written into the text.
-            sqlLookup &= " LEN([CURRENCY]) = " & intMaxLen & vbCrLf
+            ' This matches a maximum length: with intMaxLen 3, a 4-character code is left out.
+            ' intMaxLen is a Short, so only an integer is written into the text.
+            sqlLookup &= " LEN([CURRENCY]) <= " & intMaxLen & vbCrLf
         End If
         sqlLookup &= " UNION" & vbCrLf
         sqlLookup &= " SELECT 1," & vbCrLf
@@ -521,6 +527,7 @@ Partial Public Class clsTaltavelPopulate
 
         conLookup.Close()
 
+        End Using
     End Sub
 
     ''' <summary>
@@ -532,7 +539,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="blnExcDNY">true to omit Currrencies with title of "DO NOT USE"</param>
     ''' <remarks>code + title</remarks>
     Public Shared Sub PopulateCurrencyList(dl As clsDatabaseLogon, ctlToPop As ListBox, ByVal blnCodeAndTitle As Boolean, Optional ByVal blnExcDNY As Boolean = False)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String = ""
         Dim intSeq As Short = 0
         Dim blnOneOnList As Boolean = False
@@ -591,6 +598,7 @@ Partial Public Class clsTaltavelPopulate
 
         conLookup.Close()
 
+        End Using
     End Sub
 
     ''' <summary>
@@ -600,7 +608,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="ctlToPop">Listview to populate</param>
     ''' <remarks>code + title</remarks>
     Public Shared Sub PopulateCurrencyList(dl As clsDatabaseLogon, ctlToPop As ListView)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String = ""
         Dim intSeq As Short = 0
 
@@ -644,6 +652,7 @@ Partial Public Class clsTaltavelPopulate
 
         conLookup.Close()
 
+        End Using
     End Sub
 
 #End Region
@@ -661,7 +670,7 @@ Partial Public Class clsTaltavelPopulate
     ''' Stays on first title selected if not changed or restored
     ''' </remarks>
     Public Shared Sub PopulateVATLedgersCombo(dl As clsDatabaseLogon, ctlToPop As ComboBox, ByVal blnTitle As Boolean)
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String
         Dim blnOneOnList As Boolean = False
 
@@ -718,6 +727,7 @@ Partial Public Class clsTaltavelPopulate
             ctlToPop.SelectedIndex = -1
         End Try
 
+        End Using
     End Sub
 
     ''' <summary>
@@ -738,7 +748,7 @@ Partial Public Class clsTaltavelPopulate
     ''' </remarks>
     Public Shared Function PopulateVATAccountsCombo(dl As clsDatabaseLogon, ctlToPop As ComboBox, ByVal strLedger As String, ByVal blnTitle As Boolean, Optional blnSelect As Boolean = False) As Integer
         Dim intVATPeriods As Integer = 0
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String
         Dim intSeq As Short = 0
         Dim blnOneOnList As Boolean = False
@@ -786,8 +796,9 @@ Partial Public Class clsTaltavelPopulate
         adpLookup.SelectCommand = cmdLookup
         adpLookup.Fill(dstLookup, "Lookup")
 
-        ' The count includes the prompt row when blnSelect is set: three periods return 4.
+        ' The count excludes the prompt row when blnSelect is set: three periods return 3.
         intVATPeriods = dstLookup.Tables(0).Rows.Count
+        If blnSelect Then intVATPeriods -= 1
 
         If intVATPeriods = intSeq + 1 Then
             blnOneOnList = True
@@ -818,6 +829,7 @@ Partial Public Class clsTaltavelPopulate
             ctlToPop.SelectedIndex = -1
         End Try
 
+        End Using
         Return intVATPeriods
 
     End Function
@@ -871,7 +883,8 @@ Partial Public Class clsTaltavelPopulate
             adpLookup = Nothing
             dstLookup = Nothing
         Catch ex As Exception
-
+            conLookup.Close()
+            Throw
         End Try
 
         conLookup.Close()
@@ -934,7 +947,8 @@ Partial Public Class clsTaltavelPopulate
             adpLookup = Nothing
             dstLookup = Nothing
         Catch ex As Exception
-
+            conLookup.Close()
+            Throw
         End Try
 
         conLookup.Close()
@@ -960,7 +974,7 @@ Partial Public Class clsTaltavelPopulate
     ''' <param name="blnIncSelect">False not to add "Select Tax code" line to beginning of list (default)</param>
     ''' <param name="strModule">Optional 2-char code of module to create VAT Code only applicable to that module</param>
     Public Shared Sub PopulateVATCodeCombo(dl As clsDatabaseLogon, ctlToPop As ComboBox, Optional ByVal blnIncNone As Boolean = False, Optional ByVal blnIncSelect As Boolean = False, Optional ByVal strModule As String = "")
-        Dim conLookup As New SqlConnection   'database connection
+        Using conLookup As New SqlConnection   'database connection
         Dim sqlLookup As String
         Dim intSeq As Short = 0
         Dim blnOneOnList As Boolean = False
@@ -1038,6 +1052,7 @@ Partial Public Class clsTaltavelPopulate
             ctlToPop.SelectedIndex = -1
         End Try
 
+        End Using
     End Sub
 
 #End Region
