@@ -24,6 +24,7 @@ Partial Public Class clsTaltavelPopulate
 
         cnT.ConnectionString = dl.ConnectString
         cnT.Open()
+        Try
 
         strS = "SELECT TAX_CODE AS CODE,"
         strS &= vbCrLf & " DESCRIPTION"
@@ -44,7 +45,9 @@ Partial Public Class clsTaltavelPopulate
 
         da = Nothing
         ds = Nothing
-        cnT.Close()
+        Finally
+            cnT.Close()
+        End Try
 
     End Sub
 
@@ -55,6 +58,7 @@ Partial Public Class clsTaltavelPopulate
         'get the connection string for the chosen company etc.
         cnT.ConnectionString = dl.ConnectString
         cnT.Open()
+        Try
 
         strS = "SELECT 2," 'the 2 is to sort the list in description order, 1 will keep select code at the top of the list once everything has been sorted.
         strS &= vbCrLf & " TAX_CODE AS CODE,"
@@ -81,7 +85,9 @@ Partial Public Class clsTaltavelPopulate
         End If
         sqlDB = Nothing
         ds = Nothing
-        cnT.Close()
+        Finally
+            cnT.Close()
+        End Try
         Return dt
     End Function
 
