@@ -348,7 +348,7 @@ Partial Public Class clsTaltavelPopulate
             'some code to remove empty/unnecessary groups - left as an exercise
             'for the reader :-)
             If blnShowGroupsWithNoItems = False Then
-                strSQL = strSQL & " AND ISNULL(IG.ITEM_COUNT,0) = 0" & vbCrLf
+                strSQL = strSQL & " AND ISNULL(IG.ITEM_COUNT,0) > 0" & vbCrLf
             End If
             If blnFlagSet = True Then
                 strSQL = strSQL & " AND IG.GROUP_ID IN" & vbCrLf
@@ -678,6 +678,7 @@ Partial Public Class clsTaltavelPopulate
 
         'Open connection
         conLocal.Open()
+        Try
 
         'Create the objects
         Dim cmdLocal As New SqlCommand(strSQL, conLocal)
@@ -703,7 +704,7 @@ Partial Public Class clsTaltavelPopulate
         'for the ComboBox so it can retrieve the RFC code
         'when the user selects an item from the list
         If dgvCtlToPop Is Nothing Then
-            ' ctlToPop must be supplied when no grid cell is given. This code is outside the Try.
+            ' ctlToPop must be supplied when no grid cell is given. Errors here are not caught.
             ' Clearing DataSource first drops the old binding before the new table is attached.
             ' CODE and DESCRIPTION are the column aliases in the query.
             ctlToPop.DataSource = Nothing
@@ -723,7 +724,9 @@ Partial Public Class clsTaltavelPopulate
 
         ' The bound table stays referenced by the control after the connection closes and dsLocal
         ' is released.
-        conLocal.Close()
+        Finally
+            conLocal.Close()
+        End Try
 
         Try
             'Set the selected index to either 0 or the optional row as required
