@@ -455,7 +455,7 @@ Partial Public Class clsTaltavelPopulate
 
                         End Select
 
-                    Case "PO", "SO"
+                    Case "PO", "SO", "RS"
                         Select Case strRowCode
 
                             Case "AO", "PD", "D"
@@ -472,7 +472,7 @@ Partial Public Class clsTaltavelPopulate
                         End Select
 
 
-                    Case "GR", "SR", "DS", "CR", "IS", "RE", "PT", "QT", "RD", "RS", "SQ", "ST"
+                    Case "GR", "SR", "DS", "CR", "IS", "RE", "PT", "QT", "RD", "SQ", "ST"
                         Select Case strRowCode
 
                             Case "A"
@@ -522,7 +522,7 @@ Partial Public Class clsTaltavelPopulate
                         ' All five invoice statuses are selected.
                         lstToPop.SetSelected(intLoop, True)
 
-                    Case "PO", "SO", "GR", "DS"
+                    Case "PO", "SO", "GR", "DS", "RS"
 
                         Select Case strRowCode
 
