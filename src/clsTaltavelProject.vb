@@ -304,6 +304,7 @@ Public Class clsTaltavelProject
             Dim custCB As SqlCommandBuilder = New SqlCommandBuilder(daChargeTo)
             Dim insCommand As SqlCommand
             Dim intRecAffected As Integer
+            Dim blnInsert As Boolean = False
 
             ' Ending this block, including any Exit Function inside it, disposes the connection,
             ' so the early returns below still release it.
@@ -313,6 +314,7 @@ Public Class clsTaltavelProject
                 If dstChargeTo.Tables(0).Rows.Count = 0 Then
                     drChargeTo = dstChargeTo.Tables(0).NewRow
                     dstChargeTo.Tables(0).Rows.Add(drChargeTo)
+                    blnInsert = True
                 Else
                     drChargeTo = dstChargeTo.Tables(0).Rows(0)
                 End If
@@ -441,7 +443,7 @@ Public Class clsTaltavelProject
                 ' The identity is read only when exactly one row was written and it was an insert.
                 ' An update keeps the caller's id.
                 If intRecAffected = 1 Then
-                    If mintProjectId = 0 Then
+                    If blnInsert Then
                         insCommand = New SqlCommand
                         insCommand.Connection = mcnPackages
                         ' @@IDENTITY is tracked per connection, so this must run on the same open
@@ -504,9 +506,23 @@ Public Class clsTaltavelProject
                 mstrProjectCode = CStr(drChargeTo.Item("project_code"))
                 mstrStatus = CStr(drChargeTo.Item("status"))
                 mstrSublevels = CStr(drChargeTo.Item("sublevels"))
-                ' A NULL column leaves the field at its current value instead of resetting it.
-                ' Reusing one object across Retrieve calls can therefore carry values over from an
-                ' earlier record.
+                ' Optional fields are cleared first, so a NULL column leaves the field unset
+                ' rather than carrying over a value from an earlier record.
+                mstrModule = Nothing
+                mstrShortTitle = Nothing
+                mintComponentId = 0
+                mintParentProjectId = 0
+                mdtStartDate = System.DateTime.MinValue
+                mdtEndDate = System.DateTime.MinValue
+                mintManager = 0
+                mintLeader = 0
+                mintSponsor = 0
+                mstrLedger = Nothing
+                mstrAccount = Nothing
+                mstrTextField1 = Nothing
+                mstrTextField2 = Nothing
+                mstrTextField3 = Nothing
+                mstrTextField4 = Nothing
                 If Not (drChargeTo.IsNull("module")) Then
                     mstrModule = CStr(drChargeTo.Item("module"))
                 End If
