@@ -164,7 +164,7 @@ Public Class clsTaltavelUDISetting
                     mblnFieldDisplayed = False
                     mstrFieldAlias = strTextFieldDerived
                     If blnExistingDoc Then
-                        txtControl.Text = drIn.Item(mstrFieldName)
+                        txtControl.Text = drIn.Item(mstrFieldName).ToString()
                     End If
                 Else
                     drRow = dsSQL.Tables(0).Rows(0)
@@ -205,7 +205,7 @@ Public Class clsTaltavelUDISetting
                         cboControl.DisplayMember = "VALUE"
                         cboControl.SelectedIndex = 0
 
-                        If blnExistingDoc Then
+                        If blnExistingDoc AndAlso Not drIn.IsNull(mstrFieldName) Then
                             ' A stored value replaces the placeholder selected above.
                             cboControl.Text = drIn.Item(mstrFieldName)
                         End If
@@ -221,7 +221,7 @@ Public Class clsTaltavelUDISetting
 
                         If blnExistingDoc Then
                             ' An empty or NULL stored value is shown as "No".
-                            If drIn.IsNull(mstrFieldName) Or drIn.Item(mstrFieldName) = "" Then
+                            If drIn.IsNull(mstrFieldName) OrElse drIn.Item(mstrFieldName) = "" Then
                                 cboControl.Text = "No"
                             Else
                                 cboControl.Text = drIn.Item(mstrFieldName)
@@ -232,7 +232,7 @@ Public Class clsTaltavelUDISetting
                         mblnFieldDisplayed = False
 
                         If blnExistingDoc Then
-                            txtControl.Text = drIn.Item(mstrFieldName)
+                            txtControl.Text = drIn.Item(mstrFieldName).ToString()
                         End If
                     End If
                 End If
@@ -290,8 +290,12 @@ Public Class clsTaltavelUDISetting
                 ElseIf drUDIRow.Item("ACCESS_ALLOWED") = "M" Then
                     mblnFieldMandatory = True
                     If blnUseYellow Then
-                        ' Only the text box is tinted, whatever ControlType is.
-                        TextControl.BackColor = System.Drawing.Color.LemonChiffon
+                        ' The control matching ControlType is tinted.
+                        If mstrControlType = "Combo" Then
+                            cboControl.BackColor = System.Drawing.Color.LemonChiffon
+                        Else
+                            txtControl.BackColor = System.Drawing.Color.LemonChiffon
+                        End If
                     End If
 
                 End If
