@@ -129,7 +129,7 @@ Public Class clsTaltavelVATCode
                 ' throws, the Catch records it, and Retrieve returns False with the fields read
                 ' before it already replaced.
                 mstrDescription = dr("description")
-                If dr.IsNull("currency") = False Then mstrCurrency = dr("currency")
+                If dr.IsNull("currency") = False Then mstrCurrency = dr("currency") Else mstrCurrency = ""
                 mstrRecoverable = dr("recoverable")
                 Retrieve = True
             End If
