@@ -102,6 +102,7 @@ Public Class clsTimesheet
 		Dim drTable As DataRow
 		Dim intRowsCnt As Integer
 		Dim intReturnValue As Integer
+		Dim blnInserted As Boolean
 
 		' Set default return value.
 		intReturnValue = 0
@@ -146,6 +147,7 @@ Public Class clsTimesheet
 				If dsInsert.Tables(0).Rows.Count = 0 Then
 					' Insert a new row.
 					drTable = dsInsert.Tables(0).NewRow
+					blnInserted = True
 					' Adding the row marks it as Added, so Update issues an INSERT. A fetched
 					' row whose values change is issued as an UPDATE.
 					dsInsert.Tables(0).Rows.Add(drTable)
@@ -285,11 +287,11 @@ Public Class clsTimesheet
 				' Update the database.
 				intRowsCnt = adpInsert.Update(dsInsert, "Insert")
 
-				' The identity is read back only when exactly one row was written and the
-				' instance started with id 0. An update keeps the id it already had.
+				' The identity is read back only when exactly one row was written and that
+				' row was inserted. An update keeps the id it already had.
 				If intRowsCnt = 1 Then
 					' Get the pass back value if a new row was inserted.
-					If mintTimesheetId = 0 Then
+					If blnInserted Then
 						' This runs on the same connection as the insert, so @@IDENTITY
 						' reports the value generated in this session.
 						cmdIdentity = New SqlClient.SqlCommand
