@@ -133,6 +133,7 @@ Public Class clsUoMConversion
         Catch ex As Exception
 
             mstrErrorMessage = ex.Message
+            If myConnection IsNot Nothing Then myConnection.Close()
 
         End Try
 
@@ -200,6 +201,7 @@ Public Class clsUoMConversion
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If myConnection IsNot Nothing Then myConnection.Close()
         End Try
 
     End Function
@@ -240,6 +242,7 @@ Public Class clsUoMConversion
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+            If myConnection IsNot Nothing Then myConnection.Close()
         End Try
 
     End Function
