@@ -157,10 +157,9 @@ Public Class clsUser
                 Dim drLookup As DataRow = dsLookup.Tables(0).Rows(0)
 
                 mstrUserid = drLookup("userid") 'primary
-                ' A NULL usergroup or title keeps the previous field value, so an object reused
-                ' for another user can carry values over.
-                If Not drLookup.IsNull("usergroup") Then mstrUsergroup = drLookup("usergroup")
-                If Not drLookup.IsNull("title") Then mstrTitle = drLookup("title")
+                ' A NULL usergroup or title is read as Nothing, which Save writes back as NULL.
+                If Not drLookup.IsNull("usergroup") Then mstrUsergroup = drLookup("usergroup") Else mstrUsergroup = Nothing
+                If Not drLookup.IsNull("title") Then mstrTitle = drLookup("title") Else mstrTitle = Nothing
                 Retrieve = True
             End If
 
