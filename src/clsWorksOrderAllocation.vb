@@ -179,6 +179,8 @@ Public Class clsWorksOrderAllocation
 		
 		Catch ex As Exception
 		mstrErrorMessage = ex.Message
+		Finally
+		If myConnection IsNot Nothing Then myConnection.Dispose()
 		End Try
 		
     End Function
@@ -259,6 +261,8 @@ Public Class clsWorksOrderAllocation
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
+            If myConnection IsNot Nothing Then myConnection.Dispose()
         End Try
 
     End Function
@@ -302,6 +306,8 @@ Public Class clsWorksOrderAllocation
 		
 		Catch ex As Exception
 		mstrErrorMessage = ex.Message
+		Finally
+		If myConnection IsNot Nothing Then myConnection.Dispose()
 		End Try
 		
 	End Function
