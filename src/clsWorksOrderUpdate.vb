@@ -172,6 +172,8 @@ Public Class clsWorksOrderUpdate
     Catch excError As Exception
       ' Any failure is kept in ErrorMessage and the function returns False.
       mstrErrorMessage = excError.Message
+    Finally
+      If dbADO IsNot Nothing Then dbADO.Dispose()
     End Try
 
   End Function
@@ -240,6 +242,8 @@ Public Class clsWorksOrderUpdate
 
     Catch excError As Exception
       mstrErrorMessage = excError.Message
+    Finally
+      If dbADO IsNot Nothing Then dbADO.Dispose()
     End Try
 
   End Function
