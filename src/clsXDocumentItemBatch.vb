@@ -28,6 +28,8 @@ Public Class clsXDocumentItemBatch
             }
             ' Open is inside the Try here, so a failure to connect ends up in ErrorMessage and
             ' Save returns False.
+            ' Leaving this block by any path, Exit Function included, disposes the connection.
+            Using cnInsert As SqlClient.SqlConnection = SqlConnection
             SqlConnection.Open()
             'Firstly check to see if we are updating an existing record
             'this is done by constructing a select on the record, and seeing if the record returns
@@ -69,8 +71,6 @@ Public Class clsXDocumentItemBatch
 
             Dim intInsProcessed As Integer
 
-            ' Leaving this block by any path, Exit Function included, disposes the connection.
-            Using cnInsert As SqlClient.SqlConnection = SqlConnection
                 If dsInsert.Tables(0).Rows.Count = 0 Then
                     'No record - add a new one.
                     drInsert = dsInsert.Tables(0).NewRow
@@ -133,10 +133,10 @@ Public Class clsXDocumentItemBatch
                 If (intInsProcessed = 1) Then
                     Save = True
                 End If
-            End Using
             sqlDataAdapter = Nothing
             dsInsert = Nothing
             SqlConnection.Close()
+            End Using
 
         Catch e As Exception
             mstrErrorMessage = e.Message
@@ -159,6 +159,7 @@ Public Class clsXDocumentItemBatch
             Dim SqlConnection As New SqlClient.SqlConnection With {
                 .ConnectionString = mstrConnection
             }
+            Using cnLookup As SqlClient.SqlConnection = SqlConnection
             SqlConnection.Open()
             strSQL = "SELECT DOCUMENT_NO," & vbNewLine
             strSQL &= " ITEM_ID," & vbNewLine
@@ -205,6 +206,7 @@ Public Class clsXDocumentItemBatch
             sqlDataAdapter = Nothing
             dsLookup = Nothing
             SqlConnection.Close()
+            End Using
 
         Catch e As Exception
             mstrErrorMessage = e.Message
