@@ -24,8 +24,8 @@ Public Class clsStockTransaction
 
     ''' <summary>
     ''' Writes the movement. TransactionType "IS" stores the quantity as an issue (negative), "RE"
-    ''' as a receipt (positive). When no type is given it follows the document type: SR, DS, CR,
-    ''' II and IS issue stock, the other types receive it. True when the row was written.
+    ''' as a receipt (positive). When no type is given it follows the document type: SR, DS, II
+    ''' and IS issue stock, the other types receive it. True when the row was written.
     ''' </summary>
     Public Function Insert() As Boolean
         Dim strSQL As String
@@ -38,7 +38,7 @@ Public Class clsStockTransaction
         strType = mstrTransactionType & ""
         If strType = "" Then
             Select Case mstrDocumentType
-                Case "SR", "DS", "CR", "II", "IS"
+                Case "SR", "DS", "II", "IS"
                     strType = "IS"
                 Case Else
                     strType = "RE"
