@@ -90,11 +90,15 @@ Public Class P4DocumentTests
     <Fact>
     Public Sub J1_MissingTemplate_Fails1010_AndFullRange_SavesNothing()
         MakeTemplate(999)
+        MakeDoc("P4D1", "PO", "UO")
         Dim d As New clsDocument(Nothing, "")
         d.DatabaseLogon = dl
+        d.DocumentNumber = "P4D1"
         d.CreateNew(False, -1, "NOPE")
         Assert.Equal("Failed", d.ImportStatus)
         Assert.Equal(1010, CInt(d.ReturnCode))
+        ' The existing document of that number is kept when the call fails.
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4D1'")))
 
         ' Range 100-999 already at 999: no number, nothing saved (not "P4T-1").
         d = New clsDocument(Nothing, "")
@@ -157,6 +161,8 @@ Public Class P4DocumentTests
         MakeDoc("P4D4", "PO", "UO")
         MakeLine("P4D4", "ITEMA", 0, 2, 10, lineNo:=1)
         MakeLine("P4D4", "ITEMB", 0, 3, 10, lineNo:=2)
+        ' Another company's document of the same number does not count.
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, HOME_NET_VALUE, VAT_VALUE, TAX_CODE, TAX_RATE) VALUES ('P4X', 'P4D4', 'ITEMA', 0, 1, 100, 20, 'S', 20)")
         Exec("DELETE FROM DSDBA.VAT_NOMINALS WHERE TAX_CODE = 'S' AND INPUTS = 'Y'")
         Exec("INSERT INTO DSDBA.VAT_NOMINALS (TAX_CODE, INPUTS, NOMINAL, COMPANY) VALUES ('S', 'Y', '2200', @p0)", Company)
         Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'S'")
@@ -266,6 +272,8 @@ Public Class P4DocumentTests
         Assert.Equal(5.0, CDbl(rows(1)("QUANTITY")))
         ' The period balance of the receiving sublocation goes up by the quantity moved.
         Assert.Equal(5.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK' AND STOCK_LOCATION = 'L1A'", Company)))
+        ' And that of the source sublocation goes down by it.
+        Assert.Equal(-5.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK' AND STOCK_LOCATION = 'L1B'", Company)))
     End Sub
 
     <Fact>
@@ -278,6 +286,7 @@ Public Class P4DocumentTests
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
         Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
         Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4ST8'")
+        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
 
         Assert.True(Loaded("P4ST8").CreateStockTransactions())
         Dim rows = Table("SELECT TRANSACTION_TYPE, STOCK_LOCATION, QUANTITY FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4ST8'").Rows
@@ -285,6 +294,30 @@ Public Class P4DocumentTests
         Assert.Equal("IS", rows(0)("TRANSACTION_TYPE"))
         Assert.Equal("L1A", rows(0)("STOCK_LOCATION"))
         Assert.Equal(-2.0, CDbl(rows(0)("QUANTITY")))
+        ' The period balance moves by the difference too, not by the recorded quantity.
+        Assert.Equal(-2.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK' AND STOCK_LOCATION = 'L1A'", Company)))
+    End Sub
+
+    <Fact>
+    Public Sub J8_CustomerReturnPutsStockBack()
+        DocType("CR", "ST")
+        MakeTemplate()
+        MakeDoc("P4CR8", "CR", "UA")
+        MakeLine("P4CR8", "P4STK", 0, 3, 10)
+        If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.SYSTEM_SETTINGS WHERE COMPANY = @p0", Company)) = 0 Then
+            Exec("INSERT INTO DSDBA.SYSTEM_SETTINGS (COMPANY) VALUES (@p0)", Company)
+        End If
+        Exec("UPDATE DSDBA.SYSTEM_SETTINGS SET CUSTOMER_RETURN_TO_STOCK = 'Y' WHERE COMPANY = @p0", Company)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
+        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4CR8'")
+        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+
+        ' The 3 returned go back into stock; the average price stays, not the sale price 10.
+        Assert.True(Loaded("P4CR8").CreateStockTransactions())
+        Assert.Equal(3.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4CR8'")))
+        Assert.Equal(3.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK' AND STOCK_LOCATION = 'L1A'", Company)))
+        Assert.Equal(2.0, CDbl(Scalar("SELECT AVERAGE_PRICE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)))
     End Sub
 
     <Fact>
