@@ -48,6 +48,9 @@ Public Class P10BusinessTests
         Assert.Equal(110.0, clsItemTypePrice.GetItemTypePrice(dl, 1, "ABS-10-20-30", "-", False), 4)
         Assert.Equal(100.0, clsItemTypePrice.GetItemTypePrice(dl, 1, "ABS-11-20-30", "-", False), 4)
         Assert.Equal(0.0, clsItemTypePrice.GetItemTypePrice(dl, 2, "ABS-10-20-30", "-", False), 4)
+        ' A row saved without a material (NULL) does not stop the lookup.
+        Exec("INSERT INTO PCSDBA.M_ITEM_TYPE_PRICING (COMPANY, TEST_SEQ, ITEM_TYPE, MATERIAL, BASE_PRICE, PRICE_LIST_ID) VALUES (@p0, 0, 'AB%', NULL, 50, 1)", Company)
+        Assert.Equal(110.0, clsItemTypePrice.GetItemTypePrice(dl, 1, "ABS-10-20-30", "-", False), 4)
     End Sub
 
     <Fact>

@@ -152,6 +152,11 @@ Public Class P10ItemTests
         Assert.Equal(id, CInt(hit("ITEM_TYPE_GROUP_ID")))
         Assert.Null(clsItemTypeData.MatchItemTypeToGroup(dl, "N", {"TBX", "11"}, False, True, False))
         Assert.Null(clsItemTypeData.MatchItemTypeToGroup(dl, "N", {"TBX", "12"}, False, False, False))
+        ' With the first-character filter a row of another dynamic-item kind must not match.
+        Dim y As New clsItemTypeData With {.ConnectString = dl.ConnectString, .Company = Company, .DKI = "Y", .ItemType = "TBX", .Element1 = "12"}
+        Dim yid = y.Save()
+        Assert.Equal(yid, CInt(clsItemTypeData.MatchItemTypeToGroup(dl, "Y", {"TBX", "12"}, True, True, False)("ITEM_TYPE_GROUP_ID")))
+        Assert.Null(clsItemTypeData.MatchItemTypeToGroup(dl, "N", {"TBX", "12"}, True, True, False))
         Dim r As New clsItemTypeData With {.ConnectString = dl.ConnectString, .ItemTypeGroupId = id}
         Assert.True(r.Retrieve())
         Assert.Equal(20, r.PerCarton)
