@@ -30,6 +30,9 @@ Public Class clsXDocumentItemSplit
 	'Open connection to the database.
 			Dim oConnect As New SqlClient.SqlConnection
 			oConnect.ConnectionString = mstrConnection
+			' Leaving this block by any path, including the validation exits below, disposes the
+			' connection.
+			Using oConnect
 			oConnect.Open()
 
 	'Build the SQL.
@@ -65,9 +68,6 @@ Public Class clsXDocumentItemSplit
 
 	'Add/modify a row in the DataTable as appropriate.
 			Dim oDataRow As DataRow
-			' Leaving this block by any path, including the validation exits below, disposes the
-			' connection.
-			Using oConnect
 				If oDataSet.Tables(0).Rows.Count = 0 Then
 					' Key columns are set and checked only for a new row, and an existing row
 					' keeps the key it was read with. ReplicaItemSeq may be zero but SplitSeqOrder
@@ -137,13 +137,13 @@ Public Class clsXDocumentItemSplit
 				If iRowsAffected = 1 Then
 					Save = True
 				End If
-			End Using
 
 			oDataAdapter = Nothing
 	' DataSet
 			oDataSet = Nothing
 	'Close the database connection.
 			oConnect.Close()
+			End Using
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message
 		End Try
@@ -164,6 +164,7 @@ Public Class clsXDocumentItemSplit
 	'Open connection to the database.
 			Dim oConnect As New SqlClient.SqlConnection
 			oConnect.ConnectionString = mstrConnection
+			Using oConnect
 			oConnect.Open()
 			
 	'Build the SQL.
@@ -216,6 +217,7 @@ Public Class clsXDocumentItemSplit
 				' DataSet
 			oDataSet = Nothing
 			oConnect.Close()
+			End Using
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message
 		End Try
