@@ -178,6 +178,13 @@ Public Class P10BusinessTests
         Assert.True(r.RetrieveFromCode())
         Assert.Equal(id, r.CountryId)
         Assert.Equal("Testland", r.Country)
+
+        ' Reused for a country without Intrastat, the object no longer holds the earlier "Y".
+        Exec("DELETE FROM DSDBA.COUNTRIES WHERE SHORT_CODE = 'TQN'")
+        Exec("INSERT INTO DSDBA.COUNTRIES (SHORT_CODE, COUNTRY, COUNTRY_TYPE) VALUES ('TQN', 'Nulland', 'E')")
+        r.ShortCode = "TQN"
+        Assert.True(r.RetrieveFromCode())
+        Assert.True(String.IsNullOrEmpty(r.Intrastat))
     End Sub
 
     <Fact>

@@ -84,6 +84,11 @@ Public Class P10RowTests
         Assert.True(ra.RetrieveFromGroupAndDescription())
         Assert.Equal(aid, ra.AttachmentId)
         Assert.Equal("/tmp/d.pdf", ra.FilePath)
+
+        ' Saved again after its row was deleted, the attachment returns the id of the row it inserted.
+        Assert.Equal(1, a.Delete())
+        Dim aid2 = a.Save()
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.M_ATTACHMENTS WHERE ATTACHMENT_ID = @p0", aid2)))
     End Sub
 
     <Fact>

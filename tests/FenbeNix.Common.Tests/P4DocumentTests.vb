@@ -422,6 +422,14 @@ Public Class P4DocumentTests
 
         clsDocumentItemAttribute.CopyAttributes(dl, "P4A13", "P4B13")
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.D_DOCUMENT_ITEM_ATTRIBUTES WHERE DOCUMENT_NO = 'P4B13'")))
+
+        ' An entry code with no ATTRIBUTE_ENTRIES row still loads, with an empty description.
+        Exec("UPDATE PCSDBA.D_DOCUMENT_ITEM_ATTRIBUTES SET ENTRY_CODE = 'GONE' WHERE DOCUMENT_NO = 'P4B13'")
+        Dim g As New clsDocumentItemAttribute With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "P4B13",
+            .ItemId = "ITEMA", .ReplicaItemSeq = 0, .AttributeCode = "P4COL"}
+        Assert.True(g.Retrieve(), g.ErrorMessage)
+        Assert.Equal("GONE", g.EntryCode)
+        Assert.Equal("", g.EntryCodeDescription)
     End Sub
 
     <Fact>
