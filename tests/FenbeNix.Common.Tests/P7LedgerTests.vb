@@ -34,13 +34,14 @@ Public Class P7LedgerTests
         Next
     End Sub
 
-    ' J63: the items to allocate are counted from the query's rows; a bad query counts 0.
+    ' J63: the items to allocate are counted from the query's rows; a bad query throws.
     <Fact> Public Sub J63_CountItemsToAllocate()
         Exec("DELETE FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7'")
         Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, NOMINAL, ACCOUNT, VALUE, DETAILSTATUS) VALUES ('P7', '4000', 'A1', 10, 'O'), ('P7', '4000', 'A1', -10, 'O'), ('P7', '4000', 'A2', 5, 'P')")
         Dim cx As New clsDreamExternalConnection
         Assert.Equal(2, cx.CountItemsToAllocate(ConnectString(), "SELECT ID FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7' AND ACCOUNT = 'A1'"))
-        Assert.Equal(0, cx.CountItemsToAllocate(ConnectString(), "SELECT NOSUCHCOLUMN FROM SQSDBA.D_DETAILS"))
+        Assert.Throws(Of SqlException)(Function() cx.CountItemsToAllocate(ConnectString(), "SELECT NOSUCHCOLUMN FROM SQSDBA.D_DETAILS"))
+        Assert.Throws(Of SqlException)(Function() cx.CheckAllocationByQueryBalance(ConnectString(), "SELECT NOSUCHCOLUMN FROM SQSDBA.D_DETAILS"))
         Assert.Equal(0.0, cx.CheckAllocationByQueryBalance(ConnectString(), "SELECT SUM(VALUE) FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7' AND ACCOUNT = 'A1'"))
     End Sub
 

@@ -304,11 +304,13 @@ Public Class P8LogonTests
         uo.LoadFromRegistry()
         uo.TreeSort = 3
         uo.UseAutoComplete = False
+        uo.MyEmail = "Joe@Eplr.Co.Uk"
         uo.SaveToRegistry()
         Dim r As New clsFenbeNixUserOptions(dl)
         r.LoadFromRegistry()
         Assert.Equal(3, r.TreeSort)
         Assert.False(r.UseAutoComplete)
+        Assert.Equal("Joe@renvodex.co.uk", r.MyEmail)
     End Sub
 
     <Fact>
