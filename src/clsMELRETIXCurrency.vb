@@ -192,9 +192,11 @@ Public Class clsMELRETIXCurrency
                 mstrTitle = rowSQL("TITLE")
                 mintAccess = rowSQL("ACCESS")
                 mintCommid = rowSQL("COMMID")
-                ' A NULL symbol leaves the current Symbol value unchanged.
+                ' A NULL symbol sets Symbol to "".
                 If rowSQL.IsNull("SYMBOL") = False Then
                     mstrSymbol = rowSQL("SYMBOL")
+                Else
+                    mstrSymbol = ""
                 End If
                 mshtDisplaydecimals = rowSQL("DISPLAYDECIMALS")
                 mshtRatedecimals = rowSQL("RATEDECIMALS")
