@@ -575,9 +575,9 @@ Partial Public Class clsQuotation
 
                 If intRowsAffected = 1 Then
 
-                    ' The identity is read only when no ID is held yet. In update mode a non-zero
-                    ' mintQuotationId is kept as it is.
-                    If mintQuotationId = 0 Then
+                    ' The identity is read for every new row. In update mode mintQuotationId is
+                    ' kept as it is.
+                    If mblnForceUpdateNotNew = False Then
                         'Insert successful, so retrieve the auto generated ID
                         Dim cmdGetIdentity As New SqlCommand
                         cmdGetIdentity.Connection = cnTemp
