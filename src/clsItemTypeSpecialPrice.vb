@@ -53,6 +53,7 @@ Public Class clsItemTypeSpecialPrice
             Dim dsSave As New DataSet("dsInsert")
             Dim intResult As Integer
             Dim drSave As DataRow
+            Dim blnNewRow As Boolean = False
 
             ' The command builder created below derives the INSERT and UPDATE from this select, so
             ' the select has to keep returning the table's key column.
@@ -68,6 +69,7 @@ Public Class clsItemTypeSpecialPrice
                 If dsSave.Tables(0).Rows.Count = 0 Then
                     drSave = dsSave.Tables(0).NewRow
                     dsSave.Tables(0).Rows.Add(drSave)
+                    blnNewRow = True
                 Else
                     drSave = dsSave.Tables(0).Rows(0)
                 End If
@@ -93,10 +95,9 @@ Public Class clsItemTypeSpecialPrice
                 intResult = daSave.Update(dsSave, "Insert")
                 ' Get any newly generated record ID
                 If intResult = 1 Then
-                    ' Only an id of 0 is read back. A nonzero id that matched no row is inserted
-                    ' and returned as it was set. @@IDENTITY is per session, so it must run on
-                    ' this connection before the Using block disposes it.
-                    If mintItemTypeGroupId = 0 Then
+                    ' Only an inserted row reads back its id. @@IDENTITY is per session, so it
+                    ' must run on this connection before the Using block disposes it.
+                    If blnNewRow Then
                         Dim cmdNew As New SqlCommand
                         cmdNew.Connection = cnDB
                         cmdNew.CommandText = "SELECT @@IDENTITY"
