@@ -38,6 +38,7 @@ Public Class clsKeylistKey
         Dim sqlCommandBuilder_Insert As SqlCommandBuilder
         Dim sqlConnection_Insert As SqlConnection
         Dim intRowsAffected As Integer
+        Dim blnNewRow As Boolean = False
 
         save = 0
 
@@ -72,6 +73,7 @@ Public Class clsKeylistKey
                     If .Rows.Count = 0 Then
                         drInsert = .NewRow
                         .Rows.Add(drInsert)
+                        blnNewRow = True
                     Else
                         drInsert = .Rows(0)
                     End If
@@ -119,9 +121,9 @@ Public Class clsKeylistKey
 
                     If intRowsAffected = 1 Then
                         If mblnMELRETIX = True Then
-                            ' An ID of 0 marks a freshly inserted MELRETIX row. @@IDENTITY gives the
+                            ' A freshly inserted MELRETIX row reads its ID. @@IDENTITY gives the
                             ' last identity generated in this connection's session, in any scope.
-                            If mintID = Nothing Then
+                            If blnNewRow Then
                                 Dim sqlConnection As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
                                 sqlConnection.Connection = sqlConnection_Insert
                                 sqlConnection.CommandText = "SELECT @@IDENTITY"
