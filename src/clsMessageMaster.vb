@@ -51,12 +51,14 @@ Public Class clsMessageMaster
             ldaFenbenixData.SelectCommand = lcmFenbenixData
             ldaFenbenixData.Fill(ldsFenbenixData, "Insert")
             Dim ldrFenbenixData As DataRow
+            Dim lblnNewRow As Boolean = False
             Dim lcbINSERT As New SqlClient.SqlCommandBuilder(ldaFenbenixData)
 
             Using lcnFENBENIX
                 If ldsFenbenixData.Tables(0).Rows.Count = 0 Then
                     ldrFenbenixData = ldsFenbenixData.Tables(0).NewRow()
                     ldsFenbenixData.Tables(0).Rows.Add(ldrFenbenixData)
+                    lblnNewRow = True
                 Else
                     ldrFenbenixData = ldsFenbenixData.Tables(0).Rows(0)
                 End If
@@ -86,7 +88,7 @@ Public Class clsMessageMaster
                 ' A new message takes the identity the insert just made, read on the same
                 ' connection.
                 If lintRowsAffected = 1 Then
-                    If mintMessageID = 0 Then
+                    If lblnNewRow Then
                         lcmFENBENIX = New SqlClient.SqlCommand
                         lcmFENBENIX.Connection = lcnFENBENIX
                         lcmFENBENIX.CommandText = "SELECT @@IDENTITY"
