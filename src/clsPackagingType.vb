@@ -57,6 +57,7 @@ Public Class clsPackagingType
             Dim dsSave As New DataSet("dsInsert")
             Dim intResult As Integer
             Dim drSave As DataRow
+            Dim blnNewRow As Boolean = False
 
             ' The command builder below derives the INSERT and UPDATE from this select, so the
             ' select must keep returning the key column.
@@ -71,6 +72,7 @@ Public Class clsPackagingType
                 If dsSave.Tables(0).Rows.Count = 0 Then
                     drSave = dsSave.Tables(0).NewRow
                     dsSave.Tables(0).Rows.Add(drSave)
+                    blnNewRow = True
                 Else
                     drSave = dsSave.Tables(0).Rows(0)
                 End If
@@ -121,10 +123,9 @@ Public Class clsPackagingType
                 intResult = daSave.Update(dsSave, "Insert")
                 ' Get any newly generated record ID
                 If intResult = 1 Then
-                    ' Only an id of 0 reads back the generated id. A nonzero id that matched no
-                    ' row is inserted and returned as it was set. @@IDENTITY is per session, so it
-                    ' must run on this connection before the Using block disposes it.
-                    If mintPackagingTypeId = 0 Then
+                    ' Only an inserted row reads back the generated id. @@IDENTITY is per
+                    ' session, so it must run on this connection before the Using block disposes it.
+                    If blnNewRow Then
                         Dim cmdNew As New SqlCommand
                         cmdNew.Connection = cnDB
                         cmdNew.CommandText = "SELECT @@IDENTITY"
