@@ -47,6 +47,7 @@ Public Class clsProductionSystemUser
 			Dim dstUpdate As DataSet = New DataSet("dsInsert")
 			Dim drwInsert As DataRow
 			Dim rowsaffected As Int32
+			Dim blnNewRow As Boolean = False
 
 			dadUpdate.SelectCommand = cmdSelect
 			dadUpdate.Fill(dstUpdate, "Insert")
@@ -56,6 +57,7 @@ Public Class clsProductionSystemUser
 				If dstUpdate.Tables(0).Rows.Count = 0 Then
 					drwInsert = dstUpdate.Tables(0).NewRow
 					dstUpdate.Tables(0).Rows.Add(drwInsert)
+					blnNewRow = True
 				Else
 					drwInsert = dstUpdate.Tables(0).Rows(0)
 				End If
@@ -122,7 +124,7 @@ Public Class clsProductionSystemUser
 
 				If rowsaffected = 1 Then
 					'successful
-					If mintPersonId = 0 Then
+					If blnNewRow Then
 						cmdPara = New SqlCommand
 						cmdPara.Connection = conMain
 						cmdPara.CommandText = "SELECT @@IDENTITY"
