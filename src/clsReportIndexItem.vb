@@ -58,6 +58,7 @@ Public Class clsReportIndexItem
 			Dim dsRecord As New DataSet("dsInsert")
 			Dim drRecord As DataRow
 			Dim intCount As Integer
+			Dim blnNew As Boolean = False
 
 			SqlCmd = New SqlCommand(strSQL, cnDatabase)
 			SqlDA.SelectCommand = SqlCmd
@@ -73,6 +74,7 @@ Public Class clsReportIndexItem
 
 				If dsRecord.Tables(0).Rows.Count = 0 Then
 					drRecord = dsRecord.Tables(0).NewRow
+					blnNew = True
 					dsRecord.Tables(0).Rows.Add(drRecord)
 				Else
 					drRecord = dsRecord.Tables(0).Rows(0)
@@ -131,7 +133,7 @@ Public Class clsReportIndexItem
 					' The identity is read only after an insert. It runs on the same connection
 					' because @@IDENTITY is scoped to the session. For example, a new row given id
 					' 57 makes both the member and the return value 57.
-					If mintReportIndexItemId = 0 Then
+					If blnNew Then
 						cmdTemp = New SqlCommand
 						cmdTemp.Connection = cnDatabase
 						cmdTemp.CommandText = "SELECT @@IDENTITY"
