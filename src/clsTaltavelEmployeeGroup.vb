@@ -45,6 +45,7 @@ Public Class clsTaltavelEmployeeGroup
             Dim adpInsert As SqlDataAdapter = New SqlDataAdapter
             Dim dstInsert As DataSet = New DataSet("dsInsert")
             Dim rowInsert As DataRow
+            Dim blnNewRow As Boolean = False
 
             adpInsert.SelectCommand = cmdToExecute
 
@@ -60,6 +61,7 @@ Public Class clsTaltavelEmployeeGroup
                 If dstInsert.Tables(0).Rows.Count = 0 Then
                     rowInsert = dstInsert.Tables(0).NewRow()
                     dstInsert.Tables(0).Rows.Add(rowInsert)
+                    blnNewRow = True
 
                 Else
 
@@ -98,7 +100,7 @@ Public Class clsTaltavelEmployeeGroup
 
                 If intRecordsAffected = 1 Then
                     ' Only a new group needs its id read back. An existing one keeps GroupId.
-                    If mintGroupId = 0 Then
+                    If blnNewRow Then
 
                         ' @@IDENTITY is scoped to the connection, so it must run on conn after
                         ' the insert and before End Using disposes it.
