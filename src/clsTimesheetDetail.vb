@@ -80,6 +80,7 @@ Public Class clsTimesheetDetail
         Dim drTable As DataRow
         Dim intRowsCnt As Integer
         Dim intReturnValue As Integer
+        Dim blnNewRow As Boolean = False
 
         ' Set default return value.
         intReturnValue = 0
@@ -124,6 +125,7 @@ Public Class clsTimesheetDetail
                     drTable = dsInsert.Tables(0).NewRow
                     ' A row added to the table is marked Added, so Update sends an INSERT for it.
                     dsInsert.Tables(0).Rows.Add(drTable)
+                    blnNewRow = True
                 Else
                     ' Update the matched row.
                     drTable = dsInsert.Tables(0).Rows.Item(0)
@@ -207,11 +209,10 @@ Public Class clsTimesheetDetail
                 ' Update the database.
                 intRowsCnt = adpInsert.Update(dsInsert, "Insert")
 
-                ' A new identity is fetched only after a single-row write from an instance whose
-                ' id was 0.
+                ' A new identity is fetched only after a single-row insert.
                 If intRowsCnt = 1 Then
                     ' Get the pass back value if a new row was inserted.
-                    If mintTimesheetDetailId = 0 Then
+                    If blnNewRow Then
                         cmdIdentity = New SqlClient.SqlCommand
                         cmdIdentity.Connection = cnMain
                         cmdIdentity.CommandText = "SELECT @@IDENTITY"
