@@ -24,6 +24,7 @@ Public Class clsTransportMessage
         Dim objDS As DataSet
         Dim objBuilder As SqlCommandBuilder
         Dim objRow As DataRow
+        Dim blnInsert As Boolean = False
         Save = 0
         objCon = New SqlConnection With {
             .ConnectionString = mstrConnection
@@ -46,6 +47,7 @@ Public Class clsTransportMessage
                     'insert mode
                     objRow = objDS.Tables(0).NewRow
                     objDS.Tables(0).Rows.Add(objRow)
+                    blnInsert = True
                 Else
                     'update mode
                     objRow = objDS.Tables(0).Rows(0)
@@ -69,9 +71,9 @@ Public Class clsTransportMessage
                 'If no errors generated - commit whole update
                 intCount = objAdapter.Update(objDS, "Insert")
                 If intCount = 1 Then
-                    ' Only a zero code triggers the read-back, so an update never replaces
+                    ' Only an insert triggers the read-back, so an update never replaces
                     ' MessageCode.
-                    If mshtMessageCode = 0 Then
+                    If blnInsert Then
                         'Insert mode - get last id
                         Dim objIDCmd As New SqlCommand
                         With objIDCmd
