@@ -472,6 +472,7 @@ Public Class P4DocumentTests
         MakeDoc("P4D16", "PO", "UO")
         MakeLine("P4D16", "ITEMA", 0, 1, 1, lineNo:=1)
         MakeLine("P4D16", "ITEMA", 1, 1, 1, lineNo:=2)
+        Exec("UPDATE DSDBA.DOCUMENTS SET REPEATING_DOCUMENT = 'Y' WHERE DOCUMENT_NO = 'P4D16'")
         Dim t As New clsTaltavelDocument With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "P4D16"}
         Assert.True(t.Retrieve(), t.ErrorMessage)
         Assert.True(t.LoadItemsFromDatabase())
@@ -480,6 +481,7 @@ Public Class P4DocumentTests
         t.Status = "AO"
         Assert.True(t.Save(), t.ErrorMessage)
         Assert.Equal("AO", Scalar("SELECT STATUS FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4D16'"))
+        Assert.Equal("Y", Scalar("SELECT REPEATING_DOCUMENT FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4D16'"))
     End Sub
 
     <Fact>

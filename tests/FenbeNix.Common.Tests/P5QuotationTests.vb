@@ -51,6 +51,11 @@ Public Class P5QuotationTests
         r.ConnectString = dl.ConnectString
         Assert.True(r.Retrieve())
         Assert.Equal(1, r.Delete())
+        ' Saved again after Delete, the object takes the new row's id, so a further Save updates it.
+        Dim id2 = r.Save()
+        Assert.NotEqual(id, id2)
+        Assert.Equal(id2, r.Save())
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'TQH1'")))
     End Sub
 
     <Fact>
