@@ -134,8 +134,8 @@ Public Class clsTaltavelUpdates
 
         ' Build up the SQL statement to update the tables
         strSQL = "UPDATE DSDBA.DOCUMENTS" & vbNewLine
-        ' Only day, month name and year are written, so any time of day in dtNewDate is dropped.
-        strSQL = strSQL & " SET DOCUMENT_DATE = '" & Format(dtNewDate, "dd MMMM yyyy") & "'" & vbNewLine
+        ' Only the date is written, so any time of day in dtNewDate is dropped.
+        strSQL = strSQL & " SET DOCUMENT_DATE = '" & ssDatesAndTimes.ssSQLDateString(dtNewDate) & "'" & vbNewLine
         ' There is no company filter, so every document with this number is changed, whichever
         ' company it belongs to.
         strSQL = strSQL & " WHERE DOCUMENT_NO = @DocumentNo" & vbNewLine
@@ -400,7 +400,7 @@ Public Class clsTaltavelUpdates
                 strSQL = strSQL & " SET CP_ACKNOWLEDGED = 'Y'," & vbNewLine
                 strSQL = strSQL & " CP_ACKNOWLEDGED_BY = @UserName," & vbNewLine
                 ' Only the date is stored, without a time of day.
-                strSQL = strSQL & " CP_ACKNOWLEDGED_DATE = '" & Format(Date.Now, "dd MMMM yyyy") & "'," & vbNewLine
+                strSQL = strSQL & " CP_ACKNOWLEDGED_DATE = '" & ssDatesAndTimes.ssSQLDateString(Date.Now) & "'," & vbNewLine
                 ' ISNULL makes the first acknowledgement count 1 instead of leaving NULL. Every
                 ' call adds one more.
                 strSQL = strSQL & " COPIES_PRINTED = ISNULL(COPIES_PRINTED,0) + 1" & vbNewLine
@@ -409,7 +409,7 @@ Public Class clsTaltavelUpdates
                 If blnRelease Then
                     strSQL = strSQL & ", CP_RELEASED = 'Y'" & vbNewLine
                     strSQL = strSQL & ", CP_RELEASED_BY = @UserName" & vbNewLine
-                    strSQL = strSQL & ", CP_RELEASED_DATE = '" & Format(Date.Now, "dd MMMM yyyy") & "'" & vbNewLine
+                    strSQL = strSQL & ", CP_RELEASED_DATE = '" & ssDatesAndTimes.ssSQLDateString(Date.Now) & "'" & vbNewLine
                 End If
                 strSQL = strSQL & " WHERE COMPANY = @Company" & vbNewLine
                 strSQL = strSQL & " AND DOCUMENT_NO = @DocumentNo"
@@ -462,7 +462,7 @@ Public Class clsTaltavelUpdates
                 strSQL = strSQL & " [" & strColumn & "_BY] = @UserName," & vbNewLine
                 ' The user and date are written whatever value strYN sets, including when a flag
                 ' is being cleared.
-                strSQL = strSQL & " [" & strColumn & "_DATE] = '" & Format(Date.Now, "dd MMMM yyyy") & "'" & vbNewLine
+                strSQL = strSQL & " [" & strColumn & "_DATE] = '" & ssDatesAndTimes.ssSQLDateString(Date.Now) & "'" & vbNewLine
                 strSQL = strSQL & " WHERE COMPANY = @Company" & vbNewLine
                 strSQL = strSQL & " AND DOCUMENT_NO = @DocumentNo"
                 AddParameter(command, "@YN", strYN)
