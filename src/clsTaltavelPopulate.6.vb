@@ -194,10 +194,10 @@ Partial Public Class clsTaltavelPopulate
         strSQLQuery += " WHERE R.COMPANY = @Company" & vbCrLf
         strSQLQuery += " AND R.STATUS = @Status" & vbCrLf
         If dtFromDate <> Nothing Then
-            strSQLQuery += " AND R.DOCUMENT_DATE >= '" & Format(dtFromDate, "dd MMMM yyyy") & " 00:00AM'" & vbCrLf
+            strSQLQuery += " AND R.DOCUMENT_DATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtFromDate) & " 00:00AM'" & vbCrLf
         End If
         If dtToDate <> Nothing Then
-            strSQLQuery += " AND R.DOCUMENT_DATE <= '" & Format(dtToDate, "dd MMMM yyyy") & " 11:59PM'" & vbCrLf
+            strSQLQuery += " AND R.DOCUMENT_DATE <= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtToDate) & " 11:59PM'" & vbCrLf
         End If
         If strAndClause <> "" Then
             strSQLQuery += strAndClause & vbCrLf
