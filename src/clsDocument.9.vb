@@ -43,9 +43,8 @@ Partial Public Class clsDocument
 			If mdl.DreamVersion <> 0 Then
 				strSelect = "SELECT TOP 1 YEARCODE + ':' + PERIOD"
 				strSelect = strSelect & " FROM SQSDBA.M_PERIOD"
-				' The date goes into the SQL as text with the month abbreviated by name. Month
-				' names follow the current culture.
-				strSelect = strSelect & " WHERE PERIODEND >= '" & Format(dtWhen, "dd MMM yyyy") & "'"
+				' The date goes into the SQL as yyyyMMdd text, whatever the current culture.
+				strSelect = strSelect & " WHERE PERIODEND >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtWhen) & "'"
 				strSelect = strSelect & " AND PERIOD IS NOT NULL"
 				' Periods carrying any of these codes are never returned, even when their end date
 				' is the nearest one.
@@ -61,7 +60,7 @@ Partial Public Class clsDocument
 			Else
 				strSelect = "SELECT TOP 1 YEARCODE + ':' + PERIOD"
 				strSelect = strSelect & " FROM DSDBA.PERIOD"
-				strSelect = strSelect & " WHERE PERIODEND >= '" & Format(dtWhen, "dd MMM yyyy") & "'"
+				strSelect = strSelect & " WHERE PERIODEND >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtWhen) & "'"
 				strSelect = strSelect & " AND PERIOD IS NOT NULL"
 				strSelect = strSelect & " AND PERIOD NOT IN ('R','00','13','14','15','98','99')"
 				strSelect = strSelect & " ORDER BY PERIODEND"
@@ -144,9 +143,8 @@ Partial Public Class clsDocument
 				str_Renamed = str_Renamed & vbNewLine & " AND T.TAXSTATUS = 'O'"
 				str_Renamed = str_Renamed & vbNewLine & " AND T.AUTOMATIC = 'Y'"
 				' Only the end date is compared with the document date, so a tax account whose
-				' STARTDATE is after the document date still qualifies. The month is written out
-				' in full here.
-				str_Renamed = str_Renamed & vbNewLine & " AND T.ENDDATE >= '" & Format(dtDocDate, "dd MMMM yyyy") & "'" & vbNewLine
+				' STARTDATE is after the document date still qualifies.
+				str_Renamed = str_Renamed & vbNewLine & " AND T.ENDDATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtDocDate) & "'" & vbNewLine
 				' With a single aggregate row, this ORDER BY does not choose between accounts. The
 				' lowest ACCOUNT code among qualifying rows is returned. If 2200 and 2201 both
 				' qualify, 2200 comes back whatever their start dates.
