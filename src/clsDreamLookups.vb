@@ -1831,9 +1831,8 @@ Public Class clsDreamLookups
             If blnUseAuto Then
                 strSQL = strSQL & " AND T.AUTOMATIC = 'Y'" & vbCrLf
             End If
-            ' The date goes into the text as day, full month name and year, written with the
-            ' thread's culture.
-            strSQL = strSQL & " AND T.ENDDATE >= '" & Format(dtDocDate, "dd MMMM yyyy") & "'" & vbCrLf
+            ' The date goes into the text as yyyyMMdd, whatever the thread's culture.
+            strSQL = strSQL & " AND T.ENDDATE >= '" & ssDatesAndTimes.ssSQLDateString(dtDocDate) & "'" & vbCrLf
             strSQL = strSQL & " ORDER BY T.STARTDATE"
             Dim cmd As New SqlClient.SqlCommand(strSQL, cn)
             cmd.Parameters.AddWithValue("@Company", If(dl.CompanyCode, ""))
