@@ -229,10 +229,10 @@ Partial Public Class clsTaltavelPopulate
         Else
           ' #12:00:00 AM# is the default Date value, so a Nothing date adds no bound.
           If dtFromDate <> #12:00:00 AM# Then
-            sSQL = sSQL & " AND D.DOCUMENT_DATE >= '" & Format$(dtFromDate, "dd MMMM yyyy") & " 00:00AM'" & vbCrLf
+            sSQL = sSQL & " AND D.DOCUMENT_DATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtFromDate) & " 00:00AM'" & vbCrLf
           End If
           If dtToDate <> #12:00:00 AM# Then
-            sSQL = sSQL & " AND D.DOCUMENT_DATE <= '" & Format$(dtToDate, "dd MMMM yyyy") & " 11:59PM'" & vbCrLf
+            sSQL = sSQL & " AND D.DOCUMENT_DATE <= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtToDate) & " 11:59PM'" & vbCrLf
           End If
         End If
       End If
@@ -308,7 +308,7 @@ Partial Public Class clsTaltavelPopulate
 
     ' Applies on top of any period or date filter, and only when a cutoff has been given.
     If dtSearchCutoff > #12:00:00 AM# Then
-      sSQL = sSQL & " AND D.DOCUMENT_DATE >= '" & Format$(dtSearchCutoff, "dd MMMM yyyy") & " 00:00AM'" & vbCrLf
+      sSQL = sSQL & " AND D.DOCUMENT_DATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtSearchCutoff) & " 00:00AM'" & vbCrLf
     End If
 
     If blnAllDocsForDerivedMode Then
