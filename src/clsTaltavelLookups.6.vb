@@ -97,7 +97,7 @@ Partial Public Class clsTaltavelLookups
             ' The default date (#12:00:00 AM#) means no date filter, so the most recent STARTDATE
             ' is used. Otherwise the latest rate starting on or before dtDate is used.
             If dtDate <> #12:00:00 AM# Then
-                strSQL += " AND STARTDATE <= '" & Format(dtDate, "dd MMMM yyyy") & "'" & vbCrLf
+                strSQL += " AND STARTDATE <= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtDate) & "'" & vbCrLf
             End If
             strSQL += " ORDER BY CD.STARTDATE DESC"
 
@@ -389,7 +389,7 @@ Partial Public Class clsTaltavelLookups
                 ' considered.
                 strSQL += " AND T.TAXSTATUS = 'O'" & vbCrLf
                 strSQL += " AND T.AUTOMATIC = 'Y'" & vbCrLf
-                strSQL += " AND T.ENDDATE >= '" & Format(dtWhen, "dd MMMM yyyy") & "'" & vbCrLf
+                strSQL += " AND T.ENDDATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtWhen) & "'" & vbCrLf
                 strSQL += " ORDER BY MIN(T.STARTDATE)"
             Else
                 ' This path returns a ledger code, not an account, from the DSDBA ledger table.
@@ -447,7 +447,7 @@ Partial Public Class clsTaltavelLookups
             strSQL = "SELECT TOP 1 TAX_RATE" & vbCrLf
             strSQL += " FROM DSDBA.VAT_RATES" & vbCrLf
             strSQL += " WHERE TAX_CODE = @RateCode" & vbCrLf
-            strSQL += " AND EFFECTIVE_FROM <= '" & Format(dtDocDateOrTodayIfBlank, "dd MMMM yyyy") & "'" & vbCrLf
+            strSQL += " AND EFFECTIVE_FROM <= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtDocDateOrTodayIfBlank) & "'" & vbCrLf
             strSQL += " ORDER BY EFFECTIVE_FROM DESC"
 
             Dim cmnd As New SqlClient.SqlCommand(strSQL, cnn)
