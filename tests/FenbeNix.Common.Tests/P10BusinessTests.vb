@@ -250,6 +250,11 @@ Public Class P10BusinessTests
         Dim r As New clsTimesheet With {.ConnectString = dl.ConnectString, .TimesheetId = id}
         Assert.True(r.Retrieve())
         Assert.Equal(5.0, r.DaysWorked, 2)
+        ' Saved again after its row was deleted, the timesheet is inserted anew and gets the new id.
+        Assert.Equal(1, r.Delete())
+        Dim id2 = t.Save()
+        Assert.NotEqual(id, id2)
+        Assert.True(New clsTimesheet With {.ConnectString = dl.ConnectString, .TimesheetId = id2}.Retrieve())
     End Sub
 
     <Fact>

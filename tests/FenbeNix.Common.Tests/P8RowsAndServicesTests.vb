@@ -340,6 +340,12 @@ Public Class P8RowsAndServicesTests
         Assert.Equal("T8PRJ", r.ProjectCode)
         Assert.Equal(#2024-01-01#, r.StartDate)
         Assert.Equal(1, r.Delete())
+        ' Saved again after its row was deleted, the project is inserted anew and gets the new id.
+        Dim id2 As Integer = p.Save()
+        Assert.NotEqual(id, id2)
+        Dim r2 As New clsTaltavelProject With {.ConnectString = dl.ConnectString, .ProjectId = id2}
+        Assert.True(r2.Retrieve(), r2.ErrorMessage)
+        Assert.Equal(1, r2.Delete())
     End Sub
 
     <Fact>
@@ -380,6 +386,22 @@ Public Class P8RowsAndServicesTests
             Assert.Equal("Order ref (hidden)", lbl2.Text)
             Assert.False(s2.FieldDisplayed)
             Assert.False(s2.FieldMandatory)
+            ' An existing document whose yes/no and free-text values are NULL: "No" and an empty box, no error.
+            Exec("INSERT INTO DSDBA.TEXT_FIELDS (TABLE_NAME, FIELD_NAME, DOCUMENT_LABEL, DISPLAYED, HEADING, SORT_LIST, DISPLAY_TYPE) VALUES ('DOCUMENTS', 'TEXT_FIELD_2', 'T8LBL', 'Y', 'Fragile', 'N', 'CB'), ('DOCUMENTS', 'TEXT_FIELD_3', 'T8LBL', 'Y', 'Note', 'N', 'TX')")
+            Dim dt As New DataTable
+            dt.Columns.Add("TEXT_FIELD_2") : dt.Columns.Add("TEXT_FIELD_3")
+            Dim drIn = dt.Rows.Add(DBNull.Value, DBNull.Value)
+            Dim lbl3 As New Label, cbo3 As New ComboBox, lbl4 As New Label, txt4 As New TextBox With {.Text = "old"}
+            f.Controls.AddRange({lbl3, cbo3, lbl4, txt4})
+            Dim s3 As New clsTaltavelUDISetting With {.DatabaseLogon = dl, .DocumentLabel = "T8LBL", .PrototypeID = 8815, .InputMethod = "T8IM",
+                .FieldName = "TEXT_FIELD_2", .LabelControl = lbl3, .ComboControl = cbo3, .ControlType = "Combo"}
+            Dim s4 As New clsTaltavelUDISetting With {.DatabaseLogon = dl, .DocumentLabel = "T8LBL", .PrototypeID = 8815, .InputMethod = "T8IM",
+                .FieldName = "TEXT_FIELD_3", .LabelControl = lbl4, .TextControl = txt4, .ControlType = "Text"}
+            Assert.Empty(CloseMessageBoxes(Sub()
+                                               s3.SetUpField("P8 Tests", True, drIn)
+                                               s4.SetUpField("P8 Tests", True, drIn)
+                                           End Sub))
+            Assert.Equal({"Fragile", "No", "Note", ""}, {lbl3.Text, cbo3.Text, lbl4.Text, txt4.Text})
         End Using
     End Sub
 
