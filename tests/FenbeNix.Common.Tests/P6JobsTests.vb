@@ -126,6 +126,11 @@ Public Class P6JobsTests
         Assert.False(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35", "DS", True, rows))
         Exec("UPDATE DSDBA.STOCK_TRANSACTIONS SET QUANTITY = -6 WHERE DOCUMENT_NO = 'P6DS35'")
         Assert.False(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35", "DS", False, rows))
+        ' Two lines of one item (10 and 5 delivered) moved by three transactions still balance.
+        NewDoc("P6DS35B", "DS", "A")
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, QUANTITY, DELIVERED_QUANTITY) VALUES (@p0, 'P6DS35B', 'P6T35', 1, 10, 10), (@p0, 'P6DS35B', 'P6T35', 2, 5, 5)", Company)
+        Move("P6DS35B", "P6T35", 1, "P6L35", -4) : Move("P6DS35B", "P6T35", 2, "P6L35", -6) : Move("P6DS35B", "P6T35", 3, "P6L35", -5)
+        Assert.True(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35B", "DS", False, rows))
     End Sub
 
     ' J35/J56: balances that differ from their transactions are reported; the balance procedure recalculates
@@ -253,6 +258,10 @@ Public Class P6JobsTests
         Assert.Equal("EUR", cur)
         Assert.Equal("P6N4000", clsTaltavelLookups.GetNominalForLedger(dl, "P6NL", "PU", cur))
         Assert.Equal("GBP", cur)
+        ' A nominal on a ledger without a type and with no external allocation flag is Normal.
+        Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P6N6000'")
+        Exec("INSERT INTO SQSDBA.M_NOMINAL (NOMINAL, COMPANYCODE, LEDGER, EXTERNALALLOC) VALUES ('P6N6000', @p0, 'P6NX', NULL)", Company)
+        Assert.Equal("Normal", clsTaltavelLookups.GetNominalCategory(dl, "P6N6000"))
 
         Exec("DELETE FROM DSDBA.ACCOUNTS WHERE COMPANY = @p0 AND ACCOUNT = 'P6ACD'", Company)
         Exec("INSERT INTO DSDBA.ACCOUNTS (COMPANY, LEDGER, ACCOUNT, TITLE) VALUES (@p0, 'SL', 'P6ACD', 'Data Ltd')", Company)

@@ -25,7 +25,7 @@ Public Class P6LookupsTests
         Assert.Equal(1, CInt(Scalar(sql & clsTaltavelLookups.SubClauseOS_SO(False, True))))
     End Sub
 
-    ' J34: the row behind a document and the documents cross-referenced with it, by type.
+    ' J34: the row behind a document and the documents cross-referenced with it, by type; a NULL number reads 0.
     <Fact> Public Sub DocumentRowAndRelatedDocumentsByType()
         Doc("P6SI1", "SI", "A") : Doc("P6DS1", "DS", "A") : Doc("P6DS2", "DS", "A") : Doc("P6SO2", "SO", "AO")
         Exec("DELETE FROM DSDBA.DOCUMENT_XREF WHERE DOCUMENT_NO LIKE 'P6%'")
@@ -40,6 +40,7 @@ Public Class P6LookupsTests
         Assert.Equal({"P6DS1", "P6DS2"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DOCUMENT_NO"))).ToArray())
         Assert.Equal(3, clsTaltavelLookups.GetRelatedDocumentsAsDatatable(dl, "P6SI1", "").Rows.Count)
         Assert.Equal(0, clsTaltavelLookups.GetRelatedDocumentsAsDatatable(dl, "P6NONE", "('DS')").Rows.Count)
+        Assert.Equal(0.0, clsTaltavelLookups.GetDNumberFromDocnum(dl, "P6SI1", "VAT_TOTAL_RATE1"))
     End Sub
 
     ' Settings, module, average price, replacement and division list read the rows made here.
@@ -198,7 +199,7 @@ Public Class P6LookupsTests
         Assert.Equal(3.0, Math.Round(avp, 4))
     End Sub
 
-    ' J58: closing an order marks header and lines despatched; a new document date is stored.
+    ' J58: closing an order marks header and lines despatched; a new document date is stored, on a German client too.
     <Fact> Public Sub CloseOrderAndChangeItsDate()
         Doc("P6PO1", "PO", "AO")
         Line("P6PO1", "P6ITEM", 1, 3)
@@ -208,6 +209,13 @@ Public Class P6LookupsTests
         Assert.Equal("D", CStr(Scalar("SELECT STATUS FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P6PO1'")).Trim)
         Assert.True(clsTaltavelUpdates.UpdateDocumentDate(dl, "P6PO1", New Date(2026, 4, 2)))
         Assert.Equal(New Date(2026, 4, 2), CDate(Scalar("SELECT DOCUMENT_DATE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P6PO1'")).Date)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(clsTaltavelUpdates.UpdateDocumentDate(dl, "P6PO1", New Date(2026, 3, 20)))
+        Finally
+            UseBritishCulture()
+        End Try
+        Assert.Equal(New Date(2026, 3, 20), CDate(Scalar("SELECT DOCUMENT_DATE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P6PO1'")).Date)
         Assert.False(clsTaltavelUpdates.CloseOrder(dl, "P6NONE"))
     End Sub
 
