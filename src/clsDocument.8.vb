@@ -613,60 +613,9 @@ Partial Public Class clsDocument
                                     ' UPDATE CURRENT PERIODS STOCKPERIODBALANCE
                                     '----------------------------------------------------------------------------
 
-                                    Dim dblOpeningSPB As Double
-                                    Dim objStockPeriodBal As clsStockPeriodBal
-
-                                    objStockPeriodBal = New clsStockPeriodBal()
-
-                                    objStockPeriodBal.ConnectString = mdl.ConnectString
-
-                                    objStockPeriodBal.Company = mdl.CompanyCode
-                                    objStockPeriodBal.StockLocation = dr("STOCK_SUBLOCATION")
-                                    objStockPeriodBal.ItemId = strITemId
-                                    objStockPeriodBal.Yearcode = ssLeftOfChar(strYearAndPeriod, ":")
-                                    objStockPeriodBal.Period = ssRightOfChar(strYearAndPeriod, ":")
-                                    ' When no balance exists for this period, it starts from the
-                                    ' opening balance for today. For example, an opening balance
-                                    ' of 50 with an outgoing 5 gives 45, and with an incoming 5
-                                    ' gives 55.
-                                    If Not objStockPeriodBal.Retrieve() Then
-                                        dblOpeningSPB = GetOpeningSPB(mdl, dr("STOCK_SUBLOCATION"), Date.Today, strITemId)
-                                        If blnIsIn Then
-                                            objStockPeriodBal.Quantity = dblOpeningSPB - dblItemQuantity
-                                        Else
-                                            objStockPeriodBal.Quantity = dblOpeningSPB + dblItemQuantity
-                                        End If
-                                    Else
-                                        If blnIsIn Then
-                                            objStockPeriodBal.Quantity -= dblItemQuantity
-                                        Else
-                                            objStockPeriodBal.Quantity += dblItemQuantity
-                                        End If
-                                    End If
-
-
-                                    ' As with the period price, a failed Save is shown and
-                                    ' processing continues.
-                                    If Not objStockPeriodBal.Save() Then
-                                        Windows.Forms.MessageBox.Show(objStockPeriodBal.ErrorMessage)
-                                    End If
-
+                                    UpdateStockPeriodBal(dr("STOCK_SUBLOCATION"), strITemId, strYearAndPeriod, If(blnIsIn, -dblItemQuantity, dblItemQuantity))
                                     If mstrDocType = "TF" Then
-                                        objStockPeriodBal = New clsStockPeriodBal()
-                                        objStockPeriodBal.ConnectString = mdl.ConnectString
-                                        objStockPeriodBal.Company = mdl.CompanyCode
-                                        objStockPeriodBal.StockLocation = dr("TRANSF_FROM_SUBLOC")
-                                        objStockPeriodBal.ItemId = strITemId
-                                        objStockPeriodBal.Yearcode = ssLeftOfChar(strYearAndPeriod, ":")
-                                        objStockPeriodBal.Period = ssRightOfChar(strYearAndPeriod, ":")
-                                        If Not objStockPeriodBal.Retrieve() Then
-                                            objStockPeriodBal.Quantity = GetOpeningSPB(mdl, dr("TRANSF_FROM_SUBLOC"), Date.Today, strITemId) - dblItemQuantity
-                                        Else
-                                            objStockPeriodBal.Quantity -= dblItemQuantity
-                                        End If
-                                        If Not objStockPeriodBal.Save() Then
-                                            Windows.Forms.MessageBox.Show(objStockPeriodBal.ErrorMessage)
-                                        End If
+                                        UpdateStockPeriodBal(dr("TRANSF_FROM_SUBLOC"), strITemId, strYearAndPeriod, -dblItemQuantity)
                                     End If
 
                                 End If
@@ -717,6 +666,29 @@ Partial Public Class clsDocument
 
 
     End Function
+
+    ''' <summary>
+    ''' Adds dblChange to the item's STOCK_PERIOD_BAL row for the sublocation and period. When no
+    ''' balance exists for this period, it starts from the opening balance for today. For example, an
+    ''' opening balance of 50 with a change of -5 gives 45. A failed Save is shown and processing
+    ''' continues.
+    ''' </summary>
+    Private Sub UpdateStockPeriodBal(ByVal strSubLocation As String, ByVal strItemId As String, ByVal strYearAndPeriod As String, ByVal dblChange As Double)
+        Dim objStockPeriodBal As New clsStockPeriodBal()
+        objStockPeriodBal.ConnectString = mdl.ConnectString
+        objStockPeriodBal.Company = mdl.CompanyCode
+        objStockPeriodBal.StockLocation = strSubLocation
+        objStockPeriodBal.ItemId = strItemId
+        objStockPeriodBal.Yearcode = ssLeftOfChar(strYearAndPeriod, ":")
+        objStockPeriodBal.Period = ssRightOfChar(strYearAndPeriod, ":")
+        If Not objStockPeriodBal.Retrieve() Then
+            objStockPeriodBal.Quantity = GetOpeningSPB(mdl, strSubLocation, Date.Today, strItemId)
+        End If
+        objStockPeriodBal.Quantity += dblChange
+        If Not objStockPeriodBal.Save() Then
+            Windows.Forms.MessageBox.Show(objStockPeriodBal.ErrorMessage)
+        End If
+    End Sub
 
 
 #End Region
