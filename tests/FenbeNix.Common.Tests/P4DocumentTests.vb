@@ -51,6 +51,14 @@ Public Class P4DocumentTests
              Company, no, item, seq, status, qty, price, qty * price, Math.Round(qty * price * rate / 100, 2), tax, rate, lineNo, parent)
     End Sub
 
+    ' Stock item P4STK at average price 2, with no transactions for the document and no period balances.
+    Private Sub FreshStockItem(no As String)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
+        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = @p0", no)
+        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+    End Sub
+
     Private Function Loaded(no As String) As clsDocument
         Dim d As New clsDocument(Nothing, "")
         d.DatabaseLogon = dl
@@ -256,10 +264,7 @@ Public Class P4DocumentTests
         MakeTemplate()
         MakeDoc("P4TF8", "TF", "UA")
         MakeLine("P4TF8", "P4STK", 0, 5, 2)
-        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
-        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
-        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4TF8'")
-        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+        FreshStockItem("P4TF8")
 
         Dim d = Loaded("P4TF8")
         Assert.True(d.CreateStockTransactions(), d.ErrorMessage)
@@ -283,10 +288,7 @@ Public Class P4DocumentTests
         MakeDoc("P4ST8", "ST", "UA")
         MakeLine("P4ST8", "P4STK", 0, 10, 2)
         Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET STOCKTAKE_QUANTITY = 8 WHERE DOCUMENT_NO = 'P4ST8'")
-        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
-        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
-        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4ST8'")
-        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+        FreshStockItem("P4ST8")
 
         Assert.True(Loaded("P4ST8").CreateStockTransactions())
         Dim rows = Table("SELECT TRANSACTION_TYPE, STOCK_LOCATION, QUANTITY FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4ST8'").Rows
@@ -308,10 +310,7 @@ Public Class P4DocumentTests
             Exec("INSERT INTO DSDBA.SYSTEM_SETTINGS (COMPANY) VALUES (@p0)", Company)
         End If
         Exec("UPDATE DSDBA.SYSTEM_SETTINGS SET CUSTOMER_RETURN_TO_STOCK = 'Y' WHERE COMPANY = @p0", Company)
-        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
-        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM, BATCH_TRACKING, AVERAGE_PRICE, COST_OF_SALES) VALUES (@p0, 'P4STK', 'Y', 'N', 2, 2)", Company)
-        Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE DOCUMENT_NO = 'P4CR8'")
-        Exec("DELETE FROM DSDBA.STOCK_PERIOD_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P4STK'", Company)
+        FreshStockItem("P4CR8")
 
         ' The 3 returned go back into stock; the average price stays, not the sale price 10.
         Assert.True(Loaded("P4CR8").CreateStockTransactions())
