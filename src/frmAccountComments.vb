@@ -27,7 +27,7 @@ Public Class frmAccountComments
         cboDescription.Items.Add("Other")
 
         ' Only "Edit" loads a stored comment; any other value, including Nothing, shows a blank
-        ' new comment. SaveComment instead tests for "New" when it picks the timestamp.
+        ' new comment. SaveComment applies the same test when it picks the timestamp.
         If mstrDataMode = "Edit" Then
             LoadComment()
         Else
@@ -105,7 +105,7 @@ Public Class frmAccountComments
             .Company = mdl.CompanyCode
             .Ledger = mstrLedger
             .Account = mstrAccount
-            If DataMode = "New" Then
+            If DataMode <> "Edit" Then
                 ' New comments get the current time to the millisecond on a 24-hour clock. Edits
                 ' keep the value the comment was loaded with.
                 .CommentDateTime = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss.fff")
