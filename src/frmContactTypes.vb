@@ -78,6 +78,7 @@ Public Class frmContactTypes
         ' Assign the connection string from the database logon
         dbConn.ConnectionString = mdl.ConnectString
         dbConn.Open()
+        Try
 
         ' Select all contact types...
         strSql = "SELECT CONTACT_TYPE_ID,"
@@ -102,8 +103,10 @@ Public Class frmContactTypes
         ' Show data...
         dgvToPop.DataSource = dbsData
 
-        ' Close connection
-        dbConn.Close()
+        Finally
+            ' Close connection
+            dbConn.Close()
+        End Try
 
     End Sub
     Private Sub ChangeUserGridColumnTypes()
@@ -202,6 +205,10 @@ Public Class frmContactTypes
                         strUsageSQL = strUsageSQL & vbCrLf & " FROM PCSDBA.M_QUOTATIONS"
                         strUsageSQL = strUsageSQL & vbCrLf & " WHERE ISNULL(CONTACT_ID,0) = " & intProductID & ")"
                         objUsageCount = ssDatabaseServices.ssExecuteScriptScalar(mdl, strError, strUsageSQL)
+                        If strError <> "" Then
+                            MessageBox.Show("Error checking contact type usage: " & vbCrLf & strError, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            Exit Sub
+                        End If
                         ' A Nothing result converts to 0, which lets the delete go ahead.
                         intUsageCount2 = Convert.ToInt32(objUsageCount)
 
