@@ -96,6 +96,7 @@ Public Class frmCurrentUsers
         cnSa.ConnectionString = ssDatabaseServices.GetSAConnectString(mdl, Password)
 
         cnSa.Open()
+        Try
         Dim cmdBackup As New SqlClient.SqlCommand
         cmdBackup.CommandType = CommandType.StoredProcedure
         cmdBackup.CommandText = readerSql
@@ -151,7 +152,9 @@ Public Class frmCurrentUsers
         End If
         adp = Nothing
         dset = Nothing
+        Finally
         cnSa.Close()
+        End Try
 
       End If
     End With
