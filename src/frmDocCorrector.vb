@@ -62,7 +62,10 @@ Public Class frmDocCorrector
             End If
             'OK then apply it to the FenbeNix doc
             mcDoc.AccountingDocNum = Me.txtDocType.Text & "." & Me.txtDocNum.Text
-            If Not mcDoc.Save() Then MessageBox.Show("Could not save new details for document " & Me.mstrDocumentNo & ":" & vbCrLf & mcDoc.ErrorMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            If Not mcDoc.Save() Then
+                MessageBox.Show("Could not save new details for document " & Me.mstrDocumentNo & ":" & vbCrLf & mcDoc.ErrorMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                e.Cancel = True
+            End If
 
         End If
     End Sub
@@ -79,12 +82,13 @@ Public Class frmDocCorrector
             MessageBox.Show("You must enter a document number!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End If
-        If Not IsNumeric(Me.txtDocNum.Text) Then
+        Dim lngDocNum As Long
+        If Not Long.TryParse(Me.txtDocNum.Text, lngDocNum) Then
             MessageBox.Show("You must enter a numeric value as the document number!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End If
-        ' Runs last, so CLng only sees non-empty numeric text.
-        If Not clsDreamLookups.FinanceDocumentExists(mdl, Me.txtDocType.Text, CLng(Me.txtDocNum.Text)) Then
+        ' Runs last, so lngDocNum only holds a successfully parsed whole number.
+        If Not clsDreamLookups.FinanceDocumentExists(mdl, Me.txtDocType.Text, lngDocNum) Then
             MessageBox.Show("Finance document " & Me.txtDocType.Text & "." & Me.txtDocNum.Text & " doesn't exist!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return False
         End If
