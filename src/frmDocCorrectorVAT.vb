@@ -80,12 +80,16 @@ Public Class frmDocCorrectorVAT
 		Dim dteTransDate As Date
 		Dim strVATAccount As String, dblVATRate As Double
 
-        If IsDate(txtDocDate.Text) = False Then
-            MessageBox.Show("The date you have entered is not valid!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            Exit Sub
-        End If
+        ' The field is filled day/month/year, so that form is read first; any other entry is read
+        ' in the machine's own date form.
+        If Date.TryParseExact(txtDocDate.Text, "dd/MM/yyyy", Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, dteTransDate) = False Then
+            If IsDate(txtDocDate.Text) = False Then
+                MessageBox.Show("The date you have entered is not valid!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
 
-        dteTransDate = CType(txtDocDate.Text, Date)
+            dteTransDate = CType(txtDocDate.Text, Date)
+        End If
 
         strVATAccount = clsTaltavelLookups.GetVATAccountForDate(mdl, dteTransDate, mblnDreamIsMELRETIX)
 
@@ -145,11 +149,14 @@ Public Class frmDocCorrectorVAT
 		Dim dblNewVATRate As Double
 		Dim dblNewVATAmount As Double
 
-		' All three rows are checked before anything is written, so a blank new rate stops the
+		' All three rows are checked before anything is written, so a blank or non-numeric new rate stops the
 		' whole update rather than leaving it partly applied. Rows with no code are skipped.
 		If txtVATCode1.Text <> "" Then
 			If txtNewVATRate1.Text = "" Then
 				MessageBox.Show("You can't leave the new rate blank for vat rate 1.", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+				Exit Sub
+			ElseIf Double.TryParse(txtNewVATRate1.Text.Replace("%", ""), dblNewVATRate) = False Then
+				MessageBox.Show("The new rate for vat rate 1 is not a valid number.", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 				Exit Sub
 			End If
 		End If
@@ -158,12 +165,18 @@ Public Class frmDocCorrectorVAT
 			If txtNewVATRate2.Text = "" Then
 				MessageBox.Show("You can't leave the new rate blank for vat rate 2.", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 				Exit Sub
+			ElseIf Double.TryParse(txtNewVATRate2.Text.Replace("%", ""), dblNewVATRate) = False Then
+				MessageBox.Show("The new rate for vat rate 2 is not a valid number.", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+				Exit Sub
 			End If
 		End If
 
 		If txtVATCode3.Text <> "" Then
 			If txtNewVATRate3.Text = "" Then
 				MessageBox.Show("You can't leave the new rate blank for vat rate 3.", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+				Exit Sub
+			ElseIf Double.TryParse(txtNewVATRate3.Text.Replace("%", ""), dblNewVATRate) = False Then
+				MessageBox.Show("The new rate for vat rate 3 is not a valid number.", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 				Exit Sub
 			End If
 		End If
