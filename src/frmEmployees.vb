@@ -66,7 +66,7 @@ Public Class frmEmployees
     Private Sub Me_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If mblnDataChanged Then
             If MessageBox.Show("Data has changed. Save Changes?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
-                e.Cancel = True
+                e.Cancel = False
                 Exit Sub
             Else
                 ' A failed save keeps the form open, so the edits are not lost.
@@ -97,6 +97,8 @@ Public Class frmEmployees
             Exit Sub
         End If
 
+        Dim intEE As Int32 = CInt(lstEmployees.SelectedValue)
+
         If mblnDataChanged Then
             If MessageBox.Show("Data has changed. Save Changes?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
                 Exit Sub
@@ -108,8 +110,6 @@ Public Class frmEmployees
         ' This must run before mcEE is created, because ClearScreen sets mcEE to Nothing. Passing
         ' True keeps the list selection that was just made.
         ClearScreen(True)
-
-        Dim intEE As Int32 = CInt(lstEmployees.SelectedValue)
 
         mcEE = New clsMelviZaEmployee
         With mcEE
