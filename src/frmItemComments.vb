@@ -128,9 +128,9 @@ Public Class frmItemComments
         If Me.DialogResult = System.Windows.Forms.DialogResult.OK Then
             mstrComments = txtComments.Text
             mstrInternalComments = txtInternalComments.Text
-            ' At header level the reference is not edited here, so the marker is returned instead
-            ' of the box's text.
-            If mblnHeaderLevel = True Then
+            ' At header level populated from properties the reference box is hidden, so the marker
+            ' is returned instead of the box's text.
+            If mblnHeaderLevel = True AndAlso mblnPopulateFromDocument = False Then
                 mstrReference = FenbeNix.Net.ssStrings.ssUserCancelledString()
             Else
                 mstrReference = txtReference.Text
