@@ -23,6 +23,7 @@ Public Class frmLogonCredentials
         lblComment.Text = Me.FormComment
         txtUserEmail.Text = Convert.ToString(txtUserEmail.Tag)
         txtUserEmail.ForeColor = Color.DimGray
+        txtPassword.PasswordChar = ""
         txtPassword.Text = Convert.ToString(txtPassword.Tag)
         txtPassword.ForeColor = Color.DimGray
         If ssTesting.AllowTestMode Or ssTesting.AllowPseudoTestMode Then
