@@ -56,9 +56,9 @@ Public Class frmMessageLog
     Private Sub dgvMessages_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgvMessages.DoubleClick
 
         Dim lstrMessageBody As String = ""
-        Dim lintGridRow As Int16
+        Dim lintGridRow As Integer
         lintGridRow = -1
-        If Me.dgvMessages.CurrentRow IsNot Nothing Then lintGridRow = CType(Me.dgvMessages.CurrentRow.Index, Int16)
+        If Me.dgvMessages.CurrentRow IsNot Nothing Then lintGridRow = Me.dgvMessages.CurrentRow.Index
 
         If lintGridRow > -1 Then
             ' Column 3 is the message body, following the SELECT column order. Reordering the
@@ -169,13 +169,15 @@ Public Class frmMessageLog
 
         sqlDataAdapter1.SelectCommand = sqlCommand1
 
-        sqlDataAdapter1.Fill(dsMessages, "MessageLog")
+        Try
+            sqlDataAdapter1.Fill(dsMessages, "MessageLog")
 
-        bdsMessages.DataSource = dsMessages.Tables("MessageLog")
+            bdsMessages.DataSource = dsMessages.Tables("MessageLog")
 
-        Me.dgvMessages.DataSource = bdsMessages
-
-        sqlConnection1.Close()
+            Me.dgvMessages.DataSource = bdsMessages
+        Finally
+            sqlConnection1.Close()
+        End Try
 
         SetGridStyle(Me.dgvMessages, 12, 23, 0, False, False, 0, 0)
 
