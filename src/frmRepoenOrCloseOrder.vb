@@ -198,11 +198,12 @@ Public Class frmRepoenOrCloseOrder
                             Else
                                 strItemStatus = "PD"        'part delivered
                             End If
-                            UpdateDocumentItem(mstrDocumentNo, _
+                            If UpdateDocumentItem(mstrDocumentNo, _
                                 CType(.Rows(iRow).Cells(mcgItemID).Value, String), _
-                                CType(.Rows(iRow).Cells(mcgSeq).Value, Int16), strItemStatus, "N")
-                            intUpdatedRecords = intUpdatedRecords + 1
-                            fPDRecordFound = True           'flag as part delivered
+                                CType(.Rows(iRow).Cells(mcgSeq).Value, Int16), strItemStatus, "N") Then
+                                intUpdatedRecords = intUpdatedRecords + 1
+                                fPDRecordFound = True           'flag as part delivered
+                            End If
 
                         Case "ZZ", "IZ"
                             'do nothing
@@ -214,11 +215,12 @@ Public Class frmRepoenOrCloseOrder
                             Else
                                 strItemStatus = "D"         'fully delivered
                             End If
-                            UpdateDocumentItem(mstrDocumentNo, _
+                            If UpdateDocumentItem(mstrDocumentNo, _
                                 CType(.Rows(iRow).Cells(mcgItemID).Value, String), _
-                                CType(.Rows(iRow).Cells(mcgSeq).Value, Int16), strItemStatus, "Y")
-                            intUpdatedRecords = intUpdatedRecords + 1
-                            fDRecordFound = True            'flag as fully delivered
+                                CType(.Rows(iRow).Cells(mcgSeq).Value, Int16), strItemStatus, "Y") Then
+                                intUpdatedRecords = intUpdatedRecords + 1
+                                fDRecordFound = True            'flag as fully delivered
+                            End If
 
                     End Select
 
@@ -242,13 +244,16 @@ Public Class frmRepoenOrCloseOrder
         End If
 
         If intUpdatedRecords > 0 Then
-            UpdateDocumentStatus(mstrDocumentNo, strDocStatus)
+            Dim fStatusUpdated As Boolean = UpdateDocumentStatus(mstrDocumentNo, strDocStatus)
             ' Reloading the grid sets every Upd? cell back to 0, so the same rows are not updated
             ' twice.
             Call PopulateScreen()
             ' Success needs every selected line to be updated. A partial update returns False, and
             ' closing is cancelled even though some lines were already written.
-            If intUpdatedRecords = intSelectedRecords Then
+            If Not fStatusUpdated Then
+                MessageBox.Show("The document status could not be updated!", _
+                    mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ElseIf intUpdatedRecords = intSelectedRecords Then
                 MessageBox.Show("All selected items were re-opened or closed!", _
                     mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 fSuccess = True
@@ -304,6 +309,8 @@ Public Class frmRepoenOrCloseOrder
         Catch ex As Exception
             'nothing
 
+        Finally
+            sqlConn.Dispose()
         End Try
 
         Return fSuccess
@@ -347,6 +354,8 @@ Public Class frmRepoenOrCloseOrder
         Catch ex As Exception
             'nothing
 
+        Finally
+            sqlConn.Dispose()
         End Try
 
         Return fSuccess
