@@ -99,6 +99,12 @@ Public Class frmReportingIndexItems
             Exit Sub
         End If
 
+        If mstrIndexType <> "SANAL" AndAlso mstrIndexType <> "REGANAL" Then
+            dgvData.DataSource = Nothing
+            dgvData.Columns.Clear()
+            Exit Sub
+        End If
+
         PopulateDataGrid(dgvData)
         FenbeNix.Net.ssControls.SetGridStyle(dgvData, 12, 21, 0, False, False, 0, 0)
         ChangeUserGridColumnTypes()
@@ -122,6 +128,7 @@ Public Class frmReportingIndexItems
 
         cn.ConnectionString = mdl.ConnectString
         cn.Open()
+        Try
 
         Select Case mstrIndexType
             Case "SANAL", "REGANAL"
@@ -164,8 +171,10 @@ Public Class frmReportingIndexItems
         ' Assign the binding source to the data grid
         dgvToPop.DataSource = dbsData
 
-        ' daData.Update later opens and closes this connection itself.
-        cn.Close()
+        Finally
+            ' daData.Update later opens and closes this connection itself.
+            cn.Close()
+        End Try
 
     End Sub
 
@@ -272,6 +281,7 @@ Public Class frmReportingIndexItems
         Try
             With Me.dgvData
                 For i = 0 To .Rows.Count - 1
+                    If .Rows(i).IsNewRow Then Continue For
                     ' The hidden columns are stamped here because the user never sees them; rows
                     ' added in the grid get their index, type and company only at this point.
                     .Rows(i).Cells(mgcIndexID).Value = mintIndexID
