@@ -82,6 +82,7 @@ Public Class frmReportingIndexes
         '---------------------
         cnSQL.ConnectionString = mdl.ConnectString
         cnSQL.Open()
+        Try
 
         'Set up the select query (M entity)
         '----------------------------------
@@ -129,9 +130,11 @@ Public Class frmReportingIndexes
         dbsData.DataSource = dsData.Tables(0)
         dgvToPop.DataSource = dbsData
 
-        ' The adapter keeps this connection for the later save, and it reopens a closed connection
-        ' itself when Update runs.
-        cnSQL.Close()
+        Finally
+            ' The adapter keeps this connection for the later save, and it reopens a closed connection
+            ' itself when Update runs.
+            cnSQL.Close()
+        End Try
 
 
     End Sub
@@ -215,6 +218,8 @@ Public Class frmReportingIndexes
 
             With dgvData
 
+                .EndEdit()
+                dbsData.EndEdit()
                 ' A Short counter limits this to 32,767 rows; a larger grid raises an overflow,
                 ' which the Catch below reports.
                 intRowCount = .Rows.Count - 1
