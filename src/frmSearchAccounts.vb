@@ -75,6 +75,7 @@ Public Class frmSearchAccounts
         Dim objTempSQLConnection As New SqlConnection
         objTempSQLConnection.ConnectionString = mdl.ConnectString
 
+        Try
         ' open the database connection
         objTempSQLConnection.Open()
 
@@ -108,7 +109,9 @@ Public Class frmSearchAccounts
         ' Close the dataset and objects.
         daDB = Nothing
         dsLookup = Nothing
+        Finally
         objTempSQLConnection.Close()
+        End Try
 
     End Sub
 
