@@ -28,9 +28,9 @@ Public Class frmSearchAndNext
                 ' Updated on every pass so it holds the matched row when the loop exits; Find Next
                 ' resumes after it.
                 mintGridRow = intRow
-                ' Like with a trailing "*" is a prefix match: "AB" matches "AB" and "ABC" but not
-                ' "XAB". Empty text matches the first row.
-                If FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol)) Like Me.txtFind.Text & "*" Then
+                ' This is a prefix match: "AB" matches "AB" and "ABC" but not "XAB". Empty text
+                ' matches the first row.
+                If FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol)).StartsWith(Me.txtFind.Text, StringComparison.Ordinal) Then
                     .Rows(intRow).Selected = True
                     btnFindNext.Text = "Find Next"
                     Exit Sub
@@ -53,7 +53,7 @@ Public Class frmSearchAndNext
                 For intRow = 0 To .Rows.Count - 1
                     mintGridRow = intRow
                     strValue = FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol))
-                    If FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol)) Like Me.txtFind.Text & "*" Then
+                    If FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol)).StartsWith(Me.txtFind.Text, StringComparison.Ordinal) Then
                         .Rows(intRow).Selected = True
                         btnFindNext.Text = "Find Next"
                         Exit Sub
@@ -70,7 +70,7 @@ Public Class frmSearchAndNext
                 mintGridRow += 1
                 For intRow = mintGridRow To .Rows.Count - 1
                     mintGridRow = intRow
-                    If FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol)) Like Me.txtFind.Text & "*" Then
+                    If FenbeNix.Net.ssControls.GetValueFromCellAsString(.Rows(intRow).Cells(mintGridCol)).StartsWith(Me.txtFind.Text, StringComparison.Ordinal) Then
                         .Rows(intRow).Selected = True
                         Exit Sub
                     End If
