@@ -92,8 +92,6 @@ Public Class frmSearchListDouble
         strSearch = txtSearch.Text
         If strSearch.Contains("*") Then
             MessageBox.Show("You don't need wildcards to search this list - these will be ignored.", "Search Criteria", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            ' Only "*" is removed. Other Like pattern characters such as "?", "#" and "[" still
-            ' act as patterns in "Contains" mode.
             strSearch = strSearch.Replace("*", "")
         End If
 
@@ -113,7 +111,7 @@ Public Class frmSearchListDouble
                     Exit For
                 End If
             Else
-                If strItem.ToUpper Like "*" & strSearch.ToUpper & "*" Then
+                If strItem.ToUpper.Contains(strSearch.ToUpper) Then
                     lvwSearch.Items(Index).Selected = True
                     lvwSearch.EnsureVisible(Index)
                     Exit For
@@ -130,7 +128,7 @@ Public Class frmSearchListDouble
         Dim strErrorMessage As String = ""
         Dim strSql As String
         Dim intSearchField As Integer
-        Dim strSearchString As String
+        Dim blnMatch As Boolean
         ' Starts at -1 because filtered rows skip some table rows. List positions then differ from
         ' row positions, so this tracks the last item added.
         Dim intIndex As Integer = -1
@@ -158,6 +156,9 @@ Public Class frmSearchListDouble
             End If
 
             at = ssDatabaseServices.ssGetDataset(mdl, strErrorMessage, strSql, "", "", 0)
+            If strErrorMessage <> "" Then
+                MessageBox.Show(strErrorMessage, "Search List", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
 
             lvwSearch.Items.Clear()
 
@@ -167,11 +168,11 @@ Public Class frmSearchListDouble
                     dtr = at.Tables(0).Rows(Index)
                     If Not strSearch = "" Then
                         If rbStarts.Checked Then
-                            strSearchString = strSearch & "*"
+                            blnMatch = CStr(dtr(intSearchField)).StartsWith(strSearch, StringComparison.Ordinal)
                         Else
-                            strSearchString = "*" & strSearch & "*"
+                            blnMatch = CStr(dtr(intSearchField)).Contains(strSearch)
                         End If
-                        If dtr(intSearchField) Like strSearchString Then
+                        If blnMatch Then
                             intIndex += 1
                             lvwSearch.Items.Add(dtr(0))
                             lvwSearch.Items(intIndex).SubItems.Add(dtr(1))
