@@ -159,7 +159,7 @@ Public Class frmSearchListTriple
             End If
         Else
             intSearchPosition = 2
-            strQuery = Me.mstrQueryString & vbCrLf & " ORDER BY 2"
+            strQuery = Me.mstrQueryString & vbCrLf & " ORDER BY 3"
         End If
 
         ds = ssDatabaseServices.ssGetDataset(Me.mdl, strError, strQuery, "", "", 0)
