@@ -134,6 +134,12 @@ Public Class frmSelectDocTypeSelections
         ' Strips the trailing comma, so "('GR','PO'," plus ")" becomes "('GR','PO')".
         strIn = strIn.Replace(",)", ")")
 
+        ' With no kind ticked there is nothing to match, so the list is left empty.
+        If strIn = "()" Then
+            lvwSearch.Items.Clear()
+            Exit Sub
+        End If
+
         strSQL = "SELECT PT.DOCUMENT_LABEL," & vbCrLf
         strSQL += " DT.DESCRIPTION," & vbCrLf
         strSQL += " PT.DOCUMENT_TITLE" & vbCrLf
