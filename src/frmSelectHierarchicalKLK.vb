@@ -79,7 +79,7 @@ Public Class frmSelectHierarchicalKLK
         objTempSQLConnection.Open()
 
         ' The connection is opened outside this Try, so a connection failure reaches the caller.
-        ' Any later failure is swallowed, and the tree keeps whatever nodes were already added.
+        ' Any later failure is reported here, and the tree keeps whatever nodes were already added.
         Try
 
             ' Declare variables to store record source
@@ -269,10 +269,11 @@ Public Class frmSelectHierarchicalKLK
 
         Catch Excep As Exception
 
-            ' Outside test mode the failure is silent and the dialog shows an empty or partial
-            ' tree.
+            ' Outside test mode the user is warned that the tree may be empty or partial.
             If mdl.TestMode = True Then
                 MessageBox.Show(Excep.Message)
+            Else
+                MessageBox.Show("The list could not be loaded completely." & vbNewLine & Excep.Message, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
 
         End Try
