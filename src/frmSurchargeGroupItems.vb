@@ -72,6 +72,7 @@ Public Class frmSurchargeGroupItems
 
         dbcData.ConnectionString = mdl.ConnectString
         dbcData.Open()
+        Try
 
         lstrSelect = "SELECT COMPANY," & vbNewLine
         lstrSelect &= " SURCHARGE_GROUP_CODE," & vbNewLine
@@ -94,7 +95,9 @@ Public Class frmSurchargeGroupItems
         dbsData.DataSource = dsData.Tables(0)
         dgvToPop.DataSource = dbsData
 
+        Finally
         dbcData.Close()
+        End Try
 
     End Sub
     
