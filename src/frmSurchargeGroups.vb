@@ -66,6 +66,7 @@ Public Class frmSurchargeGroups
 
         dbcData.ConnectionString = mdl.ConnectString
         dbcData.Open()
+        Try
 
         lstrSelect = "SELECT COMPANY," & vbNewLine
         lstrSelect &= " SURCHARGE_GROUP_CODE," & vbNewLine
@@ -88,7 +89,9 @@ Public Class frmSurchargeGroups
         dbsData.DataSource = dsData.Tables(0)
         dgvToPop.DataSource = dbsData
 
+        Finally
         dbcData.Close()
+        End Try
 
     End Sub
 
