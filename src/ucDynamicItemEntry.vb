@@ -552,11 +552,23 @@ Public Class ucDynamicItemEntry
 
         Dim stElements() As String
 
-        ' Index 0 is the generic type and indexes 1 to 3 are the elements, so the ID must split
-        ' into at least four parts. For example "SHIRT-RED-M-L" with "-" gives four parts. A full
-        ' ID from GetDynamicItemFullId has one part per element whose ID flag is set, so it fits
-        ' here only when all three flags are set.
+        ' Index 0 is the generic type and indexes 1 to 3 are the elements. For example
+        ' "SHIRT-RED-M-L" with "-" gives four parts. A full ID from GetDynamicItemFullId has one
+        ' part per element whose ID flag is set; when there are fewer than four parts, they are
+        ' given to the flagged elements in order and the other elements are left blank.
         stElements = Split(strFullItemID, mstrSeparatorItem)
+
+        If UBound(stElements) < 3 Then
+            Dim stParts() As String = stElements
+            Dim intPart As Integer = 1
+            stElements = New String() {stParts(0), "", "", ""}
+            For sh As Short = 0 To 2
+                If mblnElementUpdatesID(sh) AndAlso intPart <= UBound(stParts) Then
+                    stElements(sh + 1) = stParts(intPart)
+                    intPart += 1
+                End If
+            Next
+        End If
 
         If mblnUseCombos = True Then
             ssControls.SetComboValueFromColumn(cboGenericItemType, 0, stElements(0), False)
