@@ -195,6 +195,12 @@ Public Class frmPaymentterms
             Dim o As Object
 
             o = ssDatabaseServices.ssExecuteScriptScalar(mdl, sError, sSQL)
+            If sError <> "" Then
+                MessageBox.Show("Error checking payment term usage: " & vbCrLf & sError, mdl.AppAndVersion(2),
+                            MessageBoxButtons.OK,
+                            MessageBoxIcon.Exclamation)
+                Exit Sub
+            End If
             Dim intCount As Integer = Convert.ToInt32(o)
 
             ' The count is the sum over documents and quotations, so 2 documents and 1 quotation
