@@ -220,6 +220,8 @@ Public Class P9FormsTests2
     <Fact>
     Public Sub J141_Employees_SavedEmployeeListedWithItsId()
         Exec("DELETE FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'P9Bsurname'")
+        Exec("DELETE FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'P9Bother'")
+        Exec("INSERT INTO SSDBA.M_EMPLOYEE (FIRST_NAME, SURNAME, STATUS) VALUES ('Otto', 'P9Bother', 'A')")
         Using frm As New frmEmployees With {.DatabaseLogon = P9Logon(), .ConnectionSSDB = ConnectString(), .MyRegistryKey = "Software\FenbeNixP9Tests\Employees"}
             ShowDialogWith(frm,
                 Sub(f)
@@ -236,8 +238,26 @@ Public Class P9FormsTests2
                     lst.SelectedItem = item
                     Assert.Equal(CStr(intId), Ctl(Of TextBox)(f, "txtID").Text)
                     Assert.Equal("petra@p9.example", Ctl(Of TextBox)(f, "txtEmail").Text)
+                    ' an edit, then another employee clicked: Yes saves the edit and shows the clicked one
+                    Ctl(Of TextBox)(f, "txtEmail").Text = "petra@p9b.example"
+                    lst.SelectedItem = lst.Items.Cast(Of DataRowView).First(Function(r) CStr(r("DESCRIPTION")) = "Otto P9Bother")
+                    Assert.Equal("Otto", Ctl(Of TextBox)(f, "txtFirstName").Text)
                 End Sub)
         End Using
+        ' an edit, then close answering No: the form closes and the edit is dropped
+        Using frm As New frmEmployees With {.DatabaseLogon = P9Logon(), .ConnectionSSDB = ConnectString(), .MyRegistryKey = "Software\FenbeNixP9Tests\Employees"}
+            ShowDialogWith(frm,
+                Sub(f)
+                    AnswerMessageBoxes(f, DialogResult.No, New List(Of String))
+                    Dim lst As ListBox = Ctl(Of ListBox)(f, "lstEmployees")
+                    lst.SelectedItem = lst.Items.Cast(Of DataRowView).First(Function(r) CStr(r("DESCRIPTION")) = "Petra P9Bsurname")
+                    Ctl(Of TextBox)(f, "txtEmail").Text = "petra@p9c.example"
+                    f.Close()
+                    ' a refused close keeps the form open: leave it by saving
+                    If f.Visible Then Ctl(Of Button)(f, "btnSave").PerformClick()
+                End Sub)
+        End Using
+        Assert.Equal("petra@p9b.example", CStr(Scalar("SELECT EMAIL FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'P9Bsurname'")))
         Assert.Equal("A", CStr(Scalar("SELECT STATUS FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'P9Bsurname'")))
     End Sub
 
