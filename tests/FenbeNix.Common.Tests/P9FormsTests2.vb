@@ -382,6 +382,39 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
+    Public Sub J145_ReportingIndexItems_ItemChangedWithNewRowPlaceholderShownIsSaved()
+        Dim intIndex As Integer = NewReportIndex("P9B Placeholder Index", "SANAL", "")
+        Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BV1', 'P9B value', @p0, 1, 'A'), ('P9BV2', 'P9B value 2', @p0, 2, 'A')", intIndex)
+        Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_ITEMS (REPORT_INDEX_ID, REPORT_INDEX_VALUE_CODE, REPORT_INDEX_ITEM_RECID, REPORT_INDEX_ITEM_TYPE, COMPANY) VALUES (@p0, 'P9BV1', 1, 'COUNTRY', 'T1')", intIndex)
+        Dim seen As New List(Of String)
+        Using frm As New frmReportingIndexItems With {.DatabaseLogon = P9Logon(), .SeafoodCompanyType = 1}
+            ShowDialogWith(frm,
+                Sub(f)
+                    AnswerMessageBoxes(f, DialogResult.OK, seen)
+                    Ctl(Of ComboBox)(f, "cboIndex").SelectedValue = intIndex
+                    Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvData")
+                    Assert.True(grid.AllowUserToAddRows)
+                    GridTable(grid).Rows(0)("REPORT_INDEX_VALUE_CODE") = "P9BV2"
+                    Ctl(Of Button)(f, "btnUpdate").PerformClick()
+                End Sub)
+        End Using
+        Assert.Empty(seen)
+        Assert.Equal({"P9BV2|1|COUNTRY|T1"}, Table("SELECT REPORT_INDEX_VALUE_CODE, REPORT_INDEX_ITEM_RECID, REPORT_INDEX_ITEM_TYPE, COMPANY FROM PCSDBA.D_REPORT_INDEX_ITEMS WHERE REPORT_INDEX_ID = @p0", intIndex).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub J145_ReportingIndexItems_IndexOfUncardedTypeShowsEmptyGrid()
+        Dim intIndex As Integer = NewReportIndex("P9B Uncarded Index", "P9BTYPE", "")
+        Using frm As New frmReportingIndexItems With {.DatabaseLogon = P9Logon(), .SeafoodCompanyType = 1}
+            ShowDialogWith(frm,
+                Sub(f)
+                    Ctl(Of ComboBox)(f, "cboIndex").SelectedValue = intIndex
+                    Assert.Equal(0, Ctl(Of DataGridView)(f, "dgvData").Columns.Count)
+                End Sub)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J146_ReportingIndexValues_GridValueSaved_UsedValueKept()
         Dim intIndex As Integer = NewReportIndex("P9B Values Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BUSED', 'P9B used', @p0, 1, 'A')", intIndex)
