@@ -348,6 +348,30 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
+    Public Sub J144_ReportingIndexes_TitleStillBeingTypedIsSaved()
+        Exec("DELETE FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE = 'P9B Typed Title'")
+        Dim intIndex As Integer = NewReportIndex("P9B Typed Index", "SANAL", "")
+        Using frm As New frmReportingIndexes With {.DatabaseLogon = P9Logon()}
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvData")
+                    grid.AllowUserToAddRows = False
+                    ' rows other parts left without a security level: the user gives them zero, as the form asks
+                    For Each r As DataGridViewRow In grid.Rows
+                        If r.Cells(5).Value Is DBNull.Value Then r.Cells(5).Value = 0
+                    Next
+                    ' the user types a new title and clicks Update with the cell still in edit
+                    grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(r.Cells(0).Value) = intIndex).Cells(3)
+                    grid.BeginEdit(True)
+                    grid.EditingControl.Text = "P9B Typed Title"
+                    AnswerMessageBoxes(f, DialogResult.OK, New List(Of String))
+                    Ctl(Of Button)(f, "btnUpdate").PerformClick()
+                End Sub)
+        End Using
+        Assert.Equal("P9B Typed Title", CStr(Scalar("SELECT REPORT_INDEX_TITLE FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_ID = @p0", intIndex)))
+    End Sub
+
+    <Fact>
     Public Sub J145_ReportingIndexItems_CountryAndCustomerRowsSavedForIndex()
         Dim intIndex As Integer = NewReportIndex("P9B Items Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BV1', 'P9B value', @p0, 1, 'A')", intIndex)
