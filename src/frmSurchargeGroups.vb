@@ -130,6 +130,7 @@ Public Class frmSurchargeGroups
             With dgvData
                 ' More than 32768 rows overflows CShort. The Catch below reports that.
                 For lintI = 0 To CShort(.Rows.Count - 1)
+                    If .Rows(lintI).IsNewRow Then Continue For
                     .Rows(lintI).Cells(mgcCompany).Value = mdl.CompanyCode
                     ' Only DBNull is rejected. The first bad row stops the save with nothing
                     ' written.
