@@ -169,6 +169,7 @@ Public Class frmSurchargeGroupItems
                 ' CShort overflows once the grid has more than 32768 rows. The Catch below reports
                 ' that as an update error.
                 For lintI = 0 To CShort(.Rows.Count - 1)
+                    If .Rows(lintI).IsNewRow Then Continue For
                     .Rows(lintI).Cells(mgcCompany).Value = mdl.CompanyCode
                     ' Only DBNull is rejected. The first bad row stops the save before anything is
                     ' written, and company codes stamped so far stay in the table.
