@@ -302,6 +302,7 @@ Public Class frmReportingIndexValues
                 ' stops the save with nothing sent. The duplicate check compares every pair, so 3
                 ' rows make 6 comparisons.
                 For k = 0 To .Rows.Count - 1
+                    If .Rows(k).IsNewRow Then Continue For
                     ' Stamping the current index ID on every row gives rows added in the grid
                     ' their owning index.
                     .Rows(k).Cells(mgcIndexID).Value = mintIndexID
