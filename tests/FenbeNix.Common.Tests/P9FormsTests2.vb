@@ -499,6 +499,26 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
+    Public Sub J146_ReportingIndexValues_TitleChangedWithNewRowPlaceholderShownIsSaved()
+        Dim intIndex As Integer = NewReportIndex("P9B Placeholder Values Index", "SANAL", "")
+        Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BPV', 'P9B old title', @p0, 1, 'A')", intIndex)
+        Dim seen As New List(Of String)
+        Using frm As New frmReportingIndexValues With {.DatabaseLogon = P9Logon()}
+            ShowDialogWith(frm,
+                Sub(f)
+                    AnswerMessageBoxes(f, DialogResult.OK, seen)
+                    Ctl(Of ComboBox)(f, "cboIndex").SelectedValue = intIndex
+                    Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvData")
+                    Assert.True(grid.AllowUserToAddRows)
+                    GridTable(grid).Rows(0)("REPORT_INDEX_VALUE_TITLE") = "P9B new title"
+                    Ctl(Of Button)(f, "btnUpdate").PerformClick()
+                End Sub)
+        End Using
+        Assert.Empty(seen)
+        Assert.Equal("P9B new title", CStr(Scalar("SELECT REPORT_INDEX_VALUE_TITLE FROM PCSDBA.D_REPORT_INDEX_VALUES WHERE REPORT_INDEX_ID = @p0", intIndex)))
+    End Sub
+
+    <Fact>
     Public Sub J147_J148_SurchargeGroupsAndMembers_SavedForOwnCompany()
         Exec("DELETE FROM PCSDBA.D_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE LIKE 'P9B%'")
         Exec("DELETE FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE LIKE 'P9B%'")
@@ -539,6 +559,33 @@ Public Class P9FormsTests2
                 End Sub)
         End Using
         Assert.Equal("T1", CStr(Scalar("SELECT COMPANY FROM PCSDBA.D_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BG' AND SURCHARGE_CODE = 'P9BS'")))
+    End Sub
+
+    <Fact>
+    Public Sub J147_J148_SurchargeGroupsAndMembers_ChangedWithNewRowPlaceholderShownAreSaved()
+        Exec("DELETE FROM PCSDBA.D_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BPG'")
+        Exec("DELETE FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BPG'")
+        Exec("DELETE FROM PCSDBA.M_SURCHARGES WHERE SURCHARGE_CODE IN ('P9BPS', 'P9BPT')")
+        Exec("INSERT INTO PCSDBA.M_SURCHARGE_GROUPS (COMPANY, SURCHARGE_GROUP_CODE, SURCHARGE_GROUP_NAME) VALUES ('T1', 'P9BPG', 'P9B old name')")
+        Exec("INSERT INTO PCSDBA.M_SURCHARGES (SURCHARGE_NAME, COMPANY, SURCHARGE_CODE) VALUES ('P9B fuel', 'T1', 'P9BPS'), ('P9B toll', 'T1', 'P9BPT')")
+        Exec("INSERT INTO PCSDBA.D_SURCHARGE_GROUPS (COMPANY, SURCHARGE_GROUP_CODE, SURCHARGE_CODE) VALUES ('T1', 'P9BPG', 'P9BPS')")
+        Dim seen As New List(Of String)
+        For Each pick In {(New frmSurchargeGroups With {.DatabaseLogon = P9Logon()}, "SURCHARGE_GROUP_NAME", "P9B new name"),
+                          (CType(New frmSurchargeGroupItems With {.DatabaseLogon = P9Logon()}, Form), "SURCHARGE_CODE", "P9BPT")}
+            Using frm As Form = pick.Item1
+                ShowDialogWith(frm,
+                    Sub(f)
+                        AnswerMessageBoxes(f, DialogResult.OK, seen)
+                        Dim grid As DataGridView = Ctl(Of DataGridView)(f, "dgvData")
+                        Assert.True(grid.AllowUserToAddRows)
+                        GridTable(grid).Rows.Cast(Of DataRow).First(Function(r) CStr(r("SURCHARGE_GROUP_CODE")) = "P9BPG")(pick.Item2) = pick.Item3
+                        Ctl(Of Button)(f, "btnUpdate").PerformClick()
+                    End Sub)
+            End Using
+        Next
+        Assert.Empty(seen)
+        Assert.Equal("P9B new name", CStr(Scalar("SELECT SURCHARGE_GROUP_NAME FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BPG'")))
+        Assert.Equal("P9BPT", CStr(Scalar("SELECT SURCHARGE_CODE FROM PCSDBA.D_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BPG'")))
     End Sub
 
     ''' <summary>Notes the address of a failed navigation (the web browser's NavigateError).</summary>
