@@ -334,6 +334,9 @@ Public Class P9FormsTests3
                     Ctl(Of Button)(f, "btnOK").PerformClick()
                     Assert.True(f.Visible)
                     Assert.Contains("Finance document SINV.999 doesn't exist!", seen)
+                    Ctl(Of TextBox)(f, "txtDocNum").Text = "1,234"
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                    Assert.Contains("You must enter a numeric value as the document number!", seen)
                     Ctl(Of TextBox)(f, "txtDocNum").Text = "1234"
                     Ctl(Of Button)(f, "btnOK").PerformClick()
                 End Sub)
