@@ -419,6 +419,39 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
+    Public Sub J160_DocCorrectorVAT_DayFirstDateOnUSMachine_BadSecondRateWritesNothing()
+        Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'P9V'")
+        Exec("INSERT INTO DSDBA.VAT_RATES (TAX_CODE, TAX_RATE, EFFECTIVE_FROM) VALUES ('P9V', 17.5, '2008-01-01'), ('P9V', 20, '2011-01-04')")
+        MakeP9CDoc("P9CDV61", "SI", ", VAT_CODE_RATE1, VAT_ACCOUNT_RATE1, VAT_TOTAL_RATE1, VAT_CODE_RATE2, VAT_ACCOUNT_RATE2", ", 'P9V', 'P9VAT20', 20, 'P9W', 'P9VAT20'")
+        Exec("UPDATE DSDBA.DOCUMENTS SET DOCUMENT_DATE = @p0 WHERE DOCUMENT_NO = 'P9CDV61'", New Date(2011, 1, 3))
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, DESCRIPTION, TAX_CODE, TAX_RATE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, VAT_VALUE, DOCUMENT_VAT_VALUE) " &
+             "VALUES ('P9C', 'P9CDV61', 'P9GOODS', 1, 'Goods', 'P9V', 20, 100, 100, 20, 20)")
+        Dim dl As clsDatabaseLogon = P9CLogon()
+        ' A machine set to month/day dates: the form still shows the date day first (03/01/2011).
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Using frm As New frmDocCorrectorVAT
+                frm.DatabaseLogon = dl
+                frm.MyRegistryKey = "Software\FenbeNixP9Tests\DocCorrectorVAT"
+                frm.DocumentNo = "P9CDV61"
+                Dim seen As New List(Of String)
+                AnswerMessageBoxes(frm, seen:=seen)
+                ShowDialogWith(frm,
+                    Sub(f)
+                        Ctl(Of Button)(f, "btnGetRate").PerformClick()
+                        Assert.Equal("17.50%", Ctl(Of TextBox)(f, "txtNewVATRate1").Text)
+                        Ctl(Of TextBox)(f, "txtNewVATRate2").Text = "twenty"
+                        Ctl(Of Button)(f, "btnUpdateRates").PerformClick()
+                        Assert.Contains("The new rate for vat rate 2 is not a valid number.", seen)
+                    End Sub)
+            End Using
+        Finally
+            UseBritishCulture()
+        End Try
+        Assert.Equal(20.0, CDbl(Scalar("SELECT VAT_VALUE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P9CDV61'")))
+    End Sub
+
+    <Fact>
     Public Sub J162_AttachmentTree_DoubleClickChooses_ClearAndSetSelections()
         Exec("DELETE FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION LIKE 'P9C %'")
         Exec("DELETE FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'P9C Terms'")
