@@ -188,6 +188,23 @@ Public Class P9FormsTests
             ShowDialogWith(frm, Sub(f) Ctl(Of Button)(f, "btnCancel").PerformClick())
             Assert.Equal(FenbeNix.Net.ssStrings.ssUserCancelledString(), frm.Comments)
         End Using
+        ' At header level read from the document the reference box is shown, so its edit comes back.
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P9IC61'")
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, DOCUMENT_DATE, CREATED_DATE, CREATOR, PROTOTYPE_NO, DOCUMENT_TITLE, STATUS, ACCOUNT_TITLE, DOCUMENT_CURRENCY, DOCUMENT_EXCH_RATE, GOODS_OR_SERVICE, COMMITMENTS, REFERENCE) " &
+             "VALUES ('T1', 'P9IC61', 'SI', @p0, @p0, 'P9USER', 959, 'P9 doc', 'P9B', 'P9 Customer', 'GBP', 1, 'G', 'N', 'R1')", New Date(2024, 3, 1))
+        Using frm As New frmItemComments
+            frm.DatabaseLogon = P9Logon()
+            frm.HeaderLevel = True
+            frm.PopulateFromDocument = True
+            frm.DocumentNo = "P9IC61"
+            ShowDialogWith(frm,
+                Sub(f)
+                    Assert.Equal("R1", Ctl(Of TextBox)(f, "txtReference").Text)
+                    Ctl(Of TextBox)(f, "txtReference").Text = "R2"
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("R2", frm.Reference)
+        End Using
     End Sub
 
     <Fact>
