@@ -229,6 +229,8 @@ Public Class P8LogonTests
             frm.FormComment = "Cloud logon"
             Dim res As DialogResult = ShowDialogWith(frm,
                 Sub(f)
+                    ' The placeholder is shown readable, not masked.
+                    Assert.Equal(ChrW(0), Ctl(Of TextBox)(f, "txtPassword").PasswordChar)
                     Ctl(Of TextBox)(f, "txtUserEmail").Text = "p8@example.invalid"
                     Ctl(Of TextBox)(f, "txtPassword").Text = "secret"
                     Ctl(Of Button)(f, "btnOK").PerformClick()
