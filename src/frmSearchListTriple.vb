@@ -97,7 +97,6 @@ Public Class frmSearchListTriple
         Dim i As Integer    ' loop counter
 
         strSearch = Me.txtSearch.Text
-        ' Only "*" is removed. In contains mode, ?, # and [ still act as Like pattern characters.
         If strSearch.Contains("*") Then
             MessageBox.Show("You don't need wildcards to search this list - these will be ignored.", "Search Criteria", MessageBoxButtons.OK, MessageBoxIcon.Information)
             strSearch = strSearch.Replace("*", "")
@@ -120,7 +119,7 @@ Public Class frmSearchListTriple
                     Exit For
                 End If
             Else
-                If strSearchItem.ToUpper Like "*" & strSearch.ToUpper & "*" Then
+                If strSearchItem.ToUpper.Contains(strSearch.ToUpper) Then
                     Me.lvwSearch.Items(i).Selected = True
                     Me.lvwSearch.EnsureVisible(i)
                     Exit For
@@ -143,7 +142,7 @@ Public Class frmSearchListTriple
         ' Starts at -1 and is bumped before use, so it is always the index of the item just added.
         ' In filter mode, i counts all rows while the list holds only the matches.
         Dim intFoundPosition As Integer = -1
-        Dim strSearchString As String
+        Dim blnMatch As Boolean
         Dim strError As String = ""
         Dim strQuery As String
 
@@ -187,14 +186,13 @@ Public Class frmSearchListTriple
                 If strSearch <> "" Then
 
                     If Me.rbStarts.Checked Then
-                        strSearchString = strSearch & "*"
+                        blnMatch = CStr(dr(intSearchPosition)).StartsWith(strSearch, StringComparison.Ordinal)
                     Else
-                        strSearchString = "*" & strSearch & "*"
+                        blnMatch = CStr(dr(intSearchPosition)).Contains(strSearch)
                     End If
 
-                    ' Like follows the file's Option Compare setting, and any ?, # or [ typed in
-                    ' strSearch acts as a pattern character.
-                    If dr(intSearchPosition) Like strSearchString Then
+                    ' The match is case-sensitive.
+                    If blnMatch Then
                         intFoundPosition += 1
 
                         If intOrderPos = 1 Then
