@@ -57,7 +57,7 @@ Public Class P9FormsTests3
             grid.MultiSelect = False
             grid.Columns.Add("c0", "Code")
             grid.Columns.Add("c1", "Name")
-            For Each n As String In {"Apple", "Banana", "Apricot", "Cherry"}
+            For Each n As String In {"Apple", "Banana", "Apricot", "Cherry", "Crate 12", "Crate #2"}
                 grid.Rows.Add(n.Substring(0, 3).ToUpper, n)
             Next
             host.Controls.Add(grid)
@@ -75,6 +75,10 @@ Public Class P9FormsTests3
                                 Assert.True(grid.Rows(0).Selected)
                                 Ctl(Of Button)(f, "btnFindNext").PerformClick()
                                 Assert.True(grid.Rows(2).Selected)
+                                ' "#" is text to find, not a digit wildcard.
+                                Ctl(Of TextBox)(f, "txtFind").Text = "Crate #"
+                                Ctl(Of Button)(f, "btnFind").PerformClick()
+                                Assert.True(grid.Rows(5).Selected)
                             End Sub)
                     End Using
                 End Sub)
