@@ -133,6 +133,19 @@ Public Class P9FormsTests3
             Assert.Equal("C1", frm.SearchResult.strCode)
             Assert.Equal("Red paint", frm.SearchResult.strDescription)
         End Using
+        ' The searched text is matched as text: "#5" is not "any digit, then 5".
+        Using frm As New frmSearchListDouble
+            frm.DatabaseLogon = P9CLogon()
+            frm.QueryString = "SELECT 'B15' AS CODE, 'Box 15' AS DESCR UNION ALL SELECT 'C5', 'Crate #5'"
+            frm.ColumnHeadings = {"Code", "Description"}
+            ShowDialogWith(frm,
+                Sub(f)
+                    Ctl(Of TextBox)(f, "txtSearch").Text = "#5"
+                    Ctl(Of Button)(f, "btnSearch").PerformClick()
+                    Ctl(Of Button)(f, "btnOK").PerformClick()
+                End Sub)
+            Assert.Equal("C5", frm.SearchResult.strCode)
+        End Using
     End Sub
 
     <Fact>
