@@ -167,6 +167,17 @@ Public Class P9FormsTests3
             Assert.Equal("Q8", frm.SearchResult.strCode)
             Assert.Equal("01/04/2024", frm.SearchResult.strDescription)
         End Using
+        ' Searching by description lists the rows in description order.
+        Using frm As New frmSearchListTriple
+            frm.DatabaseLogon = P9CLogon()
+            frm.QueryString = "SELECT 1 AS ID, 'A1' AS CODE, 'Zinc' AS DESCR UNION ALL SELECT 2, 'B2', 'Brass'"
+            frm.ColumnHeadings = {"ID", "Code", "Description"}
+            ShowDialogWith(frm,
+                Sub(f)
+                    Dim lvw As ListView = Ctl(Of ListView)(f, "lvwSearch")
+                    Assert.Equal({"Brass", "Zinc"}, lvw.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text).ToArray())
+                End Sub)
+        End Using
     End Sub
 
     <Fact>
