@@ -543,6 +543,9 @@ Public Class P9FormsTests3
                     Assert.True(uc.StandardMode)
                     Assert.Equal("P9DYN1", uc.StandardItem.ItemId)
                     Assert.Equal("A", uc.StandardItem.Status)
+                    ' With no element in the ID (no element types here), the full ID is the generic type alone.
+                    uc.EnterElements("P9DYNW")
+                    Assert.Equal("P9DYNW", txt.Text)
                 End Sub)
             Assert.Contains("Item 'P9DYNW' is set as withdrawn!", seen)
         End Using
