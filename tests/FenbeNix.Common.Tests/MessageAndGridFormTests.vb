@@ -1,8 +1,8 @@
-' P9 (second part): message boxes, viewers and maintenance grids of the library (jobs J126-J148), opened as
+' Message boxes, viewers and maintenance grids of the library, opened as
 ' a calling program opens them: created with New, properties set, shown under Xvfb, controls set as a user
 ' would, then what is saved or returned is checked.
 
-Public Class P9FormsTests2
+Public Class MessageAndGridFormTests
 
     Private Shared Function P9Logon() As clsDatabaseLogon
         Dim dl As clsDatabaseLogon = Logon()
@@ -16,7 +16,7 @@ Public Class P9FormsTests2
     End Function
 
     <Fact>
-    Public Sub J126_About_ShowsCreditsSystemAndSqlVersion_FallsBackWhenSupportPageFails()
+    Public Sub About_ShowsCreditsSystemAndSqlVersion_FallsBackWhenSupportPageFails()
         Using frm As New frmAbout
             frm.DatabaseLogon = P9Logon()
             frm.ExtraInfo = "P9 extra"
@@ -42,7 +42,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J127_Credits_LaysOutOwnershipAndThanksBlocks()
+    Public Sub Credits_LaysOutOwnershipAndThanksBlocks()
         Using frm As New frmCredits
             frm.FormCaption = "P9 credits"
             frm.FenbeNixLogoVisible = True
@@ -61,7 +61,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J128_ErrorMessage_ShowsNumberAppIntroAndDetailsInModalDialog()
+    Public Sub ErrorMessage_ShowsNumberAppIntroAndDetailsInModalDialog()
         Dim err As New clsErrorMessage With {.Code = 42, .Intro = "P9 intro", .Details = "P9 details",
                                              .FormCaption = "P9 error", .FormAppName = "Ledger", .FormAppBuild = "9.1"}
         Dim strSeen As String = ""
@@ -76,7 +76,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J129_Warning_SavesDontShowAgainStateOnClose()
+    Public Sub Warning_SavesDontShowAgainStateOnClose()
         Dim strKey As String = "J129" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Using frm As New frmWarning With {.WarningText = "P9 stock is low", .RegApplication = "FenbeNixP9Tests", .RegSection = "Warnings", .RegKey = strKey}
             ShowDialogWith(frm,
@@ -94,7 +94,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J130_RUS_EscalatesQuestion_AnswerYesOnlyAfterOk()
+    Public Sub RUS_EscalatesQuestion_AnswerYesOnlyAfterOk()
         Using frm As New frmRUS With {.MessagePrefix = "Stock will be lost.", .Action = "delete the batch", .Repeats = 3}
             ShowDialogWith(frm,
                 Sub(f)
@@ -114,7 +114,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J133_DataVisualiser_ShowsRowsCountAndRunningTotal()
+    Public Sub DataVisualiser_ShowsRowsCountAndRunningTotal()
         Dim dt As New DataTable
         dt.Columns.Add("CODE", GetType(String))
         dt.Columns.Add("NOTE", GetType(String))
@@ -138,7 +138,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J136_AccountComments_NewCommentSaved_EditKeepsItsTime()
+    Public Sub AccountComments_NewCommentSaved_EditKeepsItsTime()
         Exec("DELETE FROM DSDBA.ACCOUNT_COMMENTS WHERE ACCOUNT = 'P9ACC'")
         Dim dtmBefore As Date = Date.Now.AddSeconds(-2)
         Using frm As New frmAccountComments With {.DatabaseLogon = P9Logon(), .DataMode = "New", .Ledger = "SL", .Account = "P9ACC", .UserID = "P9USER"}
@@ -176,7 +176,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J137_ContactTypes_RenameAndNewSaved_SystemAndUsedTypesKept_UnusedDeleted()
+    Public Sub ContactTypes_RenameAndNewSaved_SystemAndUsedTypesKept_UnusedDeleted()
         Exec("DELETE FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID BETWEEN 9901 AND 9904 OR CONTACT_TYPE_NAME = 'P9 Phone'")
         Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'P9BQ1'")
         Exec("INSERT INTO PCSDBA.M_CONTACT_TYPES (CONTACT_TYPE_ID, CONTACT_TYPE_NAME, STATUS) VALUES (9901, 'P9 Email', 'A')")
@@ -218,7 +218,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J141_Employees_SavedEmployeeListedWithItsId()
+    Public Sub Employees_SavedEmployeeListedWithItsId()
         Exec("DELETE FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'P9Bsurname'")
         Exec("DELETE FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'P9Bother'")
         Exec("INSERT INTO SSDBA.M_EMPLOYEE (FIRST_NAME, SURNAME, STATUS) VALUES ('Otto', 'P9Bother', 'A')")
@@ -262,7 +262,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J143_MessageLog_HidesOthersPrivateSendsUnlessAdmin()
+    Public Sub MessageLog_HidesOthersPrivateSendsUnlessAdmin()
         Exec("DELETE FROM PCSDBA.D_MESSAGING_LOG WHERE MESSAGING_ID BETWEEN 99431 AND 99433")
         Exec("DELETE FROM PCSDBA.M_MESSAGE_MASTERS WHERE MESSAGE_NAME LIKE 'P9B%'")
         Exec("INSERT INTO PCSDBA.M_MESSAGE_MASTERS (MESSAGE_NAME, MESSAGE_OWNER, MESSAGE_IS_PRIVATE, MESSAGE_IS_DUNNING, MESSAGE_STATUS) VALUES ('P9B other private', 'P9OTHER', 'Y', 'N', 'A')")
@@ -309,7 +309,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J144_ReportingIndexes_TwoNewIndexesSavedWithStatusA()
+    Public Sub ReportingIndexes_TwoNewIndexesSavedWithStatusA()
         Exec("DELETE FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE IN ('P9B Regions', 'P9B Sectors')")
         Using frm As New frmReportingIndexes With {.DatabaseLogon = P9Logon()}
             ShowDialogWith(frm,
@@ -348,7 +348,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J144_ReportingIndexes_TitleStillBeingTypedIsSaved()
+    Public Sub ReportingIndexes_TitleStillBeingTypedIsSaved()
         Exec("DELETE FROM PCSDBA.M_REPORT_INDEXES WHERE REPORT_INDEX_TITLE = 'P9B Typed Title'")
         Dim intIndex As Integer = NewReportIndex("P9B Typed Index", "SANAL", "")
         Using frm As New frmReportingIndexes With {.DatabaseLogon = P9Logon()}
@@ -372,7 +372,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J145_ReportingIndexItems_CountryAndCustomerRowsSavedForIndex()
+    Public Sub ReportingIndexItems_CountryAndCustomerRowsSavedForIndex()
         Dim intIndex As Integer = NewReportIndex("P9B Items Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BV1', 'P9B value', @p0, 1, 'A')", intIndex)
         Exec("DELETE FROM DSDBA.COUNTRIES WHERE COUNTRY = 'P9Bland'")
@@ -406,7 +406,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J145_ReportingIndexItems_ItemChangedWithNewRowPlaceholderShownIsSaved()
+    Public Sub ReportingIndexItems_ItemChangedWithNewRowPlaceholderShownIsSaved()
         Dim intIndex As Integer = NewReportIndex("P9B Placeholder Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BV1', 'P9B value', @p0, 1, 'A'), ('P9BV2', 'P9B value 2', @p0, 2, 'A')", intIndex)
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_ITEMS (REPORT_INDEX_ID, REPORT_INDEX_VALUE_CODE, REPORT_INDEX_ITEM_RECID, REPORT_INDEX_ITEM_TYPE, COMPANY) VALUES (@p0, 'P9BV1', 1, 'COUNTRY', 'T1')", intIndex)
@@ -427,7 +427,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J145_ReportingIndexItems_IndexOfUncardedTypeShowsEmptyGrid()
+    Public Sub ReportingIndexItems_IndexOfUncardedTypeShowsEmptyGrid()
         Dim intIndex As Integer = NewReportIndex("P9B Uncarded Index", "P9BTYPE", "")
         Using frm As New frmReportingIndexItems With {.DatabaseLogon = P9Logon(), .SeafoodCompanyType = 1}
             ShowDialogWith(frm,
@@ -439,7 +439,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J146_ReportingIndexValues_GridValueSaved_UsedValueKept()
+    Public Sub ReportingIndexValues_GridValueSaved_UsedValueKept()
         Dim intIndex As Integer = NewReportIndex("P9B Values Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BUSED', 'P9B used', @p0, 1, 'A')", intIndex)
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_ITEMS (REPORT_INDEX_ID, REPORT_INDEX_VALUE_CODE, REPORT_INDEX_ITEM_RECID, REPORT_INDEX_ITEM_TYPE, COMPANY) VALUES (@p0, 'P9BUSED', 1, 'COUNTRY', 'T1')", intIndex)
@@ -472,7 +472,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J146_ReportingIndexValues_LedgerAccountSavedLeavesMelretixOnly()
+    Public Sub ReportingIndexValues_LedgerAccountSavedLeavesMelretixOnly()
         Dim intIndex As Integer = NewReportIndex("P9B Sector Index", "SANAL", "SALESSECTOR")
         Exec("DELETE FROM PCSDBA.D_REPORT_INDEX_VALUES WHERE REPORT_INDEX_VALUE_CODE = 'P9B100'")
         Exec("DELETE FROM SQSDBA.M_ACCOUNT_GBP WHERE ACCOUNT = 'P9B100'")
@@ -499,7 +499,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J146_ReportingIndexValues_TitleChangedWithNewRowPlaceholderShownIsSaved()
+    Public Sub ReportingIndexValues_TitleChangedWithNewRowPlaceholderShownIsSaved()
         Dim intIndex As Integer = NewReportIndex("P9B Placeholder Values Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BPV', 'P9B old title', @p0, 1, 'A')", intIndex)
         Dim seen As New List(Of String)
@@ -519,7 +519,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J147_J148_SurchargeGroupsAndMembers_SavedForOwnCompany()
+    Public Sub SurchargeGroupsAndMembers_SavedForOwnCompany()
         Exec("DELETE FROM PCSDBA.D_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE LIKE 'P9B%'")
         Exec("DELETE FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE LIKE 'P9B%'")
         Exec("DELETE FROM PCSDBA.M_SURCHARGES WHERE SURCHARGE_CODE = 'P9BS'")
@@ -562,7 +562,7 @@ Public Class P9FormsTests2
     End Sub
 
     <Fact>
-    Public Sub J147_J148_SurchargeGroupsAndMembers_ChangedWithNewRowPlaceholderShownAreSaved()
+    Public Sub SurchargeGroupsAndMembers_ChangedWithNewRowPlaceholderShownAreSaved()
         Exec("DELETE FROM PCSDBA.D_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BPG'")
         Exec("DELETE FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'P9BPG'")
         Exec("DELETE FROM PCSDBA.M_SURCHARGES WHERE SURCHARGE_CODE IN ('P9BPS', 'P9BPT')")

@@ -1,7 +1,7 @@
-' P10 items: configurable (dynamic) items and their rules, generic types, item-type data and
-' special prices, special BOMs, stock items and substitutes (jobs J167-J208), and posting options.
+' Items: configurable (dynamic) items and their rules, generic types, item-type data and
+' special prices, special BOMs, stock items and substitutes, and posting options.
 
-Public Class P10ItemTests
+Public Class ItemTests
 
     Private ReadOnly dl As clsDatabaseLogon = Logon()
 
@@ -25,7 +25,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J167_GenerationRule_PickedByMatchItemToRule()
+    Public Sub GenerationRule_PickedByMatchItemToRule()
         Exec("DELETE FROM DSDBA.GENERATION_RULES WHERE COMPANY = @p0", Company)
         Exec("DELETE FROM DSDBA.GENRULE_CONDITIONS WHERE COMPANY = @p0", Company)
         Exec("DELETE FROM DSDBA.GENRULE_COMPONENTS WHERE COMPANY = @p0", Company)
@@ -51,7 +51,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J171_GenericItem_CopyWithComponents()
+    Public Sub GenericItem_CopyWithComponents()
         Exec("DELETE FROM DSDBA.GENERIC_ITEMS WHERE COMPANY = @p0 AND ITEM_TYPE IN ('TGEN1', 'TGEN2')", Company)
         Exec("DELETE FROM DSDBA.ITEM_COMPONENTS WHERE COMPANY = @p0 AND ITEM_TYPE IN ('TGEN1', 'TGEN2')", Company)
         Dim g As New clsGenericItem With {.ConnectString = dl.ConnectString, .Company = Company, .ItemType = "TGEN1", .Description = "Door", .DescFromMaster = "N", .Status = "A", .UomCode = "EA", .UomGroup = "U", .TaxCode = "S", .NominalMask = "N4000"}
@@ -74,7 +74,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J172_DynamicItem_SpecialBomAndRuleBuiltComponents()
+    Public Sub DynamicItem_SpecialBomAndRuleBuiltComponents()
         MakeLocations()
         MakeStockItem("TSPC1", "Steel hinge", 40, 10, 2.5, 0.2)
         Exec("DELETE FROM DSDBA.COMPONENT_TYPES WHERE COMPONENT_ID = 'TCH'")
@@ -121,7 +121,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J174_OpenKitOrderLines_AndOutstandingComponents()
+    Public Sub OpenKitOrderLines_AndOutstandingComponents()
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO IN ('TKSO1', 'TKSO2')")
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('TKSO1', 'TKSO2')")
         Exec("DELETE FROM DSDBA.DOC_ITEM_COMPS WHERE DOCUMENT_NO = 'TKSO1'")
@@ -142,7 +142,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J175_ItemTypeData_MatchesCodeByWildcard()
+    Public Sub ItemTypeData_MatchesCodeByWildcard()
         Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_DATA WHERE COMPANY = @p0", Company)
         Dim d As New clsItemTypeData With {.ConnectString = dl.ConnectString, .Company = Company, .DKI = "N", .ItemType = "TB?", .Element1 = "10,12", .TestSeq = 1, .BagType = "B1", .PerCarton = 20}
         Dim id = d.Save()
@@ -164,7 +164,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J191_GooeyReplacement_ComparesWithSubstitute()
+    Public Sub GooeyReplacement_ComparesWithSubstitute()
         MakeStockItem("TGO1", "Original", 0, 0, 1, 1)
         MakeStockItem("TGO2", "Substitute", 50, 5, 3.14159, 0.5)
         Dim g As New clsGooeyReplacement With {.ConnectString = dl.ConnectString, .Company = Company, .OriginalItem = "TGO1", .SubstituteItem = "TGO2"}
@@ -179,7 +179,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J193_SpecialPrice_GetDynamicItemPrice()
+    Public Sub SpecialPrice_GetDynamicItemPrice()
         Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_SPECIAL_PRICING WHERE COMPANY = @p0 AND DYNAMIC_ITEM_ID = 'TSP-1-2-3'", Company)
         Dim p As New clsItemTypeSpecialPrice With {.ConnectString = dl.ConnectString, .Company = Company, .PriceListId = 3, .DynamicItemId = "TSP-1-2-3", .BasePrice = 42.5}
         Dim id = p.Save()
@@ -192,7 +192,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J207_SpecialItem_CopyWholeBom()
+    Public Sub SpecialItem_CopyWholeBom()
         Exec("DELETE FROM DSDBA.SPECIAL_ITEMS WHERE COMPANY = @p0 AND DYNAMIC_ITEM_ID IN ('TSI-A', 'TSI-B')", Company)
         Dim s As New clsSpecialItem With {.ConnectString = dl.ConnectString, .Company = Company, .DynamicItemId = "TSI-A"}
         Assert.False(s.BOMExists())
@@ -212,7 +212,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J208_StockItem_RetrieveWithQuarantine()
+    Public Sub StockItem_RetrieveWithQuarantine()
         MakeLocations()
         MakeStockItem("TSTK1", "Bolt", 100, 20, 0.75, 0.01)
         Exec("INSERT INTO DSDBA.STOCK_BALANCE (COMPANY, ITEM_ID, STOCK_LOCATION, QUANTITY) VALUES (@p0, 'TSTK1', 'TQUAR', 7), (@p0, 'TSTK1', 'TMAIN', 93)", Company)
@@ -230,7 +230,7 @@ Public Class P10ItemTests
     End Sub
 
     <Fact>
-    Public Sub J201_PostingOptions_RoundTripThroughRegistry()
+    Public Sub PostingOptions_RoundTripThroughRegistry()
         Dim before As New clsPostingOptions
         before.GetFromRegistry()
         Try

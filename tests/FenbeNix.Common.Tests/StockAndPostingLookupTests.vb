@@ -1,5 +1,5 @@
-' P6: more lookup and populate jobs, each from its own entry, on rows the test makes.
-Public Class P6JobsTests
+' More lookup and populate jobs, each from its own entry, on rows the test makes.
+Public Class StockAndPostingLookupTests
 
     Private Shared Function OnForm(Of T As {Control, New})() As T
         Dim c As New T
@@ -9,7 +9,7 @@ Public Class P6JobsTests
         Return c
     End Function
 
-    ' J37: 15 in stock from receipts 10 @ 2.00 (newest) and 10 @ 1.50 is worth 27.50 by FIFO.
+    ' 15 in stock from receipts 10 @ 2.00 (newest) and 10 @ 1.50 is worth 27.50 by FIFO.
     <Fact> Public Sub FifoValueOfStockOnHand()
         Exec("DELETE FROM DSDBA.STOCK_TRANSACTIONS WHERE ITEM_ID = 'P6FIFO'")
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE ITEM_ID = 'P6FIFO'")
@@ -24,7 +24,7 @@ Public Class P6JobsTests
         Assert.Equal(27.5, clsTaltavelLookups.GetItemFIFOValue(Logon(), "P6FIFO", 15), 6)
     End Sub
 
-    ' J39: the VAT rate for a date is the latest one in force on that date.
+    ' The VAT rate for a date is the latest one in force on that date.
     <Fact> Public Sub VatRateForADate()
         Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'P6R'")
         Exec("INSERT INTO DSDBA.VAT_RATES (TAX_CODE, TAX_RATE, EFFECTIVE_FROM) VALUES ('P6R', 17.5, '2008-01-01'), ('P6R', 20, '2011-01-04')")
@@ -33,7 +33,7 @@ Public Class P6JobsTests
         Assert.Equal(0.0, clsTaltavelLookups.GetVATRateForDate(Logon(), "P6R", New Date(2000, 1, 1)))
     End Sub
 
-    ' J47: document-type picker lists the company's templates; a lone template is preselected.
+    ' Document-type picker lists the company's templates; a lone template is preselected.
     <Fact> Public Sub DocTypeComboListsTemplates()
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL LIKE 'P6%'", Company)
         Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE) VALUES (@p0, 'P6', 'P6 Orders', 'P6OR', 'T')", Company)
@@ -43,7 +43,7 @@ Public Class P6JobsTests
         Assert.Equal("P6OR", CStr(cbo.SelectedValue))
     End Sub
 
-    ' J41/J55: the reports table row count, and the report picker with '<Select Report>' first (disabled when empty);
+    ' The reports table row count, and the report picker with '<Select Report>' first (disabled when empty);
     ' the PCSDBA print types in use for a document type, a print file's path and the count by extension.
     <Fact> Public Sub ReportsPicker()
         Exec("DELETE FROM PCSDBA.EXCEL_REPORTS WHERE REPORT_SECTION = 'P6'")
@@ -65,7 +65,7 @@ Public Class P6JobsTests
         Assert.Equal(1S, clsTaltavelLookups.CountPrintTypesForDocType(Logon(), "P6PT", "N", "XLS", True))
     End Sub
 
-    ' J51: the item combo lists the module's active items after '<Select Item>' and returns the count (a plain slip: it returned 0).
+    ' The item combo lists the module's active items after '<Select Item>' and returns the count (a plain slip: it returned 0).
     <Fact> Public Sub ItemComboListsModuleItemsAndCounts()
         Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND MODULE = 'P6'", Company)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID IN ('P6I1', 'P6I2')", Company)
@@ -78,7 +78,7 @@ Public Class P6JobsTests
         Assert.Equal(3, clsTaltavelPopulate.PopulateItemCombo(Logon(), cbo, "P6", False, "", False, True))
     End Sub
 
-    ' J57: a goods note passes its delivered quantity up to the parent order line and status.
+    ' A goods note passes its delivered quantity up to the parent order line and status.
     <Fact> Public Sub GoodsNoteUpdatesParentOrder()
         For Each d In {"P6PO9|PO|AO", "P6GR9|GR|A"}
             Dim a = d.Split("|"c)
@@ -114,7 +114,7 @@ Public Class P6JobsTests
              Company, docNo, item, seq, location, qty, batch)
     End Sub
 
-    ' J35: a despatch whose transactions sum to minus the delivered quantity checks out; a cancelled one must net to nothing.
+    ' A despatch whose transactions sum to minus the delivered quantity checks out; a cancelled one must net to nothing.
     <Fact> Public Sub DespatchTransactionsCheckAgainstDelivered()
         NewItem("P6T35")
         NewDoc("P6DS35", "DS", "A")
@@ -133,7 +133,7 @@ Public Class P6JobsTests
         Assert.True(clsTaltavelLookups.CheckDocumentTransactions(dl, "P6DS35B", "DS", False, rows))
     End Sub
 
-    ' J35/J56: balances that differ from their transactions are reported; the balance procedure recalculates
+    ' Balances that differ from their transactions are reported; the balance procedure recalculates
     ' them (location, batch and item total) so that nothing is unbalanced any more.
     <Fact> Public Sub StockBalanceProcedureMakesBalancesMatchTransactions()
         NewItem("P6SB56")
@@ -151,7 +151,7 @@ Public Class P6JobsTests
         Assert.Equal(11.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE ITEM_ID = 'P6SB56'")))
     End Sub
 
-    ' J56: the batch recalculation makes the missing balance rows and sums each location and batch; the
+    ' The batch recalculation makes the missing balance rows and sums each location and batch; the
     ' total counts free-stock locations only.
     <Fact> Public Sub StockBalancesRecalculatedForAnItem()
         NewItem("P6SBS")
@@ -170,7 +170,7 @@ Public Class P6JobsTests
         Assert.Equal(7.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE ITEM_ID = 'P6SBS'")))
     End Sub
 
-    ' J56: on-order figures from open sales, purchase and works orders; an unknown item or kind gives False.
+    ' On-order figures from open sales, purchase and works orders; an unknown item or kind gives False.
     <Fact> Public Sub OnOrderFiguresFromOpenOrders()
         Dim item = "P6OO56"
         NewItem(item)
@@ -192,7 +192,7 @@ Public Class P6JobsTests
         Assert.False(clsTaltavelSPs.UpdateOnOrderFigs(dl, item, "XX"))
     End Sub
 
-    ' J56: credit limit, open debt and the value of open sales orders (less the order being checked).
+    ' Credit limit, open debt and the value of open sales orders (less the order being checked).
     <Fact> Public Sub CreditBalanceOfAnAccount()
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P6CL'")
         Exec("DELETE FROM SQSDBA.D_DETAILS WHERE LEDGER = 'P6CL'")
@@ -207,7 +207,7 @@ Public Class P6JobsTests
         Assert.Equal(0.0, orders)
     End Sub
 
-    ' J59: the period value of each stock item is its stock in SKU units times the average price; a rerun replaces it.
+    ' The period value of each stock item is its stock in SKU units times the average price; a rerun replaces it.
     ' A stock take on a document sets its items' stock-take date.
     <Fact> Public Sub StockPeriodValueFromBalances()
         Dim dl = Logon()
@@ -231,7 +231,7 @@ Public Class P6JobsTests
         Assert.Equal(2, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.ITEMS WHERE COMPANY = 'P6SV' AND LAST_STOCKTAKE = @p0", New Date(2026, 3, 31))))
     End Sub
 
-    ' J38: a nominal or account is in use only once something refers to it; the ledger's posting nominal wins
+    ' A nominal or account is in use only once something refers to it; the ledger's posting nominal wins
     ' over its other nominals; account data reads one column of the account.
     <Fact> Public Sub NominalAndAccountFacts()
         Dim dl = Logon()
@@ -270,7 +270,7 @@ Public Class P6JobsTests
         Assert.Equal("", clsTaltavelLookups.GetAccountDataFromAccount(dl, "SL", "P6NOACC", "TITLE"))
     End Sub
 
-    ' J40: the posting set-up of a label and of a document, and the posting login from the PX settings.
+    ' The posting set-up of a label and of a document, and the posting login from the PX settings.
     <Fact> Public Sub PostingInformationAndPostUser()
         Dim dl = Logon()
         Exec("DELETE FROM DSDBA.POSTING_DOC_TYPES WHERE DOCUMENT_LABEL = 'P6IN' OR POSTING_DOC_TYPE = 'P6PI'")
@@ -310,7 +310,7 @@ Public Class P6JobsTests
         End Try
     End Sub
 
-    ' J44: UDI access falls back to the GRN entry; headings come from TEXT_FIELDS, unset ones read "Reference n".
+    ' UDI access falls back to the GRN entry; headings come from TEXT_FIELDS, unset ones read "Reference n".
     <Fact> Public Sub FieldHeadingsAndUdiBehaviour()
         Dim dl = Logon()
         Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 96044")
@@ -328,7 +328,7 @@ Public Class P6JobsTests
         Assert.Equal({"Region", "Reference 2"}, clsTaltavelLookups.GetAccountReferenceHeaders(dl, "P6TACC", True))
     End Sub
 
-    ' J45: packaging types by level and code; quotation currency, clauses with their tags filled (or the
+    ' Packaging types by level and code; quotation currency, clauses with their tags filled (or the
     ' placeholder row) and comments without system ones.
     <Fact> Public Sub PackagingAndQuotationLookups()
         Dim dl = Logon()
@@ -359,7 +359,7 @@ Public Class P6JobsTests
         Assert.Equal({"Call back Friday"}, comments.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("COMMENT"))).ToArray())
     End Sub
 
-    ' J40: authorised documents of posting labels dated from the cut-off: invoices and credits, or the stock documents.
+    ' Authorised documents of posting labels dated from the cut-off: invoices and credits, or the stock documents.
     <Fact> Public Sub UnpostedDocumentsByKind()
         Exec("DELETE FROM DSDBA.POSTING_DOC_TYPES WHERE DOCUMENT_LABEL = 'P6UP'")
         Exec("INSERT INTO DSDBA.POSTING_DOC_TYPES (POSTING_DOC_TYPE, DOCUMENT_LABEL) VALUES ('P6PI', 'P6UP')")

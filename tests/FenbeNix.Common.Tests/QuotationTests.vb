@@ -1,7 +1,7 @@
-' P5 quotations: jobs J19-J32, each run as a calling program runs it against the SQL Server stand-in.
+' Quotations: each job run as a calling program runs it against the SQL Server stand-in.
 Imports System.IO
 
-Public Class P5QuotationTests
+Public Class QuotationTests
 
     Private ReadOnly dl As clsDatabaseLogon = Logon()
 
@@ -37,7 +37,7 @@ Public Class P5QuotationTests
     End Function
 
     <Fact>
-    Public Sub J19_QuotationHeader_SaveRetrieveDelete()
+    Public Sub QuotationHeader_SaveRetrieveDelete()
         Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'TQH1'")
         Dim q = NewHeader("TQH1")
         q.Account = "C001"
@@ -59,7 +59,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J20_CreateFromTemplate_TakesNextNumber()
+    Public Sub CreateFromTemplate_TakesNextNumber()
         MakeTemplate(0)
         Dim q As New clsQuotation(False, dl)
         q.ConnectString = dl.ConnectString
@@ -77,7 +77,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J20_UnknownTemplateLabel_Fails1010()
+    Public Sub UnknownTemplateLabel_Fails1010()
         MakeTemplate()
         Dim q As New clsQuotation(False, dl)
         q.SetUpQuotation(False, "NOPE")
@@ -86,7 +86,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J21_TakeNumberOnly_StatusQN()
+    Public Sub TakeNumberOnly_StatusQN()
         MakeTemplate(510)
         Dim q As New clsQuotation(False, dl)
         q.ConnectString = dl.ConnectString
@@ -100,7 +100,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J21_RangeUsedUp_NothingSaved()
+    Public Sub RangeUsedUp_NothingSaved()
         MakeTemplate(999)
         Dim q As New clsQuotation(False, dl)
         q.ConnectString = dl.ConnectString
@@ -118,7 +118,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J22_UpdateHeaderFromItems_SumsLines()
+    Public Sub UpdateHeaderFromItems_SumsLines()
         Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'TQT1'")
         Exec("DELETE FROM PCSDBA.D_QUOTATION_ITEMS WHERE QUOTATION_NO = 'TQT1'")
         Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'TS'")
@@ -139,7 +139,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J23_LoadWithLines_CountsLines()
+    Public Sub LoadWithLines_CountsLines()
         Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'TQL1'")
         Exec("DELETE FROM PCSDBA.D_QUOTATION_ITEMS WHERE QUOTATION_NO = 'TQL1'")
         Exec("DELETE FROM PCSDBA.M_QUOTE_STATUS WHERE STATUS = 'QD'")
@@ -157,7 +157,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J24_Authorise_ReplacesMasksAndMarksAuthorised()
+    Public Sub Authorise_ReplacesMasksAndMarksAuthorised()
         Exec("DELETE FROM PCSDBA.M_QUOTATIONS WHERE QUOTATION_NO = 'TQA1'")
         Exec("DELETE FROM PCSDBA.D_QUOTATION_ITEMS WHERE QUOTATION_NO = 'TQA1'")
         Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'TMASK1'", Company)
@@ -174,7 +174,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J25_QuotationAttachment_SaveRetrieveDelete()
+    Public Sub QuotationAttachment_SaveRetrieveDelete()
         Dim a As New clsQuotationAttachment With {.ConnectString = dl.ConnectString, .QuotationId = 9001, .AttachmentId = 7, .FileNamePath = "/tmp/a.pdf"}
         Dim id = a.Save()
         Assert.True(id > 0, a.ErrorMessage)
@@ -185,7 +185,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J26_QuotationClause_SaveRetrieveDelete()
+    Public Sub QuotationClause_SaveRetrieveDelete()
         Dim c As New clsQuotationClause With {.ConnectString = dl.ConnectString, .QuotationId = 9001, .ClauseId = 3, .ClauseSeq = 1}
         Dim id = c.Save()
         Assert.True(id > 0, c.ErrorMessage)
@@ -196,7 +196,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J27_QuotationComment_SaveAndFindBySeq()
+    Public Sub QuotationComment_SaveAndFindBySeq()
         Exec("DELETE FROM PCSDBA.D_QUOTATION_COMMENTS WHERE QUOTATION_ID = 9002")
         Dim c As New clsQuotationComment With {.ConnectString = dl.ConnectString, .QuotationId = 9002, .CommentSeq = 4, .CommentUser = "tester", .CommentDatetime = Now, .Comment = "Call back"}
         Assert.True(c.Save() > 0, c.ErrorMessage)
@@ -206,14 +206,14 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J27_QuotationComment_NoUser_NotSaved()
+    Public Sub QuotationComment_NoUser_NotSaved()
         Dim c As New clsQuotationComment With {.ConnectString = dl.ConnectString, .QuotationId = 9002, .CommentSeq = 5, .CommentDatetime = Now, .Comment = "x"}
         Assert.Equal(0, c.Save())
         Assert.Contains("CommentUser", c.ErrorMessage)
     End Sub
 
     <Fact>
-    Public Sub J28_QuoteClause_SaveRetrieveDelete()
+    Public Sub QuoteClause_SaveRetrieveDelete()
         Dim c As New clsQuoteClause With {.ConnectString = dl.ConnectString, .ClauseTitle = "Validity", .ClauseText = "30 days", .DisplaySeq = 1, .Status = "A"}
         Dim id = c.Save()
         Assert.True(id > 0, c.ErrorMessage)
@@ -224,7 +224,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J29_QuoteCurrency_SaveRetrieve()
+    Public Sub QuoteCurrency_SaveRetrieve()
         Dim c As New clsQuoteCurrency With {.ConnectString = dl.ConnectString, .Currency = "TUS", .Currrate = 1.25}
         Assert.Equal("TUS", c.Save())
         Dim r As New clsQuoteCurrency With {.ConnectString = dl.ConnectString, .Currency = "TUS"}
@@ -234,7 +234,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J30_QuoteStatus_SaveRetrieveDelete()
+    Public Sub QuoteStatus_SaveRetrieveDelete()
         Dim s As New clsQuoteStatus With {.ConnectString = dl.ConnectString, .Status = "TZ", .Description = "Test", .DisplaySeq = 9}
         Assert.Equal("TZ", s.Save())
         Dim r As New clsQuoteStatus With {.ConnectString = dl.ConnectString, .Status = "TZ"}
@@ -244,7 +244,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J31_QuoteSettings_SaveRetrieve()
+    Public Sub QuoteSettings_SaveRetrieve()
         Dim s As New clsQuoteSettings With {.ConnectString = dl.ConnectString, .Company = "TS1", .ProspectLedger = "SL", .AreaKey = "AR", .HomeArea = "UK",
             .StandardVat = "S", .ZeroVat = "Z", .DefaultValidity = "30", .DefaultTemplate = 12, .QuotationSavePathRoot = "/tmp/q", .AllowSmtp = "N",
             .AttachmentFolder = "/tmp/att", .MinOrderChargeGbp = 25}
@@ -258,7 +258,7 @@ Public Class P5QuotationTests
     End Sub
 
     <Fact>
-    Public Sub J32_RefreshAttachmentsFromFolder()
+    Public Sub RefreshAttachmentsFromFolder()
         Dim root = Path.Combine(Path.GetTempPath(), "fnx-att-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(root, "TGroupA"))
         File.WriteAllText(Path.Combine(root, "TGroupA", "spec.pdf"), "x")

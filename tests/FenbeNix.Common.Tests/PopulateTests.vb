@@ -1,6 +1,6 @@
-' P6: clsTaltavelPopulate fills real controls (under Xvfb) from rows the test makes; clsTaltavelSearches returns
+' clsTaltavelPopulate fills real controls (under Xvfb) from rows the test makes; clsTaltavelSearches returns
 ' what is picked in its dialog.
-Public Class P6PopulateTests
+Public Class PopulateTests
 
     ''' <summary>A control on a (hidden) form, so data binding works as it does in a calling program.</summary>
     Private Shared Function OnForm(Of T As {Control, New})() As T
@@ -34,7 +34,7 @@ Public Class P6PopulateTests
         f.DialogResult = DialogResult.OK
     End Sub
 
-    ' J46: a fixed status list bound to CODE/DESCRIPTION with the placeholder first.
+    ' A fixed status list bound to CODE/DESCRIPTION with the placeholder first.
     <Fact> Public Sub StatusComboHasPlaceholderThenStatuses()
         Dim cbo = OnForm(Of ComboBox)()
         clsTaltavelPopulate.PopulateStatusControl("*", False, Nothing, cbo)
@@ -43,7 +43,7 @@ Public Class P6PopulateTests
         Assert.True(cbo.Items.Count > 1)
     End Sub
 
-    ' J48: a location combo lists the company's locations after '<Select Location>'; forced 'All' is selected by value.
+    ' A location combo lists the company's locations after '<Select Location>'; forced 'All' is selected by value.
     ' Asked for standard batches, the batch combo lists the company's active ones after '<Select Batch>'.
     <Fact> Public Sub LocationComboSelectsAllLocationsWhenForced()
         Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = 'P6CO'")
@@ -108,7 +108,7 @@ Public Class P6PopulateTests
         Assert.Equal({"Active", "Inactive"}, cbo.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToArray())
     End Sub
 
-    ' J61: the account search lists input-allowed accounts of the ledger and returns the one picked; "" when cancelled.
+    ' The account search lists input-allowed accounts of the ledger and returns the one picked; "" when cancelled.
     <Fact> Public Sub AccountSearchReturnsPickedCode()
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P6L'")
         Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE, INPUTALLOWED) VALUES ('P6L', 'ACME', 'Acme Ltd', 'Y'), ('P6L', 'SHUT', 'Closed Ltd', 'N'), ('P6L', 'BETA', 'Beta plc', 'Y')")
@@ -124,7 +124,7 @@ Public Class P6PopulateTests
         Assert.Equal("", clsTaltavelSearches.ShowAccountSearch(Logon(), "P6L"))
     End Sub
 
-    ' J61: the duplicate-item selector shows the given codes in one column and returns the one picked.
+    ' The duplicate-item selector shows the given codes in one column and returns the one picked.
     <Fact> Public Sub DuplicateItemSelectorReturnsPickedItem()
         WhenShown(Of frmSearchListSingle)(Sub(f) PickRow(f, "WIDGET-2"))
         Assert.Equal("WIDGET-2", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1", "WIDGET-2"}, "item"))
@@ -132,7 +132,7 @@ Public Class P6PopulateTests
         Assert.Equal("", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1"}))
     End Sub
 
-    ' J49: departments of the company after '<Select Department>'; a lone department is preselected.
+    ' Departments of the company after '<Select Department>'; a lone department is preselected.
     <Fact> Public Sub DepartmentComboPreselectsALoneDepartment()
         Dim dl = Logon()
         dl.CompanyCode = "P6DP"
@@ -148,7 +148,7 @@ Public Class P6PopulateTests
         Assert.Equal("XXXX", CStr(cbo.SelectedValue))
     End Sub
 
-    ' J50: units of a group after '<Select Units>', by description.
+    ' Units of a group after '<Select Units>', by description.
     <Fact> Public Sub UnitsComboListsTheGroupsUnits()
         Exec("DELETE FROM DSDBA.UNITS_OF_MEASURE WHERE GROUP_CODE = 'P6G'")
         Exec("INSERT INTO DSDBA.UNITS_OF_MEASURE (UOM_CODE, DESCRIPTION, GROUP_CODE) VALUES ('P6EA', 'Each', 'P6G'), ('P6BX', 'Box', 'P6G')")
@@ -158,7 +158,7 @@ Public Class P6PopulateTests
         Assert.Equal("XXXX", CStr(cbo.SelectedValue))
     End Sub
 
-    ' J52: the document list is cleared and filled with the label's documents in the status; the count is returned.
+    ' The document list is cleared and filled with the label's documents in the status; the count is returned.
     ' The comments grid shows a document's (or a requirement's) comments by type, date, user and text.
     <Fact> Public Sub DocumentListShowsMatchingDocuments()
         Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS = 'P6S'")
@@ -195,7 +195,7 @@ Public Class P6PopulateTests
         Assert.Equal({"Fitter's comments|||Fit rear"}, rows())
     End Sub
 
-    ' J53: the account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
+    ' The account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
     ' Its unpaid items show their performance date; one past the chase days is coloured salmon.
     <Fact> Public Sub TurnoverListNetsCreditsAgainstInvoices()
         Dim dl = Logon()
@@ -235,7 +235,7 @@ Public Class P6PopulateTests
         Assert.Equal({Drawing.Color.Salmon, lv.BackColor}, {lv.Items(0).BackColor, lv.Items(1).BackColor})
     End Sub
 
-    ' J54: weekly cells become running balances of stock, demand and supply; the first week below zero is orange.
+    ' Weekly cells become running balances of stock, demand and supply; the first week below zero is orange.
     <Fact> Public Sub AvailabilityGridRunsWeeklyBalances()
         Dim dl = Logon()
         dl.CompanyCode = "P6AV"

@@ -1,8 +1,8 @@
-' P9 (part 3): the search and selection dialogs, the document correctors and the library's user controls
-' (jobs J149-J166), opened as a calling program opens them: created with New, properties set, shown under
+' The search and selection dialogs, the document correctors and the library's user controls,
+' opened as a calling program opens them: created with New, properties set, shown under
 ' Xvfb, controls set as a user would, then what is saved or returned is checked.
 
-Public Class P9FormsTests3
+Public Class SearchAndCorrectorFormTests
 
     ''' <summary>A logon of its own company (P9C), so the lists these dialogs load hold only this file's rows.</summary>
     Private Shared Function P9CLogon() As clsDatabaseLogon
@@ -18,7 +18,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J149_SearchAccounts_ReturnsCodeOrCodeAndDescription_EmptyOnCancel()
+    Public Sub SearchAccounts_ReturnsCodeOrCodeAndDescription_EmptyOnCancel()
         Dim sql As String = "SELECT '100' AS CODE, 'Cash' AS DESCR UNION ALL SELECT '200', 'Bank'"
         For Each incDesc As Boolean In {False, True}
             Using frm As New frmSearchAccounts
@@ -50,7 +50,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J150_SearchAndNext_SelectsFirstThenNextMatchingRow()
+    Public Sub SearchAndNext_SelectsFirstThenNextMatchingRow()
         Using host As New Form, grid As New DataGridView
             grid.AllowUserToAddRows = False
             grid.SelectionMode = DataGridViewSelectionMode.FullRowSelect
@@ -86,7 +86,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J151_SearchItems_ReturnsChosenItem_InactiveOnlyWhenTicked()
+    Public Sub SearchItems_ReturnsChosenItem_InactiveOnlyWhenTicked()
         Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = 'P9C'")
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = 'P9C'")
         For Each it In {({"P9BOLT", "A", "Steel bolt"}), ({"P9BOLTX", "I", "Old bolt"}), ({"P9NUT", "A", "Nut"})}
@@ -114,7 +114,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J152_SearchListDouble_FiltersAndReturnsChosenRow()
+    Public Sub SearchListDouble_FiltersAndReturnsChosenRow()
         Using frm As New frmSearchListDouble
             frm.DatabaseLogon = P9CLogon()
             frm.QueryString = "SELECT 'C1' AS CODE, 'Red paint' AS DESCR UNION ALL SELECT 'C2', 'Blue paint' UNION ALL SELECT 'C3', 'Red brick'"
@@ -149,7 +149,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J153_SearchListTriple_ReturnsIdCodeAndDescription_DatesDayFirst()
+    Public Sub SearchListTriple_ReturnsIdCodeAndDescription_DatesDayFirst()
         Using frm As New frmSearchListTriple
             frm.DatabaseLogon = P9CLogon()
             frm.QueryString = "SELECT 7 AS ID, 'Q7' AS CODE, CAST('2024-03-15' AS datetime) AS DUE UNION ALL SELECT 8, 'Q8', CAST('2024-04-01' AS datetime)"
@@ -181,7 +181,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J154_SelectDocTypeSelections_ListsTicked_ReturnsLabelAndTitle()
+    Public Sub SelectDocTypeSelections_ListsTicked_ReturnsLabelAndTitle()
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = 'P9C'")
         If CInt(Scalar("SELECT COUNT(*) FROM DSDBA.DOC_TYPES WHERE DOCUMENT_TYPE IN ('SO', 'SI')")) < 2 Then
             Exec("DELETE FROM DSDBA.DOC_TYPES WHERE DOCUMENT_TYPE IN ('SO', 'SI')")
@@ -209,7 +209,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J155_SelectDocument_ListsTypeAndStatus_ShowsLines_ReturnsDoubleClickedOrOKedDocument()
+    Public Sub SelectDocument_ListsTypeAndStatus_ShowsLines_ReturnsDoubleClickedOrOKedDocument()
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE COMPANY = 'P9C'")
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = 'P9C'")
         Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS IN ('P9O', 'P9X')")
@@ -260,7 +260,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J156_SelectHierarchicalKLK_ReturnsItemKey_EmptyForFolder_CanxOnCancel()
+    Public Sub SelectHierarchicalKLK_ReturnsItemKey_EmptyForFolder_CanxOnCancel()
         Exec("DELETE FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'P9KL'")
         Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE, FOLDER) VALUES ('P9KL', 'FLD1', 'Fruit', 1)")
         Dim fld As Integer = CInt(Scalar("SELECT ID FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'P9KL' AND KEYLISTKEY = 'FLD1'"))
@@ -302,7 +302,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J157_ReopenOrCloseOrder_TickedClosedLineReopens_OpenLineCloses_HeaderFollows()
+    Public Sub ReopenOrCloseOrder_TickedClosedLineReopens_OpenLineCloses_HeaderFollows()
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P9CPO57', 'P9CSO57')")
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO IN ('P9CPO57', 'P9CSO57')")
         Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, INVOICE_STATUS, DOCUMENT_DATE, CREATED_DATE, CREATOR, PROTOTYPE_NO, DOCUMENT_TITLE, DOCUMENT_CURRENCY) VALUES ('P9C', 'P9CPO57', 'PO', 'P9B', '', @p0, @p0, 'P9USER', 0, 'Order', 'GBP')", New Date(2024, 2, 1))
@@ -343,7 +343,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J158_DocCorrector_SavesCheckedFinanceReference_RefusesUnknownOne()
+    Public Sub DocCorrector_SavesCheckedFinanceReference_RefusesUnknownOne()
         MakeP9CDoc("P9CDC58", "SI", ", ACCOUNTING_DOC_NUM", ", 'INV.100'")
         Exec("DELETE FROM SQSDBA.M_DOCUMENT WHERE COMPANYCODE = 'P9C'")
         Exec("INSERT INTO SQSDBA.M_DOCUMENT (DOCTYPE, DOCNUM, COMPANYCODE) VALUES ('SINV', '1234', 'P9C')")
@@ -373,7 +373,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J159_DocCorrectorRefs_SavesHeaderAndRelatedGoodsDocument()
+    Public Sub DocCorrectorRefs_SavesHeaderAndRelatedGoodsDocument()
         ' The calling program holds its system settings (department and division captions) in the library's globals.
         If clsFenbeNixCommonGlobals.gcSS Is Nothing Then
             clsFenbeNixCommonGlobals.gcSS = New clsSystemSettings
@@ -407,7 +407,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J160_DocCorrectorVAT_SavesNewVatAccountAndAmounts()
+    Public Sub DocCorrectorVAT_SavesNewVatAccountAndAmounts()
         Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'P9V'")
         Exec("INSERT INTO DSDBA.VAT_RATES (TAX_CODE, TAX_RATE, EFFECTIVE_FROM) VALUES ('P9V', 17.5, '2008-01-01'), ('P9V', 20, '2011-01-04')")
         Exec("DELETE FROM SQSDBA.M_LEDGER WHERE LEDGER = 'P9X'")
@@ -447,7 +447,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J160_DocCorrectorVAT_DayFirstDateOnUSMachine_BadSecondRateWritesNothing()
+    Public Sub DocCorrectorVAT_DayFirstDateOnUSMachine_BadSecondRateWritesNothing()
         Exec("DELETE FROM DSDBA.VAT_RATES WHERE TAX_CODE = 'P9V'")
         Exec("INSERT INTO DSDBA.VAT_RATES (TAX_CODE, TAX_RATE, EFFECTIVE_FROM) VALUES ('P9V', 17.5, '2008-01-01'), ('P9V', 20, '2011-01-04')")
         MakeP9CDoc("P9CDV61", "SI", ", VAT_CODE_RATE1, VAT_ACCOUNT_RATE1, VAT_TOTAL_RATE1, VAT_CODE_RATE2, VAT_ACCOUNT_RATE2", ", 'P9V', 'P9VAT20', 20, 'P9W', 'P9VAT20'")
@@ -480,7 +480,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J162_AttachmentTree_DoubleClickChooses_ClearAndSetSelections()
+    Public Sub AttachmentTree_DoubleClickChooses_ClearAndSetSelections()
         Exec("DELETE FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION LIKE 'P9C %'")
         Exec("DELETE FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'P9C Terms'")
         Exec("INSERT INTO PCSDBA.M_ATTACHMENT_GROUPS (DESCRIPTION, STATUS, DISPLAY_SEQ) VALUES ('P9C Terms', 'A', 1)")
@@ -519,7 +519,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J164_DynamicItemEntry_StandardItemSet_WithdrawnItemReported()
+    Public Sub DynamicItemEntry_StandardItemSet_WithdrawnItemReported()
         Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = 'P9C' AND ITEM_ID LIKE 'P9DYN%'")
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = 'P9C' AND ITEM_ID LIKE 'P9DYN%'")
         Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STATUS, SALES_UOM) VALUES ('P9C', 'P9DYN1', 'A', 'EA'), ('P9C', 'P9DYNW', 'W', 'EA')")
@@ -552,7 +552,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J165_Intrastat_UdiHidesDisablesAndEnforces_TermsFromPrototype()
+    Public Sub Intrastat_UdiHidesDisablesAndEnforces_TermsFromPrototype()
         Dim dl As clsDatabaseLogon = P9CLogon()
         If clsFenbeNixCommonGlobals.gcUO Is Nothing Then clsFenbeNixCommonGlobals.gcUO = New clsFenbeNixUserOptions(dl)
         Exec("DELETE FROM DSDBA.DELIVERY_MSGS WHERE MESSAGE = 'P9C Ex Works'")
@@ -591,7 +591,7 @@ Public Class P9FormsTests3
     End Sub
 
     <Fact>
-    Public Sub J166_PostingOptions_ShowsSavedOptions_SavesNew_AdvancedOnlyForMelviza()
+    Public Sub PostingOptions_ShowsSavedOptions_SavesNew_AdvancedOnlyForMelviza()
         Dim dl As clsDatabaseLogon = P9CLogon()
         ' The logon holds the licence details as Connect reads them from the database (none here: not a Melviza licence).
         dl.LicenceDetails = New clsLicenceDetails With {.ConnectString = dl.ConnectString}

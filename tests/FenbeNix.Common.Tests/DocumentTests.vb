@@ -1,7 +1,7 @@
-' P4 documents: jobs J1-J18, each run as a calling program runs it against the SQL Server stand-in, and the
+' Documents: each job run as a calling program runs it against the SQL Server stand-in, and the
 ' rules they rest on (validation codes 1710/1720, a duplicate reference, a missing template).
 
-Public Class P4DocumentTests
+Public Class DocumentTests
 
     Private ReadOnly dl As clsDatabaseLogon = Logon()
 
@@ -69,7 +69,7 @@ Public Class P4DocumentTests
     End Function
 
     <Fact>
-    Public Sub J1_CreateFromTemplate_InsertsNumberedHeader()
+    Public Sub CreateFromTemplate_InsertsNumberedHeader()
         Dim proto = MakeTemplate(0)
         Dim d As New clsDocument(Nothing, "")
         d.DatabaseLogon = dl
@@ -96,7 +96,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J1_MissingTemplate_Fails1010_AndFullRange_SavesNothing()
+    Public Sub MissingTemplate_Fails1010_AndFullRange_SavesNothing()
         MakeTemplate(999)
         MakeDoc("P4D1", "PO", "UO")
         Dim d As New clsDocument(Nothing, "")
@@ -123,7 +123,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J2_ExistsAndDuplicateReference()
+    Public Sub ExistsAndDuplicateReference()
         MakeDoc("P4D2", "PO", "UO", reference:="DUP-1")
         Dim d As New clsDocument(Nothing, "")
         d.DatabaseLogon = dl
@@ -145,7 +145,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J3_LoadDocumentWithLines()
+    Public Sub LoadDocumentWithLines()
         MakeDoc("P4D3", "PO", "UO")
         MakeLine("P4D3", "ITEMA", 0, 2, 10, lineNo:=1)
         MakeLine("P4D3", "ITEMB", 0, 1, 5, lineNo:=2)
@@ -165,7 +165,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J4_HeaderTotalsFromLines_ForcedVATCountsOnce()
+    Public Sub HeaderTotalsFromLines_ForcedVATCountsOnce()
         MakeDoc("P4D4", "PO", "UO")
         MakeLine("P4D4", "ITEMA", 0, 2, 10, lineNo:=1)
         MakeLine("P4D4", "ITEMB", 0, 3, 10, lineNo:=2)
@@ -190,7 +190,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J5_Validate_Codes1710And1720()
+    Public Sub Validate_Codes1710And1720()
         Dim d As New clsDocument(Nothing, "")
         d.DatabaseLogon = dl
         d.DocumentType = "SO"
@@ -211,7 +211,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J6_OrphanDeliveryLineFromParentOrder()
+    Public Sub OrphanDeliveryLineFromParentOrder()
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4DS6'")
         MakeDoc("P4O6", "SO", "AO")
         MakeLine("P4O6", "CDELIVERY", 0, 1, 7.5, lineNo:=1)
@@ -238,7 +238,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J7_AuthoriseAndUnauthorise()
+    Public Sub AuthoriseAndUnauthorise()
         DocType("PO", "PU")
         MakeDoc("P4D7", "PO", "UO")
         MakeLine("P4D7", "ITEMA", 0, 1, 10)
@@ -259,7 +259,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J8_TransferPostsIssueAndReceipt()
+    Public Sub TransferPostsIssueAndReceipt()
         DocType("TF", "ST")
         MakeTemplate()
         MakeDoc("P4TF8", "TF", "UA")
@@ -282,7 +282,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J8_StocktakePostsCountedMinusRecorded()
+    Public Sub StocktakePostsCountedMinusRecorded()
         DocType("ST", "ST")
         MakeTemplate()
         MakeDoc("P4ST8", "ST", "UA")
@@ -301,7 +301,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J8_CustomerReturnPutsStockBack()
+    Public Sub CustomerReturnPutsStockBack()
         DocType("CR", "ST")
         MakeTemplate()
         MakeDoc("P4CR8", "CR", "UA")
@@ -320,7 +320,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J9_CancelDocument()
+    Public Sub CancelDocument()
         MakeDoc("P4D9", "PO", "AO")
         MakeLine("P4D9", "ITEMA", 0, 1, 10)
         Exec("UPDATE DSDBA.DOCUMENTS SET AUTHORISOR = 'boss', AUTHORISED_DATE = @p0, ACCOUNTING_DOC_NUM = 'ACC9', POSTED_DATE = @p0 WHERE DOCUMENT_NO = 'P4D9'", Date.Today)
@@ -335,7 +335,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J10_RemoveZerosThenDelete()
+    Public Sub RemoveZerosThenDelete()
         MakeDoc("P4D10", "PO", "UO")
         MakeLine("P4D10", "ITEMA", 0, 0, 10, lineNo:=1)
         MakeLine("P4D10", "ITEMB", 0, 2, 10, lineNo:=2)
@@ -349,7 +349,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J11_PurchaseOrderFiledInItemBuyersTray()
+    Public Sub PurchaseOrderFiledInItemBuyersTray()
         MakeDoc("P4D11", "PO", "UO")
         MakeLine("P4D11", "P4BUY", 0, 1, 10)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P4BUY'", Company)
@@ -381,7 +381,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J12_CopyDocument_NewNumberWithLines()
+    Public Sub CopyDocument_NewNumberWithLines()
         Dim proto = MakeTemplate(199)
         MakeDoc("P4SRC12", "PO", "AO")
         Exec("UPDATE DSDBA.DOCUMENTS SET PROTOTYPE_NO = @p0 WHERE DOCUMENT_NO = 'P4SRC12'", proto)
@@ -406,7 +406,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J13_LineAttributes()
+    Public Sub LineAttributes()
         Exec("DELETE FROM PCSDBA.D_DOCUMENT_ITEM_ATTRIBUTES WHERE DOCUMENT_NO IN ('P4A13', 'P4B13')")
         Exec("DELETE FROM DSDBA.ATTRIBUTE_ENTRIES WHERE ATTRIBUTE_CODE = 'P4COL'")
         Exec("INSERT INTO DSDBA.ATTRIBUTE_ENTRIES (ATTRIBUTE_CODE, ENTRY_CODE, DESCRIPTION) VALUES ('P4COL', 'RED', 'Red')")
@@ -432,7 +432,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J14_EmbeddedObjects()
+    Public Sub EmbeddedObjects()
         Exec("DELETE FROM DSDBA.DOCUMENT_OBJECTS WHERE DOCUMENT_NO = 'P4D14'")
         Exec("DELETE FROM DSDBA.DOC_ITEM_OBJECTS WHERE DOCUMENT_NO = 'P4D14'")
         Dim bytes As Byte() = {1, 2, 3, 250}
@@ -454,7 +454,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J15_ConsignmentDetails()
+    Public Sub ConsignmentDetails()
         Exec("DELETE FROM PCSDBA.DOCUMENT_CONSIGNMENT_DETAILS WHERE DOCUMENT_NO = 'P4D15'")
         Dim c As New clsConsignmentDetails With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "P4D15",
             .ConsignorLedger = "P4L", .ConsignorAccount = "P4SUP", .ConsignmentNoteNo = "CN1", .ConfirmationDate = #1/2/2024#, .NumberOfPackages = 3}
@@ -467,7 +467,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J16_DocumentHeaderRow()
+    Public Sub DocumentHeaderRow()
         MakeDoc("P4D16", "PO", "UO")
         MakeLine("P4D16", "ITEMA", 0, 1, 1, lineNo:=1)
         MakeLine("P4D16", "ITEMA", 1, 1, 1, lineNo:=2)
@@ -484,7 +484,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J17_DocumentLineRowWithComponents()
+    Public Sub DocumentLineRowWithComponents()
         MakeDoc("P4D17", "SO", "UO")
         MakeLine("P4D17", "KIT", 0, 2, 10)
         Exec("DELETE FROM DSDBA.DOC_ITEM_COMPS WHERE DOCUMENT_NO = 'P4D17'")
@@ -510,7 +510,7 @@ Public Class P4DocumentTests
     End Sub
 
     <Fact>
-    Public Sub J18_SplitAndBatchRows()
+    Public Sub SplitAndBatchRows()
         Exec("DELETE FROM DSDBA.SPLIT_DOC_ITEMS WHERE DOCUMENT_NO = 'P4D18'")
         Exec("DELETE FROM DSDBA.DOC_ITEM_BATCHES WHERE DOCUMENT_NO = 'P4D18'")
         Dim s As New clsXDocumentItemSplit With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "P4D18", .ItemId = "ITEMA",

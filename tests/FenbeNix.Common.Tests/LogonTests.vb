@@ -1,9 +1,9 @@
-' P8 logon, licence and settings: jobs J86-J97 and the rules they rest on (connect error codes, the
+' Logon, licence and settings: each job and the rules they rest on (connect error codes, the
 ' "Standalone" user gate, minimum versions), each run as a calling program runs it against the SQL
 ' Server stand-in. The licence checks stay in force: no test makes or passes a key.
 Imports System.Linq
 
-Public Class P8LogonTests
+Public Class LogonTests
 
     Private Const TestUser As String = "T8USER"
     Private Const TestGroup As String = "TG8"
@@ -54,7 +54,7 @@ Public Class P8LogonTests
     End Function
 
     <Fact>
-    Public Sub J86_Connect_ShowsLogonForm_ThenCompanyPicker()
+    Public Sub Connect_ShowsLogonForm_ThenCompanyPicker()
         MakeUserAndCompanies()
         WithDbVersion(2200, 500, "Standalone",
             Sub()
@@ -161,14 +161,14 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J87_TaltavelLicence_RefusesUnknownLicence()
+    Public Sub TaltavelLicence_RefusesUnknownLicence()
         Dim lic As New clsTaltavelLicence("Taltavel", "P8 Tests")
         Assert.NotEqual(1, lic.CheckTaltavelLicence("P8 Licensee", "NOT-A-LICENCE", False, True))
         Assert.NotEqual(1, lic.CheckTaltavelLicence("P8 Licensee", "", False, True))
     End Sub
 
     <Fact>
-    Public Sub J88_LicenceDetails_SaveAndRetrieve()
+    Public Sub LicenceDetails_SaveAndRetrieve()
         Dim old As DataTable = Table("SELECT COMPANY_NAME, LICENCE_NO FROM DSDBA.LICENCE_DETAILS")
         Try
             Exec("DELETE FROM DSDBA.LICENCE_DETAILS")
@@ -187,7 +187,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J89_CompanyWorkflow_UnknownLicenseeGetsOnlyUnpaidStopBypass()
+    Public Sub CompanyWorkflow_UnknownLicenseeGetsOnlyUnpaidStopBypass()
         Dim dl As clsDatabaseLogon = Logon()
         dl.LicenceDetails = New clsLicenceDetails With {.CompanyName = "P8 Unknown Licensee"}
         Dim cwf As New clsCompanyWorkflow(dl)
@@ -199,7 +199,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J90_LicenceForm_RefusesTypedKey()
+    Public Sub LicenceForm_RefusesTypedKey()
         Dim dl As clsDatabaseLogon = Logon()
         Dim key As String = "Software\FenbeNixP8Tests\Licence"
         dl.RegistryKeys = {"", key, "", ""}
@@ -223,7 +223,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J91_LogonCredentials_ReturnsTypedEmailAndPassword()
+    Public Sub LogonCredentials_ReturnsTypedEmailAndPassword()
         Using frm As New frmLogonCredentials
             frm.LogonProgram = TestProgram
             frm.FormComment = "Cloud logon"
@@ -242,7 +242,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J92_SystemSettings_SaveAndRetrieve_IncludingUdoApplication()
+    Public Sub SystemSettings_SaveAndRetrieve_IncludingUdoApplication()
         Exec("DELETE FROM DSDBA.SYSTEM_SETTINGS WHERE COMPANY = 'T8S'")
         Dim ss As New clsSystemSettings With {.ConnectString = ConnectString(), .Company = "T8S"}
         ss.SetDefaults()
@@ -256,7 +256,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J93_PXSystemSettings_SaveAndRetrieve()
+    Public Sub PXSystemSettings_SaveAndRetrieve()
         Dim dl As clsDatabaseLogon = Logon()
         dl.CompanyCode = "T8S"
         Exec("DELETE FROM PCSDBA.SYSTEM_SETTINGS WHERE COMPANY = 'T8S'")
@@ -270,7 +270,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J94_PXUserGroupSettings_SaveForNamedGroup()
+    Public Sub PXUserGroupSettings_SaveForNamedGroup()
         Dim dl As clsDatabaseLogon = Logon()
         dl.UserGroup = ""
         Exec("DELETE FROM PCSDBA.USERGROUP_SETTINGS WHERE COMPANY = @p0 AND USERGROUP = @p1", Company, TestGroup)
@@ -284,7 +284,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J95_PXWorkflowSettings_SaveAndRetrieve()
+    Public Sub PXWorkflowSettings_SaveAndRetrieve()
         Dim dl As clsDatabaseLogon = Logon()
         dl.CompanyCode = "T8S"
         Exec("DELETE FROM PCSDBA.WORKFLOW_SETTINGS WHERE COMPANY = 'T8S'")
@@ -298,7 +298,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J96_UserOptions_SavedValuesComeBack()
+    Public Sub UserOptions_SavedValuesComeBack()
         Dim dl As clsDatabaseLogon = Logon()
         dl.LogonProgram = TestProgram
         dl.LicenceDetails = New clsLicenceDetails With {.CompanyName = "P8 Unknown Licensee"}
@@ -316,7 +316,7 @@ Public Class P8LogonTests
     End Sub
 
     <Fact>
-    Public Sub J97_PrepareErrorMessage_Header()
+    Public Sub PrepareErrorMessage_Header()
         Dim dl As clsDatabaseLogon = Logon()
         dl.UserName = "P8USER"
         clsFenbeNixCommonGlobals.PrepareErrorMessage(dl)

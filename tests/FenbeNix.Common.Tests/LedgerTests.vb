@@ -1,6 +1,6 @@
-' P7: ledger posting jobs (Dream through DrmExt.dll, MELRETIX through its .NET API) and the ledger
+' Ledger posting jobs (Dream through DrmExt.dll, MELRETIX through its .NET API) and the ledger
 ' lookups, pick lists and masters, each from its own entry on rows the test makes.
-Public Class P7LedgerTests
+Public Class LedgerTests
 
     Private Shared Function OnForm(Of T As {Control, New})() As T
         Dim c As New T
@@ -11,9 +11,9 @@ Public Class P7LedgerTests
     End Function
 
 
-    ' J62/J63: DrmExt.dll is not installed here, so a connect reaches the DLL call and answers 0; an
+    ' DrmExt.dll is not installed here, so a connect reaches the DLL call and answers 0; an
     ' unknown version answers -1 without a wrapper; orders exist from 3.4 on only.
-    <Fact> Public Sub J62_J63_DllConnectionByVersion()
+    <Fact> Public Sub DllConnectionByVersion()
         Dim cx As New clsDreamExternalConnection With {.DreamServerName = "127.0.0.1", .DreamDatabaseName = "P7", .DreamUserName = "u", .DreamPassword = "p", .DreamCompany = Company}
         cx.DreamVersion = 306
         Assert.Equal(0, cx.ConnectExternal())
@@ -34,8 +34,8 @@ Public Class P7LedgerTests
         Next
     End Sub
 
-    ' J63: the items to allocate are counted from the query's rows; a bad query throws.
-    <Fact> Public Sub J63_CountItemsToAllocate()
+    ' The items to allocate are counted from the query's rows; a bad query throws.
+    <Fact> Public Sub CountItemsToAllocate()
         Exec("DELETE FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7'")
         Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, NOMINAL, ACCOUNT, VALUE, DETAILSTATUS) VALUES ('P7', '4000', 'A1', 10, 'O'), ('P7', '4000', 'A1', -10, 'O'), ('P7', '4000', 'A2', 5, 'P')")
         Dim cx As New clsDreamExternalConnection
@@ -45,8 +45,8 @@ Public Class P7LedgerTests
         Assert.Equal(0.0, cx.CheckAllocationByQueryBalance(ConnectString(), "SELECT SUM(VALUE) FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P7' AND ACCOUNT = 'A1'"))
     End Sub
 
-    ' J65: a document not yet posted to the ledger only takes the new due date; True on that save.
-    <Fact> Public Sub J65_ChangeDueDateOfUnpostedDocument()
+    ' A document not yet posted to the ledger only takes the new due date; True on that save.
+    <Fact> Public Sub ChangeDueDateOfUnpostedDocument()
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)
         Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, DOCUMENT_TITLE, GOODS_OR_SERVICE, COMMITMENTS, STATUS, DOCUMENT_DATE, CREATED_DATE, DUE_DATE) VALUES (@p0, 'P7SI1', 'SI', 'Sales invoice', 'G', 'N', 'A', '2026-01-01', '2026-01-01', '2026-01-31')", Company)
         Dim ok As Boolean
@@ -55,8 +55,8 @@ Public Class P7LedgerTests
         Assert.Equal(New Date(2026, 3, 31), CDate(Scalar("SELECT DUE_DATE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7SI1'", Company)))
     End Sub
 
-    ' J64: without the ledger program folder a trading document is not posted and says why.
-    <Fact> Public Sub J64_PostWithoutLedgerProgram()
+    ' Without the ledger program folder a trading document is not posted and says why.
+    <Fact> Public Sub PostWithoutLedgerProgram()
         Dim poster As New clsDreamExtDLLPosting(Logon(306), True, IO.Path.GetTempFileName())
         Dim ok As Boolean = True
         Dim newDoc As String = ""
@@ -81,9 +81,9 @@ Public Class P7LedgerTests
         End Try
     End Sub
 
-    ' J64/J67: with the ledger 3.6 program folder found, a posting goes on into that folder to the
+    ' With the ledger 3.6 program folder found, a posting goes on into that folder to the
     ' DLL connect, which stops it here.
-    <Fact> Public Sub J64_PostReachesLedgerDll()
+    <Fact> Public Sub PostReachesLedgerDll()
         InLedgerFolder(
             Sub()
                 Assert.Equal("C:\Program Files\Unit4\Dream3.6", clsDreamExtDLLPosting.GetDreamPath(True))
@@ -98,8 +98,8 @@ Public Class P7LedgerTests
             End Sub)
     End Sub
 
-    ' J66: a batch allocation needs the ledger program folder, then the DLL connect, which stops it here.
-    <Fact> Public Sub J66_AllocationByQueryStopsAtLedgerDll()
+    ' A batch allocation needs the ledger program folder, then the DLL connect, which stops it here.
+    <Fact> Public Sub AllocationByQueryStopsAtLedgerDll()
         Dim ok As Boolean = True
         Assert.Equal("Allocation failed - could not find Dream program folder!", clsDreamExtDLLPosting.CreateAllocationByQuery(ok, Logon(306), "SL", "P7CUST"))
         Assert.False(ok)
@@ -107,7 +107,7 @@ Public Class P7LedgerTests
         Assert.False(ok)
     End Sub
 
-    ' J64/J69 rule: a document's surcharges come in the order added, with sign, accounts and the master's name.
+    ' A document's surcharges come in the order added, with sign, accounts and the master's name.
     <Fact> Public Sub SurchargesOfADocument()
         Exec("DELETE FROM PCSDBA.D_DOCUMENT_SURCHARGES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7SI'", Company)
         Exec("DELETE FROM PCSDBA.M_SURCHARGES WHERE COMPANY = @p0 AND SURCHARGE_CODE = 'P7FUEL'", Company)
@@ -126,8 +126,8 @@ Public Class P7LedgerTests
         Assert.Equal(0, clsSurchargeItemInformation.GetSurchargesForDocument(Logon(306), "P7SIXX").Count)
     End Sub
 
-    ' J67: no ledger program on this machine; versions read from the install folder names.
-    <Fact> Public Sub J67_LedgerInstallationAndVersion()
+    ' No ledger program on this machine; versions read from the install folder names.
+    <Fact> Public Sub LedgerInstallationAndVersion()
         Assert.Equal("", clsDreamExtDLLPosting.GetDreamPath(True))
         Assert.False(clsDreamExtDLLPosting.CanUserPostToDream(306, True, True, "Trader", "Trader 3", True))
         Assert.Equal("3.6", clsDreamExtDLLPosting.GetDreamVersionStringFromPath("C:\Program Files\Unit4\Dream 3.6"))
@@ -136,8 +136,8 @@ Public Class P7LedgerTests
         Assert.Equal("3.0", clsDreamExtDLLPosting.GetDreamVersionStringFromNumber("300"))
     End Sub
 
-    ' J68: the posted document's period is open exactly when its SQSACCESS is 0; admin groups always pass.
-    <Fact> Public Sub J68_PeriodSecurity()
+    ' The posted document's period is open exactly when its SQSACCESS is 0; admin groups always pass.
+    <Fact> Public Sub PeriodSecurity()
         Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('P7Y1', 'P7Y2')")
         Exec("DELETE FROM SQSDBA.M_DOCUMENT WHERE DOCTYPE = 'P7J'")
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PS1', 'P7PS2')", Company)
@@ -153,8 +153,8 @@ Public Class P7LedgerTests
         Assert.True(clsDreamExtDLLPosting.PeriodSecurityIsZero(dl, "P7PS2"))
     End Sub
 
-    ' J73: one row per journal line with its user-field values; DafDataPresent finds a line's user field.
-    <Fact> Public Sub J73_JournalLinesAndUserFields()
+    ' One row per journal line with its user-field values; DafDataPresent finds a line's user field.
+    <Fact> Public Sub JournalLinesAndUserFields()
         Exec("DELETE FROM SQSDBA.D_DETAIL_USERFIELDS WHERE DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7JN')")
         Exec("DELETE FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7JN'")
         Exec("INSERT INTO SQSDBA.D_DETAILS (COMPANYCODE, DOCTYPE, DOCNUM, NOMINAL, ACCOUNT, VALUE, DESCRIPTION) VALUES (@p0, 'P7JN', 5, '4000', '', 100, 'Sales'), (@p0, 'P7JN', 5, '2200', '', -100, 'Control')", Company)
@@ -167,8 +167,8 @@ Public Class P7LedgerTests
         Assert.False(clsMELRETIXLookups.DafDataPresent(dl, id, 72))
     End Sub
 
-    ' J74: the ledger version, the user's group and levels, and the single company of the group with its currency.
-    <Fact> Public Sub J74_LedgerLogonFacts()
+    ' The ledger version, the user's group and levels, and the single company of the group with its currency.
+    <Fact> Public Sub LedgerLogonFacts()
         Exec("DELETE FROM SQSDBA.M_PARAMNUMS WHERE PARAMKEY = 0")
         Exec("INSERT INTO SQSDBA.M_PARAMNUMS (PARAMKEY, PARAMVALUE) VALUES (0, 306)")
         Exec("DELETE FROM SQSDBA.M_USER WHERE USERNID = 'P7USER'")
@@ -193,8 +193,8 @@ Public Class P7LedgerTests
         Assert.Equal("Seven Euro", dd.HomeCurrencyTitle)
     End Sub
 
-    ' J75: the one open default trantype (POPSOP 0 from 3.2), the doc type's reversal type.
-    <Fact> Public Sub J75_TranTypesAndReversal()
+    ' The one open default trantype (POPSOP 0 from 3.2), the doc type's reversal type.
+    <Fact> Public Sub TranTypesAndReversal()
         Exec("DELETE FROM SQSDBA.M_TRANTYPE WHERE TRANTYPETYPE = 'D'")
         Exec("INSERT INTO SQSDBA.M_TRANTYPE (TRANTYPE, TRANTYPETYPE, USAGE, SQSACCESS, POPSOP, TITLE) VALUES ('P7STD', 'D', 'N', 0, 0, 'Standard'), ('P7POP', 'D', 'N', 0, 1, 'Orders')")
         Exec("DELETE FROM SQSDBA.M_DOCTYPE WHERE DOCTYPE IN ('P7SI', 'P7SC')")
@@ -204,8 +204,8 @@ Public Class P7LedgerTests
         Assert.Equal("P7SC", clsDreamLookups.GetDocTypeReversal(dl, "P7SI"))
     End Sub
 
-    ' J76: a period's range runs from the day after this company's previous period end to its own end.
-    <Fact> Public Sub J76_PeriodRangeOfThisCompany()
+    ' A period's range runs from the day after this company's previous period end to its own end.
+    <Fact> Public Sub PeriodRangeOfThisCompany()
         Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE = 'P7PR'")
         Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7PR', '01', '2031-01-31', @p0, 0), ('P7PR', '02', '2031-02-28', @p0, 0), ('P7PR', '01', '2031-02-14', 'P7X', 0)", Company)
         Dim r = clsDreamLookups.GetDreamPeriodRange(Logon(306), "P7PR", "02")
@@ -213,8 +213,8 @@ Public Class P7LedgerTests
         Assert.Equal(New Date(2031, 2, 28), r.dtEndDate)
     End Sub
 
-    ' J77/J74: ledger facts and the currency master's title.
-    <Fact> Public Sub J77_NominalAndCurrencyFacts()
+    ' Ledger facts and the currency master's title.
+    <Fact> Public Sub NominalAndCurrencyFacts()
         Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P7N1'")
         Exec("INSERT INTO SQSDBA.M_NOMINAL (NOMINAL, COMPANYCODE, INPUTALLOWED, TITLE) VALUES ('P7N1', @p0, 'Y', 'P7 sales')", Company)
         Exec("DELETE FROM SQSDBA.M_CURRENCY WHERE CURRENCY = 'P7C'")
@@ -227,9 +227,9 @@ Public Class P7LedgerTests
         Assert.Equal("", clsDreamLookups.GetCurrencyTitle(dl, "P7Z"))
     End Sub
 
-    ' J76: a ledger year runs from the day after the previous year's end; this period is the first
+    ' A ledger year runs from the day after the previous year's end; this period is the first
     ' that ends today or later.
-    <Fact> Public Sub J76_YearRangeAndThisPeriod()
+    <Fact> Public Sub YearRangeAndThisPeriod()
         Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('P7YA', 'P7YB', 'P7YT')")
         Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7YA', NULL, '2098-12-31', @p0, 0), ('P7YB', NULL, '2099-12-31', @p0, 0), ('P7YT', '01', @p1, @p0, 0), ('P7YT', '02', @p2, @p0, 0)", Company, Today.AddDays(-1), Today)
         Dim dl = Logon(306)
@@ -241,9 +241,9 @@ Public Class P7LedgerTests
         Assert.Equal(Today, p.dtEndDate)
     End Sub
 
-    ' J77: the next free account code after the highest of its three-letter stem; an account's access
+    ' The next free account code after the highest of its three-letter stem; an account's access
     ' level (-2 unknown or not input-allowed, -1 found so when any is asked); a nominal's ledger; a balance; a posted ledger document.
-    <Fact> Public Sub J77_AccountFactsAndNextCode()
+    <Fact> Public Sub AccountFactsAndNextCode()
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P7AL'")
         Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, INPUTALLOWED, SQSACCESS) VALUES ('P7AL', 'SEV001', 'Y', 3), ('P7AL', 'SEV007', 'N', 0)")
         Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P7N3'")
@@ -265,9 +265,9 @@ Public Class P7LedgerTests
         Assert.False(clsDreamLookups.FinanceDocumentExists(dl, "P7FD", 13))
     End Sub
 
-    ' J78: an open, input-allowed automatic VAT account can be posted to; a closed one moves to the
+    ' An open, input-allowed automatic VAT account can be posted to; a closed one moves to the
     ' next open one ("ACCOUNT:START"); a date finds the open VAT account covering it.
-    <Fact> Public Sub J78_VatPeriods()
+    <Fact> Public Sub VatPeriods()
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P7VL'")
         Exec("DELETE FROM SQSDBA.M_TAXACCOUNT WHERE LEDGER = 'P7VL'")
         Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, INPUTALLOWED) VALUES ('P7VL', 'Q1', 'Y'), ('P7VL', 'Q2', 'Y'), ('P7VL', 'Q3', 'Y')")
@@ -283,9 +283,9 @@ Public Class P7LedgerTests
         Assert.Equal("NoFuturePeriods", clsDreamLookups.GetVATPeriodForDate(dl, "P7VL", New Date(2026, 8, 1), True))
     End Sub
 
-    ' J79: open items of the default trantype aged against a date; the paylist's accounts once each
+    ' Open items of the default trantype aged against a date; the paylist's accounts once each
     ' with the factor's email; the paylist's lines as a remittance (values sign-flipped).
-    <Fact> Public Sub J79_AgedCreditorsPaylistAndRemittance()
+    <Fact> Public Sub AgedCreditorsPaylistAndRemittance()
         Exec("DELETE FROM SQSDBA.D_DETAILS WHERE LEDGER = 'P7CR'")
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P7CR'")
         Exec("DELETE FROM SQSDBA.M_NAMEACCOUNT WHERE LEDGER = 'P7CR'")
@@ -315,8 +315,8 @@ Public Class P7LedgerTests
         Assert.Null(clsDreamLookups.GetRemittanceDetails(dl, "P7NOPAY", True, 0))
     End Sub
 
-    ' J80: the keys of the chosen key list only; the index list with its <None> row.
-    <Fact> Public Sub J80_KeyListKeysAndIndexList()
+    ' The keys of the chosen key list only; the index list with its <None> row.
+    <Fact> Public Sub KeyListKeysAndIndexList()
         Exec("DELETE FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST IN ('P7KL', 'P7KX')")
         Exec("INSERT INTO SQSDBA.D_KEYLISTKEY (KEYLIST, KEYLISTKEY, TITLE) VALUES ('P7KL', 'B', 'Bee'), ('P7KL', 'A', 'Ay'), ('P7KX', 'C', 'Sea')")
         Dim cbo = OnForm(Of ComboBox)()
@@ -332,8 +332,8 @@ Public Class P7LedgerTests
         Assert.Contains("P7IDX", cboIdx.Items.Cast(Of Object).Select(Function(o) CStr(o)))
     End Sub
 
-    ' J81: a new name and address record takes the defaults for what is left blank.
-    <Fact> Public Sub J81_NameAndAddressRecord()
+    ' A new name and address record takes the defaults for what is left blank.
+    <Fact> Public Sub NameAndAddressRecord()
         Exec("DELETE FROM SQSDBA.M_NAMEACCOUNT WHERE LEDGER = 'P7L' AND ACCOUNT = 'P7A'")
         Dim na As New clsDreamNameAccount With {.DatabaseLogon = Logon(306), .Ledger = "P7L", .Account = "P7A", .Addressname = "Seven Ltd", .Address1 = "1 High St", .Posttown = "LEEDS"}
         Assert.True(na.Save(), na.ErrorMessage)
@@ -346,8 +346,8 @@ Public Class P7LedgerTests
         Assert.Equal(3, back.Sqsaccess)
     End Sub
 
-    ' J82: a paylist header is read with its title, amount and currency.
-    <Fact> Public Sub J82_PaylistHeader()
+    ' A paylist header is read with its title, amount and currency.
+    <Fact> Public Sub PaylistHeader()
         Exec("DELETE FROM SQSDBA.M_PAYLIST WHERE PAYLIST = 'P7PL'")
         Exec("INSERT INTO SQSDBA.M_PAYLIST (PAYLIST, TITLE, COMPANYCODE, DUEDATE, AMOUNT, CURRENCY, STATUS) VALUES ('P7PL', 'March run', @p0, '2026-03-31', 1234.5, 'GBP', 'O')", Company)
         Dim pl As New clsDreamPaylist With {.ConnectString = ConnectString(), .Paylist = "P7PL"}
@@ -359,8 +359,8 @@ Public Class P7LedgerTests
         Assert.False(New clsDreamPaylist With {.ConnectString = ConnectString(), .Paylist = "P7NONE"}.Retrieve())
     End Sub
 
-    ' J83: both currency masters save (returning the code), read back and delete one row.
-    <Fact> Public Sub J83_CurrencyMasters()
+    ' Both currency masters save (returning the code), read back and delete one row.
+    <Fact> Public Sub CurrencyMasters()
         Exec("DELETE FROM dbo.M_CURRENCY WHERE CURRENCY = 'P7D'")
         Exec("DELETE FROM SQSDBA.M_CURRENCY WHERE CURRENCY = 'P7D'")
         Dim m As New clsMELRETIXCurrency With {.ConnectString = ConnectString(), .Currency = "P7D", .Title = "Seven Dollars", .Symbol = "$", .Displaydecimals = 2, .Ratedecimals = 6}
@@ -377,8 +377,8 @@ Public Class P7LedgerTests
         Assert.Equal(1, sb.Delete())
     End Sub
 
-    ' J84/J85: a new employee gets its identity; the lists show employees and production users.
-    <Fact> Public Sub J84_J85_EmployeesAndProductionUsers()
+    ' A new employee gets its identity; the lists show employees and production users.
+    <Fact> Public Sub EmployeesAndProductionUsers()
         Exec("DELETE FROM SSDBA.M_EMPLOYEE WHERE SURNAME = 'Sevenson'")
         Dim e As New clsMelviZaEmployee With {.ConnectString = ConnectString(), .EmployeeId = 0, .FirstName = "Sam", .Surname = "Sevenson", .Status = "A"}
         Dim id = e.Save()
@@ -427,10 +427,10 @@ Public Class P7LedgerTests
         Return dt
     End Function
 
-    ' J69: a purchase invoice in euros and a stock transfer go to the ledger as new documents of the
+    ' A purchase invoice in euros and a stock transfer go to the ledger as new documents of the
     ' given types and are marked posted; the invoice's home, nominal and account net values are first
     ' set to its items' rounded home total (home-currency nominal and account).
-    <Fact> Public Sub J69_PostTradingAndStockDocuments()
+    <Fact> Public Sub PostTradingAndStockDocuments()
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PI000001', 'P7ST000001')", Company)
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P7PI000001', 'P7ST000001')")
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PI'", Company)
@@ -478,10 +478,10 @@ Public Class P7LedgerTests
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
     End Sub
 
-    ' J72/J70/J73/J77: a journal is posted with its lines (reversed when asked) and their VAT and description
+    ' A journal is posted with its lines (reversed when asked) and their VAT and description
     ' user fields, numbered by the ledger and found by the ledger lookups; amended, its VAT user field changes
     ' in place and a new line is added; then deleted.
-    <Fact> Public Sub J72_J70_PostAndDeleteJournal()
+    <Fact> Public Sub PostAndDeleteJournal()
         Exec("DELETE FROM SQSDBA.M_USERFIELDS WHERE TITLE IN ('DAF_VAT Amount', 'DAF_Description')")
         Exec("INSERT INTO SQSDBA.M_USERFIELDS (ID, TITLE) VALUES (71, 'DAF_VAT Amount'), (72, 'DAF_Description')")
         Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE = '2026' AND COMPANYCODE = @p0", Company)
@@ -526,8 +526,8 @@ Public Class P7LedgerTests
         Assert.False(poster.DeleteDocument("P7JNL", 999999))
     End Sub
 
-    ' J71: an existing ledger account takes the given address; an unknown account is left alone.
-    <Fact> Public Sub J71_UpdateLedgerAccountAddress()
+    ' An existing ledger account takes the given address; an unknown account is left alone.
+    <Fact> Public Sub UpdateLedgerAccountAddress()
         Dim api = Ledger()
         Dim acc = api.NewDataItem(MELRETIXNetObjects.DataTypes.ACCOUNT)
         acc.SetValue("LEDGER", "SL")

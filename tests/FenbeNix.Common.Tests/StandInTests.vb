@@ -1,5 +1,5 @@
 ' The SQL Server stand-in as the library reaches it: through SqlClient under Mono and the library's own classes.
-Public Class P3StandInTests
+Public Class StandInTests
 
     <Fact>
     Public Sub ConnectionOpensWithTheLogonsConnectString()

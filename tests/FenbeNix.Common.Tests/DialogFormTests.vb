@@ -1,8 +1,8 @@
-' P9: the library's dialogs and user controls, opened as a calling program opens them (jobs J126-J166):
+' The library's dialogs and user controls, opened as a calling program opens them:
 ' created with New, properties set, shown under Xvfb, controls set as a user would, then what is saved
 ' or returned is checked.
 
-Public Class P9FormsTests
+Public Class DialogFormTests
 
     Private Shared Function P9Logon() As clsDatabaseLogon
         Dim dl As clsDatabaseLogon = Logon()
@@ -16,7 +16,7 @@ Public Class P9FormsTests
     End Function
 
     <Fact>
-    Public Sub J134_MessagePreview_ShowsSubjectAndBodyReadOnly()
+    Public Sub MessagePreview_ShowsSubjectAndBodyReadOnly()
         Using frm As New frmMessagePreview
             frm.Subject = "P9 subject"
             frm.Body = "P9 body"
@@ -29,7 +29,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J131_ChooseOption_ReturnsPickedChoiceAfterOk_EmptyOnCancel()
+    Public Sub ChooseOption_ReturnsPickedChoiceAfterOk_EmptyOnCancel()
         Using frm As New frmChooseOption
             frm.DatabaseLogon = P9Logon()
             frm.Choices = {"Invoice", "Credit"}
@@ -54,7 +54,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J132_SelectDate_ReturnsPickedDate()
+    Public Sub SelectDate_ReturnsPickedDate()
         Using dlg As New dlgSelectDate
             ShowDialogWith(dlg,
                 Sub(f)
@@ -66,7 +66,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J139_PaymentTerms_ListsOwnCompany_SavesEditedAndNewTermWithCompanyAndStatusA()
+    Public Sub PaymentTerms_ListsOwnCompany_SavesEditedAndNewTermWithCompanyAndStatusA()
         Exec("DELETE FROM DSDBA.PAYMENT_TERMS WHERE PAYMENT_TERM_CODE LIKE 'P9%'")
         Exec("INSERT INTO DSDBA.PAYMENT_TERMS (COMPANY, PAYMENT_TERM_CODE, PAYMENT_TERM, STATUS) VALUES ('T1', 'P930', 'P9 30 days', 'A')")
         Exec("INSERT INTO DSDBA.PAYMENT_TERMS (COMPANY, PAYMENT_TERM_CODE, PAYMENT_TERM, STATUS) VALUES ('ZZ', 'P9ZZ', 'P9 other company', 'A')")
@@ -94,7 +94,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J138_CurrentUsers_ListsApplicationLogons()
+    Public Sub CurrentUsers_ListsApplicationLogons()
         Exec("DELETE FROM DSDBA.CURRENT_USERS WHERE USERID LIKE 'P9%'")
         Exec("INSERT INTO DSDBA.CURRENT_USERS (USERID, LOGON_APPLICATION, LOGON_TIME, COMPUTER, LOGON_VERSION) VALUES ('P9ANNE', 'Taltavel Extra', @p0, 'PC9', '9.1')", New Date(2024, 5, 1, 9, 30, 0))
         Using frm As New frmCurrentUsers
@@ -110,7 +110,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J142_MessageMasters_AddedMessageSavedAndListed()
+    Public Sub MessageMasters_AddedMessageSavedAndListed()
         Exec("DELETE FROM PCSDBA.M_MESSAGE_MASTERS WHERE MESSAGE_NAME LIKE 'P9%'")
         If CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.M_LANGUAGES WHERE LANGUAGE_CODE = 'en'")) = 0 Then
             Exec("INSERT INTO PCSDBA.M_LANGUAGES (LANGUAGE_CODE, LANGUAGAE_NAME, ACTIVE) VALUES ('en', 'English', 1)")
@@ -144,7 +144,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J140_Periods_ListsYearsAndSavesEditedPeriod()
+    Public Sub Periods_ListsYearsAndSavesEditedPeriod()
         Exec("DELETE FROM DSDBA.PERIOD WHERE COMPANY = 'T1' AND YEARCODE IN ('2091', '2092')")
         Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY, ACCESS_LEVEL) VALUES ('2091', '01', 'Jan 2091', @p0, 'A01', 'T1', 0)", New Date(2091, 1, 31))
         Exec("INSERT INTO DSDBA.PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, MNEMONIC, COMPANY, ACCESS_LEVEL) VALUES ('2091', '02', 'Feb 2091', @p0, 'A02', 'T1', 0)", New Date(2091, 2, 28))
@@ -166,7 +166,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J161_ItemComments_ReturnsEditsAfterOk_CancelledMarkerOtherwise()
+    Public Sub ItemComments_ReturnsEditsAfterOk_CancelledMarkerOtherwise()
         Using frm As New frmItemComments
             frm.DatabaseLogon = P9Logon()
             frm.Comments = "old"
@@ -208,7 +208,7 @@ Public Class P9FormsTests
     End Sub
 
     <Fact>
-    Public Sub J163_BasketSummary_VatAndGrossShownAgainAfterGoodsOnly()
+    Public Sub BasketSummary_VatAndGrossShownAgainAfterGoodsOnly()
         Using host As New Form, uc As New ucBasketSummaryWithVAT
             host.Controls.Add(uc)
             ShowDialogWith(host,
@@ -228,7 +228,7 @@ Public Class P9FormsTests
 
     ''' <summary>ucComments on a form: references, dates and comments of a document row under UDI rules.</summary>
     <Fact>
-    Public Sub J159_Comments_LoadsDocumentRow_EnforcesMandatoryReferenceAndDates()
+    Public Sub Comments_LoadsDocumentRow_EnforcesMandatoryReferenceAndDates()
         Dim dl As clsDatabaseLogon = P9Logon()
         Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 9901")
         Exec("INSERT INTO DSDBA.UDI (PROTOTYPE_NO, INPUT_METHOD, FIELD_NAME, ACCESS_ALLOWED) VALUES (9901, 'STD', 'REFERENCE_2', 'M')")

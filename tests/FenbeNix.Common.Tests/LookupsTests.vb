@@ -1,5 +1,5 @@
-' P6: clsTaltavelLookups, clsTaltavelSPs and clsTaltavelUpdates against the SQL Server stand-in, on rows each test makes.
-Public Class P6LookupsTests
+' clsTaltavelLookups, clsTaltavelSPs and clsTaltavelUpdates against the SQL Server stand-in, on rows each test makes.
+Public Class LookupsTests
 
     Private Shared Sub Doc(docNo As String, docType As String, status As String, Optional vat1 As String = Nothing, Optional vat2 As String = Nothing)
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE COMPANY = @p0 AND DOCUMENT_NO = @p1", Company, docNo)
@@ -13,7 +13,7 @@ Public Class P6LookupsTests
              Company, docNo, item, seq, qty, delivered, taxCode, net)
     End Sub
 
-    ' J33: a sales-order clause put into a caller's query over D and DI counts only open lines.
+    ' A sales-order clause put into a caller's query over D and DI counts only open lines.
     <Fact> Public Sub SalesOrderClauseFindsOnlyOutstandingLines()
         Doc("P6SO1", "SO", "AO")
         Line("P6SO1", "P6ITEM", 1, 10, 4)
@@ -25,7 +25,7 @@ Public Class P6LookupsTests
         Assert.Equal(1, CInt(Scalar(sql & clsTaltavelLookups.SubClauseOS_SO(False, True))))
     End Sub
 
-    ' J34: the row behind a document and the documents cross-referenced with it, by type; a NULL number reads 0.
+    ' The row behind a document and the documents cross-referenced with it, by type; a NULL number reads 0.
     <Fact> Public Sub DocumentRowAndRelatedDocumentsByType()
         Doc("P6SI1", "SI", "A") : Doc("P6DS1", "DS", "A") : Doc("P6DS2", "DS", "A") : Doc("P6SO2", "SO", "AO")
         Exec("DELETE FROM DSDBA.DOCUMENT_XREF WHERE DOCUMENT_NO LIKE 'P6%'")
@@ -78,7 +78,7 @@ Public Class P6LookupsTests
         Assert.Equal("AB", clsTaltavelLookups.GetDivisionListAsString(dl))
     End Sub
 
-    ' J37/J59: the default sub-location set for an item is read back; an inactive one only when allowed; a new one replaces it.
+    ' The default sub-location set for an item is read back; an inactive one only when allowed; a new one replaces it.
     <Fact> Public Sub DefaultSubLocationIsSetAndReadBack()
         Dim dl = Logon()
         Exec("DELETE FROM DSDBA.STOCKLOCATION_ITEM WHERE ITEM_ID = 'P6SUBITEM'")
@@ -107,7 +107,7 @@ Public Class P6LookupsTests
         Assert.Equal("", clsTaltavelLookups.GetYearAndPeriod(dl, New Date(2030, 1, 1)))
     End Sub
 
-    ' J39: each VAT slot of the analysis sums only the lines at its own code (a plain slip).
+    ' Each VAT slot of the analysis sums only the lines at its own code (a plain slip).
     <Fact> Public Sub VatAnalysisSumsEachCodeSeparately()
         Exec("DELETE FROM DSDBA.VAT WHERE TAX_CODE IN ('P6S','P6Z')")
         Exec("INSERT INTO DSDBA.VAT (TAX_CODE, DESCRIPTION, RECOVERABLE) VALUES ('P6S', 'Standard', 'Y'), ('P6Z', 'Zero', 'Y')")
@@ -120,7 +120,7 @@ Public Class P6LookupsTests
         Assert.Equal("", clsTaltavelLookups.GetTaltavelStatusDescription(Logon(), "P6SI2", "P6X"))
     End Sub
 
-    ' J36: the account list price comes from the account's own price-list series only; an account item price in force comes first.
+    ' The account list price comes from the account's own price-list series only; an account item price in force comes first.
     <Fact> Public Sub AccountListPriceUsesTheAccountsSeries()
         Exec("DELETE FROM DSDBA.PRICE_LIST_ITEMS WHERE ITEM_ID = 'P6PRICED'")
         Exec("DELETE FROM DSDBA.PRICE_LIST_HEADERS WHERE PRICE_LIST_ID IN (96001, 96002)")
@@ -142,7 +142,7 @@ Public Class P6LookupsTests
         Assert.Equal(5.0, clsTaltavelLookups.GetItemPrice(strDesc, Logon(), "P6AI2", "SA", 0, "GBP", "SL", "P6ACC"))
     End Sub
 
-    ' J42: a stock line is checked against its sub-location's stock (a plain slip: it was read as a batch).
+    ' A stock line is checked against its sub-location's stock (a plain slip: it was read as a batch).
     <Fact> Public Sub ResultingBalanceUsesTheSubLocationStock()
         Exec("DELETE FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6STK'")
         Exec("INSERT INTO DSDBA.STOCK_BALANCE (COMPANY, ITEM_ID, STOCK_LOCATION, QUANTITY) VALUES (@p0, 'P6STK', 'P6SHELF', 5)", Company)
@@ -153,7 +153,7 @@ Public Class P6LookupsTests
         Assert.True(clsTaltavelLookups.AreResultingBalancesAllowed(Logon(), "GR", "N", dt))
     End Sub
 
-    ' J43: fixed code mappings.
+    ' Fixed code mappings.
     <Fact> Public Sub CodeAndNameMappings()
         Assert.Equal("AO", clsTaltavelLookups.GetStatusCodeFromName("Authorised", True))
         Assert.Equal("A", clsTaltavelLookups.GetStatusCodeFromName("Authorised", False))
@@ -190,7 +190,7 @@ Public Class P6LookupsTests
         Assert.False(clsTaltavelLookups.TestTaltavelConnection("Data Source=127.0.0.1,1;Initial Catalog=x;User Id=sa;Password=x;Connect Timeout=2", ""))
     End Sub
 
-    ' J56: the average-price procedure's results come back through the ByRef arguments.
+    ' The average-price procedure's results come back through the ByRef arguments.
     <Fact> Public Sub AveragePriceIsReadBack()
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P6AP'", Company)
         Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, AVERAGE_PRICE, TOTAL_STOCK) VALUES (@p0, 'P6AP', 2, 10)", Company)
@@ -199,7 +199,7 @@ Public Class P6LookupsTests
         Assert.Equal(3.0, Math.Round(avp, 4))
     End Sub
 
-    ' J58: closing an order marks header and lines despatched; a new document date is stored, on a German client too.
+    ' Closing an order marks header and lines despatched; a new document date is stored, on a German client too.
     <Fact> Public Sub CloseOrderAndChangeItsDate()
         Doc("P6PO1", "PO", "AO")
         Line("P6PO1", "P6ITEM", 1, 3)
@@ -219,7 +219,7 @@ Public Class P6LookupsTests
         Assert.False(clsTaltavelUpdates.CloseOrder(dl, "P6NONE"))
     End Sub
 
-    ' J60: six reference headings for a label; only the chosen address stays default.
+    ' Six reference headings for a label; only the chosen address stays default.
     <Fact> Public Sub DefaultReferencesAndDefaultAddress()
         Dim dl = Logon()
         Exec("DELETE FROM DSDBA.TEXT_FIELDS WHERE DOCUMENT_LABEL = 'P6L'")

@@ -1,14 +1,14 @@
-' P8 row classes and database services: jobs J100-J125 (one short test each; J99's ClickOnce check
+' Row classes and database services (one short test a job; the ClickOnce check
 ' can't load under Mono, whose System.Deployment is empty), plus the rules mended in these files
 ' (GetUDOSeq value, nominal save result, text-field label test, next integer on an empty table, the
 ' MELRETIX connect string, the first matrix code on an empty table, a login that already exists).
 
-Public Class P8RowsAndServicesTests
+Public Class RowsAndServicesTests
 
     Private ReadOnly dl As clsDatabaseLogon = Logon()
 
     <Fact>
-    Public Sub J100_ElectronicTrading_GetUDOSeq_ReturnsTheSequence()
+    Public Sub ElectronicTrading_GetUDOSeq_ReturnsTheSequence()
         Exec("DELETE FROM PCSDBA.D_ELECTRONIC_TRADING_UDO WHERE COMPANY = @p0 AND ACCOUNT = 'T8ACC'", Company)
         Exec("INSERT INTO PCSDBA.D_ELECTRONIC_TRADING_UDO (COMPANY, LEDGER, ACCOUNT, DOCTYPE, UDOSEQ) VALUES (@p0, 'SL', 'T8ACC', 'SI', 7)", Company)
         Dim et As New clsElectronicTradingDetails With {.DatabaseLogon = dl, .Company = Company, .Ledger = "SL", .Account = "T8ACC"}
@@ -17,7 +17,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J103_Nominal_SaveRetrieveDelete()
+    Public Sub Nominal_SaveRetrieveDelete()
         Exec("DELETE FROM DSDBA.NOMINALS WHERE COMPANY = @p0 AND NOMINAL = 'T8NOM'", Company)
         Dim n As New clsTaltavelNominal With {.ConnectString = dl.ConnectString, .Company = Company, .Nominal = "T8NOM", .Title = "P8 nominal",
             .NominalType = "B", .Inputallowed = "Y"}
@@ -32,7 +32,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J104_TextFieldLookup_LabelMustBeSet()
+    Public Sub TextFieldLookup_LabelMustBeSet()
         Exec("DELETE FROM DSDBA.TEXT_FIELD_LOOKUPS WHERE TABLE_NAME = 'T8TABLE'")
         Dim l As New clsTextFieldLookup With {.ConnectString = dl.ConnectString, .TableName = "T8TABLE", .FieldName = "T8FIELD", .Seqno = 1, .Value = "Red"}
         Assert.False(l.Save())
@@ -44,7 +44,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J111_Language_SaveRetrieveDelete()
+    Public Sub Language_SaveRetrieveDelete()
         Exec("DELETE FROM PCSDBA.M_LANGUAGES WHERE LANGUAGE_CODE = 'T8'")
         Dim l As New clsTaltavelLanguage With {.ConnectString = dl.ConnectString, .LanguageCode = "T8", .LanguagaeName = "Testish", .Active = True}
         Assert.Equal("T8", l.Save())
@@ -55,7 +55,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J112_Ledger_SaveRetrieveDelete()
+    Public Sub Ledger_SaveRetrieveDelete()
         Exec("DELETE FROM DSDBA.LEDGERS WHERE LEDGER = 'T8L'")
         Dim l As New clsTaltavelLedger With {.ConnectString = dl.ConnectString, .Ledger = "T8L", .Title = "P8 ledger", .LedgerType = "S", .InputAllowed = "Y", .Company = Company}
         Assert.Equal("T8L", l.Save())
@@ -66,7 +66,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J120_VATCode_SaveRetrieveDelete()
+    Public Sub VATCode_SaveRetrieveDelete()
         Exec("DELETE FROM DSDBA.VAT WHERE TAX_CODE = 'T8V'")
         Dim v As New clsTaltavelVATCode With {.ConnectString = dl.ConnectString, .TaxCode = "T8V", .Description = "P8 rate", .Currency = "GBP", .Recoverable = "Y"}
         Assert.Equal("T8V", v.Save())
@@ -77,7 +77,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J116_UserGroupInfo_SaveAndRetrieve_AndStandaloneGroup()
+    Public Sub UserGroupInfo_SaveAndRetrieve_AndStandaloneGroup()
         Exec("DELETE FROM DSDBA.USER_GROUP_INFO WHERE USER_GROUP = 'TG8'")
         Dim g As New clsTaltavelUserGroupInfo With {.ConnectString = dl.ConnectString, .UserGroup = "TG8", .BudgetPeriodPct = 12.5}
         Assert.Equal("TG8", g.Save())
@@ -90,7 +90,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J121_ExecuteScriptAndLookup()
+    Public Sub ExecuteScriptAndLookup()
         Dim err As String = ""
         Exec("DELETE FROM DSDBA.VAT WHERE TAX_CODE = 'T8X'")
         Assert.Equal(1, ssDatabaseServices.ssExecuteScript(dl, err, "INSERT INTO DSDBA.VAT (TAX_CODE, DESCRIPTION) VALUES ('T8X', 'Scripted')"))
@@ -111,7 +111,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J123_ConnectStrings_NameServerDatabaseAndUser()
+    Public Sub ConnectStrings_NameServerDatabaseAndUser()
         Dim psf As String = ssDatabaseServices.GetPSFDBConnectString(dl)
         Assert.Equal("Data Source=" & dl.Server & ";Initial Catalog=" & dl.Database & ";User Id=sa;Password=;", psf)
         Dim sa As String = ssDatabaseServices.GetSAConnectString(dl, "pw")
@@ -123,7 +123,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J125_MelvizaAndReportingDetected_WhereTablesExist()
+    Public Sub MelvizaAndReportingDetected_WhereTablesExist()
         Assert.False(ssDatabaseServices.CheckMelvizaConnection(ConnectString().Replace(DatabaseName, "P8NOSUCHDB")))
         Exec("DELETE FROM SSDBA.D_APPLIED_UPDATES WHERE UPDATE_NAME = 'P8 update'")
         Exec("INSERT INTO SSDBA.D_APPLIED_UPDATES (UPDATE_NAME, APPLIED_DATE) VALUES ('P8 update', @p0)", Date.Today)
@@ -132,7 +132,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J98_CompanyDefaults_ByDatabaseName()
+    Public Sub CompanyDefaults_ByDatabaseName()
         Dim d As clsDatabaseLogon = Logon()
         d.Database = "EPLSTOCKTEST"
         Assert.Equal("Contract No", clsCompanyDefaults.GetDefaultOption(d, "Ref1 Alias"))
@@ -143,7 +143,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J122_ComboOfDistinctExistingValues()
+    Public Sub ComboOfDistinctExistingValues()
         Exec("DELETE FROM DSDBA.VAT WHERE TAX_CODE IN ('T8P', 'T8Q', 'T8R')")
         Exec("INSERT INTO DSDBA.VAT (TAX_CODE, DESCRIPTION, CURRENCY) VALUES ('T8P', 'p', 'T8A'), ('T8Q', 'q', 'T8A'), ('T8R', 'r', 'T8B')")
         Dim cbo As New ComboBox
@@ -152,7 +152,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J101_PostingLog_SaveUpdatesTheOneRow_AndNeedsADate()
+    Public Sub PostingLog_SaveUpdatesTheOneRow_AndNeedsADate()
         Exec("DELETE FROM PCSDBA.M_POSTING_LOG WHERE COMPANY = @p0 AND DOCUMENT_NO = 'T8DOC1'", Company)
         Dim e As New clsPostingLogEntry With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "T8DOC1",
             .PostingDate = #2024-03-05 10:30:00#, .Success = "N"}
@@ -170,7 +170,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J102_ModuleItem_NextSequenceInGroup_AndClassFilter()
+    Public Sub ModuleItem_NextSequenceInGroup_AndClassFilter()
         Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID LIKE 'T8MI%'", Company)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID LIKE 'T8MI%'", Company)
         Exec("INSERT INTO DSDBA.MODULE_ITEMS (COMPANY, ITEM_ID, MODULE, SEQUENCE_NO, GROUP_ID, DESCRIPTION) VALUES (@p0, 'T8MI1', 'T8M', 41, 8802, 'first')", Company)
@@ -192,7 +192,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J105_TextField_SaveRetrieve_AndItsLookups()
+    Public Sub TextField_SaveRetrieve_AndItsLookups()
         Exec("DELETE FROM DSDBA.TEXT_FIELDS WHERE TABLE_NAME = 'T8TF'")
         Exec("DELETE FROM DSDBA.TEXT_FIELD_LOOKUPS WHERE TABLE_NAME = 'T8TF'")
         Dim tf As New clsTaltavelTextField With {.ConnectString = dl.ConnectString, .TableName = "T8TF", .FieldName = "TEXT_FIELD_1",
@@ -209,7 +209,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J106_AttributeAndEntry_InUseWhenAModuleItemRefersToThem()
+    Public Sub AttributeAndEntry_InUseWhenAModuleItemRefersToThem()
         Exec("DELETE FROM DSDBA.MODULE_ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'T8ATT'", Company)
         Exec("DELETE FROM DSDBA.ATTRIBUTE_ENTRIES WHERE ATTRIBUTE_CODE = 'T8COL'")
         Exec("DELETE FROM DSDBA.ITEM_ATTRIBUTES WHERE ATTRIBUTE_CODE = 'T8COL'")
@@ -234,7 +234,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J107_Matrix_GetsNextCode_EntriesSequencedPerAttribute()
+    Public Sub Matrix_GetsNextCode_EntriesSequencedPerAttribute()
         Exec("DELETE FROM DSDBA.ITEM_MATRICES WHERE DESCRIPTION = 'P8 matrix'")
         Dim top As Object = Scalar("SELECT MAX(MATRIX_CODE) FROM DSDBA.ITEM_MATRICES")
         Dim m As New clsTaltavelItemMatrix With {.ConnectString = dl.ConnectString, .Description = "P8 matrix", .FirstAttribute = "T8SIZE",
@@ -263,7 +263,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J108_CurrentUsers_AddCheckCountAndClear()
+    Public Sub CurrentUsers_AddCheckCountAndClear()
         Const App As String = "P8 Test App"
         Exec("DELETE FROM DSDBA.CURRENT_USERS WHERE LOGON_APPLICATION = @p0", App)
         Dim cu As New clsTaltavelCurrentUser With {.ConnectString = dl.ConnectString, .Userid = "T8U1", .LogonApplication = App,
@@ -285,7 +285,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J109_Employee_NewGetsId_FoundByIdOrUser_DefaultBuyer()
+    Public Sub Employee_NewGetsId_FoundByIdOrUser_DefaultBuyer()
         Exec("DELETE FROM DSDBA.EMPLOYEES WHERE COMPANY = 'T8E'")
         Dim e As New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .Company = "T8E", .Surname = "Tester", .Forenames = "Pat",
             .Initials = "PT", .Title = "Mx", .Status = "A", .Timesheets = "N", .Userid = "T8EMP", .DefaultBuyer = "Y"}
@@ -317,7 +317,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J110_EmployeeGroup_SaveReturnsNewId()
+    Public Sub EmployeeGroup_SaveReturnsNewId()
         Exec("DELETE FROM DSDBA.EMPLOYEE_GROUPS WHERE COMPANY = 'T8E'")
         Dim g As New clsTaltavelEmployeeGroup With {.ConnectString = dl.ConnectString, .Company = "T8E", .Description = "P8 group", .AutoAssign = "N"}
         Dim id As Integer = g.Save()
@@ -329,7 +329,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J113_Project_SaveReturnsNewId()
+    Public Sub Project_SaveReturnsNewId()
         Exec("DELETE FROM DSDBA.PROJECTS WHERE COMPANY = 'T8P'")
         Dim p As New clsTaltavelProject With {.ConnectString = dl.ConnectString, .Company = "T8P", .Title = "P8 project", .ProjectLevel = 1,
             .ProjectCode = "T8PRJ", .Status = "A", .Sublevels = "N", .StartDate = #2024-01-01#}
@@ -349,7 +349,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J114_UDI_AccessRuleRoundTrips()
+    Public Sub UDI_AccessRuleRoundTrips()
         Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 8814")
         Dim u As New clsTaltavelUDI With {.ConnectString = dl.ConnectString, .PrototypeNo = 8814, .InputMethod = "T8IM", .FieldName = "ORDER_REF", .AccessAllowed = "D"}
         Assert.True(u.Save(), u.ErrorMessage)
@@ -362,7 +362,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J115_UDISetting_LaysOutComboAndHiddenField()
+    Public Sub UDISetting_LaysOutComboAndHiddenField()
         Exec("DELETE FROM DSDBA.TEXT_FIELDS WHERE TABLE_NAME = 'DOCUMENTS' AND DOCUMENT_LABEL = 'T8LBL'")
         Exec("DELETE FROM DSDBA.TEXT_FIELD_LOOKUPS WHERE TABLE_NAME = 'DOCUMENTS' AND DOCUMENT_LABEL = 'T8LBL'")
         Exec("DELETE FROM DSDBA.UDI WHERE PROTOTYPE_NO = 8815")
@@ -406,7 +406,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J117_UserGroupAccount_RoundTrips()
+    Public Sub UserGroupAccount_RoundTrips()
         Exec("DELETE FROM DSDBA.USERGROUP_ACCOUNTS WHERE USERGROUP = 'TG8'")
         Dim a As New clsTaltavelUserGroupAccount With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .Ledger = "SL", .Account = "T8ACC",
             .Nominal = "4000", .ProgramModule = "T8M", .Company = Company}
@@ -419,7 +419,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J118_UserGroupItemGroup_RoundTrips()
+    Public Sub UserGroupItemGroup_RoundTrips()
         Exec("DELETE FROM DSDBA.USERGROUP_PGROUPS WHERE USERGROUP = 'TG8'")
         Dim g As New clsTaltavelUserGroupItemGroup With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .GroupId = 8818, .ProgramModule = "T8M",
             .Company = Company, .GroupAccess = "R"}
@@ -431,7 +431,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J119_UserPrototype_RoundTrips()
+    Public Sub UserPrototype_RoundTrips()
         Exec("DELETE FROM DSDBA.USER_PROTOTYPES WHERE USERGROUP = 'TG8'")
         Dim p As New clsTaltavelUserPrototype With {.ConnectString = dl.ConnectString, .Usergroup = "TG8", .PrototypeNo = 8819, .Maintain = "Y",
             .AllowUse = "Y", .RefMandatory = "Y", .NominalMandatory = "N"}
@@ -445,7 +445,7 @@ Public Class P8RowsAndServicesTests
     End Sub
 
     <Fact>
-    Public Sub J124_LoginUserAndRole_CreatedAsSa_AlreadyExistsIsSuccess()
+    Public Sub LoginUserAndRole_CreatedAsSa_AlreadyExistsIsSuccess()
         Dim err As String = ""
         Dim sa As String = ssDatabaseServices.GetSAConnectString(dl, "standin")
         Assert.True(ssDatabaseServices.ssAddLogin(err, dl, "p8b_login", "standin", False, "Pw-p8b1"), err)

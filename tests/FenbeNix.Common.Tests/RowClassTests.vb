@@ -1,12 +1,12 @@
-' P10 row classes: accounts, attachments, logs, key lists, branches, PRW, print formats, reporting
-' indexes, requirements (jobs J169-J205), each saved and read back as a calling program does it.
+' Row classes: accounts, attachments, logs, key lists, branches, PRW, print formats, reporting
+' indexes, requirements, each saved and read back as a calling program does it.
 
-Public Class P10RowTests
+Public Class RowClassTests
 
     Private ReadOnly dl As clsDatabaseLogon = Logon()
 
     <Fact>
-    Public Sub J169_ExtraValueTypeAndValue_SaveRetrieve()
+    Public Sub ExtraValueTypeAndValue_SaveRetrieve()
         Exec("DELETE FROM DSDBA.EXTRA_VALUE_TYPES WHERE ELEMENT_TYPE = 92")
         Exec("DELETE FROM DSDBA.EXTRA_VALUES WHERE ELEMENT_TYPE = 92")
         Dim t As New clsDynamicExtraValueType With {.ConnectString = dl.ConnectString, .ElementType = "92", .ExtraValueType = "WT", .Company = Company, .Description = "Weight", .Status = "A"}
@@ -22,7 +22,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J170_ComponentType_SaveRetrieve()
+    Public Sub ComponentType_SaveRetrieve()
         Exec("DELETE FROM DSDBA.COMPONENT_TYPES WHERE COMPONENT_ID = 'TCT1'")
         Dim c As New clsDynamicComponentType With {.ConnectString = dl.ConnectString, .ComponentId = "TCT1", .Company = Company, .Description = "Hinge", .Status = "A", .DisplaySeq = 3}
         Assert.True(c.Save(), c.ErrorMessage)
@@ -33,7 +33,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J178_Account_SaveRetrieveDelete()
+    Public Sub Account_SaveRetrieveDelete()
         Exec("DELETE FROM DSDBA.ACCOUNTS WHERE ACCOUNT = 'TACC1'")
         Dim a As New clsAccount With {.ConnectString = dl.ConnectString, .Company = Company, .Ledger = "SL", .Account = "TACC1", .Type = "C", .ItemCurrency = "GBP", .Title = "Test Customer",
             .Status = "A", .Address1 = "1 High Street", .Posttown = "Leeds", .Creditlimit = 5000}
@@ -47,7 +47,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J179_AccountComment_SaveAndFindByKey()
+    Public Sub AccountComment_SaveAndFindByKey()
         Exec("DELETE FROM DSDBA.ACCOUNT_COMMENTS WHERE ACCOUNT = 'TACC2'")
         Dim c As New clsAccountComment With {.ConnectString = dl.ConnectString, .Company = Company, .Ledger = "SL", .Account = "TACC2",
             .CommentDateTime = "01/03/2024 10:15:00", .Userid = "tester", .Description = "Call", .Comments = "Rang about invoice"}
@@ -60,7 +60,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J179_AccountComment_NoUser_NotSaved()
+    Public Sub AccountComment_NoUser_NotSaved()
         Dim c As New clsAccountComment With {.ConnectString = dl.ConnectString, .Company = Company, .Ledger = "SL", .Account = "TACC2", .CommentDateTime = "02/03/2024 09:00:00"}
         Assert.False(c.Save())
         Assert.Contains("Userid", c.ErrorMessage)
@@ -68,7 +68,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J180_AttachmentGroupAndAttachment_FoundByDescription()
+    Public Sub AttachmentGroupAndAttachment_FoundByDescription()
         Exec("DELETE FROM PCSDBA.M_ATTACHMENTS WHERE DESCRIPTION = 'tdrawing'")
         Exec("DELETE FROM PCSDBA.M_ATTACHMENT_GROUPS WHERE DESCRIPTION = 'TDrawings'")
         Dim g As New clsAttachmentGroup With {.ConnectString = dl.ConnectString, .Description = "TDrawings", .DisplaySeq = 1, .Status = "A"}
@@ -92,7 +92,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J181_ErrorLog_SaveReturnsNewId()
+    Public Sub ErrorLog_SaveReturnsNewId()
         Dim e As New clsErrorLog With {.DatabaseLogon = dl, .Company = Company, .ErrorType = "IMP", .ErrorDatetime = Now, .UserId = "tester", .ErrorNumber = 1710, .ErrorText = "No location"}
         Dim id = e.Save()
         Assert.True(id > 0, e.ErrorMessage)
@@ -103,7 +103,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J182_ImportAndExportLogs_SaveRetrieve()
+    Public Sub ImportAndExportLogs_SaveRetrieve()
         Dim i As New clsImportLog With {.DatabaseLogon = dl, .Company = Company, .ImportType = "SO", .ImportDatetime = Now, .UserId = "tester",
             .ImportSuccess = True, .ImportMessage = "ok", .ImportedData = "SO1", .FileName = "orders.csv"}
         Dim iid = i.Save()
@@ -123,7 +123,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J183_AdhocLogEntry_SaveTakesLogonCompany()
+    Public Sub AdhocLogEntry_SaveTakesLogonCompany()
         Dim e As New clsAdhocLogEntry With {.DatabaseLogon = dl, .UserName = "tester", .EventDate = Now, .EventType = "PRINT", .EventScreen = "frmTest", .EventDetail = "printed", .DocumentNo = "TAD1"}
         Dim id = e.Save()
         Assert.True(id > 0, e.ErrorMessage)
@@ -135,7 +135,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J192_ItemTypePricingRule_SaveRetrieveDelete()
+    Public Sub ItemTypePricingRule_SaveRetrieveDelete()
         Dim p As New clsItemTypePricingRule With {.ConnectString = dl.ConnectString, .Company = Company, .PriceListId = 7, .ItemType = "TZ%", .AppliesTo = "2", .CodeFind = "10", .Uplift = 5}
         Dim id = p.Save()
         Assert.True(id > 0, p.ErrorMessage)
@@ -146,7 +146,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J194_KeylistAndKey_IdFilledAndFoundByIdInMelretixMode()
+    Public Sub KeylistAndKey_IdFilledAndFoundByIdInMelretixMode()
         Exec("DELETE FROM SQSDBA.D_KEYLISTKEY WHERE KEYLIST = 'TKL'")
         Exec("DELETE FROM SQSDBA.M_KEYLIST WHERE KEYLIST = 'TKL'")
         Dim l As New clsKeylist With {.ConnectString = dl.ConnectString, .Keylist = "TKL", .Title = "Regions"}
@@ -169,7 +169,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J195_OrganisationBranch_AddressAsClass()
+    Public Sub OrganisationBranch_AddressAsClass()
         Dim b As New clsOrganisationBranch With {.ConnectString = dl.ConnectString, .BranchName = "Leeds", .OrganisationId = 1, .Addressname = "Leeds branch",
             .Address1 = "2 Park Row", .Posttown = "Leeds", .Postcode = "LS1 1AA", .Country = "UK", .BranchCode = "TLDS", .BranchStatus = "A"}
         Dim id = b.Save()
@@ -183,7 +183,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J197_PrwSettings_OneRowForCompany()
+    Public Sub PrwSettings_OneRowForCompany()
         Exec("DELETE FROM DSDBA.PRW_SETTINGS WHERE COMPANY = @p0", Company)
         Dim s As New clsPRWSettings With {.DatabaseLogon = dl, .Company = Company, .Ledger = "PL", .DefaultAccount = "S001", .FdLimit = 250, .UseTasks = "Y", .ItemIncludes = "A", .UseBudget = "N"}
         Assert.True(s.Save(), s.ErrorMessage)
@@ -197,7 +197,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J199_PrwFix_RetrieveWhileMarked()
+    Public Sub PrwFix_RetrieveWhileMarked()
         Dim f As New clsPRWFix With {.ConnectString = dl.ConnectString, .Company = Company, .DocumentNo = "TFIX1"}
         f.Delete()
         Assert.False(f.Retrieve())
@@ -208,7 +208,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J202_PrintTypeFormat_BothTables()
+    Public Sub PrintTypeFormat_BothTables()
         For Each px In {True, False}
             Dim f As New clsPrintTypeFormat With {.ConnectString = dl.ConnectString, .FormatDescription = "Tagged text", .FormatExtension = "txt", .ShuffleBlanks = "Y", .Newline = "CRLF", .TagPrefix = "<<", .TagSuffix = ">>"}
             Dim id = f.Save(px)
@@ -221,7 +221,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J204_ReportIndex_ValueFoundByCode()
+    Public Sub ReportIndex_ValueFoundByCode()
         Exec("DELETE FROM PCSDBA.D_REPORT_INDEX_VALUES WHERE REPORT_INDEX_VALUE_CODE = 'TRIV1'")
         Exec("DELETE FROM PCSDBA.D_REPORT_INDEX_ITEMS WHERE REPORT_INDEX_ITEM_RECID = 9041")
         Dim ix As New clsReportIndex With {.ConnectString = dl.ConnectString, .ReportIndexType = "N", .ReportIndexLevel = 1, .ReportIndexTitle = "Region", .ReportIndexLedger = "NL", .ReportIndexStatus = "A"}
@@ -240,7 +240,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J205_Requirement_UpThenProcessed()
+    Public Sub Requirement_UpThenProcessed()
         Dim req As New clsRequirement With {.DatabaseLogon = dl, .Company = Company, .ItemID = "TREQ", .Quantity = 4, .RequiredDate = Date.Today.AddDays(3),
             .CreateUser = "tester", .CreateDate = Date.Today, .RequirementType = "RQ"}
         Dim id = req.Save(0)
@@ -258,7 +258,7 @@ Public Class P10RowTests
     End Sub
 
     <Fact>
-    Public Sub J205_Requirement_NoRequiredDate_NotSaved()
+    Public Sub Requirement_NoRequiredDate_NotSaved()
         Dim req As New clsRequirement With {.DatabaseLogon = dl, .Company = Company, .ItemID = "TREQ"}
         Assert.Equal(0, req.Save(0))
         Assert.Equal("No Required Date specified", req.ErrorMessage)

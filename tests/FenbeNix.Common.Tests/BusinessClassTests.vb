@@ -1,8 +1,8 @@
-' P10 other business classes: jobs J167-J217, each run as a calling program runs it against the SQL
+' Other business classes, each run as a calling program runs it against the SQL
 ' Server stand-in (and, for SFTP, Debian's OpenSSH server on 127.0.0.1).
 Imports System.IO
 
-Public Class P10BusinessTests
+Public Class BusinessClassTests
 
     Private ReadOnly dl As clsDatabaseLogon = Logon()
 
@@ -14,7 +14,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J168_ElementTypeAndValue_SaveRetrieve()
+    Public Sub ElementTypeAndValue_SaveRetrieve()
         Exec("DELETE FROM DSDBA.ELEMENT_TYPES WHERE ELEMENT_TYPE = 91")
         Exec("DELETE FROM DSDBA.ELEMENT_VALUES WHERE ELEMENT_TYPE = 91")
         Dim t As New clsDynamicElementType With {.ConnectString = dl.ConnectString, .ElementType = "91", .Company = Company, .ElementSeq = 1, .Description = "Colour",
@@ -28,7 +28,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J173_CheckStandardItemStatus()
+    Public Sub CheckStandardItemStatus()
         MakeItem("TSTA", "A", "EA")
         MakeItem("TSTB", "A", "")
         MakeItem("TSTC", "I", "EA")
@@ -39,7 +39,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J176_ItemTypePrice_WithPricingRule()
+    Public Sub ItemTypePrice_WithPricingRule()
         Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_PRICING WHERE COMPANY = @p0", Company)
         Exec("DELETE FROM PCSDBA.M_ITEM_TYPE_PRICING_RULES WHERE COMPANY = @p0", Company)
         Exec("INSERT INTO PCSDBA.M_ITEM_TYPE_PRICING (COMPANY, TEST_SEQ, ITEM_TYPE, MATERIAL, BASE_PRICE, PRICE_LIST_ID) VALUES (@p0, 1, 'AB%', 'S', 100, 1)", Company)
@@ -54,7 +54,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J177_BillOfMaterials_HeaderAndDetails()
+    Public Sub BillOfMaterials_HeaderAndDetails()
         Exec("DELETE FROM DSDBA.BOM_HEADER WHERE ITEM_ID = 'TBOM'")
         Exec("DELETE FROM DSDBA.BOM_DETAILS WHERE ITEM_ID = 'TBOM'")
         Dim h As New clsBOMHeader With {.ConnectString = dl.ConnectString, .ItemId = "TBOM", .Company = Company, .BomSeq = 1, .EffectiveFrom = Date.Today}
@@ -71,7 +71,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J185_CsvExport_HeaderAndQuotedLines()
+    Public Sub CsvExport_HeaderAndQuotedLines()
         Exec("DELETE FROM PCSDBA.D_CSV_MAPPING WHERE MAPPING_ID = 901")
         Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_ELEMENTS WHERE MAPPING_ID = 901")
         Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_FIELDS WHERE MAPPING_FIELD_ID IN (9011, 9012, 9013)")
@@ -97,7 +97,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J196_Prototype_TemplateFoundByLabel()
+    Public Sub Prototype_TemplateFoundByLabel()
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'TPL'", Company)
         Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE, AUTO_INCREMENT, GOODS_OR_SERVICE, START_RANGE, END_RANGE, AUTHORISED, COMMITMENTS) VALUES (@p0, 'SO', 'Sales order', 'TPL', 'P', 'Y', 'G', 1, 9, 'N', 'N')", Company)
         Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE, AUTO_INCREMENT, GOODS_OR_SERVICE, START_RANGE, END_RANGE, AUTHORISED, COMMITMENTS) VALUES (@p0, 'SO', 'Order template', 'TPL', 'T', 'Y', 'G', 1, 9, 'N', 'N')", Company)
@@ -109,7 +109,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J198_PrwTask_SaveReturnsNewId()
+    Public Sub PrwTask_SaveReturnsNewId()
         Dim t As New clsPRWTask With {.ConnectString = dl.ConnectString, .TaskName = "Check stock"}
         Dim id = t.Save()
         Assert.True(id > 0, t.ErrorMessage)
@@ -120,7 +120,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J206_Sftp_UploadAndDownload()
+    Public Sub Sftp_UploadAndDownload()
         Dim work = Path.Combine(Path.GetTempPath(), "fnx-sftp-" & Guid.NewGuid().ToString("N"))
         Dim user = "fnx" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim folder = "/home/" & user
@@ -143,7 +143,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J216_WorksOrderAllocation_DeleteForDocument()
+    Public Sub WorksOrderAllocation_DeleteForDocument()
         Exec("DELETE FROM DSDBA.WORKS_ORDER_ALLOCS WHERE DOCUMENT_NO = 'TWO1'")
         Dim a As New clsWorksOrderAllocation With {.ConnectString = dl.ConnectString, .Authorised = True, .ItemId = "TC1", .Company = Company, .Description = "Component",
             .DocumentNo = "TWO1", .ParentItemId = "TP", .ParentItemSeq = 0, .Quantity = 3, .UomCode = "TEA", .QtyPerUnit = 1}
@@ -154,7 +154,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J217_WorksOrderUpdate_SaveRetrieveAndItems()
+    Public Sub WorksOrderUpdate_SaveRetrieveAndItems()
         Exec("DELETE FROM DSDBA.WRKS_ORD_UPDATES WHERE DOCUMENT_NO = 'TWO2'")
         Dim u As New clsWorksOrderUpdate With {.ConnectString = dl.ConnectString, .DocumentNo = "TWO2", .UpdateNo = 1, .DocumentDate = Date.Today,
             .Creator = "tester", .StartDate = Date.Today, .Status = "O"}
@@ -169,7 +169,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J187_Country_SaveAndFindByCode()
+    Public Sub Country_SaveAndFindByCode()
         Exec("DELETE FROM DSDBA.COUNTRIES WHERE SHORT_CODE = 'TQ'")
         Dim c As New clsCountry With {.ConnectString = dl.ConnectString, .ShortCode = "TQ", .Country = "Testland", .CountryType = "E", .Intrastat = "Y"}
         Dim id = c.Save()
@@ -188,7 +188,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J188_DeliveryMessage_FindByIntrastatCode()
+    Public Sub DeliveryMessage_FindByIntrastatCode()
         Exec("DELETE FROM DSDBA.DELIVERY_MSGS WHERE INTRASTAT_CODE = 'TQX'")
         Dim m As New clsDeliveryMessage With {.ConnectString = dl.ConnectString, .Message = "Ex works", .IntrastatCode = "TQX"}
         Dim code = m.Save()
@@ -200,7 +200,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J189_GdprBasis_SaveRetrieveDelete()
+    Public Sub GdprBasis_SaveRetrieveDelete()
         Dim g As New clsGDPRBasis With {.ConnectString = dl.ConnectString, .GdprBasisCode = "TC", .GdprBasisDescription = "Consent", .RequiresDate = "Y", .Status = "A"}
         Assert.Equal("TC", g.Save())
         Dim r As New clsGDPRBasis With {.ConnectString = dl.ConnectString, .GdprBasisCode = "TC"}
@@ -210,7 +210,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J190_ItemBatch_SaveRetrieve()
+    Public Sub ItemBatch_SaveRetrieve()
         Exec("DELETE FROM DSDBA.ITEM_BATCHES WHERE ITEM_ID = 'TBAT'")
         Dim b As New clsItemBatch With {.ConnectString = dl.ConnectString, .ItemId = "TBAT", .Company = Company, .BatchNo = "B1", .Status = "A", .Comments = "first"}
         Assert.True(b.Save(), b.ErrorMessage)
@@ -220,7 +220,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J200_PackagingTypeAndFit_SaveRetrieve()
+    Public Sub PackagingTypeAndFit_SaveRetrieve()
         Dim t As New clsPackagingType With {.ConnectString = dl.ConnectString, .PackagingCode = "TBOX", .Company = Company, .ItemId = "TBOXITEM", .Description = "Box", .Status = "A", .PackagingLevel = 1}
         Dim outer = t.Save()
         Assert.True(outer > 0, t.ErrorMessage)
@@ -233,7 +233,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J209_SurchargeGroup_SaveRetrieve()
+    Public Sub SurchargeGroup_SaveRetrieve()
         Exec("DELETE FROM PCSDBA.M_SURCHARGE_GROUPS WHERE SURCHARGE_GROUP_CODE = 'TSG'")
         Dim g As New clsSurchargeGroup With {.ConnectString = dl.ConnectString, .Company = Company, .SurchargeGroupCode = "TSG", .SurchargeGroupName = "Fuel"}
         Assert.True(g.Save(), g.ErrorMessage)
@@ -243,7 +243,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J210_Timesheet_SaveRetrieve()
+    Public Sub Timesheet_SaveRetrieve()
         Dim t As New clsTimesheet With {.ConnectString = dl.ConnectString, .FileName = "week1.xls", .Status = "N", .WeekCommencing = #1/1/2024#, .WeekEnding = #1/7/2024#, .DaysWorked = 5}
         Dim id = t.Save()
         Assert.True(id > 0, t.ErrorMessage)
@@ -258,7 +258,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J211_TransactionType_SaveRetrieveDelete()
+    Public Sub TransactionType_SaveRetrieveDelete()
         Dim t As New clsTransactionType With {.ConnectString = dl.ConnectString, .Code = "T9", .Title = "Test sale"}
         Assert.Equal("T9", t.Save())
         Dim r As New clsTransactionType With {.ConnectString = dl.ConnectString, .Code = "T9"}
@@ -268,7 +268,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J212_TransportMessage_FindByIntrastatCode()
+    Public Sub TransportMessage_FindByIntrastatCode()
         Exec("DELETE FROM DSDBA.TRANSPORT_MSGS WHERE INTRASTAT_CODE = 'TQ3'")
         Dim m As New clsTransportMessage With {.ConnectString = dl.ConnectString, .Message = "Road", .IntrastatCode = "TQ3"}
         Dim code = m.Save()
@@ -279,7 +279,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J213_UnitOfMeasure_SaveRetrieveDelete()
+    Public Sub UnitOfMeasure_SaveRetrieveDelete()
         Dim u As New clsUnitOfMeasure With {.ConnectString = dl.ConnectString, .UomCode = "TBX", .Description = "Box of 10", .Status = "A", .ConvFactor = 10, .Symbol = "bx"}
         Assert.Equal("TBX", u.Save())
         Dim r As New clsUnitOfMeasure With {.ConnectString = dl.ConnectString, .UomCode = "TBX"}
@@ -289,7 +289,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J215_User_SaveRetrieveDelete()
+    Public Sub User_SaveRetrieveDelete()
         Dim u As New clsUser With {.ConnectString = dl.ConnectString, .Userid = "tuser", .Usergroup = "SALES", .Title = "Test User"}
         Assert.Equal("tuser", u.Save())
         Dim r As New clsUser With {.ConnectString = dl.ConnectString, .Userid = "tuser"}
@@ -299,7 +299,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J184_DebugFile_HoldsDebugText()
+    Public Sub DebugFile_HoldsDebugText()
         Dim file = Path.Combine(Path.GetTempPath(), "fnx-debug-" & Guid.NewGuid().ToString("N") & ".txt")
         Dim m As New clsErrorMessage With {.DebugFile = file, .DebugText = "step 3 failed"}
         m.WriteDebugFile()
@@ -307,7 +307,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J186_MessageTags_FilledFromQuotation()
+    Public Sub MessageTags_FilledFromQuotation()
         Dim q As New clsQuotation(False, dl, "TQ77")
         q.Reference1 = "PO-1"
         Assert.Equal("Quote TQ77" & vbCrLf & "ref PO-1", clsCommonUDO.ReplaceMessageTags("Quote <<QuotationNo>>|ref <<Reference1>>", "", q))
@@ -315,7 +315,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J203_ProductionUser_RetrieveFromBarcode()
+    Public Sub ProductionUser_RetrieveFromBarcode()
         Exec("DELETE FROM SSDBA.M_PROD_SYSTEM_USER WHERE BARCODE = 'TBC1'")
         Dim u As New clsProductionSystemUser With {.ConnectString = dl.ConnectString, .PersonName = "Pat", .JobTitle = "Picker", .Barcode = "TBC1", .UserName = "pat",
             .Password = "pw", .DatabaseName = "FNXTEST", .ServerName = "127.0.0.1", .AccessLevel = 2, .Status = "A"}
@@ -327,7 +327,7 @@ Public Class P10BusinessTests
     End Sub
 
     <Fact>
-    Public Sub J214_UoMConversion_SaveRetrieve()
+    Public Sub UoMConversion_SaveRetrieve()
         Exec("DELETE FROM PCSDBA.M_ITEM_UOM_CONVERSIONS WHERE ITEM_ID = 'TUOM'")
         Dim c As New clsUoMConversion With {.ConnectString = dl.ConnectString, .Company = Company, .ItemID = "TUOM", .UoMConversion = "1 box = 12 each"}
         Assert.True(c.Save(), c.ErrorMessage)
