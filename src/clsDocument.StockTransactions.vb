@@ -38,7 +38,7 @@ Partial Public Class clsDocument
 
         ' True means the movement reduces stock: the period balance below is decreased when it is
         ' set and increased when it is not.
-        Dim blnIsIn As Boolean
+        Dim blnIsIssue As Boolean
 
         Dim objConn As New SqlConnection
 
@@ -319,10 +319,10 @@ Partial Public Class clsDocument
                                             .Quantity = dblQuantitySold
                                             If dblQuantitySold < 0 Then
                                                 .TransactionType = "IS"
-                                                blnIsIn = True
+                                                blnIsIssue = True
                                             Else
                                                 .TransactionType = "RE"
-                                                blnIsIn = False
+                                                blnIsIssue = False
                                             End If
 
                                             ' "Y" items take BATCH_NO as it is. For "O" items,
@@ -384,11 +384,11 @@ Partial Public Class clsDocument
                                                 If seq = 1 Then
                                                     .StockLocation = dr("TRANSF_FROM_SUBLOC")
                                                     .TransactionType = "IS"
-                                                    blnIsIn = True
+                                                    blnIsIssue = True
                                                 Else
                                                     .StockLocation = dr("STOCK_SUBLOCATION")
                                                     .TransactionType = "RE"
-                                                    blnIsIn = False
+                                                    blnIsIssue = False
                                                 End If
 
                                                 .Company = mdl.CompanyCode
@@ -512,9 +512,9 @@ Partial Public Class clsDocument
                                                 ' These types reduce the period balance below; GR,
                                                 ' IR, RE and CR increase it.
                                                 Case "SR", "DS", "II", "IS"
-                                                    blnIsIn = True
+                                                    blnIsIssue = True
                                                 Case Else
-                                                    blnIsIn = False
+                                                    blnIsIssue = False
                                             End Select
                                             .Price = dr("PRICE")
 
@@ -554,7 +554,7 @@ Partial Public Class clsDocument
 
                                     ' ST uses the size of the stocktake difference, CR the quantity
                                     ' posted, and TF uses QUANTITY rather than the transfer quantity.
-                                    ' After a transfer, blnIsIn holds the second leg's value, so the
+                                    ' After a transfer, blnIsIssue holds the second leg's value, so the
                                     ' period balance below applies to the receiving sublocation, and
                                     ' the source sublocation is reduced separately.
                                     Select Case mstrDocType
@@ -573,7 +573,7 @@ Partial Public Class clsDocument
                                     ' the same starting values. A customer return comes back at the
                                     ' average price, so it is passed as an issue and leaves it as is.
                                     If mstrDocType <> "TF" Then
-                                        UpdateAveragePrice(mdl, blnIsIn Or mstrDocType = "CR", strITemId, dblItemQuantity, dr("PRICE"), dr("AVERAGE_PRICE"), dr("COST_OF_SALES"))
+                                        UpdateAveragePrice(mdl, blnIsIssue Or mstrDocType = "CR", strITemId, dblItemQuantity, dr("PRICE"), dr("AVERAGE_PRICE"), dr("COST_OF_SALES"))
                                     End If
 
                                     '----------------------------------------------------------------------------
@@ -613,7 +613,7 @@ Partial Public Class clsDocument
                                     ' UPDATE CURRENT PERIODS STOCKPERIODBALANCE
                                     '----------------------------------------------------------------------------
 
-                                    UpdateStockPeriodBal(dr("STOCK_SUBLOCATION"), strITemId, strYearAndPeriod, If(blnIsIn, -dblItemQuantity, dblItemQuantity))
+                                    UpdateStockPeriodBal(dr("STOCK_SUBLOCATION"), strITemId, strYearAndPeriod, If(blnIsIssue, -dblItemQuantity, dblItemQuantity))
                                     If mstrDocType = "TF" Then
                                         UpdateStockPeriodBal(dr("TRANSF_FROM_SUBLOC"), strITemId, strYearAndPeriod, -dblItemQuantity)
                                     End If
