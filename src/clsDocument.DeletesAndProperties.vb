@@ -104,8 +104,7 @@ Partial Public Class clsDocument
 	''' none is found or on error (ReturnCode 1850).
 	''' </summary>
 	Private Function GetVATAccount(ByRef dtDocDate As Date) As String
-		'UPGRADE_NOTE: str was upgraded to str_Renamed.
-		Dim str_Renamed As String
+		Dim strSelect As String
 		
 		GetVATAccount = ""
 		
@@ -119,38 +118,38 @@ Partial Public Class clsDocument
 			If mdl.DreamVersion = 0 Then
 				' Version 0 ignores the date and takes the first ledger of type 'X'. With no ORDER
 				' BY, the server decides which one comes first when several exist.
-				str_Renamed = "SELECT LEDGER FROM DSDBA.LEDGERS WHERE LEDGER_TYPE = 'X'"
+				strSelect = "SELECT LEDGER FROM DSDBA.LEDGERS WHERE LEDGER_TYPE = 'X'"
 			Else
 				' Every column is an aggregate and there is no GROUP BY, so this query always
 				' yields exactly one row. ISNULL turns "no qualifying account" into an empty
 				' string rather than zero rows.
-				str_Renamed = "SELECT ISNULL(MIN(A.ACCOUNT),''),"
-				str_Renamed = str_Renamed & vbNewLine & " MIN(T.STARTDATE),"
-				str_Renamed = str_Renamed & vbNewLine & " MIN(T.ENDDATE)"
-				str_Renamed = str_Renamed & vbNewLine & " FROM SQSDBA.M_ACCOUNT A,"
-				str_Renamed = str_Renamed & vbNewLine & " SQSDBA.M_TAXACCOUNT T"
-				str_Renamed = str_Renamed & vbNewLine & " WHERE A.LEDGER IN"
-				str_Renamed = str_Renamed & vbNewLine & " (SELECT LEDGER"
-				str_Renamed = str_Renamed & vbNewLine & " FROM SQSDBA.M_LEDGER"
-				str_Renamed = str_Renamed & vbNewLine & " WHERE TYPE = 'X'"
+				strSelect = "SELECT ISNULL(MIN(A.ACCOUNT),''),"
+				strSelect = strSelect & vbNewLine & " MIN(T.STARTDATE),"
+				strSelect = strSelect & vbNewLine & " MIN(T.ENDDATE)"
+				strSelect = strSelect & vbNewLine & " FROM SQSDBA.M_ACCOUNT A,"
+				strSelect = strSelect & vbNewLine & " SQSDBA.M_TAXACCOUNT T"
+				strSelect = strSelect & vbNewLine & " WHERE A.LEDGER IN"
+				strSelect = strSelect & vbNewLine & " (SELECT LEDGER"
+				strSelect = strSelect & vbNewLine & " FROM SQSDBA.M_LEDGER"
+				strSelect = strSelect & vbNewLine & " WHERE TYPE = 'X'"
 				Dim dbName As String = mdl.Database
 
 				' Ledgers with a NULL COMPANYCODE match every company. This line also closes the
 				' ledger subselect.
-				str_Renamed = str_Renamed & vbNewLine & " AND ISNULL(COMPANYCODE,@COMPANYCODE) = @COMPANYCODE)" & vbNewLine
-				str_Renamed = str_Renamed & " AND A.LEDGER = T.LEDGER"
-				str_Renamed = str_Renamed & vbNewLine & " AND A.ACCOUNT = T.ACCOUNT"
-				str_Renamed = str_Renamed & vbNewLine & " AND T.TAXSTATUS = 'O'"
-				str_Renamed = str_Renamed & vbNewLine & " AND T.AUTOMATIC = 'Y'"
+				strSelect = strSelect & vbNewLine & " AND ISNULL(COMPANYCODE,@COMPANYCODE) = @COMPANYCODE)" & vbNewLine
+				strSelect = strSelect & " AND A.LEDGER = T.LEDGER"
+				strSelect = strSelect & vbNewLine & " AND A.ACCOUNT = T.ACCOUNT"
+				strSelect = strSelect & vbNewLine & " AND T.TAXSTATUS = 'O'"
+				strSelect = strSelect & vbNewLine & " AND T.AUTOMATIC = 'Y'"
 				' Only the end date is compared with the document date, so a tax account whose
 				' STARTDATE is after the document date still qualifies.
-				str_Renamed = str_Renamed & vbNewLine & " AND T.ENDDATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtDocDate) & "'" & vbNewLine
+				strSelect = strSelect & vbNewLine & " AND T.ENDDATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtDocDate) & "'" & vbNewLine
 				' With a single aggregate row, this ORDER BY does not choose between accounts. The
 				' lowest ACCOUNT code among qualifying rows is returned. If 2200 and 2201 both
 				' qualify, 2200 comes back whatever their start dates.
-				str_Renamed = str_Renamed & " ORDER BY MIN(T.STARTDATE)"
+				strSelect = strSelect & " ORDER BY MIN(T.STARTDATE)"
 			End If
-			Dim cmdExecute As SqlCommand = New SqlCommand(str_Renamed, cnSetAuthority)
+			Dim cmdExecute As SqlCommand = New SqlCommand(strSelect, cnSetAuthority)
 			cmdExecute.Parameters.AddWithValue("@COMPANYCODE", If(mstrCompany, ""))
 			Dim daDocuments As SqlDataAdapter = New SqlDataAdapter
 			Dim dsDocuments As DataSet = New DataSet("dsLookup")
