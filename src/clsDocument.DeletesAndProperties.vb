@@ -30,14 +30,14 @@ Partial Public Class clsDocument
 		GetYearAndPeriod = ""
 		
 		Dim strSelect As String
-		Dim cnSetAuthority As SqlConnection = New SqlConnection
+		Dim cnYearAndPeriod As SqlConnection = New SqlConnection
 		mstrErrorMessage = ""
 		
-		cnSetAuthority.ConnectionString = mdl.ConnectString
+		cnYearAndPeriod.ConnectionString = mdl.ConnectString
 		' Open sits outside the Try. A failed open is thrown to the caller instead of being
 		' recorded in ReturnCode and ErrorMessage. The same holds for every database method in
 		' this class.
-		cnSetAuthority.Open()
+		cnYearAndPeriod.Open()
 		
 		Try
 			If mdl.DreamVersion <> 0 Then
@@ -65,7 +65,7 @@ Partial Public Class clsDocument
 				strSelect = strSelect & " AND PERIOD NOT IN ('R','00','13','14','15','98','99')"
 				strSelect = strSelect & " ORDER BY PERIODEND"
 			End If
-			Dim cmdExecute As SqlCommand = New SqlCommand(strSelect, cnSetAuthority)
+			Dim cmdExecute As SqlCommand = New SqlCommand(strSelect, cnYearAndPeriod)
 			' The parameter is added on every branch, but only the version 300+ text refers to it.
 			' A Nothing company is sent as an empty string.
 			cmdExecute.Parameters.AddWithValue("@COMPANYCODE", If(mstrCompany, ""))
@@ -94,7 +94,7 @@ Partial Public Class clsDocument
 			End If
 		End Try
 		
-		cnSetAuthority.Close()
+		cnYearAndPeriod.Close()
 		
 	End Function
 	
@@ -108,11 +108,11 @@ Partial Public Class clsDocument
 		
 		GetVATAccount = ""
 		
-		Dim cnSetAuthority As SqlConnection = New SqlConnection
+		Dim cnVATAccount As SqlConnection = New SqlConnection
 		mstrErrorMessage = ""
 		
-		cnSetAuthority.ConnectionString = mdl.ConnectString
-		cnSetAuthority.Open()
+		cnVATAccount.ConnectionString = mdl.ConnectString
+		cnVATAccount.Open()
 		
 		Try
 			If mdl.DreamVersion = 0 Then
@@ -149,7 +149,7 @@ Partial Public Class clsDocument
 				' qualify, 2200 comes back whatever their start dates.
 				strSelect = strSelect & " ORDER BY MIN(T.STARTDATE)"
 			End If
-			Dim cmdExecute As SqlCommand = New SqlCommand(strSelect, cnSetAuthority)
+			Dim cmdExecute As SqlCommand = New SqlCommand(strSelect, cnVATAccount)
 			cmdExecute.Parameters.AddWithValue("@COMPANYCODE", If(mstrCompany, ""))
 			Dim daDocuments As SqlDataAdapter = New SqlDataAdapter
 			Dim dsDocuments As DataSet = New DataSet("dsLookup")
@@ -175,7 +175,7 @@ Partial Public Class clsDocument
 			End If
 		End Try
 		
-		cnSetAuthority.Close()
+		cnVATAccount.Close()
 	End Function
 	
 	
@@ -201,11 +201,11 @@ Partial Public Class clsDocument
 		GetNewMatchNumber = 0
 		
 		'Open connection to check for match ref
-		Dim cnSetAuthority As SqlConnection = New SqlConnection
+		Dim cnMatchNumber As SqlConnection = New SqlConnection
 		mstrErrorMessage = ""
 		
-		cnSetAuthority.ConnectionString = mdl.ConnectString
-		cnSetAuthority.Open()
+		cnMatchNumber.ConnectionString = mdl.ConnectString
+		cnMatchNumber.Open()
 		
 		Try
 			
@@ -216,7 +216,7 @@ Partial Public Class clsDocument
 			strSelect = strSelect & vbNewLine & " WHERE SEQUENCE_TYPE = 'DOCUMENT_MATCHING'"
 			
 			'Build Lookup command
-			cmdExecute = New SqlCommand(strSelect, cnSetAuthority)
+			cmdExecute = New SqlCommand(strSelect, cnMatchNumber)
 			daDocuments = New SqlDataAdapter
 			dsDocuments = New DataSet("dsLookup")
 			daDocuments.SelectCommand = cmdExecute
@@ -230,9 +230,9 @@ Partial Public Class clsDocument
 			dsDocuments = Nothing
 			
 			'Update sequence no
-			Using cnUpdateSequence As SqlConnection = cnSetAuthority
+			Using cnUpdateSequence As SqlConnection = cnMatchNumber
 				'Build Update command
-				cmdUpdate = New SqlCommand(strSelect, cnSetAuthority)
+				cmdUpdate = New SqlCommand(strSelect, cnMatchNumber)
 				daUpdate = New SqlDataAdapter
 				dsUpdate = New DataSet("dsUpdate")
 				daUpdate.SelectCommand = cmdUpdate
@@ -259,7 +259,7 @@ Partial Public Class clsDocument
 			End If
 		End Try
 		
-		cnSetAuthority.Close()
+		cnMatchNumber.Close()
 	End Function
 	''' <summary>
 	''' Deletes the document's detail rows and, unless told to keep it, its DOCUMENTS header. Child
