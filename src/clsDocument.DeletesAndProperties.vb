@@ -267,7 +267,7 @@ Partial Public Class clsDocument
 	''' leaves the earlier deletes done. It returns False with ErrorMessage set, but ReturnCode is
 	''' not changed.
 	''' </summary>
-	Private Function DeleteDocument(ByVal blnIncSurcharges As Boolean, ByVal bnlnLeaveDocumentHeader As Boolean) As Boolean
+	Private Function DeleteDocument(ByVal blnIncSurcharges As Boolean, ByVal blnLeaveDocumentHeader As Boolean) As Boolean
 		DeleteDocument = False
 		mstrErrorMessage = ""
 		Dim strDelete As String
@@ -317,7 +317,7 @@ Partial Public Class clsDocument
 			cmdExecute.Parameters.AddWithValue("@DOCUMENT_NO", If(mstrDocumentNo, ""))
 			cmdExecute.ExecuteNonQuery()
 			' When True, the header row is kept and only its detail rows are removed.
-			If bnlnLeaveDocumentHeader = False Then
+			If blnLeaveDocumentHeader = False Then
 				strDelete = "DELETE FROM DSDBA.DOCUMENTS"
 				strDelete = strDelete & " WHERE DOCUMENT_NO = @DOCUMENT_NO"
 				cmdExecute = New SqlCommand(strDelete, cnWrite)
