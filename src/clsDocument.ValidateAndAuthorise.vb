@@ -190,12 +190,10 @@ Partial Public Class clsDocument
                 objCheckCmd.CommandText = strSQL
                 objCheckCmd.Parameters.AddWithValue("@ParentDocNum", If(strParentDocNum, ""))
                 objCheckCmd.Parameters.AddWithValue("@ItemID", drGetItems.Item("item_id").ToString())
-                Dim cmdCountCheck As System.Data.SqlClient.SqlCommand
-                cmdCountCheck = objCheckCmd
 
                 ' Any DS document not in status ZZ with the same reference_1 as the parent counts,
                 ' so a line billed on an earlier note is not added twice.
-                Dim num_items As Integer = cmdCountCheck.ExecuteScalar
+                Dim num_items As Integer = objCheckCmd.ExecuteScalar
                 If num_items = 0 Then
 
 
