@@ -1132,17 +1132,17 @@ Partial Public Class clsDocument
                         End If
                         If mblnPostingDoc Then
                             ' An explicit due date wins. Otherwise the due date is the document
-                            ' date plus mdtDueDateDays; for example, 30 gives the document date
+                            ' date plus mintDueDateDays; for example, 30 gives the document date
                             ' plus 30 days. A negative day count leaves the due date unset.
                             If mdtDueDate <> #12:00:00 AM# Then
                                 dtDueDate = mdtDueDate
 
                             Else
                                 ' 30/10/2014
-                                If mdtDueDateDays < 0 Then
+                                If mintDueDateDays < 0 Then
                                     ' Do not populate the due date as invoice date just unknown
                                 Else
-                                    dtDueDate = DateAdd(DateInterval.Day, mdtDueDateDays, mdtDocDate)
+                                    dtDueDate = DateAdd(DateInterval.Day, mintDueDateDays, mdtDocDate)
                                 End If
                             End If
 

@@ -189,7 +189,7 @@ Partial Public Class clsDocument
     ''' <summary>
     ''' Holds -1 when the template gives no days to the due date.
     ''' </summary>
-    Private mdtDueDateDays As Short                  '4.2.12.0 22/01/17
+    Private mintDueDateDays As Short                 '4.2.12.0 22/01/17
     Private mstrPostValues As String                 '4.2.12.0 22/01/17
     Private mdblHomeNetValue As Double              '4.2.12.2 18/04/17 [IC20170417-03] 
     Private mdblDocNetValue As Double               '4.2.12.2 18/04/17 [IC20170417-03]
@@ -363,7 +363,7 @@ Partial Public Class clsDocument
             mstrPostValues = sqlRow.Item("post_values")
             mstrPostCOS = sqlRow.Item("post_cost_of_sales")
             ' -1 when the template has no DAYS_TO_DUE_DATE, so 0 remains a real setting.
-            mdtDueDateDays = sqlRow.Item("days_to_due_date")    '4.2.12.0 22/01/17
+            mintDueDateDays = sqlRow.Item("days_to_due_date")   '4.2.12.0 22/01/17
             If sqlRow.IsNull("tax_code") = False Then               'MH20060717
                 mstrOverrideVatCode = sqlRow.Item("tax_code")
             End If
