@@ -515,7 +515,7 @@ Partial Public Class clsTaltavelLookups
     ''' "". Errors are not caught.
     ''' </summary>
     Public Shared Function GetDStringFromDocnum(dl As clsDatabaseLogon, strDocument As String, strWhat As String) As String
-        Dim strContact As String
+        Dim strValue As String
         Dim objCon As New SqlConnection
         Dim objCommand As SqlCommand
         Dim objAdapter As SqlDataAdapter
@@ -539,9 +539,9 @@ Partial Public Class clsTaltavelLookups
             objAdapter.Fill(objDS, "Lookup")
             If objDS.Tables(0).Rows.Count > 0 Then
                 objDR = objDS.Tables(0).Rows(0)
-                strContact = Convert.ToString(objDR(0))
+                strValue = Convert.ToString(objDR(0))
             Else
-                strContact = ""
+                strValue = ""
             End If
             objAdapter = Nothing
             objDS = Nothing
@@ -549,14 +549,14 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         End Try
 
-        Return strContact
+        Return strValue
     End Function
 
     ''' <summary>
     ''' Reads the named column as a number and returns 0 when the document is not found.
     ''' </summary>
     Public Shared Function GetDNumberFromDocnum(dl As clsDatabaseLogon, strDocument As String, strWhat As String) As Double
-        Dim strContact As Double
+        Dim dblValue As Double
         Dim objCon As New SqlConnection
         Dim objCommand As SqlCommand
         Dim objAdapter As SqlDataAdapter
@@ -580,9 +580,9 @@ Partial Public Class clsTaltavelLookups
             objAdapter.Fill(objDS, "Lookup")
             If objDS.Tables(0).Rows.Count > 0 Then
                 objDR = objDS.Tables(0).Rows(0)
-                strContact = If(objDR.IsNull(0), 0.0, Convert.ToDouble(objDR(0)))
+                dblValue = If(objDR.IsNull(0), 0.0, Convert.ToDouble(objDR(0)))
             Else
-                strContact = 0.0
+                dblValue = 0.0
             End If
             objAdapter = Nothing
             objDS = Nothing
@@ -590,7 +590,7 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         End Try
 
-        Return strContact
+        Return dblValue
     End Function
 
     ''' <summary>
@@ -598,7 +598,7 @@ Partial Public Class clsTaltavelLookups
     ''' BY, so which line's value is returned is not fixed.
     ''' </summary>
     Public Shared Function GetDiStringFromDocnum(dl As clsDatabaseLogon, strDocument As String, strWhat As String) As String
-        Dim strContact As String
+        Dim strValue As String
         Dim objCon As New SqlConnection
         Dim objCommand As SqlCommand
         Dim objAdapter As SqlDataAdapter
@@ -625,9 +625,9 @@ Partial Public Class clsTaltavelLookups
             objAdapter.Fill(objDS, "Lookup")
             If objDS.Tables(0).Rows.Count > 0 Then
                 objDR = objDS.Tables(0).Rows(0)
-                strContact = Convert.ToString(objDR(0))
+                strValue = Convert.ToString(objDR(0))
             Else
-                strContact = ""
+                strValue = ""
             End If
             objAdapter = Nothing
             objDS = Nothing
@@ -635,7 +635,7 @@ Partial Public Class clsTaltavelLookups
             objCon.Close()
         End Try
 
-        Return strContact
+        Return strValue
     End Function
 
     ''' <summary>
