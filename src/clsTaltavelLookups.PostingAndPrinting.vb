@@ -268,7 +268,7 @@ Partial Public Class clsTaltavelLookups
 
     Public Shared Function GetPrintFilePath(ByVal dl As clsDatabaseLogon, ByVal strDocType As String, ByVal intSeqNo As Integer, Optional ByVal blnExcelTextOrSSRS As Boolean = False) As String
 
-        Dim strDocFolder As String = ""
+        Dim strFilePath As String = ""
         Dim strSQL As String
 
         Using sqlConn As New SqlClient.SqlConnection
@@ -303,7 +303,7 @@ Partial Public Class clsTaltavelLookups
         ' Returns "" when no row matches. Otherwise it returns the UDO_FILENAME of the first row.
         If ds.Tables(0).Rows.Count > 0 Then
             dr = ds.Tables(0).Rows(0)
-            strDocFolder = dr(0).ToString()
+            strFilePath = dr(0).ToString()
         End If
 
         da = Nothing
@@ -311,7 +311,7 @@ Partial Public Class clsTaltavelLookups
         sqlConn.Close()
         End Using
 
-        Return strDocFolder
+        Return strFilePath
 
 
     End Function
@@ -469,10 +469,10 @@ Partial Public Class clsTaltavelLookups
             Select Case strAllow
                 Case "W"
 
-                    Dim strResponse As DialogResult = MessageBox.Show("This document will result in negative stock balances. Continue?" & strErrors, dl.AppAndVersion(2), MessageBoxButtons.YesNo, _
+                    Dim intResponse As DialogResult = MessageBox.Show("This document will result in negative stock balances. Continue?" & strErrors, dl.AppAndVersion(2), MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question)
 
-                    If strResponse = DialogResult.Yes Then
+                    If intResponse = DialogResult.Yes Then
                         blnOK = True
                     End If
 
@@ -543,10 +543,10 @@ Partial Public Class clsTaltavelLookups
             Select Case strAllow
                 Case "W"
 
-                    Dim strResponse As DialogResult = MessageBox.Show("This document will result in negative stock balances. Continue?" & strErrors, dl.AppAndVersion(2), MessageBoxButtons.YesNo, _
+                    Dim intResponse As DialogResult = MessageBox.Show("This document will result in negative stock balances. Continue?" & strErrors, dl.AppAndVersion(2), MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question)
 
-                    If strResponse = DialogResult.Yes Then
+                    If intResponse = DialogResult.Yes Then
                         blnOK = True
                     End If
 
@@ -591,7 +591,7 @@ Partial Public Class clsTaltavelLookups
         '2 means valid combination
         '3 means invalid combination
         '4 means inconsistent documents selected
-        Dim strError As Short = 0
+        Dim intReturn As Short = 0
 
         Try
 
@@ -661,7 +661,7 @@ Partial Public Class clsTaltavelLookups
         End Try
 
         ' Also reached when an exception is swallowed, so callers see 0.
-        Return strError
+        Return intReturn
 
     End Function
 
