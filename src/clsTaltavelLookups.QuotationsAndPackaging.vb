@@ -112,9 +112,9 @@ Partial Public Class clsTaltavelLookups
         ' The colon count is the length lost by removing every ":". For example, "A:B:C" is length
         ' 5 and "ABC" is length 3, so the count is 2.
         Dim strTest As String = str.Replace(":", "")
-        Dim intLen As Integer = str.Length - strTest.Length
-        If intLen = 1 Then p_strCode = ssLeftOfChar(cbo.Text, ":")
-        If intLen = 2 Then p_strCode = ssBetweenTwoChars(cbo.Text, ":")
+        Dim intColonCount As Integer = str.Length - strTest.Length
+        If intColonCount = 1 Then p_strCode = ssLeftOfChar(cbo.Text, ":")
+        If intColonCount = 2 Then p_strCode = ssBetweenTwoChars(cbo.Text, ":")
 
         Return p_strCode
     End Function
