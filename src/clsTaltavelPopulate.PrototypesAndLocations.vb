@@ -16,7 +16,7 @@ Partial Public Class clsTaltavelPopulate
 
         Dim cn As New SqlConnection
         Dim strSQL As String
-        Dim stratlRecNum As Short = 0
+        Dim intRecNum As Short = 0
         Dim blnIsTemplate As Boolean = False
 
         cn.ConnectionString = dl.ConnectString
@@ -46,9 +46,9 @@ Partial Public Class clsTaltavelPopulate
             sda.SelectCommand = cmd
             sda.Fill(ds, "Lookup")
 
-            ' No placeholder is added, so stratlRecNum stays 0. A single template and the general
+            ' No placeholder is added, so intRecNum stays 0. A single template and the general
             ' case both select index 0.
-            If ds.Tables(0).Rows.Count = stratlRecNum + 1 Then
+            If ds.Tables(0).Rows.Count = intRecNum + 1 Then
                 blnIsTemplate = True
             End If
 
@@ -69,7 +69,7 @@ Partial Public Class clsTaltavelPopulate
         Try
             If blnIsTemplate = True Then
                 'An existing template should be selected
-                ctlToPop.SelectedIndex = stratlRecNum
+                ctlToPop.SelectedIndex = intRecNum
             Else
                 ' An empty result makes index 0 invalid; the Catch then clears the selection with
                 ' -1.
@@ -96,7 +96,7 @@ Partial Public Class clsTaltavelPopulate
         Dim lngLineCount As Integer = 0
         Dim cn As New SqlConnection
         Dim strSQL As String
-        Dim stratlRecNum As Short = 0
+        Dim intRecNum As Short = 0
         Dim blnIsTemplate As Boolean = False
 
         ' The combo stays disabled while the list is filled. It is re-enabled only when the user
@@ -155,14 +155,14 @@ Partial Public Class clsTaltavelPopulate
         End If
 
         ' The placeholder row has PROTOTYPE_NO 0 and an empty label, so ORDER BY 1, 2 puts it
-        ' first while real prototype numbers are above zero. stratlRecNum becomes 1, the index of
+        ' first while real prototype numbers are above zero. intRecNum becomes 1, the index of
         ' the first real document.
         strSQL = strSQL & " UNION"
         strSQL = strSQL & " SELECT 0,"
         strSQL = strSQL & " '',"
         strSQL = strSQL & vbNewLine
         strSQL = strSQL & " '<Select Document Type>' AS DOCUMENT_CHOICE"
-        stratlRecNum = stratlRecNum + 1
+        intRecNum = intRecNum + 1
 
         strSQL = strSQL & " ORDER BY 1, 2"
 
@@ -181,12 +181,12 @@ Partial Public Class clsTaltavelPopulate
 
         ' Exactly one real document: it is selected below and the combo stays disabled, since
         ' Enabled is set back to True only in the other branches.
-        If ds.Tables(0).Rows.Count = stratlRecNum + 1 Then
+        If ds.Tables(0).Rows.Count = intRecNum + 1 Then
             blnIsTemplate = True
         End If
         'lngLineCount gives the number of lines where there are
         '  valid entries in the table
-        lngLineCount = ds.Tables(0).Rows.Count - stratlRecNum
+        lngLineCount = ds.Tables(0).Rows.Count - intRecNum
 
         ctlToPop.DataSource = ds.Tables(0)
         ctlToPop.ValueMember = "PROTOTYPE_NO"
@@ -221,7 +221,7 @@ Partial Public Class clsTaltavelPopulate
             Else
                 If blnIsTemplate = True Then
                     'An existing template should be selected
-                    ctlToPop.SelectedIndex = stratlRecNum
+                    ctlToPop.SelectedIndex = intRecNum
                 Else
                     ctlToPop.SelectedIndex = 0
                     ctlToPop.Enabled = True
@@ -248,7 +248,7 @@ Partial Public Class clsTaltavelPopulate
 
         Dim cn As New SqlConnection
         Dim strSQL As String
-        Dim stratlRecNum As Short = 0
+        Dim intRecNum As Short = 0
         Dim blnIsTemplate As Boolean = False
 
         ' With blnNoPreselect the combo is enabled at once. Otherwise it stays disabled unless the
@@ -297,7 +297,7 @@ Partial Public Class clsTaltavelPopulate
         strSQL = strSQL & " '<Select Template>',"
         strSQL = strSQL & vbNewLine
         strSQL = strSQL & " '<Select Document Type>' AS DOCUMENT_CHOICE"
-        stratlRecNum = stratlRecNum + 1
+        intRecNum = intRecNum + 1
 
         strSQL = strSQL & " ORDER BY 1, 2"
 
@@ -313,7 +313,7 @@ Partial Public Class clsTaltavelPopulate
         sda.SelectCommand = cmd
         sda.Fill(ds, "Lookup")
 
-        If ds.Tables(0).Rows.Count = stratlRecNum + 1 Then
+        If ds.Tables(0).Rows.Count = intRecNum + 1 Then
             blnIsTemplate = True
         End If
 
@@ -355,7 +355,7 @@ Partial Public Class clsTaltavelPopulate
             If blnNoPreselect = False Then
                 If blnIsTemplate = True Then
                     'An existing template should be selected
-                    ctlToPop.SelectedIndex = stratlRecNum
+                    ctlToPop.SelectedIndex = intRecNum
                 Else
                     ctlToPop.SelectedIndex = 0
                     ctlToPop.Enabled = True
@@ -377,7 +377,7 @@ Partial Public Class clsTaltavelPopulate
         '-------------------------------------------------------------------
 
         Dim cn As New SqlConnection
-        Dim stratlRecNum As Short
+        Dim intRecNum As Short
         Dim dsrLineIn As DataRow
         Dim strSQL As String
 
@@ -434,10 +434,10 @@ Partial Public Class clsTaltavelPopulate
             Else
                 ' Items are not cleared first, so repeated calls append. Item(0) is the 'label :
                 ' title' text, or PROTOTYPE_NO when blnJustTitle is set.
-                For stratlRecNum = 0 To ds.Tables(0).Rows.Count - 1
-                    dsrLineIn = ds.Tables(0).Rows(stratlRecNum)
+                For intRecNum = 0 To ds.Tables(0).Rows.Count - 1
+                    dsrLineIn = ds.Tables(0).Rows(intRecNum)
                     ctlList.Items.Add(dsrLineIn.Item(0))
-                Next stratlRecNum
+                Next intRecNum
             End If
 
             sda = Nothing
@@ -514,7 +514,7 @@ Partial Public Class clsTaltavelPopulate
 
         Dim cn As New SqlConnection
         Dim strSQL As String
-        Dim stratlRecNum As Short = 0
+        Dim intRecNum As Short = 0
         Dim blnIsTemplate As Boolean = False
 
         cn.ConnectionString = dl.ConnectString
@@ -539,23 +539,23 @@ Partial Public Class clsTaltavelPopulate
             strSQL = strSQL & " SELECT 3," & vbNewLine
             strSQL = strSQL & " 'ALL'," & vbNewLine
             strSQL = strSQL & " '<All Locations>'" & vbNewLine
-            stratlRecNum = stratlRecNum + 1
+            intRecNum = intRecNum + 1
         End If
         If blnAllowNone = True Then
             strSQL = strSQL & " UNION" & vbNewLine
             strSQL = strSQL & " SELECT 2," & vbNewLine
             strSQL = strSQL & " 'NONE'," & vbNewLine
             strSQL = strSQL & " '<None>'" & vbNewLine
-            stratlRecNum = stratlRecNum + 1
+            intRecNum = intRecNum + 1
         End If
         strSQL = strSQL & " UNION" & vbNewLine
         strSQL = strSQL & " SELECT 1," & vbNewLine
         strSQL = strSQL & " 'XXXX'," & vbNewLine
         strSQL = strSQL & " '<Select Location>'" & vbNewLine
-        ' stratlRecNum now counts the placeholder rows, so it is the index of the first real
+        ' intRecNum now counts the placeholder rows, so it is the index of the first real
         ' location. Example: with blnIncAll and blnAllowNone it is 3, and a four-row table means
         ' exactly one real location, which is then selected.
-        stratlRecNum = stratlRecNum + 1
+        intRecNum = intRecNum + 1
 
         strSQL = strSQL & " ORDER BY 1, 3"
 
@@ -567,7 +567,7 @@ Partial Public Class clsTaltavelPopulate
         sda.SelectCommand = cmd
         sda.Fill(ds, "Lookup")
 
-        If ds.Tables(0).Rows.Count = stratlRecNum + 1 Then
+        If ds.Tables(0).Rows.Count = intRecNum + 1 Then
             blnIsTemplate = True
         End If
 
@@ -597,7 +597,7 @@ Partial Public Class clsTaltavelPopulate
                         'This form forces the first value in the list
                         ctlToPop.SelectedValue = "ALL"
                     Else
-                        ctlToPop.SelectedIndex = stratlRecNum
+                        ctlToPop.SelectedIndex = intRecNum
                     End If
                 Else
                     ctlToPop.SelectedIndex = 0
@@ -623,7 +623,7 @@ Partial Public Class clsTaltavelPopulate
 
         Dim cn As New SqlConnection
         Dim strSQL As String
-        Dim stratlRecNum As Short = 0
+        Dim intRecNum As Short = 0
         Dim blnIsTemplate As Boolean = False
         Dim strFirstLoc As String = ""
 
@@ -663,29 +663,29 @@ Partial Public Class clsTaltavelPopulate
         strSQL = strSQL & " SELECT 1," & vbNewLine
         strSQL = strSQL & " 'XXXX'," & vbNewLine
         strSQL = strSQL & " '<Select Sublocation>'" & vbNewLine
-        ' stratlRecNum ends as the index of the first real sublocation. Example: with blnAllowNone
+        ' intRecNum ends as the index of the first real sublocation. Example: with blnAllowNone
         ' and blnIncDefLoc it is 3, so a four-row table means exactly one real sublocation.
-        stratlRecNum = stratlRecNum + 1
+        intRecNum = intRecNum + 1
         If blnAllowNone = True Then
             strSQL = strSQL & " UNION" & vbNewLine
             strSQL = strSQL & " SELECT 2," & vbNewLine
             strSQL = strSQL & " 'NONE'," & vbNewLine
             strSQL = strSQL & " '<None>'" & vbNewLine
-            stratlRecNum = stratlRecNum + 1
+            intRecNum = intRecNum + 1
         End If
         If blnAllowAllSubLocs = True Then
             strSQL = strSQL & " UNION" & vbNewLine
             strSQL = strSQL & " SELECT 3," & vbNewLine
             strSQL = strSQL & " 'ALL'," & vbNewLine
             strSQL = strSQL & " '<All Sublocations>'" & vbNewLine
-            stratlRecNum = stratlRecNum + 1
+            intRecNum = intRecNum + 1
         End If
         If blnIncDefLoc = True Then
             strSQL = strSQL & " UNION" & vbNewLine
             strSQL = strSQL & " SELECT 4," & vbNewLine
             strSQL = strSQL & " 'DEF'," & vbNewLine
             strSQL = strSQL & " '<Item Default>'" & vbNewLine
-            stratlRecNum = stratlRecNum + 1
+            intRecNum = intRecNum + 1
         End If
 
         strSQL = strSQL & " ORDER BY 1, 3"
@@ -708,10 +708,10 @@ Partial Public Class clsTaltavelPopulate
                 ' up as the empty string.
                 If strLoc <> "" Then
                     'First subloc required
-                    If ds.Tables(0).Rows.Count > stratlRecNum Then
+                    If ds.Tables(0).Rows.Count > intRecNum Then
                         ' Rows are ordered by description, so this is the alphabetically first
                         ' sublocation, not the lowest code.
-                        With ds.Tables(0).Rows(stratlRecNum)
+                        With ds.Tables(0).Rows(intRecNum)
                             strFirstLoc = .Item("CODE")
                         End With
                     End If
@@ -719,7 +719,7 @@ Partial Public Class clsTaltavelPopulate
             End If
         End If
 
-        If ds.Tables(0).Rows.Count = stratlRecNum + 1 Then
+        If ds.Tables(0).Rows.Count = intRecNum + 1 Then
             blnIsTemplate = True
         End If
 
@@ -751,7 +751,7 @@ Partial Public Class clsTaltavelPopulate
             Else
                 If blnIsTemplate = True Then
                     'An existing template should be selected
-                    ctlToPop.SelectedIndex = stratlRecNum
+                    ctlToPop.SelectedIndex = intRecNum
                 Else
                     ctlToPop.SelectedIndex = 0
                 End If
@@ -777,7 +777,7 @@ Partial Public Class clsTaltavelPopulate
 
         Dim cn As New SqlConnection
         Dim strSQL As String
-        Dim stratlRecNum As Short = 0
+        Dim intRecNum As Short = 0
         Dim blnIsTemplate As Boolean = False
         Dim strFirstLoc As String = ""
 
@@ -813,7 +813,7 @@ Partial Public Class clsTaltavelPopulate
         strSQL = strSQL & " SELECT 1," & vbNewLine
         strSQL = strSQL & " 'XXXX'," & vbNewLine
         strSQL = strSQL & " '<Select Sublocation>'" & vbNewLine
-        stratlRecNum = stratlRecNum + 1
+        intRecNum = intRecNum + 1
 
         strSQL = strSQL & " ORDER BY 1, 3" & vbNewLine
 
@@ -832,15 +832,15 @@ Partial Public Class clsTaltavelPopulate
 
         If ctlToPop Is Nothing = True Then
             If blnUseFirstSubLoc = True Then
-                If ds.Tables(0).Rows.Count > stratlRecNum Then
-                    With ds.Tables(0).Rows(stratlRecNum)
+                If ds.Tables(0).Rows.Count > intRecNum Then
+                    With ds.Tables(0).Rows(intRecNum)
                         strFirstLoc = .Item("CODE")
                     End With
                 End If
             End If
         End If
 
-        If ds.Tables(0).Rows.Count = stratlRecNum + 1 Then
+        If ds.Tables(0).Rows.Count = intRecNum + 1 Then
             blnIsTemplate = True
         End If
 
@@ -872,7 +872,7 @@ Partial Public Class clsTaltavelPopulate
             Else
                 If blnIsTemplate = True Then
                     'An existing template should be selected
-                    ctlToPop.SelectedIndex = stratlRecNum
+                    ctlToPop.SelectedIndex = intRecNum
                 Else
                     ctlToPop.SelectedIndex = 0
                 End If
