@@ -28,7 +28,7 @@ Partial Public Class clsTaltavelPopulate
         ' population through the Catch.
         Dim iRow As Int16, jRow As Int16, jCol As Int16
         Dim intGridItemCol As Int16 = 1
-        Dim cellValue As Windows.Forms.DataGridViewCell
+        Dim dgvCell As Windows.Forms.DataGridViewCell
         cnn.ConnectionString = dl.ConnectString
         ' Opened outside the Try, so a failure to connect reaches the caller instead of the
         ' message box.
@@ -133,10 +133,10 @@ Partial Public Class clsTaltavelPopulate
                                     ' for the item takes it.
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
+                                        dgvCell = .Rows(jRow).Cells(jCol)
                                         ' Demand is subtracted here. The supply sections further
                                         ' down add into the same cells.
-                                        cellValue.Value = cellValue.Value - dblBalance
+                                        dgvCell.Value = dgvCell.Value - dblBalance
                                         Exit For
                                     End If
 
@@ -153,8 +153,8 @@ Partial Public Class clsTaltavelPopulate
                                         ' search. The row search carries on, so a later grid row
                                         ' with the same item ID is also updated.
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value - dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value - dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -231,8 +231,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value - dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value - dblBalance
                                         Exit For
                                     End If
 
@@ -240,8 +240,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value - dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value - dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -293,8 +293,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value - dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value - dblBalance
                                         Exit For
                                     End If
 
@@ -302,8 +302,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value - dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value - dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -339,8 +339,8 @@ Partial Public Class clsTaltavelPopulate
                                     ' dtLastMonday.
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value - dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value - dblBalance
                                         Exit For
                                     End If
 
@@ -348,8 +348,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value - dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value - dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -399,8 +399,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value + dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value + dblBalance
                                         Exit For
                                     End If
 
@@ -408,8 +408,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value + dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value + dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -459,8 +459,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value + dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value + dblBalance
                                         Exit For
                                     End If
 
@@ -468,8 +468,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value + dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value + dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -522,8 +522,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value + dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value + dblBalance
                                         Exit For
                                     End If
 
@@ -531,8 +531,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value + dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value + dblBalance
                                             Exit For
                                         End If
                                     Next
@@ -581,8 +581,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     If dtRequiredDate <= dtFirstMonday Then
                                         jCol = 4 + intGridItemCol
-                                        cellValue = .Rows(jRow).Cells(jCol)
-                                        cellValue.Value = cellValue.Value + dblBalance
+                                        dgvCell = .Rows(jRow).Cells(jCol)
+                                        dgvCell.Value = dgvCell.Value + dblBalance
                                         Exit For
                                     End If
 
@@ -590,8 +590,8 @@ Partial Public Class clsTaltavelPopulate
 
                                     For jCol = 4 + intGridItemCol + 1 To intLastGridCol
                                         If dtRequiredDate = DateAdd(DateInterval.Day, 7 * (jCol - 4 - intGridItemCol), dtFirstMonday) Then
-                                            cellValue = .Rows(jRow).Cells(jCol)
-                                            cellValue.Value = cellValue.Value + dblBalance
+                                            dgvCell = .Rows(jRow).Cells(jCol)
+                                            dgvCell.Value = dgvCell.Value + dblBalance
                                             Exit For
                                         End If
                                     Next
