@@ -297,7 +297,7 @@ Partial Public Class clsTaltavelPopulate
                                              Optional ByVal strDescStarts As String = "", Optional ByVal blnBatchedItems As Boolean = False, _
                                              Optional ByVal blnIncInactive As Boolean = False) As Integer
 
-        Dim intShowInactiveStockWarning As Integer = 0
+        Dim intRowCount As Integer = 0
 
         Dim strSQL As String = ""
 
@@ -372,7 +372,6 @@ Partial Public Class clsTaltavelPopulate
             End If
             strSQL = strSQL & " ORDER BY 1, " & If(blnBackwards, "3", "2")
 
-            Dim codeCount As Integer
             sqlCommon = New DbSqlServer.SqlCommand(strSQL, recCommon)
             sqlCommon.Parameters.AddWithValue("@COMPANY", If(dl.CompanyCode, ""))
             sqlCommon.Parameters.AddWithValue("@MODULE", If(strModule, ""))
@@ -394,8 +393,7 @@ Partial Public Class clsTaltavelPopulate
             cboToPop.DisplayMember = "DESCRIPTION"
 
             ' The count includes the '<Select Item>' row, so a successful fill gives at least 1.
-            codeCount = dstCommon.Tables(0).Rows.Count
-            intShowInactiveStockWarning = codeCount
+            intRowCount = dstCommon.Tables(0).Rows.Count
 
             adpCommon = Nothing
             dstCommon = Nothing
@@ -406,7 +404,7 @@ Partial Public Class clsTaltavelPopulate
 
         recCommon.Close()
 
-        Return intShowInactiveStockWarning
+        Return intRowCount
 
     End Function
 
