@@ -63,7 +63,7 @@ Partial Public Class clsTaltavelPopulate
         Dim ndArrayMaxDepth(3) As TreeNode
         Dim strNewParent, strOldParent As String
         Dim strItem(21) As String
-        Dim blnFlagSet As Boolean = False
+        Dim blnProdGroupSecurity As Boolean = False
 
         Dim strOldItem As String = ssStrings.ssUserCancelledString()
         Dim strItemID, strItemName, strItemIDDesc As String
@@ -73,18 +73,18 @@ Partial Public Class clsTaltavelPopulate
             ' These user groups skip production group security in every module.
             Case "SQSDBA", "DSDBA"
                 'Force flag off if user is SysDBA
-                blnFlagSet = False
+                blnProdGroupSecurity = False
 
             Case Else
                 ' Stock work is never limited by production group security.
                 If strModule = "ST" Then
-                    blnFlagSet = False
+                    blnProdGroupSecurity = False
                 Else
                     ' Other users are limited only when the company setting is exactly "Y".
                     If clsTaltavelLookups.GetTaltavelSystemSetting(dl, "PROD_GRP_SECURITY") = "Y" Then
-                        blnFlagSet = True
+                        blnProdGroupSecurity = True
                     Else
-                        blnFlagSet = False
+                        blnProdGroupSecurity = False
                     End If
                 End If
         End Select
@@ -273,7 +273,7 @@ Partial Public Class clsTaltavelPopulate
 
             ' Only groups that the user's group has been given access to in this module and
             ' company are kept.
-            If blnFlagSet = True Then
+            If blnProdGroupSecurity = True Then
                 strSQL = strSQL & " AND IG.GROUP_ID IN" & vbCrLf
                 strSQL = strSQL & " (SELECT GROUP_ID FROM" & vbCrLf
                 strSQL = strSQL & " DSDBA.USERGROUP_PGROUPS" & vbCrLf
@@ -350,7 +350,7 @@ Partial Public Class clsTaltavelPopulate
             If blnShowGroupsWithNoItems = False Then
                 strSQL = strSQL & " AND ISNULL(IG.ITEM_COUNT,0) > 0" & vbCrLf
             End If
-            If blnFlagSet = True Then
+            If blnProdGroupSecurity = True Then
                 strSQL = strSQL & " AND IG.GROUP_ID IN" & vbCrLf
                 strSQL = strSQL & " (SELECT GROUP_ID FROM" & vbCrLf
                 strSQL = strSQL & " DSDBA.USERGROUP_PGROUPS" & vbCrLf
