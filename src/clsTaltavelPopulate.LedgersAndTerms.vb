@@ -729,11 +729,11 @@ Partial Public Class clsTaltavelPopulate
         ' the select list. Values below 10 bind the table. Values of 10 and above add the
         ' placeholders and descriptions as plain items.
         Select Case intFillMethod
-            Case 1, 11 'Co
+            Case sseLedgerComboFillMethod.Code, sseLedgerComboFillMethod.CodeItems 'Co
                 strSql &= " L.LEDGER AS DESCRIPTION" & vbCrLf
-            Case 2, 12 'Ti
+            Case sseLedgerComboFillMethod.Title, sseLedgerComboFillMethod.TitleItems 'Ti
                 strSql &= " L.TITLE AS DESCRIPTION" & vbCrLf
-            Case 3, 13 'Co+Ti
+            Case sseLedgerComboFillMethod.CodeAndTitle, sseLedgerComboFillMethod.CodeAndTitleItems 'Co+Ti
                 strSql &= " L.LEDGER + ': ' + L.TITLE AS DESCRIPTION" & vbCrLf
         End Select
         ' Source table is M_LEDGER when MELRETIXDatabase is set, SQSDBA.M_LEDGER when DreamVersion is
