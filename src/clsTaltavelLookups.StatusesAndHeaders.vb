@@ -426,11 +426,11 @@ Partial Public Class clsTaltavelLookups
     ''' <summary>
     ''' Get headers of user-defined item fields
     ''' </summary>
-    ''' <param name="blnHeinrichIfNotDisplayed">Whether to put some nonsense in if the given field is not enabled</param>
+    ''' <param name="blnNonsenseIfNotDisplayed">Whether to put some nonsense in if the given field is not enabled</param>
     ''' <param name="blnForDMHeading">Whether to attach DM detail to the heading</param>
     ''' <param name="blnGenericItems">Whether the user-defined fields are to be sourced from the ordinary items or generic items</param>
     ''' <returns>An array containing the user-defined item field headings</returns>
-    Public Shared Function GetItemTextFieldHeaders(ByVal dl As clsDatabaseLogon, ByVal blnHeinrichIfNotDisplayed As Boolean, Optional ByVal blnForDMHeading As Boolean = False, Optional ByVal blnGenericItems As Boolean = False) As String()
+    Public Shared Function GetItemTextFieldHeaders(ByVal dl As clsDatabaseLogon, ByVal blnNonsenseIfNotDisplayed As Boolean, Optional ByVal blnForDMHeading As Boolean = False, Optional ByVal blnGenericItems As Boolean = False) As String()
 
         Dim dbcConnection As SqlConnection = New SqlConnection
         Dim dbcCommand As SqlCommand
@@ -498,7 +498,7 @@ Partial Public Class clsTaltavelLookups
                     'Attach display type to field name when doing DMs
                     saRtn(shtCount) = drRef("HEADING") & " (" & drRef("DISPLAY") & ")"
                 Else
-                    If blnHeinrichIfNotDisplayed Then
+                    If blnNonsenseIfNotDisplayed Then
                         ' A hidden field (DISPLAYED = 'N') still occupies its slot, filled from
                         ' ssStrings.ssEncryptionKey(), so later indexes stay aligned with the
                         ' field numbers.
@@ -542,10 +542,10 @@ Partial Public Class clsTaltavelLookups
     ''' <summary>
     ''' Get Account reference headers
     ''' </summary>
-    ''' <param name="blnHeinrichIfNotDisplayed">Whether to put some nonsense in if the given field is not enabled</param>
+    ''' <param name="blnNonsenseIfNotDisplayed">Whether to put some nonsense in if the given field is not enabled</param>
     ''' <param name="blnForDMHeading">Whether to attach DM detail to the heading</param>
     ''' <returns>An array containing the account reference headings</returns>
-    Public Shared Function GetAccountReferenceHeaders(ByVal dl As clsDatabaseLogon, ByVal strTableName As String, ByVal blnHeinrichIfNotDisplayed As Boolean, Optional ByVal blnForDMHeading As Boolean = False) As String()
+    Public Shared Function GetAccountReferenceHeaders(ByVal dl As clsDatabaseLogon, ByVal strTableName As String, ByVal blnNonsenseIfNotDisplayed As Boolean, Optional ByVal blnForDMHeading As Boolean = False) As String()
 
         Dim dbcConnection As SqlConnection = New SqlConnection
         Dim dbcCommand As SqlCommand
@@ -602,7 +602,7 @@ Partial Public Class clsTaltavelLookups
                     saRtn(shtCount) = drRef("HEADING") & " (" & drRef("DISPLAY") & ")"
                 Else
 
-                    If blnHeinrichIfNotDisplayed Then
+                    If blnNonsenseIfNotDisplayed Then
 
                         ' Hidden references keep their slot so later indexes still line up with
                         ' the reference numbers.
