@@ -101,7 +101,7 @@ Public Class frmSelectDocTypeSelections
 
     Private Sub PopulateListView(Optional ByVal strSearch As String = "")
         Dim ix As Integer
-        Dim strExecutive As String = ""
+        Dim strError As String = ""
         Dim strSQL As String
         Dim dsData As DataSet
         Dim dr As DataRow
@@ -151,7 +151,7 @@ Public Class frmSelectDocTypeSelections
         strSQL += " AND TEMPLATE_PROTOTYPE = 'T'" & vbCrLf
         strSQL += " AND DT.DOCUMENT_TYPE IN " & strIn
 
-        dsData = ssDatabaseServices.ssGetDataset(mdl, strExecutive, strSQL, "", "", 0)
+        dsData = ssDatabaseServices.ssGetDataset(mdl, strError, strSQL, "", "", 0)
 
         lvwSearch.Items.Clear()
 
