@@ -133,7 +133,7 @@ Public Class frmSearchListDouble
         ' row positions, so this tracks the last item added.
         Dim intIndex As Integer = -1
         Dim dtr As DataRow
-        Dim at As DataSet
+        Dim ds As DataSet
 
         ' A supplied table takes priority over the query. It is loaded in its own row order, and
         ' both the filter text and the chosen search field are ignored.
@@ -155,7 +155,7 @@ Public Class frmSearchListDouble
                 strSql = mstrQueryString & vbNewLine & " ORDER BY 2"
             End If
 
-            at = ssDatabaseServices.ssGetDataset(mdl, strErrorMessage, strSql, "", "", 0)
+            ds = ssDatabaseServices.ssGetDataset(mdl, strErrorMessage, strSql, "", "", 0)
             If strErrorMessage <> "" Then
                 MessageBox.Show(strErrorMessage, "Search List", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
@@ -163,9 +163,9 @@ Public Class frmSearchListDouble
             lvwSearch.Items.Clear()
 
             ' If the query returns no DataSet, the list is left empty.
-            If Not at Is Nothing Then
-                For Index = 0 To at.Tables(0).Rows.Count - 1
-                    dtr = at.Tables(0).Rows(Index)
+            If Not ds Is Nothing Then
+                For Index = 0 To ds.Tables(0).Rows.Count - 1
+                    dtr = ds.Tables(0).Rows(Index)
                     If Not strSearch = "" Then
                         If rbStarts.Checked Then
                             blnMatch = CStr(dtr(intSearchField)).StartsWith(strSearch, StringComparison.Ordinal)
@@ -185,7 +185,7 @@ Public Class frmSearchListDouble
                     End If
                 Next
             End If
-            at = Nothing
+            ds = Nothing
         End If
     End Sub
 #End Region
