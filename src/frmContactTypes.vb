@@ -156,10 +156,10 @@ Public Class frmContactTypes
     Private Sub cmsGridDeleteContactType_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmsGridDeleteContactType.Click
         Dim i As Short
         Dim strStatus As String
-        Dim strProdName As String
-        Dim intProductID As Integer
+        Dim strTypeName As String
+        Dim intContactTypeID As Integer
         Dim ii As Short
-        Dim strAssignSQL As String
+        Dim strDeleteSQL As String
 
         With dgvData
 
@@ -182,14 +182,14 @@ Public Class frmContactTypes
 
                 ' User / ACTIVE / INACTIVE can be deleted...
 
-                strProdName = .Rows(i).Cells(mgcTypeName).Value
+                strTypeName = .Rows(i).Cells(mgcTypeName).Value
                 ' Only Yes goes on to delete. Any other answer leaves the data untouched.
-                Select Case MessageBox.Show("Are you sure you want to delete contact type '" & strProdName & "'? This could leave orphan database records...", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                Select Case MessageBox.Show("Are you sure you want to delete contact type '" & strTypeName & "'? This could leave orphan database records...", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     Case System.Windows.Forms.DialogResult.Yes
 
                         ' Remove the contact type.
 
-                        intProductID = .Rows(i).Cells(mgcID).Value
+                        intContactTypeID = .Rows(i).Cells(mgcID).Value
                         Dim objUsageCount As Object
                         Dim intUsageCount2 As Integer
                         Dim strUsageSQL As String
@@ -200,10 +200,10 @@ Public Class frmContactTypes
                         ' refused.
                         strUsageSQL = "SELECT (SELECT COUNT('x') "
                         strUsageSQL = strUsageSQL & vbCrLf & " FROM DSDBA.DOCUMENTS "
-                        strUsageSQL = strUsageSQL & vbCrLf & " WHERE ISNULL(CONTACT_ID,0) = " & intProductID & ")"
+                        strUsageSQL = strUsageSQL & vbCrLf & " WHERE ISNULL(CONTACT_ID,0) = " & intContactTypeID & ")"
                         strUsageSQL = strUsageSQL & vbCrLf & " + (SELECT COUNT('x') "
                         strUsageSQL = strUsageSQL & vbCrLf & " FROM PCSDBA.M_QUOTATIONS"
-                        strUsageSQL = strUsageSQL & vbCrLf & " WHERE ISNULL(CONTACT_ID,0) = " & intProductID & ")"
+                        strUsageSQL = strUsageSQL & vbCrLf & " WHERE ISNULL(CONTACT_ID,0) = " & intContactTypeID & ")"
                         objUsageCount = ssDatabaseServices.ssExecuteScriptScalar(mdl, strError, strUsageSQL)
                         If strError <> "" Then
                             MessageBox.Show("Error checking contact type usage: " & vbCrLf & strError, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -217,9 +217,9 @@ Public Class frmContactTypes
                             Exit Sub
                         End If
 
-                        strAssignSQL = "DELETE FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID = " & intProductID & ""
+                        strDeleteSQL = "DELETE FROM PCSDBA.M_CONTACT_TYPES WHERE CONTACT_TYPE_ID = " & intContactTypeID & ""
 
-                        If ssDatabaseServices.ssExecuteScript(mdl, strError, strAssignSQL, 30) = False Then
+                        If ssDatabaseServices.ssExecuteScript(mdl, strError, strDeleteSQL, 30) = False Then
                             MessageBox.Show("Error deleting contact type: " & vbCrLf & strError, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                             Exit Sub
                         End If
