@@ -97,11 +97,11 @@ Public Class frmCurrentUsers
 
         cnSa.Open()
         Try
-        Dim cmdBackup As New SqlClient.SqlCommand
-        cmdBackup.CommandType = CommandType.StoredProcedure
-        cmdBackup.CommandText = readerSql
-        cmdBackup.Connection = cnSa
-        cmd = cmdBackup
+        Dim cmdWho As New SqlClient.SqlCommand
+        cmdWho.CommandType = CommandType.StoredProcedure
+        cmdWho.CommandText = readerSql
+        cmdWho.Connection = cnSa
+        cmd = cmdWho
         Dim dset As New DataSet
         Dim adp As SqlDataAdapter
         Dim strDateString As String
