@@ -296,14 +296,14 @@ Public Class frmSelectHierarchicalKLK
         Dim nodY As TreeNode
         Dim nodZ As TreeNode
         Dim nodTemp As TreeNode
-        Dim strTag As String
+        Dim strNodeName As String
 
         ' Code the body of the procedure.
         Try
 
             For Each nodX In tvKeyListKeys.Nodes(0).Nodes
-                strTag = nodX.Name
-                If strTag = strItem Then
+                strNodeName = nodX.Name
+                If strNodeName = strItem Then
                     ' Setting SelectedNode raises AfterSelect, which updates ReturnKeyListKey.
                     tvKeyListKeys.SelectedNode = nodX
                     tvKeyListKeys.Select()
@@ -312,8 +312,8 @@ Public Class frmSelectHierarchicalKLK
                     Return blnSuccess
                 Else
                     For Each nodY In nodX.Nodes
-                        strTag = nodY.Name
-                        If strTag = strItem Then
+                        strNodeName = nodY.Name
+                        If strNodeName = strItem Then
                             tvKeyListKeys.SelectedNode = nodY
                             tvKeyListKeys.Select()
                             tvKeyListKeys.Focus()
@@ -321,8 +321,8 @@ Public Class frmSelectHierarchicalKLK
                             Return blnSuccess
                         Else
                             For Each nodZ In nodY.Nodes
-                                strTag = nodZ.Name
-                                If strTag = strItem Then
+                                strNodeName = nodZ.Name
+                                If strNodeName = strItem Then
                                     tvKeyListKeys.SelectedNode = nodZ
                                     tvKeyListKeys.Select()
                                     tvKeyListKeys.Focus()
@@ -330,8 +330,8 @@ Public Class frmSelectHierarchicalKLK
                                     Return blnSuccess
                                 Else
                                     For Each nodTemp In nodZ.Nodes
-                                        strTag = nodTemp.Name
-                                        If strTag = strItem Then
+                                        strNodeName = nodTemp.Name
+                                        If strNodeName = strItem Then
                                             tvKeyListKeys.SelectedNode = nodTemp
                                             tvKeyListKeys.Select()
                                             tvKeyListKeys.Focus()
