@@ -18,8 +18,7 @@ Public Class frmRepoenOrCloseOrder
     '================================================================================
     Private Const mcgItemID As Int16 = 0
     ''' <summary>
-    ''' These indices must match the column order set in the designer and the literal cell indices
-    ''' used in PopulateScreen.
+    ''' These indices must match the column order set in the designer.
     ''' </summary>
     Private Const mcgSeq As Int16 = 1
     Private Const mcgQty As Int16 = 2
@@ -133,17 +132,17 @@ Public Class frmRepoenOrCloseOrder
                     .Rows.Add()
 
                     'now go back and put the data in
-                    .Rows.Item(intRow).Cells(0).Value = oDocItem.ItemID
+                    .Rows.Item(intRow).Cells(mcgItemID).Value = oDocItem.ItemID
                     ' The hidden Seq value is needed, together with Item, to find the line row in
                     ' DOCUMENT_ITEMS.
-                    .Rows.Item(intRow).Cells(1).Value = oDocItem.ReplicaItemSeq
-                    .Rows.Item(intRow).Cells(2).Value = oDocItem.Quantity
-                    .Rows.Item(intRow).Cells(3).Value = oDocItem.DeliveredQty
-                    .Rows.Item(intRow).Cells(4).Value = oDocItem.Status
-                    .Rows.Item(intRow).Cells(5).Value = oDocItem.StatusName
-                    .Rows.Item(intRow).Cells(6).Value = oDocItem.Complete
+                    .Rows.Item(intRow).Cells(mcgSeq).Value = oDocItem.ReplicaItemSeq
+                    .Rows.Item(intRow).Cells(mcgQty).Value = oDocItem.Quantity
+                    .Rows.Item(intRow).Cells(mcgDelQty).Value = oDocItem.DeliveredQty
+                    .Rows.Item(intRow).Cells(mcgStatus).Value = oDocItem.Status
+                    .Rows.Item(intRow).Cells(mcgStatusName).Value = oDocItem.StatusName
+                    .Rows.Item(intRow).Cells(mcgComplete).Value = oDocItem.Complete
                     ' 0 is the column's FalseValue, so every line starts unticked.
-                    .Rows.Item(intRow).Cells(7).Value = 0
+                    .Rows.Item(intRow).Cells(mcgUpdate).Value = 0
 
                     intRow = intRow + 1
 
