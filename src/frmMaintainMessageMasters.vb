@@ -71,7 +71,7 @@ Public Class frmMaintainMessageMasters
             If MessageBox.Show("Data has changed. Save Changes?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                 ' A failed or invalid save keeps the form open; answering No closes it and drops
                 ' the edits.
-                If Not SavePrintType() Then e.Cancel = True
+                If Not SaveMessage() Then e.Cancel = True
             End If
         End If
     End Sub
@@ -82,7 +82,7 @@ Public Class frmMaintainMessageMasters
 
         If mblnDataChanged Then
             If MessageBox.Show("Data has changed. Save changes?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                If Not SavePrintType() Then Exit Sub
+                If Not SaveMessage() Then Exit Sub
             End If
         End If
 
@@ -125,7 +125,7 @@ Public Class frmMaintainMessageMasters
     End Sub
 
     Private Sub Me_TakeActionNow() Handles MyBase.TakeActionNow
-        If SavePrintType() Then
+        If SaveMessage() Then
             ClearDetails()
             ' The list is rebuilt under mblnPopping, so the rebuild does not trigger the selection
             ' handler or the save prompt.
@@ -139,7 +139,7 @@ Public Class frmMaintainMessageMasters
     Private Sub btnAddMessage_Click(sender As Object, e As EventArgs) Handles btnAddMessage.Click
         If mblnDataChanged Then
             If MessageBox.Show("Data has changed. Save changes instead?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                If SavePrintType() Then Exit Sub
+                If SaveMessage() Then Exit Sub
             End If
         End If
 
@@ -168,7 +168,7 @@ Public Class frmMaintainMessageMasters
     Private Sub btnDeleteMessage_Click(sender As Object, e As EventArgs) Handles btnDeleteMessage.Click
         If mblnDataChanged Then
             If MessageBox.Show("Data has changed. Save changes instead?", mdl.AppAndVersion(2), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                If SavePrintType() Then Exit Sub
+                If SaveMessage() Then Exit Sub
             End If
         End If
 
@@ -370,7 +370,7 @@ Public Class frmMaintainMessageMasters
     ''' Returns True only when validation passes and Save reports success. The dirty flag is cleared
     ''' only in that case, so callers can keep the form open or stay on the record.
     ''' </summary>
-    Private Function SavePrintType() As Boolean
+    Private Function SaveMessage() As Boolean
         Dim blnSaved As Boolean = False
 
         If Not ValidateSelections() Then Return blnSaved
