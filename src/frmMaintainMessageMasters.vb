@@ -177,7 +177,7 @@ Public Class frmMaintainMessageMasters
         ' is pressed.
         If mcMessage Is Nothing Then Exit Sub
 
-        If Not CType(mcMessage.Delete, Boolean) Then
+        If Not mcMessage.Delete Then
             MessageBox.Show("Error deleting message:" & vbNewLine & mcMessage.ErrorMessage, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
