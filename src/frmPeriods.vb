@@ -18,7 +18,7 @@ Public Class frmPeriods
 		ssRegistryServices.ssCreateKeyInHKCU(mstrMyRegistryKey)
 
 		If ssRegistryServices.ssReadKeyInHKCU(mstrMyRegistryKey, "Max",
-		System.Convert.ToString(False), System.Convert.ToBoolean(False)) = "True" Then
+		System.Convert.ToString(False), False) = "True" Then
 			Me.WindowState = FormWindowState.Maximized
 		Else
 			Try
