@@ -332,7 +332,7 @@ Public Class frmPeriods
 		Dim strThisMnemonic As String
 		Dim strThisYear As String
 		Dim strNewYear As String
-		Dim nInsertCount As Integer
+		Dim nFailedInsertCount As Integer
 		Dim strNewPeriodEnd As String
 
 		AddNewYear = False
@@ -341,7 +341,7 @@ Public Class frmPeriods
 		' The control limits this to 1 to 9 years.
 		nIncrease = System.Convert.ToInt32(nudAddYears.Value)
 
-		nInsertCount = 0
+		nFailedInsertCount = 0
 		For nRow As Short = 0 To dgvPeriods.Rows.Count - 1
 			strThisPeriod = ssControls.GetValueFromCellAsString(dgvPeriods.Rows(nRow).Cells(0))
 			strThisTitle = CStr(dgvPeriods.Rows(nRow).Cells(1).Value)
@@ -421,7 +421,7 @@ Public Class frmPeriods
 				strSQLQuery = strSQLQuery & " '" & EscapeSql(strThisMnemonic) & "'," & vbNewLine
 				strSQLQuery = strSQLQuery & " 'SEA_GBP'" & vbNewLine
 				If ssDatabaseServices.ssExecuteScript(objMELRETIXSpoofDB, strErrorMessage, strSQLQuery, 30) = 0 Then
-					nInsertCount += 1
+					nFailedInsertCount += 1
 				End If
 
 			Else
@@ -458,7 +458,7 @@ Public Class frmPeriods
 					strSQLQuery = strSQLQuery & " 0," & vbNewLine
 					strSQLQuery = strSQLQuery & " '" & EscapeSql(strThisMnemonic) & "'" & vbNewLine
 					If ssDatabaseServices.ssExecuteScript(objPSFDB, strErrorMessage, strSQLQuery, 30) = 0 Then
-						nInsertCount += 1
+						nFailedInsertCount += 1
 					End If
 
 				Else
@@ -473,13 +473,13 @@ Public Class frmPeriods
 					strSQLQuery = strSQLQuery & " '" & EscapeSql(mdl.CompanyCode) & "'," & vbNewLine
 					strSQLQuery = strSQLQuery & " 0" & vbNewLine
 					If ssDatabaseServices.ssExecuteScript(mdl, strErrorMessage, strSQLQuery, 30) = 0 Then
-						nInsertCount += 1
+						nFailedInsertCount += 1
 					End If
 				End If
 			End If
 		Next
 
-		If nInsertCount = 0 Then
+		If nFailedInsertCount = 0 Then
 			MessageBox.Show("Year added successfully. Please check period end dates carefully, and press 'Update' if you change any details!", mdl.AppAndVersion(2),
 			MessageBoxButtons.OK, MessageBoxIcon.Information)
 			AddNewYear = True
