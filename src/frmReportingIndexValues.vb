@@ -277,11 +277,11 @@ Public Class frmReportingIndexValues
     Private Sub Me_TakeActionNow() Handles Me.TakeActionNow
         ' The title is captured before the save, because the list is rebound afterwards and it
         ' displays titles.
-        Dim strCode As String = txtTitle.Text
+        Dim strTitle As String = txtTitle.Text
         If ValidateRecord() Then
             SaveRecord()
             PopulateAcountList()
-            SelectParticularItemInListBox(lstAccounts, strCode)
+            SelectParticularItemInListBox(lstAccounts, strTitle)
             mblnRecordChanged = False
         Else
 
