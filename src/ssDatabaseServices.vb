@@ -27,7 +27,7 @@ Public Class ssDatabaseServices
         ' have yet to be checked.
         '-----------------------------------------------------------------------------
         GetMasterDBConnectString = ""
-        Dim strID As String = strSApw
+        Dim strPW As String = strSApw
         Dim strUser As String = "sa"
         Select Case dl.Server.ToUpper
             Case "devsql.example".ToUpper
@@ -37,12 +37,12 @@ Public Class ssDatabaseServices
             Case Else
         End Select
         If dl.AzureDatabase Then
-            GetMasterDBConnectString = "Server=tcp:" & dl.Server.ToLower() & ".database.windows.net,1433;Database=master;User ID=" & strUser & "@" & dl.Server.ToLower() & ".database.windows.net;Password=" & strID & ";Trusted_Connection=False;Encrypt=True;"
+            GetMasterDBConnectString = "Server=tcp:" & dl.Server.ToLower() & ".database.windows.net,1433;Database=master;User ID=" & strUser & "@" & dl.Server.ToLower() & ".database.windows.net;Password=" & strPW & ";Trusted_Connection=False;Encrypt=True;"
         Else
             GetMasterDBConnectString = "Data Source=" & dl.Server & _
                       ";Initial Catalog=master" & _
                       ";User Id=" & strUser & _
-                      ";Password=" & strID & ";"
+                      ";Password=" & strPW & ";"
         End If
     End Function
     Public Shared Function GetSAConnectString(dl As clsDatabaseLogon, strSApw As String) As String
@@ -51,7 +51,7 @@ Public Class ssDatabaseServices
         ' have yet to be checked.
         '-----------------------------------------------------------------------------
         GetSAConnectString = ""
-        Dim strID As String = strSApw
+        Dim strPW As String = strSApw
         Dim strUser As String = "sa"
         Select Case dl.Server.ToUpper
             Case "devsql.example".ToUpper
@@ -61,12 +61,12 @@ Public Class ssDatabaseServices
             Case Else
         End Select
         If dl.AzureDatabase Then
-            GetSAConnectString = "Server=tcp:" & dl.Server.ToLower() & ".database.windows.net,1433;Database=" & dl.Database & ";User ID=" & strUser & "@" & dl.Server.ToLower() & ".database.windows.net;Password=" & strID & ";Trusted_Connection=False;Encrypt=True;"
+            GetSAConnectString = "Server=tcp:" & dl.Server.ToLower() & ".database.windows.net,1433;Database=" & dl.Database & ";User ID=" & strUser & "@" & dl.Server.ToLower() & ".database.windows.net;Password=" & strPW & ";Trusted_Connection=False;Encrypt=True;"
         Else
             GetSAConnectString = "Data Source=" & dl.Server & _
                      ";Initial Catalog=" & dl.Database & _
                      ";User Id=" & strUser & _
-                     ";Password=" & strID & ";"
+                     ";Password=" & strPW & ";"
         End If
     End Function
     Public Shared Function GetMelvizaConnectStringFromServer(strServerForSSDB As String,
