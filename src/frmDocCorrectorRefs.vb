@@ -456,15 +456,15 @@ Public Class frmDocCorrectorRefs
                             .EuCountry = Me.ucIntrastat.CountryOfDestination
                             'save this goods doc
                             If mcGDoc.Save Then
-                                srtCount1 = CShort(srtCount1 + 1S)
+                                srtCount1 = srtCount1 + 1S
                             Else
-                                srtCount2 = CShort(srtCount2 + 1S)
+                                srtCount2 = srtCount2 + 1S
                             End If
                         End With
                     Else
                         ' A goods document that cannot be retrieved counts as a failure, the same
                         ' as a failed save.
-                        srtCount2 = CShort(srtCount2 + 1S)
+                        srtCount2 = srtCount2 + 1S
                     End If
                 Next i
                 ' For example, 3 saved and 1 failed gives "And 3 related goods documents updated
