@@ -39,7 +39,7 @@ Public Class ucIntrastat
     ''' <summary>
     ''' True for existing documents; makes the value properties ignore the visibility flags.
     ''' </summary>
-    Private mblnCopied As Boolean
+    Private mblnExistingDoc As Boolean
 
 #End Region
     ''' <summary>
@@ -106,7 +106,7 @@ Public Class ucIntrastat
         ' An existing document makes the value properties return whatever the combos hold, even
         ' for fields the access rules hide, so stored values pass back unchanged instead of being
         ' zeroed.
-        mblnCopied = blnExistingDoc
+        mblnExistingDoc = blnExistingDoc
 
         Try
             sdcDB.ConnectionString = mdl.ConnectString
@@ -766,7 +766,7 @@ Public Class ucIntrastat
     ''' </summary>
     Public ReadOnly Property Terms() As Int16
         Get
-            If mblnCopied Then
+            If mblnExistingDoc Then
 
                 If cboTerms.Text = "<none>" Then
                     Return 0
@@ -790,7 +790,7 @@ Public Class ucIntrastat
 
     Public ReadOnly Property Transport() As Int16
         Get
-            If mblnCopied Then
+            If mblnExistingDoc Then
                 If cboTransport.Text = "<none>" Then
                     Return 0
                 Else
@@ -816,7 +816,7 @@ Public Class ucIntrastat
     ''' </summary>
     Public ReadOnly Property TransactionType() As String
         Get
-            If mblnCopied Then
+            If mblnExistingDoc Then
                 If cboTransactionType.Text = "<none>" Then
                     Return ""
                 Else
@@ -839,7 +839,7 @@ Public Class ucIntrastat
 
     Public ReadOnly Property CountryOfOrigin() As Int16
         Get
-            If mblnCopied Then
+            If mblnExistingDoc Then
                 If cboCountryOfOrigin.Text = "<none>" Then
                     Return 0
                 Else
@@ -871,7 +871,7 @@ Public Class ucIntrastat
 
     Public ReadOnly Property CountryOfDestination() As Int16
         Get
-            If mblnCopied Then
+            If mblnExistingDoc Then
                 If cboCountryOfDestination.Text = "<none>" Then
                     Return 0
                 Else
@@ -1008,7 +1008,7 @@ Public Class ucIntrastat
     ''' </summary>
     Public ReadOnly Property DeliveryReference() As String
         Get
-            If mblnCopied Then
+            If mblnExistingDoc Then
                 Return txtDeliveryReference.Text
             Else
                 If mblnRALNONIXMode Then
