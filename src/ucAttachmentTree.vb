@@ -275,9 +275,9 @@ Public Class ucAttachmentTree
     Public Sub ClearSelections()
         ' Resetting to the Window colour marks each attachment as not chosen for
         ' GetSelectedAttachments.
-        For Each nodRoot As TreeNode In tvItems.Nodes(0).Nodes
-            For Each nodSelected As TreeNode In nodRoot.Nodes
-                nodSelected.BackColor = Color.FromKnownColor(KnownColor.Window)
+        For Each nodGroup As TreeNode In tvItems.Nodes(0).Nodes
+            For Each nodAttachment As TreeNode In nodGroup.Nodes
+                nodAttachment.BackColor = Color.FromKnownColor(KnownColor.Window)
             Next
         Next
     End Sub
