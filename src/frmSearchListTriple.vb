@@ -137,7 +137,7 @@ Public Class frmSearchListTriple
 
         Dim ds As System.Data.DataSet
         Dim dr As System.Data.DataRow
-        Dim intOrderPos As Integer
+        Dim intDatePos As Integer
         Dim intSearchPosition As Integer
         ' Starts at -1 and is bumped before use, so it is always the index of the item just added.
         ' In filter mode, i counts all rows while the list holds only the matches.
@@ -168,9 +168,9 @@ Public Class frmSearchListTriple
             ' Only the first row is checked for dates. The later tests override the earlier ones,
             ' so at most one column, the last date-like one, gets day-first formatting. Zero means
             ' none.
-            If IsDate(dr(0)) Then intOrderPos = 1
-            If IsDate(dr(1)) Then intOrderPos = 2
-            If IsDate(dr(2)) Then intOrderPos = 3
+            If IsDate(dr(0)) Then intDatePos = 1
+            If IsDate(dr(1)) Then intDatePos = 2
+            If IsDate(dr(2)) Then intDatePos = 3
         End If
 
         ' First, clear ListView rows.
@@ -195,19 +195,19 @@ Public Class frmSearchListTriple
                     If blnMatch Then
                         intFoundPosition += 1
 
-                        If intOrderPos = 1 Then
+                        If intDatePos = 1 Then
                             Me.lvwSearch.Items.Add(Format(dr(0), "dd/MM/yyyy"))
                         Else
                             Me.lvwSearch.Items.Add(dr(0))
                         End If
 
-                        If intOrderPos = 2 Then
+                        If intDatePos = 2 Then
                             Me.lvwSearch.Items.Item(intFoundPosition).SubItems.Add(Format(dr(1), "dd/MM/yyyy"))
                         Else
                             Me.lvwSearch.Items.Item(intFoundPosition).SubItems.Add(dr(1))
                         End If
 
-                        If intOrderPos = 3 Then
+                        If intDatePos = 3 Then
                             Me.lvwSearch.Items.Item(intFoundPosition).SubItems.Add(Format(dr(2), "dd/MM/yyyy"))
                         Else
                             Me.lvwSearch.Items.Item(intFoundPosition).SubItems.Add(dr(2))
@@ -215,19 +215,19 @@ Public Class frmSearchListTriple
                     End If
                 Else
                     ' With no filter every row is added, so i matches the item index here.
-                    If intOrderPos = 1 Then
+                    If intDatePos = 1 Then
                         Me.lvwSearch.Items.Add(Format(dr(0), "dd/MM/yyyy"))
                     Else
                         Me.lvwSearch.Items.Add(dr(0))
                     End If
 
-                    If intOrderPos = 2 Then
+                    If intDatePos = 2 Then
                         Me.lvwSearch.Items.Item(i).SubItems.Add(Format(dr(1), "dd/MM/yyyy"))
                     Else
                         Me.lvwSearch.Items.Item(i).SubItems.Add(dr(1))
                     End If
 
-                    If intOrderPos = 3 Then
+                    If intDatePos = 3 Then
                         Me.lvwSearch.Items.Item(i).SubItems.Add(Format(dr(2), "dd/MM/yyyy"))
                     Else
                         Me.lvwSearch.Items.Item(i).SubItems.Add(dr(2))
