@@ -90,7 +90,7 @@ Public Class frmEmployees
         mblnDataChanged = True
     End Sub
 
-    Private Sub lstUsers_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstEmployees.SelectedIndexChanged
+    Private Sub lstEmployees_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstEmployees.SelectedIndexChanged
         If mblnLoading Then Exit Sub
         If lstEmployees.SelectedItems.Count <> 1 Then
             ' Can't display multiple employees
