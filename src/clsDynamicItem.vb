@@ -1183,7 +1183,7 @@ Public Class clsDynamicItem
         Dim blnOK As Boolean = False
         Dim strSQL As String
         Dim conn As SqlConnection
-        Dim strBrackets As String
+        Dim strElementType As String
         Dim dsRules As DataSet
         Dim dtLookup As DataTable
         Dim drLookup As DataRow
@@ -1271,10 +1271,10 @@ Public Class clsDynamicItem
                     Case "G"
                         strValueToTest = mstrChunks(0)
                     Case Else
-                        strBrackets = drLookup.Item("ELEMENT_TYPE")
-                        Select Case strBrackets
+                        strElementType = drLookup.Item("ELEMENT_TYPE")
+                        Select Case strElementType
                             Case "1", "2", "3"
-                                strValueToTest = mstrChunks(Convert.ToInt16(strBrackets))
+                                strValueToTest = mstrChunks(Convert.ToInt16(strElementType))
                         End Select
                 End Select
 
@@ -1542,7 +1542,7 @@ Public Class clsDynamicItem
     Private Function ProcessReplacements(ByVal strGeneratedItem As String) As String
 
         Dim intRows As Short
-        Dim strStockWhen As String
+        Dim strReplaceItemID As String
         Dim strCriteria As String
 
         Dim strReturn As String = strGeneratedItem
@@ -1570,12 +1570,12 @@ Public Class clsDynamicItem
         For intRows = 0 To (ds.Tables(0).Rows.Count - 1)
             With ds.Tables(0).Rows(intRows)
                 strCriteria = .Item("REPLACE_WHEN")
-                strStockWhen = .Item("REPLACE_ITEM_ID")
+                strReplaceItemID = .Item("REPLACE_ITEM_ID")
 
                 Select Case strCriteria
                     ' *** if you ever set this, then do a replacement on every possible component
                     Case "A"
-                        strReturn = strStockWhen
+                        strReturn = strReplaceItemID
                         mblnUsesReplacements = True
 
                         'something with part # K in it?
@@ -1587,34 +1587,34 @@ Public Class clsDynamicItem
                         If InStr(mstrChunks(0), "K") > 0 Then
                             ' It's a glass based generic item
                             If strCriteria = "K" Then
-                                strReturn = strStockWhen
+                                strReturn = strReplaceItemID
                                 mblnUsesReplacements = True
                             End If
                             ' Attached to metal element?
                             If Left(mstrChunks(3), 1) = "M" Then
                                 If strCriteria = "M" Then
-                                    strReturn = strStockWhen
+                                    strReturn = strReplaceItemID
                                     mblnUsesReplacements = True
                                 End If
                             Else
                                 If strCriteria = "O" Then
-                                    strReturn = strStockWhen
+                                    strReturn = strReplaceItemID
                                     mblnUsesReplacements = True
                                 End If
                             End If
                         Else
                             If strCriteria = "N" Then
-                                strReturn = strStockWhen
+                                strReturn = strReplaceItemID
                                 mblnUsesReplacements = True
                             End If
                             If Left(mstrChunks(3), 1) = "M" Then
                                 If strCriteria = "G" Then
-                                    strReturn = strStockWhen
+                                    strReturn = strReplaceItemID
                                     mblnUsesReplacements = True
                                 End If
                             Else
                                 If strCriteria = "S" Then
-                                    strReturn = strStockWhen
+                                    strReturn = strReplaceItemID
                                     mblnUsesReplacements = True
                                 End If
                             End If
