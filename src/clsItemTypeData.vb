@@ -51,7 +51,7 @@ Public Class clsItemTypeData
 			Dim sdadData As New SqlClient.SqlDataAdapter
 			Dim dsData As New DataSet("dsInsert")
 			Dim rowData As DataRow
-			Dim intNewRowID As Integer
+			Dim intRowsAffected As Integer
 			Dim blnNewRow As Boolean
 
 			sdadData.SelectCommand = cmd
@@ -130,11 +130,11 @@ Public Class clsItemTypeData
 				rowData("PROD_PACK") = mdblProdPack
 
 				'Write the updated dataset to the database table
-				intNewRowID = sdadData.Update(dsData, "Insert")
+				intRowsAffected = sdadData.Update(dsData, "Insert")
 
 				' Update returns the number of rows written. The new id is read only after exactly
 				' one row was inserted for a record that had no row yet.
-				If intNewRowID = 1 Then
+				If intRowsAffected = 1 Then
 					If blnNewRow Then
 						sql = New SqlClient.SqlCommand
 						sql.Connection = conn
@@ -500,7 +500,7 @@ Public Class clsItemTypeData
 		Dim j As Integer
 		Dim strSearchElement As String
 		Dim intNextStartSeq As Integer
-		Dim intElementIdx As Integer
+		Dim intRowIdx As Integer
 		Dim blnPrefixing As Boolean
 		Dim blnItemTypeFound As Boolean
 		Dim strError As String = ""
@@ -611,8 +611,8 @@ Public Class clsItemTypeData
 				If dsData.Tables(0).Rows.Count > 0 Then
 					' Rows are tested in query order, so the first one that passes every check
 					' wins.
-					For intElementIdx = 0 To dsData.Tables(0).Rows.Count - 1
-						Dim rowData As DataRow = dsData.Tables(0).Rows(intElementIdx)
+					For intRowIdx = 0 To dsData.Tables(0).Rows.Count - 1
+						Dim rowData As DataRow = dsData.Tables(0).Rows(intRowIdx)
 						If rowData("item_type_group_id") = 18553 Then
 							Console.WriteLine(rowData("ITEM_TYPE"))
 						End If
