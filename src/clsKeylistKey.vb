@@ -124,10 +124,10 @@ Public Class clsKeylistKey
                             ' A freshly inserted MELRETIX row reads its ID. @@IDENTITY gives the
                             ' last identity generated in this connection's session, in any scope.
                             If blnNewRow Then
-                                Dim sqlConnection As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
-                                sqlConnection.Connection = sqlConnection_Insert
-                                sqlConnection.CommandText = "SELECT @@IDENTITY"
-                                mintID = Convert.ToInt32(sqlConnection.ExecuteScalar())
+                                Dim sqlCommand_Identity As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
+                                sqlCommand_Identity.Connection = sqlConnection_Insert
+                                sqlCommand_Identity.CommandText = "SELECT @@IDENTITY"
+                                mintID = Convert.ToInt32(sqlCommand_Identity.ExecuteScalar())
                             End If
                         End If
                         save = mstrKeylistkey
