@@ -119,7 +119,7 @@ Public Class clsPSFAPIPosting
         Dim dblVATTotal As Double
         Dim dblPrevVATTotal As Double
         Dim dblItemSplit As Double
-        Dim dblItemHomeSplit As Double
+        Dim dblItemDocSplit As Double
         Dim dblItemVatTotal As Double
         Dim strLedgerForCapex As String
         Dim intNumDocLines As Integer
@@ -847,33 +847,33 @@ Public Class clsPSFAPIPosting
                     objChildUF.SetValue("NOMINAL", drN("Nominal"))
                     objChildUF.SetValue("ACCOUNT", drN("Account"))
                     dblItemSplit = drN("VatValue")
-                    ' dblItemHomeSplit holds the VAT in document currency, scaled by the header
+                    ' dblItemDocSplit holds the VAT in document currency, scaled by the header
                     ' document-to-home ratio. Home VAT of 20.00 with a document gross of 250.00
                     ' and a home gross of 125.00 gives 40.00. A home gross of zero keeps the home
                     ' VAT unchanged, which avoids dividing by zero.
                     If dblHomeValue = 0 Then
-                        dblItemHomeSplit = dblItemSplit
+                        dblItemDocSplit = dblItemSplit
                     Else
-                        dblItemHomeSplit = Math.Round((dblItemSplit * dblDocValue / dblHomeValue), 2, MidpointRounding.AwayFromZero)
+                        dblItemDocSplit = Math.Round((dblItemSplit * dblDocValue / dblHomeValue), 2, MidpointRounding.AwayFromZero)
                     End If
 
                     If mstrInputSignReversal = "O" Then
                         objChildUF.SetValue("VALUE_HOME", -dblItemSplit)
-                        objChildUF.SetValue("VALUE_DOC", -dblItemHomeSplit)
+                        objChildUF.SetValue("VALUE_DOC", -dblItemDocSplit)
                         ' VALUE_USER on each VAT line carries the header home net, not the VAT
                         ' amount.
                         objChildUF.SetValue("VALUE_USER", -dblDocUserTotal)
                     Else
                         objChildUF.SetValue("VALUE_HOME", dblItemSplit)
-                        objChildUF.SetValue("VALUE_DOC", dblItemHomeSplit)
+                        objChildUF.SetValue("VALUE_DOC", dblItemDocSplit)
                         objChildUF.SetValue("VALUE_USER", dblDocUserTotal)
                     End If
 
                     objChildUF.SetValue("DESCRIPTION", "VAT")
 
                     strMiscItems = strMiscItems & "VAT Home" & vbTab & dblItemSplit.ToString & vbCrLf
-                    strMiscItems = strMiscItems & "VAT Document" & vbTab & vbTab & dblItemHomeSplit.ToString & vbCrLf
-                    dblPrevVATTotal = dblPrevVATTotal + dblItemHomeSplit
+                    strMiscItems = strMiscItems & "VAT Document" & vbTab & vbTab & dblItemDocSplit.ToString & vbCrLf
+                    dblPrevVATTotal = dblPrevVATTotal + dblItemDocSplit
                 Catch ex As Exception
                 End Try
             Next
