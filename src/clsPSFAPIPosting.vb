@@ -103,7 +103,7 @@ Public Class clsPSFAPIPosting
 
         Dim cmdItems As SqlClient.SqlCommand
         Dim daItems As SqlClient.SqlDataAdapter
-        Dim dsItmes As DataSet
+        Dim dsItems As DataSet
         Dim drItems As DataRow
         Dim intNumItems As Integer
         Dim intItemIndex As Integer
@@ -135,7 +135,7 @@ Public Class clsPSFAPIPosting
         Dim dblAccConst As Double
         Dim datLegDueDate As Date = Nothing
         Dim strNomCostT As String = ""
-        Dim strAccCoutT As String = ""
+        Dim strAccCostT As String = ""
         Dim strWhereIP As String = ""
         Dim strDocType As String
         Dim strPostSettingForCoS As String = ""
@@ -688,7 +688,7 @@ Public Class clsPSFAPIPosting
             If cPostingOptions.PostAsWIP Then
                 strNomCostT = mcPXWF.PostWIPToNominal
                 If Left(strNomCostT, 1) = "v" Then strNomCostT = dr.Item("division") & Mid$(strNomCostT, 2)
-                strAccCoutT = mcPXWF.PostWIPToAccount
+                strAccCostT = mcPXWF.PostWIPToAccount
             End If
 
             For intVATRateIndex = 0 To cPostingOptions.SLLines - 1
@@ -713,7 +713,7 @@ Public Class clsPSFAPIPosting
                 Else
 
                     objChildUF.SetValue("NOMINAL", strNomCostT)
-                    objChildUF.SetValue("ACCOUNT", strAccCoutT)
+                    objChildUF.SetValue("ACCOUNT", strAccCostT)
 
                 End If
 
@@ -980,13 +980,13 @@ Public Class clsPSFAPIPosting
         AddParameter(cmdItems, "@Company", mdl.CompanyCode)
         AddParameter(cmdItems, "@DocumentNo", cPostingOptions.DocumentNo)
         daItems = New SqlClient.SqlDataAdapter
-        dsItmes = New DataSet("dsItems")
+        dsItems = New DataSet("dsItems")
         daItems.SelectCommand = cmdItems
-        daItems.Fill(dsItmes, "Items")
+        daItems.Fill(dsItems, "Items")
 
 
         intNumItems = 0
-        intNumItemsBK = dsItmes.Tables(0).Rows.Count
+        intNumItemsBK = dsItems.Tables(0).Rows.Count
         ReDim dblItemVatCoSTotal(intNumItemsBK - 1)
         dblItemVatTotal = 0
         intNumDocLines = 0
@@ -994,7 +994,7 @@ Public Class clsPSFAPIPosting
 
         For intItemIndex = 0 To intNumItemsBK - 1
 
-            drItems = dsItmes.Tables(0).Rows(intItemIndex)
+            drItems = dsItems.Tables(0).Rows(intItemIndex)
             dblItemVatCoSTotal(intItemIndex) = Math.Round(drItems.Item("VAT_VALUE"), 2, MidpointRounding.AwayFromZero)
             'add the same decimals to the VAT total to get a match
             dblItemVatTotal = dblItemVatTotal + dblItemVatCoSTotal(intItemIndex)
@@ -1022,13 +1022,13 @@ Public Class clsPSFAPIPosting
         dblTotalItemHomeVal = 0
         dblTotalItemDocVal = 0
 
-        For intItemIndex = 0 To dsItmes.Tables(0).Rows.Count - 1
+        For intItemIndex = 0 To dsItems.Tables(0).Rows.Count - 1
 
             intIndex = intItemIndex
             ReDim Preserve strItemNom(intIndex)
             ReDim Preserve strItemAcc(intIndex)
 
-            drItems = dsItmes.Tables(0).Rows(intItemIndex)
+            drItems = dsItems.Tables(0).Rows(intItemIndex)
             dblHomeItemValue = Math.Round(drItems.Item("HOME_NET_VALUE"), 2, MidpointRounding.AwayFromZero)
             dblDocItemValue = Math.Round(drItems.Item("DOCUMENT_NET_VALUE"), intDocDecs, MidpointRounding.AwayFromZero)
             dblNomItemValue = Math.Round(drItems.Item("NOMINAL_NET_VALUE"), intNomDecs, MidpointRounding.AwayFromZero)
@@ -1066,7 +1066,7 @@ Public Class clsPSFAPIPosting
             ' three items of 33.33 gives the last item 33.34. Its document value is adjusted
             ' twice. The first adjustment brings it to the header document net. The second makes
             ' the items plus the document-currency VAT lines (dblPrevVATTotal) equal dblDocValue.
-            If intItemIndex = dsItmes.Tables(0).Rows.Count - 1 Then
+            If intItemIndex = dsItems.Tables(0).Rows.Count - 1 Then
                 'last line takes up the rounding differences
                 Dim dblDocRounding As Double = Math.Round(dblHeaderDocNet - dblTotalItemDocVal, 2, MidpointRounding.AwayFromZero)
                 dblDocItemValue = dblDocItemValue + dblDocRounding
@@ -1241,13 +1241,13 @@ Public Class clsPSFAPIPosting
                     dblTotalCoSHome = 0
                     dblTotalCoSDoc = 0
 
-                    For intItemIndex = 0 To dsItmes.Tables(0).Rows.Count - 1
+                    For intItemIndex = 0 To dsItems.Tables(0).Rows.Count - 1
 
                         intIndex = intItemIndex
                         ReDim Preserve strCOSNominal(intIndex)
                         ReDim Preserve strCOSAccount(intIndex)
 
-                        drItems = dsItmes.Tables(0).Rows(intItemIndex)
+                        drItems = dsItems.Tables(0).Rows(intItemIndex)
 
                         ' Only stock or dynamic kit items flagged POST_COST_OF_SALES are included.
                         ' COST_OF_SALES from the item query is quantity times unit cost. The
@@ -1567,7 +1567,7 @@ Public Class clsPSFAPIPosting
         da = Nothing
         ds = Nothing
         daItems = Nothing
-        dsItmes = Nothing
+        dsItems = Nothing
 
         cnDN.Close()
 
@@ -1597,7 +1597,7 @@ Public Class clsPSFAPIPosting
 
         Dim cmdItems As SqlClient.SqlCommand
         Dim daItems As SqlClient.SqlDataAdapter
-        Dim dsItmes As DataSet
+        Dim dsItems As DataSet
         Dim drItems As DataRow
         Dim intNumItems As Integer
         Dim intItemIndex As Integer
@@ -1822,17 +1822,17 @@ Public Class clsPSFAPIPosting
         cmdItems = New SqlClient.SqlCommand(strSQL, cnDN)
         AddParameter(cmdItems, "@DocumentNo", cPostingOptions.DocumentNo)
         daItems = New SqlClient.SqlDataAdapter
-        dsItmes = New DataSet("dsItems")
+        dsItems = New DataSet("dsItems")
         daItems.SelectCommand = cmdItems
-        daItems.Fill(dsItmes, "Items")
+        daItems.Fill(dsItems, "Items")
 
         intNumItems = 0
         dblItemNetTotal = 0
 
-        intNumItemsBK = dsItmes.Tables(0).Rows.Count
+        intNumItemsBK = dsItems.Tables(0).Rows.Count
 
         For intItemIndex = 0 To intNumItemsBK - 1
-            drItems = dsItmes.Tables(0).Rows(intItemIndex)
+            drItems = dsItems.Tables(0).Rows(intItemIndex)
 
             ' Only the item-side rows count towards the total checked against the header home net.
             If drItems.Item(0) = 2 Then
@@ -1860,8 +1860,8 @@ Public Class clsPSFAPIPosting
         ' the reason.
         If Not blnImbalance Then
 
-            For intItemIndex = 0 To dsItmes.Tables(0).Rows.Count - 1
-                drItems = dsItmes.Tables(0).Rows(intItemIndex)
+            For intItemIndex = 0 To dsItems.Tables(0).Rows.Count - 1
+                drItems = dsItems.Tables(0).Rows(intItemIndex)
 
                 'round to two decimal places
                 dblStockCheck = Math.Round(drItems.Item("HOME_NET_VALUE"), 2)
@@ -1978,7 +1978,7 @@ Public Class clsPSFAPIPosting
         da = Nothing
         ds = Nothing
         daItems = Nothing
-        dsItmes = Nothing
+        dsItems = Nothing
 
         cnDN.Close()
 
@@ -1990,7 +1990,7 @@ Public Class clsPSFAPIPosting
     ''' Marks the ledger document for deletion and returns True only when the update succeeds.
     ''' Failures are always logged, and shown only when not silent.
     ''' </summary>
-    Public Function DeleteDocument(ByVal strDocTYpe As String, ByVal intDocNum As Integer) As Boolean
+    Public Function DeleteDocument(ByVal strDocType As String, ByVal intDocNum As Integer) As Boolean
 
         Dim blnSuccess As Boolean = False
 
@@ -2013,7 +2013,7 @@ Public Class clsPSFAPIPosting
         End If
 
         Dim objDocRef As MELRETIXNetObjects.IPSFNetDataItem
-        objDocRef = objMELRETIXRef.DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, strDocTYpe, intDocNum, Nothing, Nothing)
+        objDocRef = objMELRETIXRef.DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, strDocType, intDocNum, Nothing, Nothing)
         objDocRef.MarkDeleted()
         If (objMELRETIXRef.UpdateData(objDocRef) = MELRETIXNetObjects.MELRETIXBusinessObjectBase.StatusUpdateResult.DataOperation_Success) Then
             blnSuccess = True
