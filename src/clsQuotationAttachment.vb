@@ -235,7 +235,7 @@ Public Class clsQuotationAttachment
             Dim cmdPackages As New SqlCommand(strsql, mcnPackages)
             cmdPackages.Parameters.AddWithValue("@QUOTATION_ATTACHMENT_ID", mintQuotationAttachmentId)
 
-            Delete = CInt(cmdPackages.ExecuteNonQuery())
+            Delete = cmdPackages.ExecuteNonQuery()
         Catch er As System.Exception
             mstrErrorMessage = er.Message
             If mblnTesting Then

@@ -228,7 +228,7 @@ Public Class clsQuotationClause
             Dim cmdPackages As New SqlCommand(strsql, mcnPackages)
             cmdPackages.Parameters.AddWithValue("@QUOTATION_CLAUSE_ID", mintQuotationClauseId)
 
-            Delete = CInt(cmdPackages.ExecuteNonQuery())
+            Delete = cmdPackages.ExecuteNonQuery()
         Catch er As System.Exception
             mstrErrorMessage = er.Message
             If mblnTesting Then
