@@ -31,7 +31,7 @@ Public Class clsMELRETIXCurrency
 
         Save = ""
 
-        Dim strValue As String
+        Dim strSQL As String
 
         Dim cnnSQL As SqlConnection
         cnnSQL = New SqlClient.SqlConnection
@@ -42,13 +42,13 @@ Public Class clsMELRETIXCurrency
 
         Try
 
-            strValue = "SELECT *" & vbNewLine
-            strValue = strValue & " FROM dbo.M_CURRENCY" & vbNewLine
-            strValue = strValue & " WHERE CURRENCY = @CURRENCY" & vbNewLine
+            strSQL = "SELECT *" & vbNewLine
+            strSQL = strSQL & " FROM dbo.M_CURRENCY" & vbNewLine
+            strSQL = strSQL & " WHERE CURRENCY = @CURRENCY" & vbNewLine
 
             Dim cmdSQL As SqlCommand
             cmdSQL = New SqlClient.SqlCommand
-            cmdSQL.CommandText = strValue
+            cmdSQL.CommandText = strSQL
             cmdSQL.Connection = cnnSQL
             ' A Nothing code is sent as an empty string so the parameter always carries a value.
             cmdSQL.Parameters.AddWithValue("@CURRENCY", If(mstrCurrency, ""))
@@ -147,7 +147,7 @@ Public Class clsMELRETIXCurrency
 
     Public Function Retrieve() As Boolean
 
-        Dim strValue As String
+        Dim strSQL As String
 
         Dim cnnSQL As SqlConnection
         cnnSQL = New SqlClient.SqlConnection
@@ -157,13 +157,13 @@ Public Class clsMELRETIXCurrency
 
         Try
 
-            strValue = "SELECT *" & vbNewLine
-            strValue = strValue & " FROM dbo.M_CURRENCY" & vbNewLine
-            strValue = strValue & " WHERE CURRENCY = @CURRENCY" & vbNewLine
+            strSQL = "SELECT *" & vbNewLine
+            strSQL = strSQL & " FROM dbo.M_CURRENCY" & vbNewLine
+            strSQL = strSQL & " WHERE CURRENCY = @CURRENCY" & vbNewLine
 
             Dim cmdSQL As SqlCommand
             cmdSQL = New SqlClient.SqlCommand
-            cmdSQL.CommandText = strValue
+            cmdSQL.CommandText = strSQL
             cmdSQL.Connection = cnnSQL
             cmdSQL.Parameters.AddWithValue("@CURRENCY", If(mstrCurrency, ""))
 
@@ -225,7 +225,7 @@ Public Class clsMELRETIXCurrency
 
     Public Function Delete() As Integer
 
-        Dim strValue As String
+        Dim strSQL As String
 
         Dim cnnSQL As SqlConnection
         cnnSQL = New SqlClient.SqlConnection
@@ -234,13 +234,13 @@ Public Class clsMELRETIXCurrency
 
         Try
 
-            strValue = "DELETE" & vbNewLine
-            strValue = strValue & " FROM dbo.M_CURRENCY" & vbNewLine
-            strValue = strValue & " WHERE CURRENCY = @CURRENCY" & vbNewLine
+            strSQL = "DELETE" & vbNewLine
+            strSQL = strSQL & " FROM dbo.M_CURRENCY" & vbNewLine
+            strSQL = strSQL & " WHERE CURRENCY = @CURRENCY" & vbNewLine
 
             Dim cmdSQL As SqlCommand
             cmdSQL = New SqlClient.SqlCommand
-            cmdSQL.CommandText = strValue
+            cmdSQL.CommandText = strSQL
             cmdSQL.Connection = cnnSQL
             cmdSQL.Parameters.AddWithValue("@CURRENCY", If(mstrCurrency, ""))
 
