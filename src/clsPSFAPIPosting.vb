@@ -609,7 +609,7 @@ Public Class clsPSFAPIPosting
         End If
 
         ' UF3 records the control-line home value, with the same sign flip as the control line
-        ' under "F". It is set before surcharges are added at 582, so it excludes them.
+        ' under "F". It is set before surcharges are added below, so it excludes them.
         If mcPXSS.MELRETIXRulesAbsent = "Y" Then
             'set other header UFs in this case
             If cPostingOptions.AltHeaderAcc <> "" Then

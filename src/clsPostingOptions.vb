@@ -97,7 +97,7 @@ Public Class clsPostingOptions
         mblnFailOnMissingMandatoryDAFs = True
         mblnComputeCurrencies = False
         mstrDocCurrencySourceOption = "SC"
-        ' Keep in step with the SLLines default read at 137, so a user with no stored value sees
+        ' Keep in step with the SLLines default read in GetFromRegistry, so a user with no stored value sees
         ' the same number either way.
         mintSLLines = 1
         mstrAltHeaderNom = ""
@@ -124,7 +124,7 @@ Public Class clsPostingOptions
         mblnPostAsWIP = False
         mblnPostHoldSA = False
         mblnPostHoldPU = False
-        ' Same default as the DocCurrencyCode read at 140. Change both together.
+        ' Same default as the DocCurrencyCode read in GetFromRegistry. Change both together.
         mstrDocCurrencyCode = "GBP"
         mblnIncUFs = False
     End Sub
