@@ -851,10 +851,10 @@ Public Class clsTaltavelUpdates
                 AddParameter(command, "@Company", dl.CompanyCode)
                 AddParameter(command, "@Year", strYear)
                 AddParameter(command, "@Period", strPeriod)
-                Dim blnResult As Integer = command.ExecuteNonQuery()
+                Dim intRowsDeleted As Integer = command.ExecuteNonQuery()
                 ' Return codes are -1 when rows were counted but none were deleted, and -2 on any
                 ' exception. Otherwise the result is the number of rows inserted, which can be 0.
-                If blnResult = 0 Then Return -1
+                If intRowsDeleted = 0 Then Return -1
             End If
 
             ' Insert whatever is in the Taltavel MELRETIX for the given period
