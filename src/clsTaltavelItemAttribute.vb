@@ -78,7 +78,7 @@ Public Class clsTaltavelItemAttribute
                 ' Checks if record is inserted successfully.If it is inserted -intrecords=1
         
                 If inti = 1 Then
-                    Save = CStr(mstrAttributeCode)
+                    Save = mstrAttributeCode
                 End If
         
             End Using ' sqlConnect
