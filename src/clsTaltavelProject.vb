@@ -599,7 +599,7 @@ Public Class clsTaltavelProject
             Dim cmdPackages As New SqlCommand(strsql, mcnPackages)
             cmdPackages.Parameters.AddWithValue("@project_id", mintProjectId)
 
-            Delete = CInt(cmdPackages.ExecuteNonQuery())
+            Delete = cmdPackages.ExecuteNonQuery()
         Catch er As System.Exception
             mstrErrorMessage = er.Message
             If mblnTesting Then
