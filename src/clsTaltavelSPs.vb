@@ -510,7 +510,7 @@ Public Class clsTaltavelSPs
     ''' Recalculates STOCK_BALANCE and BATCH_STOCK_BAL quantities from STOCK_TRANSACTIONS in one
     ''' batch. It returns 1 on success and 0 after a warning box on failure.
     ''' </summary>
-    Public Shared Function UpdateStockBalances(ByVal dl As clsDatabaseLogon, ByVal mstrAppAndVersion As String, _
+    Public Shared Function UpdateStockBalances(ByVal dl As clsDatabaseLogon, ByVal strAppAndVersion As String, _
                                                ByVal strItemID As String, _
                                                Optional ByVal shtDefaultCastDPs As Short = 2) As Integer
 
@@ -645,7 +645,7 @@ Public Class clsTaltavelSPs
             lntResult = 1
         Catch ex As Exception
             lntResult = 0
-            MessageBox.Show("An error occurred in function 'UpdateStockBalances':" & vbNewLine & ex.Message, mstrAppAndVersion, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("An error occurred in function 'UpdateStockBalances':" & vbNewLine & ex.Message, strAppAndVersion, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
         sqlCon.Close()
@@ -657,7 +657,7 @@ Public Class clsTaltavelSPs
     ''' Sets ITEMS.TOTAL_STOCK from STOCK_BALANCE, so it should run after UpdateStockBalances when
     ''' both are needed. Errors go to the console and a warning box; nothing is returned.
     ''' </summary>
-    Public Shared Sub UpdateTotalStockFigure(ByVal dl As clsDatabaseLogon, ByVal mstrAppAndVersion As String, _
+    Public Shared Sub UpdateTotalStockFigure(ByVal dl As clsDatabaseLogon, ByVal strAppAndVersion As String, _
                                              ByVal strItemID As String)
 
         Dim lntResult As Integer = 0
@@ -716,7 +716,7 @@ Public Class clsTaltavelSPs
             sqlUpdate.ExecuteNonQuery()
         Catch ex As Exception
             Console.WriteLine(strItemID & " - " & ex.Message)
-            MessageBox.Show("An error occurred in function 'UpdateTotalStockFigure':" & vbNewLine & ex.Message, mstrAppAndVersion, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("An error occurred in function 'UpdateTotalStockFigure':" & vbNewLine & ex.Message, strAppAndVersion, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
         sqlCon.Close()
