@@ -514,7 +514,7 @@ Public Class clsTaltavelSPs
                                                ByVal strItemID As String, _
                                                Optional ByVal shtDefaultCastDPs As Short = 2) As Integer
 
-        Dim lntResult As Integer = 0
+        Dim intResult As Integer = 0
         Dim sqlUpdateQry As String
         Dim sqlUpdate As System.Data.SqlClient.SqlCommand
 
@@ -640,17 +640,17 @@ Public Class clsTaltavelSPs
             sqlUpdate = New System.Data.SqlClient.SqlCommand(sqlUpdateQry, sqlCon) With {.CommandTimeout = 300}
             sqlUpdate.Parameters.AddWithValue("@FilterItemID", If(strItemID, ""))
             sqlUpdate.Parameters.AddWithValue("@CompanyCode", If(dl.CompanyCode, ""))
-            lntResult = sqlUpdate.ExecuteNonQuery
+            intResult = sqlUpdate.ExecuteNonQuery
             ' The affected-row count is discarded; callers only get 1 or 0.
-            lntResult = 1
+            intResult = 1
         Catch ex As Exception
-            lntResult = 0
+            intResult = 0
             MessageBox.Show("An error occurred in function 'UpdateStockBalances':" & vbNewLine & ex.Message, strAppAndVersion, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
         sqlCon.Close()
 
-        Return lntResult
+        Return intResult
     End Function
 
     ''' <summary>
@@ -660,7 +660,7 @@ Public Class clsTaltavelSPs
     Public Shared Sub UpdateTotalStockFigure(ByVal dl As clsDatabaseLogon, ByVal strAppAndVersion As String, _
                                              ByVal strItemID As String)
 
-        Dim lntResult As Integer = 0
+        Dim intResult As Integer = 0
         Dim sqlUpdateQry As String
         Dim sqlUpdate As System.Data.SqlClient.SqlCommand
 
