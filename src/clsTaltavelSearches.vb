@@ -21,7 +21,7 @@ Public Class clsTaltavelSearches
                                                 Optional ByVal blnSearchCode As Boolean = False) As String
 
         Dim strAccount As String = ""
-        Dim strSessionString As String = ""
+        Dim strSQL As String = ""
 
         Dim sr As clsSearchResult
 
@@ -43,15 +43,15 @@ Public Class clsTaltavelSearches
         End If
         strHeadings(1) = "Title"
 
-        strSessionString = "SELECT ACCOUNT,"
-        strSessionString &= " TITLE"
-        strSessionString &= " FROM SQSDBA.M_ACCOUNT"
+        strSQL = "SELECT ACCOUNT,"
+        strSQL &= " TITLE"
+        strSQL &= " FROM SQSDBA.M_ACCOUNT"
         ' Single quotes are doubled so a ledger value cannot end the SQL literal early; a ledger
         ' of O'B becomes 'O''B'.
-        strSessionString &= " WHERE LEDGER = '" & Replace(strLedger, "'", "''") & "'"
+        strSQL &= " WHERE LEDGER = '" & Replace(strLedger, "'", "''") & "'"
         ' Only accounts open for input are offered, so a code that cannot take postings is never
         ' returned.
-        strSessionString &= " AND INPUTALLOWED = 'Y'"
+        strSQL &= " AND INPUTALLOWED = 'Y'"
 
         ' blnSearchCode and strFilter go straight to the form. The nominal search always passes
         ' False and an empty filter.
@@ -59,7 +59,7 @@ Public Class clsTaltavelSearches
                                 "Select " & strHeadings(0), _
                                 "Select " & strMessage & " from the list below and press 'OK'.", _
                                 strHeadings, _
-                                strSessionString, _
+                                strSQL, _
                                 blnSearchCode, _
                                 strFilter, _
                                 True, _
@@ -87,7 +87,7 @@ Public Class clsTaltavelSearches
                                             Optional ByVal strNickname As String = "") As String
 
         Dim strNominal As String = ""
-        Dim strSessionString As String = ""
+        Dim strSQL As String = ""
 
         Dim sr As clsSearchResult
 
@@ -107,21 +107,21 @@ Public Class clsTaltavelSearches
         End If
         strHeadings(1) = "Title"
 
-        strSessionString = "SELECT NOMINAL,"
-        strSessionString &= " TITLE"
-        strSessionString &= " FROM SQSDBA.M_NOMINAL"
-        strSessionString &= " WHERE INPUTALLOWED = 'Y'"
+        strSQL = "SELECT NOMINAL,"
+        strSQL &= " TITLE"
+        strSQL &= " FROM SQSDBA.M_NOMINAL"
+        strSQL &= " WHERE INPUTALLOWED = 'Y'"
         ' An empty ledger adds no ledger condition, so input-allowed nominals from every ledger
         ' are listed.
         If strLedger <> "" Then
-            strSessionString &= " AND LEDGER = '" & Replace(strLedger, "'", "''") & "'"
+            strSQL &= " AND LEDGER = '" & Replace(strLedger, "'", "''") & "'"
         End If
 
         sr = clsCommonForms.ShowSearchListDoubleForm(dl, _
                                   "Select " & strHeadings(0), _
                                   "Select " & strMessage & " from the list below and press 'OK'.", _
                                    strHeadings, _
-                                   strSessionString, _
+                                   strSQL, _
                                    False, _
                                    "", _
                                    True, _
