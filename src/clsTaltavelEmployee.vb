@@ -818,8 +818,8 @@ Public Class clsTaltavelEmployee
 		Get
 			EnableOtherTrays = mstrEnableOtherTrays
 		End Get
-		Set(ByVal v As String)
-			mstrEnableOtherTrays = v
+		Set(ByVal vstrEnableOtherTrays As String)
+			mstrEnableOtherTrays = vstrEnableOtherTrays
 		End Set
 	End Property
 
