@@ -28,18 +28,18 @@ Public Class clsReportIndex
             strSQL = strSQL & " WHERE REPORT_INDEX_ID = " & mintReportIndexId & vbNewLine
 
             Dim cmdLocal As New SqlCommand(strSQL, cnLocal)
-            Dim dtrLocal As SqlDataAdapter = New SqlDataAdapter
+            Dim daLocal As SqlDataAdapter = New SqlDataAdapter
             Dim dsLocal As DataSet = New DataSet("dsInsert")
 
-            dtrLocal.SelectCommand = cmdLocal
-            dtrLocal.Fill(dsLocal, "Insert")
+            daLocal.SelectCommand = cmdLocal
+            daLocal.Fill(dsLocal, "Insert")
 
             Dim dtrNew As DataRow
             Dim cbInsert As SqlCommandBuilder
 
             ' Builds the INSERT and UPDATE commands from the SELECT. The UPDATE form needs a
             ' primary key or unique column in the result.
-            cbInsert = New SqlCommandBuilder(dtrLocal)
+            cbInsert = New SqlCommandBuilder(daLocal)
 
             ' Leaving this block, including by Exit Function, disposes the connection.
             Using cnLocal
@@ -97,7 +97,7 @@ Public Class clsReportIndex
                 End If
 
                 ' Returns the number of rows written, which is 1 for a single insert or update.
-                lngInsertCount = dtrLocal.Update(dsLocal, "Insert")
+                lngInsertCount = daLocal.Update(dsLocal, "Insert")
 
                 If lngInsertCount = 1 Then
                     ' Only a new row needs its id fetched. @@IDENTITY is per connection, so it
@@ -113,7 +113,7 @@ Public Class clsReportIndex
 
             Save = mintReportIndexId
 
-            dtrLocal = Nothing
+            daLocal = Nothing
             dsLocal = Nothing
 
         Catch erException As Exception
@@ -146,11 +146,11 @@ Public Class clsReportIndex
             strSQL = strSQL & " WHERE REPORT_INDEX_ID = " & mintReportIndexId & vbNewLine
 
             Dim cmdLocal As New SqlCommand(strSQL, cnLocal)
-            Dim dtrLocal As SqlDataAdapter = New SqlDataAdapter
+            Dim daLocal As SqlDataAdapter = New SqlDataAdapter
             Dim dsLocal As DataSet = New DataSet("dsLookup")
 
-            dtrLocal.SelectCommand = cmdLocal
-            dtrLocal.Fill(dsLocal, "Lookup")
+            daLocal.SelectCommand = cmdLocal
+            daLocal.Fill(dsLocal, "Lookup")
 
             If dsLocal.Tables(0).Rows.Count = 1 Then
                 With dsLocal.Tables(0).Rows(0)
@@ -166,7 +166,7 @@ Public Class clsReportIndex
                 End With
             End If
 
-            dtrLocal = Nothing
+            daLocal = Nothing
             dsLocal = Nothing
 
         Catch erException As Exception
