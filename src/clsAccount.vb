@@ -109,7 +109,7 @@ Public Class clsAccount
     ''' </summary>
     Public Function Save() As Boolean
 
-        Dim blnXacK As Boolean
+        Dim blnSaved As Boolean
         Dim objConnection As SqlClient.SqlConnection
         Dim strSql As String
         Dim objCommand As SqlClient.SqlCommand
@@ -171,25 +171,25 @@ Public Class clsAccount
                         objInsRow.Item("company") = mstrCompany
                     Else
                         mstrErrorMessage = "The property for string field Company cannot be null."
-                        Return blnXacK
+                        Return blnSaved
                     End If
                     If Not mstrLedger = "" Then
                         objInsRow.Item("ledger") = mstrLedger
                     Else
                         mstrErrorMessage = "The property for string field Ledger cannot be null."
-                        Return blnXacK
+                        Return blnSaved
                     End If
                     If Not mstrAccount = "" Then
                         objInsRow.Item("account") = mstrAccount
                     Else
                         mstrErrorMessage = "The property for string field Account cannot be null."
-                        Return blnXacK
+                        Return blnSaved
                     End If
                     If Not mstrType = "" Then
                         objInsRow.Item("type") = mstrType
                     Else
                         mstrErrorMessage = "The property for string field Type cannot be null."
-                        Return blnXacK
+                        Return blnSaved
                     End If
                 Else
                     ' For an existing row the key columns and type are never written, so the Type
@@ -206,7 +206,7 @@ Public Class clsAccount
                     ' ItemCurrency is checked for inserts and updates alike. An empty value stops
                     ' the save of an existing row as well, and that row is not sent.
                     mstrErrorMessage = "The property for string field ItemCurrency cannot be null."
-                    Return blnXacK
+                    Return blnSaved
                 End If
                 ' Optional text columns follow one rule: an empty or unset property writes NULL,
                 ' and it overwrites any value already stored.
@@ -593,7 +593,7 @@ Public Class clsAccount
                     ' Update returns the number of rows it inserted or updated. Only exactly one
                     ' counts as success. Any other count returns False with ErrorMessage left
                     ' unchanged.
-                    blnXacK = True
+                    blnSaved = True
                 End If
             End Using
 
@@ -614,7 +614,7 @@ Public Class clsAccount
             End If
         End Try
 
-        Return blnXacK
+        Return blnSaved
 
     End Function
 
@@ -624,7 +624,7 @@ Public Class clsAccount
     ''' </summary>
     Public Function Retrieve() As Boolean
 
-        Dim blnXacK As Boolean
+        Dim blnFound As Boolean
         Dim objConnection As SqlClient.SqlConnection
         Dim strSql As String
         Dim objCommand As SqlClient.SqlCommand
@@ -903,7 +903,7 @@ Public Class clsAccount
                         ' Do nothing
                     End Try
 
-                    blnXacK = True
+                    blnFound = True
 
                 End With
             End If
@@ -923,7 +923,7 @@ Public Class clsAccount
             End If
         End Try
 
-        Return blnXacK
+        Return blnFound
 
     End Function
 
