@@ -153,9 +153,9 @@ Public Class clsBOMDetail
       Try
 
         'Declare record
-        Dim cnSave As New SqlConnection
-        cnSave.ConnectionString = mstrConnection
-        cnSave.Open()   'open database connection
+        Dim cnRetrieve As New SqlConnection
+        cnRetrieve.ConnectionString = mstrConnection
+        cnRetrieve.Open()   'open database connection
         Dim strSQL As String
 
         'Select the existing record
@@ -182,7 +182,7 @@ Public Class clsBOMDetail
         strSQL = strSQL & " AND BD.MADE_FROM_ITEM_ID = @MadeFromItemId" & vbNewLine
         strSQL += " AND MI.MODULE = 'ST'"
 
-        Dim cmLookup As New SqlCommand(strSQL, cnSave)
+        Dim cmLookup As New SqlCommand(strSQL, cnRetrieve)
         cmLookup.Parameters.AddWithValue("@ItemId", If(mstrItemId, ""))
         cmLookup.Parameters.AddWithValue("@Company", If(mstrCompany, ""))
         cmLookup.Parameters.AddWithValue("@MadeFromItemId", If(mstrMadeFromItemId, ""))
@@ -211,7 +211,7 @@ Public Class clsBOMDetail
 
         daLookup = Nothing
         dsLookup = Nothing
-        cnSave.Close()
+        cnRetrieve.Close()
 
       Catch Excep As Exception
         mstrErrorMessage = Excep.Message
@@ -232,9 +232,9 @@ Public Class clsBOMDetail
       Try
 
         'Declare record
-        Dim cnSave As New SqlConnection
-        cnSave.ConnectionString = mstrConnection
-        cnSave.Open()   'open database connection
+        Dim cnRetrieve As New SqlConnection
+        cnRetrieve.ConnectionString = mstrConnection
+        cnRetrieve.Open()   'open database connection
         Dim strSQL As String
 
         'Select the existing record
@@ -253,7 +253,7 @@ Public Class clsBOMDetail
         strSQL = strSQL & " AND I.ITEM_ID = @MadeFromItemId" & vbNewLine
         strSQL += " AND MI.MODULE = 'ST'"
 
-        Dim cmLookup As New SqlCommand(strSQL, cnSave)
+        Dim cmLookup As New SqlCommand(strSQL, cnRetrieve)
         cmLookup.Parameters.AddWithValue("@Company", If(mstrCompany, ""))
         cmLookup.Parameters.AddWithValue("@MadeFromItemId", If(mstrMadeFromItemId, ""))
         Dim daLookup As New SqlDataAdapter
@@ -276,7 +276,7 @@ Public Class clsBOMDetail
 
         daLookup = Nothing
         dsLookup = Nothing
-        cnSave.Close()
+        cnRetrieve.Close()
 
       Catch Excep As Exception
         mstrErrorMessage = Excep.Message
