@@ -237,7 +237,7 @@ Public Class clsBOMHeader
   ''' </summary>
   Public Function GetLatestBOMSeq() As Integer
 
-    Dim intMaxSeq As Integer = 0
+    Dim intLatestSeq As Integer = 0
 
     Try
 
@@ -267,7 +267,7 @@ Public Class clsBOMHeader
       'Populate Fields from database
       If dsLookup.Tables(0).Rows.Count > 0 Then
         drwItems = dsLookup.Tables(0).Rows(0)
-        intMaxSeq = drwItems("BOM_SEQ")
+        intLatestSeq = drwItems("BOM_SEQ")
       End If
 
       daLookup = Nothing
@@ -278,7 +278,7 @@ Public Class clsBOMHeader
       mstrErrorMessage = Excep.Message
     End Try
 
-    Return intMaxSeq
+    Return intLatestSeq
 
   End Function
 
