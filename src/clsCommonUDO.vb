@@ -51,15 +51,15 @@ Public Class clsCommonUDO
         ReplaceMessageTags = Replace(ReplaceMessageTags, "<<QuotationNo>>", cQuotation.QuotationNo)
         ' Day and month have leading zeros, and the year has four digits.
         ReplaceMessageTags = Replace(ReplaceMessageTags, "<<QuotationDate>>", Format(cQuotation.QuotationDate, "dd/MM/yyyy"))
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference>>", CStr(cQuotation.Reference))
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference>>", cQuotation.Reference)
         ' Each tag includes its closing ">>", so <<Reference>> never matches inside
         ' <<Reference1>>. The order of these lines does not matter.
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference1>>", CStr(cQuotation.Reference1))
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference2>>", CStr(cQuotation.Reference2))
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference3>>", CStr(cQuotation.Reference3))
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference4>>", CStr(cQuotation.Reference4))
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference5>>", CStr(cQuotation.Reference5))
-        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference6>>", CStr(cQuotation.Reference6))
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference1>>", cQuotation.Reference1)
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference2>>", cQuotation.Reference2)
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference3>>", cQuotation.Reference3)
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference4>>", cQuotation.Reference4)
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference5>>", cQuotation.Reference5)
+        ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference6>>", cQuotation.Reference6)
         ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Employee>>", cQuotation.SalesPerson)
 
     End Function
@@ -88,13 +88,13 @@ Public Class clsCommonUDO
             ReplaceMessageTags = Replace(ReplaceMessageTags, "<<DocumentTitle>>", cDocument.DocumentTitle)
             ReplaceMessageTags = Replace(ReplaceMessageTags, "<<DocumentNo>>", cDocument.DocumentNumber)
             ReplaceMessageTags = Replace(ReplaceMessageTags, "<<DocumentDate>>", Format(cDocument.DocumentDate, "dd/MM/yyyy"))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference>>", CStr(cDocument.DocumentReference))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference1>>", CStr(cDocument.Reference1))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference2>>", CStr(cDocument.Reference2))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference3>>", CStr(cDocument.Reference3))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference4>>", CStr(cDocument.Reference4))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference5>>", CStr(cDocument.Reference5))
-            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference6>>", CStr(cDocument.Reference6))
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference>>", cDocument.DocumentReference)
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference1>>", cDocument.Reference1)
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference2>>", cDocument.Reference2)
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference3>>", cDocument.Reference3)
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference4>>", cDocument.Reference4)
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference5>>", cDocument.Reference5)
+            ReplaceMessageTags = Replace(ReplaceMessageTags, "<<Reference6>>", cDocument.Reference6)
         End If
 
     End Function
