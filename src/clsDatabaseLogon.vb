@@ -385,8 +385,8 @@ Public Class clsDatabaseLogon
             mcnSQL.ConnectionString = mstrConnectString
             mcnSQL.Open()
 
-            Dim sqlCancel As New SqlCommand(strCommandText, mcnSQL)
-            sqlCancel.ExecuteNonQuery()
+            Dim sqlComm As New SqlCommand(strCommandText, mcnSQL)
+            sqlComm.ExecuteNonQuery()
             mcnSQL.Close()
             blnOK = True
 
@@ -979,14 +979,14 @@ Public Class clsDatabaseLogon
                     'Define Dream data source
                     If strSystemType = "Dream" Then
 
-                        Dim strMELRETIXDoug As String = ""
+                        Dim strMELRETIXConnectionString As String = ""
                         If mblnMELRETIXDatabase Then
-                            strMELRETIXDoug = "Data Source=sqlhost.example;Initial Catalog=PSFSYSTEM;User Id=sa;Password=<SYSTEM_DB_PASSWORD>;"
+                            strMELRETIXConnectionString = "Data Source=sqlhost.example;Initial Catalog=PSFSYSTEM;User Id=sa;Password=<SYSTEM_DB_PASSWORD>;"
                         End If
                         If mblnUseReqUser Then
-                            dloDD = clsDreamLookups.GetDreamData(mstrConnectString, mstrUserName, mblnUseReqUser, mstrUserGroup, mblnMELRETIXDatabase, strMELRETIXDoug, mstrDatabase)
+                            dloDD = clsDreamLookups.GetDreamData(mstrConnectString, mstrUserName, mblnUseReqUser, mstrUserGroup, mblnMELRETIXDatabase, strMELRETIXConnectionString, mstrDatabase)
                         Else
-                            dloDD = clsDreamLookups.GetDreamData(mstrConnectString, mstrUserName, mblnUseReqUser, "", mblnMELRETIXDatabase, strMELRETIXDoug, mstrDatabase)
+                            dloDD = clsDreamLookups.GetDreamData(mstrConnectString, mstrUserName, mblnUseReqUser, "", mblnMELRETIXDatabase, strMELRETIXConnectionString, mstrDatabase)
                         End If
 
                         mintDreamVersion = dloDD.Version
