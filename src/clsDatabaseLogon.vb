@@ -1840,9 +1840,9 @@ ConnectEnd:
 
     Public ReadOnly Property DreamVersionString() As String
         Get
-            DreamVersionString = Left(CStr(mintDreamVersion), 1).ToString & _
+            DreamVersionString = Left(CStr(mintDreamVersion), 1) & _
                                     "." & _
-                                    Convert.ToString(Convert.ToInt16(Mid(CStr(mintDreamVersion), 2, 2).ToString))
+                                    Convert.ToString(Convert.ToInt16(Mid(CStr(mintDreamVersion), 2, 2)))
         End Get
     End Property
 
