@@ -1063,9 +1063,9 @@ Public Class clsDatabaseLogon
                                 mblnMultiCompany = True
                                 'changes or get current home currency
                                 If mblnClearDefs Then
-                                    If mstrRegistryKeys(0) <> "" Then
+                                    If mstrRegistryKeys(genSettingsKeys.strKeyConnection) <> "" Then
                                         If Not blnSkipReg Then
-                                            ssRegistryServices.ssWriteKeyInHKCU(mstrRegistryKeys(0), "Default Company with Currency Details | " & mstrDatabase, "")
+                                            ssRegistryServices.ssWriteKeyInHKCU(mstrRegistryKeys(genSettingsKeys.strKeyConnection), "Default Company with Currency Details | " & mstrDatabase, "")
                                         End If
                                     Else
                                         If Not blnSkipReg Then
@@ -1074,8 +1074,8 @@ Public Class clsDatabaseLogon
                                     End If
                                     strLookup = ""
                                 Else
-                                    If mstrRegistryKeys(0) <> "" Then
-                                        strLookup = ssRegistryServices.ssReadKeyInHKCU(mstrRegistryKeys(0), "Default Company with Currency Details | " & mstrDatabase, "", False)
+                                    If mstrRegistryKeys(genSettingsKeys.strKeyConnection) <> "" Then
+                                        strLookup = ssRegistryServices.ssReadKeyInHKCU(mstrRegistryKeys(genSettingsKeys.strKeyConnection), "Default Company with Currency Details | " & mstrDatabase, "", False)
                                     Else
                                         strLookup = ssRegistryServices.ssGetSetting(mstrLogonProgram, "Connection", "Default Company with Currency Details | " & mstrDatabase, "")
                                     End If
