@@ -1252,9 +1252,9 @@ Public Class clsDream30
         Try
             'Update DueDate
             If dtDueDate <> Nothing Then
-                ' Item 2047 is &H7FF, the value of QC_DUEDATE. Only row 1 is written, so on a
-                ' document with several lines just the first line gets the new due date.
-                If SqsSetRowItem(mintInputID, 1, 2047, Format(dtDueDate, "dd.MM.yyyy")) = False Then
+                ' Only row 1 is written, so on a document with several lines just the first
+                ' line gets the new due date.
+                If SqsSetRowItem(mintInputID, 1, QC_DUEDATE, Format(dtDueDate, "dd.MM.yyyy")) = False Then
                     Exit Function
                 End If
             End If
@@ -1672,9 +1672,7 @@ Public Class clsDream30
             If SqsSetAccountItem(mintAccountID, QC_ADDRESSNAME, strAddressName) = False Then
                 Exit Function
             End If
-            ' &H7D8 is QC_ADDRESS1. Likewise &H7D9 and &H7DA below are QC_ADDRESS2 and
-            ' QC_ADDRESS3, and &H82F is QC_SALUTATION.
-            If SqsSetAccountItem(mintAccountID, &H7D8, strADDRESS1) = False Then
+            If SqsSetAccountItem(mintAccountID, QC_ADDRESS1, strADDRESS1) = False Then
                 Exit Function
             End If
             If SqsSetAccountItem(mintAccountID, QC_POSTTOWN, UCase(strPostTown)) = False Then
@@ -1695,12 +1693,12 @@ Public Class clsDream30
                 End If
             End If
             If strAddress2 <> "" Then
-                If SqsSetAccountItem(mintAccountID, &H7D9, strAddress2) = False Then
+                If SqsSetAccountItem(mintAccountID, QC_ADDRESS2, strAddress2) = False Then
                     Exit Function
                 End If
             End If
             If strAddress3 <> "" Then
-                If SqsSetAccountItem(mintAccountID, &H7DA, strAddress3) = False Then
+                If SqsSetAccountItem(mintAccountID, QC_ADDRESS3, strAddress3) = False Then
                     Exit Function
                 End If
             End If
@@ -1730,7 +1728,7 @@ Public Class clsDream30
                 End If
             End If
             If strSalutation <> "" Then
-                If SqsSetAccountItem(mintAccountID, &H82F, strSalutation) = False Then
+                If SqsSetAccountItem(mintAccountID, QC_SALUTATION, strSalutation) = False Then
                     Exit Function
                 End If
             End If
