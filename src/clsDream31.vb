@@ -1039,8 +1039,8 @@ Public Class clsDream31
         ssUpdateDocument = False
         Try
             If dtDueDate <> Nothing Then
-                ' 2047 is QC_DUEDATE, sent as dd.MM.yyyy text.
-                If SqsSetRowItem(mintInputID, 1, 2047, Format(dtDueDate, "dd.MM.yyyy")) = False Then Return False
+                ' The due date is sent as dd.MM.yyyy text.
+                If SqsSetRowItem(mintInputID, 1, QC_DUEDATE, Format(dtDueDate, "dd.MM.yyyy")) = False Then Return False
             End If
             ssUpdateDocument = True
         Catch ex As Exception
@@ -1074,17 +1074,16 @@ Public Class clsDream31
 
             If SqsStartDocument(mintInputID, intDocumentNumber) = False Then Return False
 
-            ' 2044 is QC_DOCDATE. The date is sent as dd.MM.yyyy text.
-            If SqsSetItem(mintInputID, 2044, Format(dtDocumentDate, "dd.MM.yyyy")) = False Then Return False
+            ' The date is sent as dd.MM.yyyy text.
+            If SqsSetItem(mintInputID, QC_DOCDATE, Format(dtDocumentDate, "dd.MM.yyyy")) = False Then Return False
 
-            ' 2128 is QC_YEARCODE. An empty year code is not sent, so the interface keeps its own
-            ' value.
+            ' An empty year code is not sent, so the interface keeps its own value.
             If strYearCode <> "" Then
-                If SqsSetItem(mintInputID, 2128, strYearCode) = False Then Return False
+                If SqsSetItem(mintInputID, QC_YEARCODE, strYearCode) = False Then Return False
             End If
-            ' 2081 is QC_PERIOD. An empty period is not sent.
+            ' An empty period is not sent.
             If strPeriod <> "" Then
-                If SqsSetItem(mintInputID, 2081, strPeriod) = False Then Return False
+                If SqsSetItem(mintInputID, QC_PERIOD, strPeriod) = False Then Return False
             End If
 
             ssStartDocument = True
@@ -1103,56 +1102,53 @@ Public Class clsDream31
     Public Function ssAddLine(ByVal intRowNumber As Integer, ByVal strDescription As String, ByVal dblValue As Double, ByVal intDPs As Integer, ByVal dblDefaultFXrate As Double, ByVal strNominalCode As String, ByVal strAccount1Code As String, ByVal strAccount2Code As String, ByVal dblUserValue As Double, ByVal strUF1 As String, ByVal strUF2 As String, ByVal strUF3 As String, ByVal dtDueDate As Date, ByVal strTranType As String) As Boolean
         ssAddLine = False
         Try
-            ' The numeric item IDs in this method match the QC_ constants above. 2076 is
-            ' QC_NOMINAL, 2038 QC_DESCRIPTION, 2125 QC_VALUE, 2003 QC_ACCOUNT, 2352 QC_2NDACCOUNT,
-            ' 2124 QC_USERVALUE, 2278 to 2280 QC_USERFIELD1 to 3, 2047 QC_DUEDATE and 2702
-            ' QC_TRANTYPE. Nominal, description and value are always written, even when empty.
-            If SqsSetRowItem(mintInputID, intRowNumber, 2076, strNominalCode) = False Then Return False
-            If SqsSetRowItem(mintInputID, intRowNumber, 2038, strDescription) = False Then Return False
+            ' Nominal, description and value are always written, even when empty.
+            If SqsSetRowItem(mintInputID, intRowNumber, QC_NOMINAL, strNominalCode) = False Then Return False
+            If SqsSetRowItem(mintInputID, intRowNumber, QC_DESCRIPTION, strDescription) = False Then Return False
             ' The rounded Double goes where the declaration expects a String, so it reaches the
             ' interface as text converted with the current culture. Math.Round rounds halves to
             ' even by default: 0.125 at two places becomes 0.12, not 0.13. An intDPs outside 0 to
             ' 15 throws, and the Catch then ends the method with its default False.
-            If SqsSetRowItem(mintInputID, intRowNumber, 2125, Math.Round(dblValue, intDPs)) = False Then Return False
+            If SqsSetRowItem(mintInputID, intRowNumber, QC_VALUE, Math.Round(dblValue, intDPs)) = False Then Return False
             If strAccount1Code <> "" Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2003, strAccount1Code) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_ACCOUNT, strAccount1Code) = False Then Return False
             End If
             If strAccount2Code <> "" Then
                 ' 2352 is shared by QC_2NDACCOUNT and QC_L3ACCOUNT, so this one call sets the item
                 ' under both names.
-                If SqsSetRowItem(mintInputID, intRowNumber, 2352, strAccount2Code) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_2NDACCOUNT, strAccount2Code) = False Then Return False
             End If
             ' The user value is always rounded to two places, whatever intDPs is, and a zero user
             ' value is never sent.
             If dblUserValue <> 0 Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2124, Math.Round(dblUserValue, 2)) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_USERVALUE, Math.Round(dblUserValue, 2)) = False Then Return False
             End If
             If strUF1 <> "" Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2278, strUF1) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_USERFIELD1, strUF1) = False Then Return False
             End If
             If strUF2 <> "" Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2279, strUF2) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_USERFIELD2, strUF2) = False Then Return False
             End If
             If strUF3 <> "" Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2280, strUF3) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_USERFIELD3, strUF3) = False Then Return False
             End If
             ' Nothing for a Date is its default value, so a caller passing no due date leaves the
             ' row's due date untouched. Dates are sent as dd.MM.yyyy: two-digit day and month,
             ' four-digit year, dots as literal separators.
             If dtDueDate <> Nothing Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2047, Format(dtDueDate, "dd.MM.yyyy")) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_DUEDATE, Format(dtDueDate, "dd.MM.yyyy")) = False Then Return False
             End If
             If strTranType <> "" Then
-                If SqsSetRowItem(mintInputID, intRowNumber, 2702, strTranType) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_TRANTYPE, strTranType) = False Then Return False
             End If
             'converted values
             If dblDefaultFXrate > 0 Then
-                ' Both converted values (2074 is QC_NOMCURRENCY, 2001 is QC_ACCCURRENCY) use the
+                ' Both converted values use the
                 ' same rate and the same intDPs as the base value. For example, 200 at rate 1.5
                 ' with two places gives 300 in each. A rate of zero or below leaves both items
                 ' unset here.
-                If SqsSetRowItem(mintInputID, intRowNumber, 2074, Math.Round((dblValue * dblDefaultFXrate), intDPs)) = False Then Return False
-                If SqsSetRowItem(mintInputID, intRowNumber, 2001, Math.Round((dblValue * dblDefaultFXrate), intDPs)) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_NOMCURRENCY, Math.Round((dblValue * dblDefaultFXrate), intDPs)) = False Then Return False
+                If SqsSetRowItem(mintInputID, intRowNumber, QC_ACCCURRENCY, Math.Round((dblValue * dblDefaultFXrate), intDPs)) = False Then Return False
             End If
 
             ssAddLine = True
