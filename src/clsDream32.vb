@@ -168,8 +168,7 @@ Public Class clsDream32
 	Public Const QV_ALLOC_TOTAL_BYALLOC As Short = 1208
 	Public Const QV_DETAIL_NOALLOC_BYREFNO As Short = 1209
 	''' <summary>
-	''' Item identifiers passed as ItemID to the Set/Get item calls. The numeric literals in the
-	''' methods below are these same values; for example 2047 is QC_DUEDATE and 2044 is QC_DOCDATE.
+	''' Item identifiers passed as ItemID to the Set/Get item calls.
 	''' </summary>
 	Public Const QC_ACCCURRENCY As Short = 2001
 	Public Const QC_ACCESS As Short = 2002
@@ -1237,7 +1236,7 @@ Public Class clsDream32
 			If dtDueDate <> #12:00:00 AM# Then
 				' Only row 1 gets the due date. The format gives day.month.four-digit year with
 				' leading zeros and literal dots.
-				If SqsSetRowItem(mintInputID, 1, 2047, Format(dtDueDate, "dd.MM.yyyy")) = False Then
+				If SqsSetRowItem(mintInputID, 1, QC_DUEDATE, Format(dtDueDate, "dd.MM.yyyy")) = False Then
 					Return False
 				End If
 			End If
@@ -1290,19 +1289,17 @@ Public Class clsDream32
 			If SqsStartDocument(mintInputID, intDocumentNumber) = False Then
 				Return False
 			End If
-			' 2044 is QC_DOCDATE, written as dd.MM.yyyy.
-			If SqsSetItem(mintInputID, 2044, Format(dtDocumentDate, "dd.MM.yyyy")) = False Then
+			' The document date is written as dd.MM.yyyy.
+			If SqsSetItem(mintInputID, QC_DOCDATE, Format(dtDocumentDate, "dd.MM.yyyy")) = False Then
 				Return False
 			End If
 			If strYearCode <> "" Then
-				' 2128 is QC_YEARCODE.
-				If SqsSetItem(mintInputID, 2128, strYearCode) = False Then
+				If SqsSetItem(mintInputID, QC_YEARCODE, strYearCode) = False Then
 					Return False
 				End If
 			End If
 			If strPeriod <> "" Then
-				' 2081 is QC_PERIOD.
-				If SqsSetItem(mintInputID, 2081, strPeriod) = False Then
+				If SqsSetItem(mintInputID, QC_PERIOD, strPeriod) = False Then
 					Return False
 				End If
 			End If
@@ -1332,20 +1329,19 @@ Public Class clsDream32
 
 		Try
 
-			' 2076 is QC_NOMINAL and 2038 is QC_DESCRIPTION. Both are always sent, even when
-			' empty.
-			If SqsSetRowItem(mintInputID, intRowNumber, 2076, strNominalCode) = False Then Return False
-			If SqsSetRowItem(mintInputID, intRowNumber, 2038, strDescription) = False Then Return False
+			' Nominal and description are always sent, even when empty.
+			If SqsSetRowItem(mintInputID, intRowNumber, QC_NOMINAL, strNominalCode) = False Then Return False
+			If SqsSetRowItem(mintInputID, intRowNumber, QC_DESCRIPTION, strDescription) = False Then Return False
 			''Need to force value to the required number of DP
-			If SqsSetRowItem(mintInputID, intRowNumber, 2125,
+			If SqsSetRowItem(mintInputID, intRowNumber, QC_VALUE,
 							 Convert.ToString(Round(dblValue, intDPs))) = False Then
 				Return False
 			End If
 
 			''Allow Account 1
 			If strAccount1Code <> "" Then
-				' 2003 is QC_ACCOUNT. It is sent only when a code is given.
-				If SqsSetRowItem(mintInputID, intRowNumber, 2003, strAccount1Code) = False Then
+				' The account is sent only when a code is given.
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_ACCOUNT, strAccount1Code) = False Then
 					Return False
 				End If
 			End If
@@ -1353,7 +1349,7 @@ Public Class clsDream32
 			''Allow Account 2
 			If strAccount2Code <> "" Then
 				' 2352 is both QC_2NDACCOUNT and QC_L3ACCOUNT.
-				If SqsSetRowItem(mintInputID, intRowNumber, 2352, strAccount2Code) = False Then
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_2NDACCOUNT, strAccount2Code) = False Then
 					Return False
 				End If
 			End If
@@ -1362,7 +1358,7 @@ Public Class clsDream32
 			If dblUserValue <> 0 Then
 				' The user value is always rounded to 2 decimal places, whatever intDPs says, and
 				' a zero user value is never sent.
-				If SqsSetRowItem(mintInputID, intRowNumber, 2124,
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_USERVALUE,
 								 Convert.ToString(Round(dblUserValue, 2))) = False Then
 					Return False
 				End If
@@ -1382,16 +1378,15 @@ Public Class clsDream32
 
 			''Allow due date
 			If dtDueDate <> #12:00:00 AM# Then
-				' The unset Date value means no row due date. 2047 is QC_DUEDATE.
-				If SqsSetRowItem(mintInputID, intRowNumber, 2047,
+				' The unset Date value means no row due date.
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_DUEDATE,
 								 Format(dtDueDate, "dd.MM.yyyy")) = False Then
 					Return False
 				End If
 			End If
 
 			If strTranType <> "" Then
-				' 2702 is QC_TRANTYPE.
-				If SqsSetRowItem(mintInputID, intRowNumber, 2702, strTranType) = False Then Return False
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_TRANTYPE, strTranType) = False Then Return False
 			End If
 
 			' Only a rate above zero sets the currency values. A zero or negative rate leaves both
@@ -1400,10 +1395,10 @@ Public Class clsDream32
 
 				' Converts the raw value, not the already rounded one, and rounds the product to
 				' intDPs. For example, 100 × 1.23456 = 123.456, which becomes "123.46" with 2 DPs.
-				' The nominal-currency item (2074, QC_NOMCURRENCY) and the account-currency item
-				' (2001, QC_ACCCURRENCY) both get this same converted amount.
-				If SqsSetRowItem(mintInputID, intRowNumber, 2074, Convert.ToString(Round((dblValue * dblDefaultFXrate), intDPs))) = False Then Return False
-				If SqsSetRowItem(mintInputID, intRowNumber, 2001, Convert.ToString(Round((dblValue * dblDefaultFXrate), intDPs))) = False Then Return False
+				' The nominal-currency item and the account-currency item both get this same converted
+				' amount.
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_NOMCURRENCY, Convert.ToString(Round((dblValue * dblDefaultFXrate), intDPs))) = False Then Return False
+				If SqsSetRowItem(mintInputID, intRowNumber, QC_ACCCURRENCY, Convert.ToString(Round((dblValue * dblDefaultFXrate), intDPs))) = False Then Return False
 
 			End If
 
@@ -1425,9 +1420,9 @@ Public Class clsDream32
 		Dim strReturn As String = ""
 
 		Try
-			' Zero is VALIDATE_ALL. The engine's error text is returned whenever an error number
-			' is set, whichever way SqsValidate returned.
-			If SqsValidate(mintInputID, 0) Then
+			' The engine's error text is returned whenever an error number is set, whichever way
+			' SqsValidate returned.
+			If SqsValidate(mintInputID, VALIDATE_ALL) Then
 				''Get the error
 				If SqsGetErrorNumber() <> 0 Then
 					Return SqsGetVBErrorText()
@@ -1558,7 +1553,7 @@ Public Class clsDream32
 
 	''' <summary>
 	''' Stops at the first rejected item and returns False. Items already set stay set. The title
-	''' (2115, QC_TITLE) is always sent; empty optional strings are skipped.
+	''' is always sent; empty optional strings are skipped.
 	''' </summary>
 	Public Function ssSetAccountBasicItems(ByVal strTitle As String, Optional ByVal strInputAllowed As String = "", Optional ByVal strCurrency As String = "", Optional ByVal shtAccess As Short = 3, Optional ByVal strDetailStatus As String = "O", Optional ByVal strExternalAlloc As String = "N") As Boolean
 
@@ -1566,35 +1561,34 @@ Public Class clsDream32
 
 		Try
 
-			If SqsSetAccountItem(mintAccountID, 2115, strTitle) = False Then
+			If SqsSetAccountItem(mintAccountID, QC_TITLE, strTitle) = False Then
 				Return False
 			End If
 			If strInputAllowed <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2281, strInputAllowed) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_INPUTALLOWED, strInputAllowed) = False Then
 					Return False
 				End If
 			End If
 			If strCurrency <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2037, strCurrency) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_CURRENCY, strCurrency) = False Then
 					Return False
 				End If
 			End If
 			' An access value of 3 is never sent, so passing 3 leaves the engine's own access
-			' value. 2002 is QC_ACCESS.
+			' value.
 			If shtAccess <> 3 Then
-				If SqsSetAccountItem(mintAccountID, 2002, shtAccess.ToString) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_ACCESS, shtAccess.ToString) = False Then
 					Return False
 				End If
 			End If
-			' The defaults "O" and "N" are sent unless the caller passes an empty string. 2039 is
-			' QC_DETAILSTATUS and 2049 is QC_EXTERNALALLOC.
+			' The defaults "O" and "N" are sent unless the caller passes an empty string.
 			If strDetailStatus <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2039, strDetailStatus) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_DETAILSTATUS, strDetailStatus) = False Then
 					Return False
 				End If
 			End If
 			If strExternalAlloc <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2049, strExternalAlloc) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_EXTERNALALLOC, strExternalAlloc) = False Then
 					Return False
 				End If
 			End If
@@ -1627,15 +1621,14 @@ Public Class clsDream32
 
 		Try
 
-			' 2007 is QC_ADDRESSNAME and 2008 is QC_ADDRESS1.
-			If SqsSetAccountItem(mintAccountID, 2007, strAddressName) = False Then
+			If SqsSetAccountItem(mintAccountID, QC_ADDRESSNAME, strAddressName) = False Then
 				Return False
 			End If
-			If SqsSetAccountItem(mintAccountID, 2008, strADDRESS1) = False Then
+			If SqsSetAccountItem(mintAccountID, QC_ADDRESS1, strADDRESS1) = False Then
 				Return False
 			End If
-			' The post town is upper-cased before it is sent. 2085 is QC_POSTTOWN.
-			If SqsSetAccountItem(mintAccountID, 2085, UCase(strPostTown)) = False Then
+			' The post town is upper-cased before it is sent.
+			If SqsSetAccountItem(mintAccountID, QC_POSTTOWN, UCase(strPostTown)) = False Then
 				Return False
 			End If
 			If strAddressFormat <> "" Then
@@ -1645,47 +1638,47 @@ Public Class clsDream32
 			End If
 
 			If strPrename <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2086, strPrename) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_PRENAME, strPrename) = False Then
 					Return False
 				End If
 			End If
 			If strAddress2 <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2009, strAddress2) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_ADDRESS2, strAddress2) = False Then
 					Return False
 				End If
 			End If
 			If strAddress3 <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2010, strAddress3) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_ADDRESS3, strAddress3) = False Then
 					Return False
 				End If
 			End If
 			If strCounty <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2035, strCounty) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_COUNTY, strCounty) = False Then
 					Return False
 				End If
 			End If
 			If strCountry <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2034, strCountry) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_COUNTRY, strCountry) = False Then
 					Return False
 				End If
 			End If
 			If strPostCode1 <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2083, strPostCode1) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_POSTCODE1, strPostCode1) = False Then
 					Return False
 				End If
 			End If
 			If strPostCode2 <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2084, strPostCode2) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_POSTCODE2, strPostCode2) = False Then
 					Return False
 				End If
 			End If
 			If strContact <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2033, strContact) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_CONTACT, strContact) = False Then
 					Return False
 				End If
 			End If
 			If strSalutation <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2095, strSalutation) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_SALUTATION, strSalutation) = False Then
 					Return False
 				End If
 			End If
@@ -1700,19 +1693,18 @@ Public Class clsDream32
 				End If
 			End If
 			If strPhone <> "" Then
-				If SqsSetAccountItem(mintAccountID, 2109, strPhone) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_TELEPHONE, strPhone) = False Then
 					Return False
 				End If
 			End If
 			If strEmail <> "" Then
 				' 2475 is QC_EMAILADDRESS, not QC_EMAIL.
-				If SqsSetAccountItem(mintAccountID, 2475, strEmail) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_EMAILADDRESS, strEmail) = False Then
 					Return False
 				End If
 			End If
 			If strFax <> "" Then
-				' 2052 is QC_FAXNO.
-				If SqsSetAccountItem(mintAccountID, 2052, strFax) = False Then
+				If SqsSetAccountItem(mintAccountID, QC_FAXNO, strFax) = False Then
 					Return False
 				End If
 			End If
