@@ -1865,16 +1865,16 @@ Public Class clsDreamExtDLLPosting
                 Else
                     ' Reversing the path makes the first space found the last space in the
                     ' original. The text before it, reversed back, is the trailing version.
-                    Dim strDecarbonatedPath As String = ssReverseString(strPath)
+                    Dim strReversedPath As String = ssReverseString(strPath)
                     Dim shtFoundIt As Int16
-                    shtFoundIt = InStr(strDecarbonatedPath, " ")
+                    shtFoundIt = InStr(strReversedPath, " ")
                     If shtFoundIt = 0 Then
                         strRtnValue = "2.7"
                     Else
                         shtFoundIt -= 1
-                        strDecarbonatedPath = Left(strDecarbonatedPath, shtFoundIt)
-                        strDecarbonatedPath = ssReverseString(strDecarbonatedPath)
-                        strRtnValue = strDecarbonatedPath
+                        strReversedPath = Left(strReversedPath, shtFoundIt)
+                        strReversedPath = ssReverseString(strReversedPath)
+                        strRtnValue = strReversedPath
                     End If
                 End If
             End If
