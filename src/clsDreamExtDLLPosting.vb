@@ -78,7 +78,7 @@ Public Class clsDreamExtDLLPosting
         Dim sglVatRateRate As Single
         Dim intItemNum As Integer
 
-        Dim strLogFolder As String
+        Dim strLogEntry As String
         Dim strDreamPath As String
         Dim strCurrFolder As String
 
@@ -773,9 +773,9 @@ Public Class clsDreamExtDLLPosting
             If strRtnValue <> "" Then
                 strReturnMessage &= " with validation error:" & vbCrLf & strRtnValue & "."
                 ' Log to file
-                strLogFolder = Format(Date.Today, "dd/MM/yy") & " *** Error posting to Dream for " & cPostingOptions.DocumentNo
-                strLogFolder &= vbCrLf & "         --- Dream error was: " & strRtnValue
-                ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogFolder)
+                strLogEntry = Format(Date.Today, "dd/MM/yy") & " *** Error posting to Dream for " & cPostingOptions.DocumentNo
+                strLogEntry &= vbCrLf & "         --- Dream error was: " & strRtnValue
+                ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogEntry)
                 cDreamExtConn.StopInput()
                 cDreamExtConn.DisconnectExternal()
                 Return strReturnMessage
@@ -901,7 +901,7 @@ Public Class clsDreamExtDLLPosting
         Dim shtBasisLastUsed As Short
         Dim shtCurrSplit As Short
         Dim lngItemLoop As Integer
-        Dim strLogFolder As String
+        Dim strLogEntry As String
         Dim strDreamPath As String
         Dim strCurrFolder As String
         Dim cDreamExtConn As New clsDreamExternalConnection
@@ -1209,9 +1209,9 @@ Public Class clsDreamExtDLLPosting
             If strRtnValue <> "" Then
                 strReturnMessage &= " with validation error:" & vbCrLf & strRtnValue & "."
                 ' Log to file
-                strLogFolder = Format(Date.Today, "dd/MM/yy") & " *** Error posting to Dream for " & cPostingOptions.DocumentNo
-                strLogFolder &= vbCrLf & "         --- Dream error was: " & strRtnValue
-                ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogFolder)
+                strLogEntry = Format(Date.Today, "dd/MM/yy") & " *** Error posting to Dream for " & cPostingOptions.DocumentNo
+                strLogEntry &= vbCrLf & "         --- Dream error was: " & strRtnValue
+                ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogEntry)
                 cDreamExtConn.StopInput()
                 cDreamExtConn.DisconnectExternal()
                 Return strReturnMessage
@@ -1267,7 +1267,7 @@ Public Class clsDreamExtDLLPosting
         ' journal created by GUID reference is deleted, no matter
         ' what the document number passed is...
         Dim cDreamExtConn As New clsDreamExternalConnection
-        Dim strLogFolder As String
+        Dim strLogEntry As String
         Dim strCurrFolder As String
         Dim strDreamPath As String
         Dim ssd As ssDreamDocument = clsTaltavelLookups.GetPostedDocumentNumber(mdl, strTaltavelDoc)
@@ -1324,8 +1324,8 @@ Public Class clsDreamExtDLLPosting
             DeleteDreamDocument = cDreamExtConn.DeleteDocument(ssd.strDocumentType, ssd.intDocumentNumber)
             If Not DeleteDreamDocument Then
                 ' Log to file
-                strLogFolder = Format(Date.Today, "dd/MM/yy") & " *** Error posting to Dream for " & strTaltavelDoc
-                ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogFolder)
+                strLogEntry = Format(Date.Today, "dd/MM/yy") & " *** Error posting to Dream for " & strTaltavelDoc
+                ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogEntry)
             End If
             cDreamExtConn.StopInput()
             cDreamExtConn.DisconnectExternal()
@@ -1346,7 +1346,7 @@ Public Class clsDreamExtDLLPosting
         ' viewing a finance document) via the external dll.
         '---------------------------------------------------
         Dim cDreamExtConn As New clsDreamExternalConnection
-        Dim strLogFolder As String
+        Dim strLogEntry As String
         Dim strCurrFolder As String
         Dim strDreamPath As String
 
@@ -1393,8 +1393,8 @@ Public Class clsDreamExtDLLPosting
         DeleteDreamJournal = cDreamExtConn.DeleteDocument(ssLeftOfChar(strDocTypeDotDocNum, "."), CInt(ssRightOfChar(strDocTypeDotDocNum, ".")))
         If Not DeleteDreamJournal Then
             ' Log to file
-            strLogFolder = Format(Date.Today, "dd/MM/yy") & " *** Error deleting Dream journal " & strDocTypeDotDocNum
-            ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogFolder)
+            strLogEntry = Format(Date.Today, "dd/MM/yy") & " *** Error deleting Dream journal " & strDocTypeDotDocNum
+            ssLogFiles.AddToFileWithTimestamp(mstrErrorLog, strLogEntry)
         End If
         cDreamExtConn.StopInput()
         cDreamExtConn.DisconnectExternal()
@@ -1419,7 +1419,7 @@ Public Class clsDreamExtDLLPosting
         Dim cProDoc As New clsTaltavelDocument
         Dim strDreamDocType As String
         Dim intDreamDocNum As Integer
-        Dim strLogFolder As String
+        Dim strLogEntry As String
         Dim strCurrFolder As String
         Dim strDreamPath As String
         Dim cDreamExtConn As New clsDreamExternalConnection
@@ -1520,9 +1520,9 @@ Public Class clsDreamExtDLLPosting
                 cDreamExtConn.DisconnectExternal()
                 PE.ssFileServices.ssSetCurrentFolder(strCurrFolder)
                 If strMessage <> "" Then
-                    strLogFolder = Format(Date.Today, "dd/MM/yy") & " *** Error updating document " & strDocumentNo
-                    strLogFolder &= vbCrLf & "         --- Dream error was: " & strMessage
-                    ssLogFiles.AddToFile(strLogToFile, strLogFolder)
+                    strLogEntry = Format(Date.Today, "dd/MM/yy") & " *** Error updating document " & strDocumentNo
+                    strLogEntry &= vbCrLf & "         --- Dream error was: " & strMessage
+                    ssLogFiles.AddToFile(strLogToFile, strLogEntry)
                 End If
             End If
             '---------
