@@ -91,7 +91,7 @@ Public Class clsDreamExternalConnection
             ' An unrecognised version returns -1 and creates no wrapper, so every later call
             ' for that version takes its Case Else path.
             Case Else
-                Return Integer.Parse("-1")
+                Return -1
         End Select
 
         Return lngFunctionReturnValue
@@ -159,7 +159,7 @@ Public Class clsDreamExternalConnection
                 mintInputID = mclsDRM36.ssStartInput()
                 lngFunctionReturnValue = mintInputID
             Case Else
-                Return Integer.Parse("-1")
+                Return -1
         End Select
 
         Return lngFunctionReturnValue
@@ -512,7 +512,7 @@ Public Class clsDreamExternalConnection
                 mintAccountID = mclsDRM36.ssOpenAccount()
                 lngFunctionReturnValue = mintAccountID
             Case Else
-                Return Integer.Parse("-1")
+                Return -1
         End Select
 
         Return lngFunctionReturnValue
@@ -833,7 +833,7 @@ Public Class clsDreamExternalConnection
                 mintAllocID = mclsDRM36.ssStartAlloc()
                 lngFunctionReturnValue = mintAllocID
             Case Else
-                Return Integer.Parse("-1")
+                Return -1
         End Select
 
         Return lngFunctionReturnValue
@@ -1089,7 +1089,7 @@ Public Class clsDreamExternalConnection
                 mintOrderID = mclsDRM36.ssOpenOrder()
                 lngFunctionReturnValue = mintOrderID
             Case Else
-                Return Integer.Parse("-1")
+                Return -1
         End Select
 
         Return lngFunctionReturnValue
