@@ -172,35 +172,35 @@ Public Class clsDreamExternalConnection
     ''' ID from StartInput. Only an unrecognised version returns False.
     ''' </summary>
     Public Function StopInput() As Boolean
-        Dim lngFunctionReturnValue As Boolean = False
+        Dim blnFunctionReturnValue As Boolean = False
 
         Select Case DreamVersion
             Case 300
                 ' CInt throws if the wrapper result cannot be converted to an Integer, and
                 ' that exception reaches the caller.
                 mintInputID = CInt(mclsDrm30.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
             Case 301
                 mintInputID = CInt(mclsDRM31.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
             Case 302
                 mintInputID = CInt(mclsDRM32.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
             Case 303
                 mintInputID = CInt(mclsDRM33.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
             Case 304
                 mintInputID = CInt(mclsDRM34.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
             Case 305
                 mintInputID = CInt(mclsDRM35.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
             Case 306
                 mintInputID = CInt(mclsDRM36.ssStopInput)
-                lngFunctionReturnValue = True
+                blnFunctionReturnValue = True
         End Select
 
-        Return lngFunctionReturnValue
+        Return blnFunctionReturnValue
     End Function
 
 
@@ -890,7 +890,7 @@ Public Class clsDreamExternalConnection
     ''' it returns that value unrounded. Only the first row and first column are read.
     ''' </summary>
     Public Function CheckAllocationByQueryBalance(ByVal strConnectstring As String, ByVal strQuery As String) As Double
-        Dim dblCount As Double = -1
+        Dim dblBalance As Double = -1
 
         Dim cnADONetConnection As SqlConnection
 
@@ -908,7 +908,7 @@ Public Class clsDreamExternalConnection
             daDataAdapter.Fill(dsData, "Lookup")
 
             If dsData.Tables(0).Rows.Count = 0 Then
-                dblCount = -1
+                dblBalance = -1
             Else
                 If dsData.Tables(0).Rows.Count > 0 Then
                     ' The rounding only decides whether the balance counts as zero. For
@@ -916,9 +916,9 @@ Public Class clsDreamExternalConnection
                     ' 0.0002 and 12.345678 is returned as 12.345678. A value that cannot be
                     ' converted to a number throws here, and the error reaches the caller.
                     If Math.Round(dsData.Tables(0).Rows(0).Item(0), 4) = 0 Then
-                        dblCount = 0
+                        dblBalance = 0
                     Else
-                        dblCount = CDbl(dsData.Tables(0).Rows(0).Item(0))
+                        dblBalance = CDbl(dsData.Tables(0).Rows(0).Item(0))
                     End If
                 End If
             End If
@@ -931,7 +931,7 @@ Public Class clsDreamExternalConnection
         End Try
         cnADONetConnection.Close()
 
-        Return dblCount
+        Return dblBalance
 
     End Function
 
@@ -943,26 +943,26 @@ Public Class clsDreamExternalConnection
     ''' </summary>
     Public Function CreateAllocation(ByVal strNominal As String, ByVal strAccount As String, ByVal strWhere As String) As Boolean
         Dim blnFunctionReturnValue As Boolean = False
-        Dim tempShort As Short
-        Dim tempRows As Short
-        Dim boorWorked As Boolean = False
+        Dim shtRowCount As Short
+        Dim shtRow As Short
+        Dim blnWorked As Boolean = False
 
         Select Case DreamVersion
             Case 300
-                tempShort = mclsDrm30.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                shtRowCount = mclsDrm30.ssAllocSelectDetails(strNominal, strAccount, strWhere)
                 ' -1 = not all allocate rows met query requirements
                 ' 0 = Nothing passed selection criteria.
                 ' Numeric = Numeric no of rows passed the selection critera 
-                If tempShort = -1 Then
+                If shtRowCount = -1 Then
                     ' Returns before any row is allocated or posted.
                     Return False
                 End If
                 ' Row indexes start at 0, so a count of 3 allocates rows 0, 1 and 2. A count
                 ' of 0 skips the loop, but ssAllocPost is still called. The counter is a
                 ' Short, so the row count must fit in the Short range.
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDrm30.ssAllocateRow(tempRows)
-                    If boorWorked = False Then
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDrm30.ssAllocateRow(shtRow)
+                    If blnWorked = False Then
                         ' A failed row returns at once: later rows are not allocated and
                         ' ssAllocPost is not called.
                         Return False
@@ -973,58 +973,58 @@ Public Class clsDreamExternalConnection
                 blnFunctionReturnValue = mclsDrm30.ssAllocPost
 
             Case 301
-                tempShort = mclsDRM31.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                shtRowCount = mclsDRM31.ssAllocSelectDetails(strNominal, strAccount, strWhere)
                 ' Versions 301 to 306 follow the same -1, loop and post sequence as version
                 ' 300 above.
-                If tempShort = -1 Then Return False
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDRM31.ssAllocateRow(tempRows)
-                    If boorWorked = False Then Return False
+                If shtRowCount = -1 Then Return False
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDRM31.ssAllocateRow(shtRow)
+                    If blnWorked = False Then Return False
                 Next
                 blnFunctionReturnValue = mclsDRM31.ssAllocPost
 
             Case 302
-                tempShort = mclsDRM32.ssAllocSelectDetails(strNominal, strAccount, strWhere)
-                If tempShort = -1 Then Return False
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDRM32.ssAllocateRow(tempRows)
-                    If boorWorked = False Then Return False
+                shtRowCount = mclsDRM32.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                If shtRowCount = -1 Then Return False
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDRM32.ssAllocateRow(shtRow)
+                    If blnWorked = False Then Return False
                 Next
                 blnFunctionReturnValue = mclsDRM32.ssAllocPost
 
             Case 303
-                tempShort = mclsDRM33.ssAllocSelectDetails(strNominal, strAccount, strWhere)
-                If tempShort = -1 Then Return False
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDRM33.ssAllocateRow(tempRows)
-                    If boorWorked = False Then Return False
+                shtRowCount = mclsDRM33.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                If shtRowCount = -1 Then Return False
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDRM33.ssAllocateRow(shtRow)
+                    If blnWorked = False Then Return False
                 Next
                 blnFunctionReturnValue = mclsDRM33.ssAllocPost
 
             Case 304
-                tempShort = mclsDRM34.ssAllocSelectDetails(strNominal, strAccount, strWhere)
-                If tempShort = -1 Then Return False
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDRM34.ssAllocateRow(tempRows)
-                    If boorWorked = False Then Return False
+                shtRowCount = mclsDRM34.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                If shtRowCount = -1 Then Return False
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDRM34.ssAllocateRow(shtRow)
+                    If blnWorked = False Then Return False
                 Next
                 blnFunctionReturnValue = mclsDRM34.ssAllocPost
 
             Case 305
-                tempShort = mclsDRM35.ssAllocSelectDetails(strNominal, strAccount, strWhere)
-                If tempShort = -1 Then Return False
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDRM35.ssAllocateRow(tempRows)
-                    If boorWorked = False Then Return False
+                shtRowCount = mclsDRM35.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                If shtRowCount = -1 Then Return False
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDRM35.ssAllocateRow(shtRow)
+                    If blnWorked = False Then Return False
                 Next
                 blnFunctionReturnValue = mclsDRM35.ssAllocPost
 
             Case 306
-                tempShort = mclsDRM36.ssAllocSelectDetails(strNominal, strAccount, strWhere)
-                If tempShort = -1 Then Return False
-                For tempRows = 0 To tempShort - 1
-                    boorWorked = mclsDRM36.ssAllocateRow(tempRows)
-                    If boorWorked = False Then Return False
+                shtRowCount = mclsDRM36.ssAllocSelectDetails(strNominal, strAccount, strWhere)
+                If shtRowCount = -1 Then Return False
+                For shtRow = 0 To shtRowCount - 1
+                    blnWorked = mclsDRM36.ssAllocateRow(shtRow)
+                    If blnWorked = False Then Return False
                 Next
                 blnFunctionReturnValue = mclsDRM36.ssAllocPost
 
