@@ -1164,15 +1164,15 @@ ConnectEnd:
 
 
         Catch err As Exception
-            If Left(err.Message.ToString, 21) = "Login failed for user" Then
+            If Left(err.Message, 21) = "Login failed for user" Then
                 intConnect = 21
-            ElseIf Left(err.Message.ToString, 20) = "Cannot open database" Then
+            ElseIf Left(err.Message, 20) = "Cannot open database" Then
                 intConnect = 22
-            ElseIf Left(err.Message.ToString, 67) = "An error has occurred while establishing a connection to the server" Then
+            ElseIf Left(err.Message, 67) = "An error has occurred while establishing a connection to the server" Then
                 intConnect = 23
-            ElseIf Left(err.Message.ToString, 17) = "A network-related" Then
+            ElseIf Left(err.Message, 17) = "A network-related" Then
                 intConnect = 23
-            ElseIf Left(err.Message.ToString, 36) = "Not a valid account name or password" Then
+            ElseIf Left(err.Message, 36) = "Not a valid account name or password" Then
                 intConnect = 24
             ElseIf mblnTesting Or mblnDebugging Then
                 'Show the error message and return a 98 error code - this is more useful for diagnostic purposes than the 99 given by the code below as the message shows the actual error from VB
