@@ -89,9 +89,9 @@ Public Class clsDreamExtDLLPosting
         Dim strPostToDoctype As String
         Dim cPXDocInfo As clsTaltavelDocumentPostingInformation
         Dim intPostingJournalNo As Integer
-        Dim intVATJournalNo As Integer
-        Dim intWIPJournalNo As Integer
-        Dim intAccJournalNo As Integer
+        Dim intVATDPs As Integer
+        Dim intWIPDPs As Integer
+        Dim intAccDPs As Integer
         Dim intLineNo As Integer
         Dim dblExchangeRate As Double
         Dim dblConversionFactor As Double
@@ -204,9 +204,9 @@ Public Class clsDreamExtDLLPosting
         End If
         ' These values are used both as the rounding decimal places above and as an argument
         ' to every AddLine call below. Changing one changes both uses.
-        intVATJournalNo = 2
-        intWIPJournalNo = 2
-        intAccJournalNo = 2
+        intVATDPs = 2
+        intWIPDPs = 2
+        intAccDPs = 2
         dblExchangeRate = 1
         dblConversionFactor = 1
 
@@ -291,12 +291,12 @@ Public Class clsDreamExtDLLPosting
                 arrVatRates(5, shtVatRateNum) = drwHeader("vat_account_rate" & CStr(shtVatRateNum)) 'VAT account passed for this rate
                 arrVatRates(6, shtVatRateNum) = clsTaltavelLookups.GetTaltavelStatusDescription(mdl, cPostingOptions.DocumentNo, CStr(drwHeader("vat_code_rate" & CStr(shtVatRateNum))))
                 ' Accumulate the VAT analysis totals for later use.
-                arrVatRates(7, shtVatRateNum) = Math.Round(drwHeader("document_vat_total_rate" & CStr(shtVatRateNum)), intVATJournalNo)
-                arrVatRates(8, shtVatRateNum) = Math.Round(drwHeader("vat_total_rate" & CStr(shtVatRateNum)) * dblExchangeRate, intWIPJournalNo)
-                arrVatRates(9, shtVatRateNum) = Math.Round(drwHeader("vat_total_rate" & CStr(shtVatRateNum)) * dblConversionFactor, intAccJournalNo)
+                arrVatRates(7, shtVatRateNum) = Math.Round(drwHeader("document_vat_total_rate" & CStr(shtVatRateNum)), intVATDPs)
+                arrVatRates(8, shtVatRateNum) = Math.Round(drwHeader("vat_total_rate" & CStr(shtVatRateNum)) * dblExchangeRate, intWIPDPs)
+                arrVatRates(9, shtVatRateNum) = Math.Round(drwHeader("vat_total_rate" & CStr(shtVatRateNum)) * dblConversionFactor, intAccDPs)
                 ' Row 10, the goods value at this rate, is filled only when surcharges are
                 ' included. It is passed with the VAT line further down.
-                If cPostingOptions.IncSurcharges Then arrVatRates(10, shtVatRateNum) = Math.Round(clsTaltavelLookups.GetGoodsValueAtRate(mdl, cPostingOptions.DocumentNo, CStr(drwHeader("vat_code_rate" & CStr(shtVatRateNum)))), intAccJournalNo)
+                If cPostingOptions.IncSurcharges Then arrVatRates(10, shtVatRateNum) = Math.Round(clsTaltavelLookups.GetGoodsValueAtRate(mdl, cPostingOptions.DocumentNo, CStr(drwHeader("vat_code_rate" & CStr(shtVatRateNum)))), intAccDPs)
 
                 If Not IsDBNull(arrVatRates(0, shtVatRateNum)) Then ' That it's not a zero/missing VAT rate
                     blnChangePeriodTested = False
@@ -423,7 +423,7 @@ Public Class clsDreamExtDLLPosting
                 cDreamExtConn.AddLine(intLineNo,
                                     CStr(drwHeader("REFERENCE")),
                                     sngLineHome,
-                                    intVATJournalNo,
+                                    intVATDPs,
                                     0,
                                     strPostWIPToNominal,
                                     strPostWIPToAccount,
@@ -450,7 +450,7 @@ Public Class clsDreamExtDLLPosting
                 cDreamExtConn.AddLine(intLineNo, _
                                     CStr(drwHeader("REFERENCE")), _
                                     sngLineHome, _
-                                    intVATJournalNo, _
+                                    intVATDPs, _
                                     0, _
                                     drwHeader("NOMINAL"), _
                                     drwHeader("ACCOUNT"),
@@ -474,7 +474,7 @@ Public Class clsDreamExtDLLPosting
                             cDreamExtConn.AddLine(intLineNo,
                                                   "VAT",
                                                   CDbl(arrVatRates(3, shtVatRateNum)),
-                                                  intVATJournalNo,
+                                                  intVATDPs,
                                                   0,
                                                   CStr(arrVatRates(0, shtVatRateNum)),
                                                   CStr(arrVatRates(5, shtVatRateNum)),
@@ -485,7 +485,7 @@ Public Class clsDreamExtDLLPosting
                             cDreamExtConn.AddLine(intLineNo,
                                                   "VAT",
                                                   CDbl(arrVatRates(3, shtVatRateNum)),
-                                                  intVATJournalNo,
+                                                  intVATDPs,
                                                   0,
                                                   CStr(arrVatRates(0, shtVatRateNum)),
                                                   CStr(arrVatRates(5, shtVatRateNum)),
@@ -678,7 +678,7 @@ Public Class clsDreamExtDLLPosting
                         cDreamExtConn.AddLine(intLineNo,
                                               CStr(drwItem("Descr")),
                                               sngLineNet,
-                                              intVATJournalNo,
+                                              intVATDPs,
                                               0,
                                               CStr(drwItem("nominal")),
                                               CStr(drwItem("account")),
@@ -690,7 +690,7 @@ Public Class clsDreamExtDLLPosting
                         cDreamExtConn.AddLine(intLineNo,
                                               CStr(drwItem("Descr")),
                                               sngLineNet,
-                                              intVATJournalNo,
+                                              intVATDPs,
                                               0,
                                               CStr(drwItem("nominal")),
                                               CStr(drwItem("account")),
@@ -701,7 +701,7 @@ Public Class clsDreamExtDLLPosting
                     cDreamExtConn.AddLine(intLineNo,
                                           CStr(drwItem("Descr")),
                                           sngLineNet,
-                                          intVATJournalNo,
+                                          intVATDPs,
                                           0,
                                           CStr(drwItem("nominal")),
                                           "", "", 0, cPostingOptions.PostToUF1, cPostingOptions.PostToUF2, cPostingOptions.PostToUF3, Date.MinValue, "")
@@ -749,17 +749,17 @@ Public Class clsDreamExtDLLPosting
                         If strDebitAccount <> "" Then
                             ' Line with both accounts
                             intLineNo += 1
-                            cDreamExtConn.AddLine(intLineNo, objSurchargeItem.strName, sngLineNet, intVATJournalNo, 0, strCreditNominal, strCreditAccount, strDebitAccount, 0, "", "", "", Date.MinValue, "")
+                            cDreamExtConn.AddLine(intLineNo, objSurchargeItem.strName, sngLineNet, intVATDPs, 0, strCreditNominal, strCreditAccount, strDebitAccount, 0, "", "", "", Date.MinValue, "")
                         Else
                             intLineNo += 1
                             ' Line with credit account
-                            cDreamExtConn.AddLine(intLineNo, objSurchargeItem.strName, sngLineNet, intVATJournalNo, 0, strCreditNominal, strCreditAccount, "", 0, "", "", "", Date.MinValue, "")
+                            cDreamExtConn.AddLine(intLineNo, objSurchargeItem.strName, sngLineNet, intVATDPs, 0, strCreditNominal, strCreditAccount, "", 0, "", "", "", Date.MinValue, "")
                         End If
 
                     Else
                         intLineNo += 1
                         ' Line with just nominal
-                        cDreamExtConn.AddLine(intLineNo, objSurchargeItem.strName, sngLineNet, intVATJournalNo, 0, strCreditNominal, "", "", 0, "", "", "", Date.MinValue, "")
+                        cDreamExtConn.AddLine(intLineNo, objSurchargeItem.strName, sngLineNet, intVATDPs, 0, strCreditNominal, "", "", 0, "", "", "", Date.MinValue, "")
                     End If
                 Next
             End If
@@ -911,9 +911,9 @@ Public Class clsDreamExtDLLPosting
         Dim strPostToDoctype As String
         Dim cPXDocInfo As clsTaltavelDocumentPostingInformation
         Dim intPostingJournalNo As Integer
-        Dim intVATJournalNo As Integer
-        Dim intWIPJournalNo As Integer
-        Dim intAccJournalNo As Integer
+        Dim intVATDPs As Integer
+        Dim intWIPDPs As Integer
+        Dim intAccDPs As Integer
         Dim intLineNo As Integer
         Dim dblExchangeRate As Double
         Dim dblConversionFactor As Double
@@ -988,9 +988,9 @@ Public Class clsDreamExtDLLPosting
             Else
             End If
         End If
-        intVATJournalNo = 2
-        intWIPJournalNo = 2
-        intAccJournalNo = 2
+        intVATDPs = 2
+        intWIPDPs = 2
+        intAccDPs = 2
         dblExchangeRate = 1
         dblConversionFactor = 1
 
@@ -1173,7 +1173,7 @@ Public Class clsDreamExtDLLPosting
                         cDreamExtConn.AddLine(intLineNo,
                                               CStr(drwItem("Descr")),
                                               sngLineNet,
-                                              intVATJournalNo,
+                                              intVATDPs,
                                               1,
                                               CStr(drwItem("nominal")),
                                               CStr(drwItem("account")),
@@ -1184,7 +1184,7 @@ Public Class clsDreamExtDLLPosting
                         cDreamExtConn.AddLine(intLineNo,
                                               CStr(drwItem("Descr")),
                                               sngLineNet,
-                                              intVATJournalNo,
+                                              intVATDPs,
                                               1,
                                               CStr(drwItem("nominal")),
                                               CStr(drwItem("account")),
@@ -1195,7 +1195,7 @@ Public Class clsDreamExtDLLPosting
                     cDreamExtConn.AddLine(intLineNo, _
                                           CStr(drwItem("Descr")), _
                                           sngLineNet, _
-                                          intVATJournalNo, _
+                                          intVATDPs, _
                                           1, _
                                           CStr(drwItem("nominal")), _
                                           "", "", 0, "", "", "", Date.MinValue, "")
