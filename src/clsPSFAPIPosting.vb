@@ -1199,7 +1199,6 @@ Public Class clsPSFAPIPosting
                             Case "m"
                             Case "n"
                                 strAccAcc2 = dr.Item("ACCOUNT")
-                                intAcc2UF = 0
                             Case Else
                         End Select
 
@@ -1459,7 +1458,6 @@ Public Class clsPSFAPIPosting
                     Case "m"
                     Case "n"
                         strDetailSurchargeAcc2 = dr.Item("ACCOUNT")
-                        intAcc2UF = 0
                     Case Else
                 End Select
 

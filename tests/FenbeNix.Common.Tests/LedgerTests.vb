@@ -478,6 +478,33 @@ Public Class LedgerTests
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
     End Sub
 
+    ' Each item's and surcharge's second account goes in the DAF_Account2 user field, "n" as the header account.
+    <Fact> Public Sub PostItemSecondAccounts()
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7PJ000001'", Company)
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P7PJ000001'")
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PJ'", Company)
+        Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P7BOLT'", Company)
+        Exec("DELETE FROM PCSDBA.D_DOCUMENT_SURCHARGES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PJ'", Company)
+        Exec("INSERT INTO PCSDBA.D_DOCUMENT_SURCHARGES (COMPANY, DOCUMENT_LABEL, DOCUMENT_NO, SURCHARGE_CODE, SURCHARGE_VALUE, IS_NEGATIVE, NOMINAL, ACCOUNT, ACCOUNT_2) VALUES (@p0, 'P7PJ', 1, 'P7CARR', 5, 0, '4300', '', 'n')", Company)
+        Exec("DELETE FROM SQSDBA.M_USERFIELDS WHERE TITLE = 'DAF_Account2'")
+        Exec("INSERT INTO SQSDBA.M_USERFIELDS (ID, TITLE) VALUES (74, 'DAF_Account2')")
+        Exec("INSERT INTO DSDBA.PROTOTYPES (COMPANY, DOCUMENT_TYPE, DOCUMENT_TITLE, DOCUMENT_LABEL, TEMPLATE_PROTOTYPE, AUTO_INCREMENT, GOODS_OR_SERVICE, START_RANGE, END_RANGE, AUTHORISED, COMMITMENTS) VALUES (@p0, 'PI', 'Purchase invoice', 'P7PJ', 'P', 'Y', 'G', 1, 9, 'N', 'N')", Company)
+        Dim proto = CInt(Scalar("SELECT PROTOTYPE_NO FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PJ'", Company))
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM) VALUES (@p0, 'P7BOLT', 'Y')", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, PROTOTYPE_NO, NOMINAL, LEDGER, ACCOUNT, REFERENCE, REFERENCE_1, ORIGINATING_SCREEN, DOCUMENT_CURRENCY, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, STATUS) VALUES (@p0, 'P7PJ000001', 'PI', @p1, 'P7N2100', 'PL', 'P7SUPP', 'Bolts', 'P7SUPP', 'DOC', 'GBP', 30, 30, 30, 30, 'A')", Company, proto)
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, TAX_CODE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, VAT_VALUE, L3_ACCOUNT) VALUES " &
+             "(@p0, 'P7PJ000001', 'P7BOLT', 0, 1, 'P7N5000', 'Bolt', 'Z', 10, 10, 10, 10, 0, 'n'), (@p0, 'P7PJ000001', 'P7BOLT', 1, 2, 'P7N5000', 'Bolt', 'Z', 20, 20, 20, 20, 0, 'P7JOB')", Company)
+        Dim dl = Logon(306)
+        dl.LicenceDetails = New clsLicenceDetails With {.CompanyName = "P7 Licensee"}
+        Dim ok As Boolean
+        Dim newDoc As String = ""
+        Dim msg = MelretixPoster(dl).PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PJ000001", .IncSurcharges = True, .PXDocType = "P7LJ", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        Assert.True(ok, msg)
+        Dim acc2 = Table("SELECT USERFIELD_VALUE, USERFIELD_ID FROM SQSDBA.D_DETAIL_USERFIELDS WHERE USERFIELD_VALUE IN ('P7SUPP', 'P7JOB') AND DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7LJ' AND DOCNUM = @p0) ORDER BY USERFIELD_VALUE DESC", Mid(newDoc, 6)).Rows.Cast(Of DataRow)
+        Assert.Equal({"P7SUPP:74", "P7SUPP:74", "P7JOB:74"}, acc2.Select(Function(r) r(0) & ":" & r(1)))
+        Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
+    End Sub
+
     ' A journal is posted with its lines (reversed when asked) and their VAT and description
     ' user fields, numbered by the ledger and found by the ledger lookups; amended, its VAT user field changes
     ' in place and a new line is added; then deleted.
