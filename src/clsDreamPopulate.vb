@@ -411,11 +411,11 @@ Public Class clsDreamPopulate
             End If
             ctlToPop.Items.Add(strEntry)
             ' Rows come with the highest YEARCODE first. The -1 guard keeps the first row whose
-            ' year end is on or before today, the latest year already ended. PERIODEND IS NOT NULL
-            ' in the query keeps CDate from meeting DBNull.
+            ' year end is on or before today, the latest year already ended, as its item index
+            ' past '<Select Year>'. PERIODEND IS NOT NULL in the query keeps CDate from meeting DBNull.
             If CDate(drRow.Item(2)) <= Date.Today Then
                 If intSelectFind = -1 Then
-                    intSelectFind = intLoop
+                    intSelectFind = intLoop + 1
                 End If
             End If
 

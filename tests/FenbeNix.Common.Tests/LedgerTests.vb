@@ -241,6 +241,17 @@ Public Class LedgerTests
         Assert.Equal(Today, p.dtEndDate)
     End Sub
 
+    ' The year pick list selects the latest year already ended, past the placeholder and '<All Years>'.
+    <Fact> Public Sub YearComboSelectsLatestEndedYear()
+        Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('ZZP7A', 'ZZP7B')")
+        Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('ZZP7A', NULL, @p1, @p0, 0), ('ZZP7B', NULL, @p2, @p0, 0)", Company, Today.AddDays(-1), Today.AddYears(1))
+        Dim cbo = OnForm(Of ComboBox)()
+        clsDreamPopulate.PopulateDreamYearCombo(Logon(306), cbo, False, False, False, True)
+        Assert.Equal("ZZP7A", cbo.SelectedItem)
+        clsDreamPopulate.PopulateDreamYearCombo(Logon(306), cbo, False, False, True, True)
+        Assert.Equal("ZZP7A", cbo.SelectedItem)
+    End Sub
+
     ' The next free account code after the highest of its three-letter stem; an account's access
     ' level (-2 unknown or not input-allowed, -1 found so when any is asked); a nominal's ledger; a balance; a posted ledger document.
     <Fact> Public Sub AccountFactsAndNextCode()
