@@ -1842,9 +1842,10 @@ Public Class clsDreamExtDLLPosting
     End Function
 
     ''' <summary>
-    ''' For paths with a space before the version, the version is the text after the last space.
-    ''' For example, "...\Dream 3.4" gives "3.4". A path with no space at all gives "2.7", and
-    ''' an empty path gives "Not Found".
+    ''' The version is the text after "Dream" in the last folder name, with or without a space
+    ''' before it. For example, "...\Dream 3.4" gives "3.4" and "...\Dream3.5" gives "3.5". The
+    ''' plain "Program" folder, with no version in its name, gives "2.7", and an empty path gives
+    ''' "Not Found".
     ''' </summary>
     Public Shared Function GetDreamVersionStringFromPath(strPath As String) As String
         '==================================================================================================
@@ -1856,16 +1857,20 @@ Public Class clsDreamExtDLLPosting
         Dim strRtnValue As String = ""
 
         Try
-            If strPath.Contains("Unit4") Then
+            ' The plain Unit4 "Program" folder has no version after "\Dream", so it is read as
+            ' any other path below.
+            If strPath.Contains("Unit4") AndAlso Not strPath.EndsWith("\Program") Then
                 strRtnValue = ssRightOfChar(strPath, "4")
                 strRtnValue = Trim(strRtnValue.Replace("\Dream", ""))
             Else
                 If strPath = "" Then
                     strRtnValue = "Not Found"
                 Else
-                    ' Reversing the path makes the first space found the last space in the
-                    ' original. The text before it, reversed back, is the trailing version.
-                    Dim strReversedPath As String = ssReverseString(strPath)
+                    ' Only the last folder name is read, with a space put after "Dream" so that
+                    ' "Dream3.5" reads as "Dream 3.5". Reversing it makes the first space found
+                    ' the last space in the original. The text before it, reversed back, is the
+                    ' trailing version.
+                    Dim strReversedPath As String = ssReverseString(Mid(strPath, InStrRev(strPath, "\") + 1).Replace("Dream", "Dream "))
                     Dim shtFoundIt As Int16
                     shtFoundIt = InStr(strReversedPath, " ")
                     If shtFoundIt = 0 Then

@@ -136,6 +136,14 @@ Public Class LedgerTests
         Assert.Equal("3.0", clsDreamExtDLLPosting.GetDreamVersionStringFromNumber("300"))
     End Sub
 
+    ' From 3.5 on the folder name has no space before the version; the plain Program folder is 2.7.
+    <Fact> Public Sub LedgerVersionFromUnspacedAndProgramFolders()
+        Assert.Equal("3.5", clsDreamExtDLLPosting.GetDreamVersionStringFromPath("C:\Program Files\CODA Plc\Dream3.5"))
+        Assert.Equal(306, clsDreamExtDLLPosting.GetDreamVersionNumberFromPath("C:\Program Files (x86)\Squaresum\Dream3.6"))
+        Assert.Equal("2.7", clsDreamExtDLLPosting.GetDreamVersionStringFromPath("C:\Program Files\Squaresum\Dream\Program"))
+        Assert.Equal("2.7", clsDreamExtDLLPosting.GetDreamVersionStringFromPath("C:\Program Files\Unit4\Dream\Program"))
+    End Sub
+
     ' The posted document's period is open exactly when its SQSACCESS is 0; admin groups always pass.
     <Fact> Public Sub PeriodSecurity()
         Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('P7Y1', 'P7Y2')")
