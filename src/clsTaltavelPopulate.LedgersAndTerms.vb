@@ -886,9 +886,11 @@ Partial Public Class clsTaltavelPopulate
                 ctlToPop.Items.Clear()
                 If blnIncSelect Then
                     ctlToPop.Items.Add("<Select Ledger>")
+                    intDefaultIndex += 1
                 End If
                 If blnIncAll Then
                     ctlToPop.Items.Add("<All Ledgers>")
+                    intDefaultIndex += 1
                 End If
                 For intCounter = 0 To dstInvs.Tables(0).Rows.Count - 1
                     dtbCodes = dstInvs.Tables(0).Rows(intCounter)

@@ -148,6 +148,19 @@ Public Class PopulateTests
         Assert.Equal("XXXX", CStr(cbo.SelectedValue))
     End Sub
 
+    ' Filled as items, a lone ledger after '<Select Ledger>' is the one selected and locked.
+    <Fact> Public Sub LedgerItemsComboPreselectsALoneLedger()
+        Dim dl = Logon()
+        dl.CompanyCode = "P6LC"
+        Exec("DELETE FROM DSDBA.LEDGERS WHERE COMPANY = 'P6LC'")
+        Exec("INSERT INTO DSDBA.LEDGERS (LEDGER, LEDGER_TYPE, TITLE, COMPANY) VALUES ('P6LG', 'P6T', 'P6 Ledger', 'P6LC')")
+        Dim cbo = OnForm(Of ComboBox)()
+        clsTaltavelPopulate.PopulateLedgerCombo(dl, cbo, sseLedgerComboFillMethod.CodeItems, True, False, "", "P6LG", False, blnLockIfOnlyOneFound:=True)
+        Assert.Equal(2, cbo.Items.Count)
+        Assert.Equal("P6LG", cbo.GetItemText(cbo.SelectedItem))
+        Assert.False(cbo.Enabled)
+    End Sub
+
     ' Units of a group after '<Select Units>', by description.
     <Fact> Public Sub UnitsComboListsTheGroupsUnits()
         Exec("DELETE FROM DSDBA.UNITS_OF_MEASURE WHERE GROUP_CODE = 'P6G'")
