@@ -144,8 +144,10 @@ Partial Public Class clsTaltavelPopulate
 
         If strLinkField = "Ref1" Then
             strSQLSelect &= " AND D.REFERENCE_1 = @LinkValue" & vbNewLine
-        Else
-
+        ElseIf strLinkField = "Ref2" Then
+            strSQLSelect &= " AND D.REFERENCE_2 = @LinkValue" & vbNewLine
+        ElseIf strLinkField = "Dx.Ref2" Then
+            strSQLSelect &= " AND DI.REFERENCE_2 = @LinkValue" & vbNewLine
         End If
 
         strSQLSelect &= " ORDER BY DI.ITEM_ID," & vbNewLine

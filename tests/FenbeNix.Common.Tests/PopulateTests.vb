@@ -208,6 +208,26 @@ Public Class PopulateTests
         Assert.Equal({"Fitter's comments|||Fit rear"}, rows())
     End Sub
 
+    ' Parents of a carriage PO are the other orders linked by header Ref2 (Ref2) or line Ref2 (Dx.Ref2).
+    <Fact> Public Sub ParentItemListKeepsToLinkedOrders()
+        Dim dl = Logon()
+        dl.CompanyCode = "P6PI"
+        Exec("DELETE FROM DSDBA.DOC_STATUS WHERE STATUS = 'P6PS'")
+        Exec("INSERT INTO DSDBA.DOC_STATUS (STATUS, DESCRIPTION) VALUES ('P6PS', 'P6 open')")
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE COMPANY = 'P6PI'")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = 'P6PI'")
+        For Each d In {"P6PO0001|LNK|", "P6PO0002|OTHER|LNK", "P6PO0003|LNK|LNK"}
+            Dim a = d.Split("|"c)
+            Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS, REFERENCE_2) VALUES ('P6PI', @p0, 'PO', 'P6PS', @p1)", a(0), a(1))
+            Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, DESCRIPTION, REFERENCE_2) VALUES ('P6PI', @p0, 'P6PIX', 1, 'Goods', @p1)", a(0), a(2))
+        Next
+        Dim lv = OnForm(Of ListView)()
+        Assert.Equal(1, clsTaltavelPopulate.PopulateParentItemList(dl, "Ref2", "LNK", "P6PO0003", True, False, lv))
+        Assert.Equal("P6PO0001", lv.Items(0).SubItems(2).Text)
+        Assert.Equal(1, clsTaltavelPopulate.PopulateParentItemList(dl, "Dx.Ref2", "LNK", "P6PO0003", True, False, lv))
+        Assert.Equal("P6PO0002", lv.Items(0).SubItems(2).Text)
+    End Sub
+
     ' The account's turnover per year is invoices less credit notes (SI 100 + SC 30 gives 70); unauthorised ones are left out.
     ' Its unpaid items show their performance date; one past the chase days is coloured salmon.
     <Fact> Public Sub TurnoverListNetsCreditsAgainstInvoices()
