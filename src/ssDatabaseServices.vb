@@ -1315,7 +1315,7 @@ Public Class ssDatabaseServices
         ssCreateRole = False
         Dim strSQL As String = ""
         Dim cn As SqlConnection = New SqlConnection
-        cn.ConnectionString = GetMasterDBConnectString(dl, strSApw)
+        cn.ConnectionString = GetSAConnectString(dl, strSApw)
         cn.Open()
         strError = ""
         Try
@@ -1354,7 +1354,7 @@ Public Class ssDatabaseServices
         ssAddUserToRole = False
         Dim strSQL As String = ""
         Dim cn As SqlConnection = New SqlConnection
-        cn.ConnectionString = GetMasterDBConnectString(dl, strSApw)
+        cn.ConnectionString = GetSAConnectString(dl, strSApw)
         cn.Open()
         strError = ""
         Try

@@ -56,4 +56,15 @@ Public Class StandInTests
         ssDatabaseServices.ssGetDataTable(Logon(), strError, "SELECT NOMINALL FROM DSDBA.NOMINALS", True)
         Assert.Contains("NOMINALL", strError, StringComparison.OrdinalIgnoreCase)
     End Sub
+
+    <Fact>
+    Public Sub RoleAndMemberWithoutADatabaseNameGoIntoTheLogonsDatabase()
+        Dim dl As clsDatabaseLogon = Logon()
+        Dim strError As String = ""
+        Assert.True(ssDatabaseServices.ssAddLogin(strError, dl, "g4_login", "standin", False, "Pw-g4a1"), strError)
+        Assert.True(ssDatabaseServices.ssAddUser(strError, dl, "g4_login", "standin", False), strError)
+        Assert.True(ssDatabaseServices.ssCreateRole(strError, dl, "", "g4_role", "standin"), strError)
+        Assert.True(ssDatabaseServices.ssUserExists(dl, ConnectString(), "g4_role"))
+        Assert.True(ssDatabaseServices.ssAddUserToRole(strError, dl, "", "g4_role", "g4_login", "standin"), strError)
+    End Sub
 End Class
