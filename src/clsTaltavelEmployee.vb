@@ -210,16 +210,15 @@ Public Class clsTaltavelEmployee
 					drRow.Item("all_locations") = DBNull.Value
 				End If
 
-				' Only 0 maps to NULL. Retrieve turns a NULL address into -1, and -1 is
-				' written back as -1. For example, loading a record with no invoice address
-				' gives InvoiceAddress = -1, and saving it stores -1.
-				If mintInvoiceAddress <> 0 Then
+				' 0 and the -1 that Retrieve gives for a NULL address both map to NULL, so
+				' saving a loaded record with no invoice address keeps it NULL.
+				If mintInvoiceAddress > 0 Then
 					drRow.Item("invoice_address") = mintInvoiceAddress
 				Else
 					drRow.Item("invoice_address") = DBNull.Value
 				End If
 
-				If mintDeliveryAddress <> 0 Then
+				If mintDeliveryAddress > 0 Then
 					drRow.Item("delivery_address") = mintDeliveryAddress
 				Else
 					drRow.Item("delivery_address") = DBNull.Value
@@ -749,7 +748,7 @@ Public Class clsTaltavelEmployee
 	End Property
 
 	''' <summary>
-	''' Save stores 0 as NULL. After Retrieve, -1 means the column was NULL.
+	''' Save stores 0 or -1 as NULL. After Retrieve, -1 means the column was NULL.
 	''' </summary>
 	Public Property InvoiceAddress() As Integer
 		Get

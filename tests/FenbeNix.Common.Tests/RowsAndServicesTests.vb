@@ -317,6 +317,19 @@ Public Class RowsAndServicesTests
     End Sub
 
     <Fact>
+    Public Sub Employee_SaveAfterRetrieve_KeepsNoAddressesNull()
+        Exec("DELETE FROM DSDBA.EMPLOYEES WHERE COMPANY = 'T8N'")
+        Dim id As Integer = New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .Company = "T8N", .Surname = "Nowhere", .Forenames = "Noa",
+            .Initials = "NN", .Title = "Mx", .Status = "A", .Timesheets = "N"}.Save()
+        Assert.True(id > 0)
+        Dim r As New clsTaltavelEmployee With {.ConnectString = dl.ConnectString, .EmployeeId = id}
+        Assert.True(r.Retrieve(), r.ErrorMessage)
+        Assert.Equal(id, r.Save())
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.EMPLOYEES WHERE EMPLOYEE_ID = @p0 AND INVOICE_ADDRESS IS NULL AND DELIVERY_ADDRESS IS NULL", id)))
+        Exec("DELETE FROM DSDBA.EMPLOYEES WHERE COMPANY = 'T8N'")
+    End Sub
+
+    <Fact>
     Public Sub EmployeeGroup_SaveReturnsNewId()
         Exec("DELETE FROM DSDBA.EMPLOYEE_GROUPS WHERE COMPANY = 'T8E'")
         Dim g As New clsTaltavelEmployeeGroup With {.ConnectString = dl.ConnectString, .Company = "T8E", .Description = "P8 group", .AutoAssign = "N"}
