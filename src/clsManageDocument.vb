@@ -414,12 +414,11 @@ Public Class clsManageDocument
                        End If
                    Next shtCount
                Else
-                   If dcRetrieveDocument.ReturnCode <> 1000 Then
-                       MessageBox.Show("The system tried to create a document with no items!" & vbNewLine & _
-                            "Please quote error code " & dcRetrieveDocument.ReturnCode & ".", _
-                             gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Error)
-                       GoTo closeandexit
-                   End If
+                   ' With no lines nothing is inserted, so the copy stops here.
+                   MessageBox.Show("The system tried to create a document with no items!" & vbNewLine & _
+                        "Please quote error code " & dcRetrieveDocument.ReturnCode & ".", _
+                         gdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                   GoTo closeandexit
                End If
 
                ' The INSERT has no column list, so the SELECT columns must stay in the table's

@@ -406,6 +406,31 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub CopyDocument_NoLines_StopsWithMessage()
+        Dim proto = MakeTemplate(199)
+        MakeDoc("P4SRC19", "PO", "AO")
+        Exec("UPDATE DSDBA.DOCUMENTS SET PROTOTYPE_NO = @p0 WHERE DOCUMENT_NO = 'P4SRC19'", proto)
+        clsFenbeNixCommonGlobals.gcPXSS = New clsPXSystemSettings
+        dl.UserName = "tester"
+
+        ' Each answered message box is written to the console, whichever test's answerer closes it.
+        Dim err As Short
+        Dim newNo As String = "?"
+        Dim console As New IO.StringWriter
+        Dim was = System.Console.Out
+        System.Console.SetOut(console)
+        Try
+            CloseMessageBoxes(Sub() newNo = clsManageDocument.CopyDocument(dl, err, "P4SRC19", proto))
+        Finally
+            System.Console.SetOut(was)
+        End Try
+
+        Assert.Equal("", newNo)
+        Assert.Contains("The system tried to create a document with no items!", console.ToString())
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO LIKE 'P4T%'")))
+    End Sub
+
+    <Fact>
     Public Sub LineAttributes()
         Exec("DELETE FROM PCSDBA.D_DOCUMENT_ITEM_ATTRIBUTES WHERE DOCUMENT_NO IN ('P4A13', 'P4B13')")
         Exec("DELETE FROM DSDBA.ATTRIBUTE_ENTRIES WHERE ATTRIBUTE_CODE = 'P4COL'")
