@@ -163,7 +163,6 @@ Public Class clsFenbeNixUserOptions
         ' ignores case, and so do the replacements.
         If mstrMyEmail.ToUpper.Contains("@EPLR.CO.UK") Then
             mstrMyEmail = Replace(mstrMyEmail, "@EPLR.CO.UK", "@renvodex.co.uk", 1, -1, CompareMethod.Text)
-            mstrMyEmail = Replace(mstrMyEmail, "@eplr.co.uk", "@renvodex.co.uk")
             ' The new address is written back at once, so the next load finds nothing to migrate.
             ' No other option is saved here.
             ssSaveSetting(mdl.LogonProgram, "Options", "My Email Address", mstrMyEmail)
@@ -173,7 +172,6 @@ Public Class clsFenbeNixUserOptions
         ' only one of the two blocks.
         If mstrMyEmail.ToUpper.Contains("@BRIBEZA.CO.UK") Then
             mstrMyEmail = Replace(mstrMyEmail, "@BRIBEZA.CO.UK", "@renvodex.co.uk", 1, -1, CompareMethod.Text)
-            mstrMyEmail = Replace(mstrMyEmail, "@bribeza.co.uk", "@renvodex.co.uk")
             ssSaveSetting(mdl.LogonProgram, "Options", "My Email Address", mstrMyEmail)
         End If
 
