@@ -141,9 +141,8 @@ Public Class clsAdhocLogEntry
                 If mintInsertCount = 1 Then
 
                     ' An entry with EventId 0, or one whose EventId matched no row, takes the
-                    ' generated key. @@IDENTITY is read on
-                    ' the same open connection straight after the insert, so this has to stay
-                    ' inside the Using block.
+                    ' generated key. @@IDENTITY is read on the same open connection straight
+                    ' after the insert, so this has to stay inside the Using block.
                     If mlngEventId = 0 OrElse mblnNewRow Then
                         mcmdNewID = New SqlCommand
                         mcmdNewID.Connection = mcnDatabase
