@@ -248,12 +248,11 @@ Public Class PopulateTests
         Assert.Equal(0, clsTaltavelPopulate.PopulateTurnoverList(dl, lv, "SL", "P6TA", "PU"))
         Assert.Equal(0, lv.Items.Count)
         ' A cutoff date on a German machine (month names in German) still finds the year.
-        Dim ciWas = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
             Assert.Equal(1, clsTaltavelPopulate.PopulateTurnoverList(dl, lv, "SL", "P6TA", "SA", #2026-03-01#))
         Finally
-            Threading.Thread.CurrentThread.CurrentCulture = ciWas
+            UseBritishCulture()
         End Try
         Exec("DELETE FROM SQSDBA.D_DETAILS WHERE COMPANYCODE = 'P6TO'")
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'SL' AND ACCOUNT = 'P6TA'")

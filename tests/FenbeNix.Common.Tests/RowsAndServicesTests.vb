@@ -1,4 +1,4 @@
-' Row classes and database services (one short test a job; the ClickOnce check
+' Row classes and database services (one short test a job, none for the ClickOnce check, which
 ' can't load under Mono, whose System.Deployment is empty), plus the rules mended in these files
 ' (GetUDOSeq value, nominal save result, text-field label test, next integer on an empty table, the
 ' MELRETIX connect string, the first matrix code on an empty table, a login that already exists).
