@@ -8,9 +8,11 @@ export FNX_SQL_PORT=${FNX_SQL_PORT:-14330} FNX_SQL_DATABASE=${FNX_SQL_DATABASE:-
 
 bash "$root/stubs/SqlServer/start.sh"
 if [ -z "${DISPLAY:-}" ] || ! xdpyinfo >/dev/null 2>&1; then
-  export DISPLAY=:97
+  # the display an earlier run's Xvfb took, else :97
+  export DISPLAY=:$(cat /tmp/fnx-xvfb.display 2>/dev/null || echo 97)
   if ! xdpyinfo >/dev/null 2>&1; then
     # Xvfb picks a free display itself (a stale lock may hold :97) and writes its number once it answers.
+    rm -f /tmp/fnx-xvfb.display
     Xvfb -displayfd 3 -screen 0 1280x1024x24 3>/tmp/fnx-xvfb.display >/tmp/fnx-xvfb.log 2>&1 &
     for _ in $(seq 60); do [ -s /tmp/fnx-xvfb.display ] && break; sleep 0.5; done
     export DISPLAY=:$(cat /tmp/fnx-xvfb.display)
