@@ -720,9 +720,9 @@ Partial Public Class clsTaltavelLookups
             ' period.
             strSQL = strSQL & " (SELECT TOP 1 YEARCODE + PERIOD" & vbCrLf
             strSQL = strSQL & " FROM SQSDBA.M_PERIOD" & vbCrLf
-            ' The date is written into the SQL as text in this fixed format rather than passed as
-            ' a parameter, so the server must be able to read it.
-            strSQL = strSQL & " WHERE PERIODEND >= '" & dtDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'" & vbCrLf
+            ' The date is written into the SQL as yyyyMMdd text rather than passed as a parameter,
+            ' so the server must be able to read it.
+            strSQL = strSQL & " WHERE PERIODEND >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtDate) & "'" & vbCrLf
             strSQL = strSQL & " AND PERIOD IS NOT NULL" & vbCrLf
             strSQL = strSQL & " AND PERIOD NOT IN ('R','00','13','98','99')" & vbCrLf
             strSQL = strSQL & " ORDER BY PERIODEND)" & vbCrLf

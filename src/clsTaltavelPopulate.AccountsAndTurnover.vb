@@ -503,7 +503,7 @@ Partial Public Class clsTaltavelPopulate
         ' A Date left as Nothing is the minimum date, so the cutoff applies only when a date was
         ' passed. It includes documents from midnight of that day.
         If dtSearchCutoff > Nothing Then
-            strSQL &= " AND D.DOCUMENT_DATE >= '" & dtSearchCutoff.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'" & vbNewLine
+            strSQL &= " AND D.DOCUMENT_DATE >= '" & FenbeNix.Net.ssDatesAndTimes.ssSQLDateString(dtSearchCutoff) & "'" & vbNewLine
         End If
         strSQL &= " GROUP BY P.YEARCODE," & vbNewLine
         strSQL &= " P.TITLE" & vbNewLine
