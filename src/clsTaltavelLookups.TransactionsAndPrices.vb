@@ -838,8 +838,6 @@ Partial Public Class clsTaltavelLookups
 
             daPrice = Nothing
             dsPrice = Nothing
-        Catch ex As Exception
-            Throw
         Finally
             conn.Close()
         End Try
