@@ -469,7 +469,7 @@ Partial Public Class clsTaltavelPopulate
                 strSQL &= " SUM(ISNULL(D.HOME_NET_VALUE,0) * CASE D.DOCUMENT_TYPE WHEN 'PI' THEN 1 ELSE -1 END) AS HOME_VALUE," & vbNewLine
                 strSQL &= " SUM(ISNULL(D.DOCUMENT_NET_VALUE,0) * CASE D.DOCUMENT_TYPE WHEN 'PI' THEN 1 ELSE -1 END) AS DOCUMENT_VALUE" & vbNewLine
             Case Else
-                ' The connection is closed here because leaving early skips the Close at the end.
+                ' The connection is closed here because leaving early skips the Close after the Fill.
                 currConn.Close()
                 Exit Function
         End Select
@@ -519,9 +519,8 @@ Partial Public Class clsTaltavelPopulate
         daLookup.SelectCommand = cmdLookup
         Try
             daLookup.Fill(dsLookup, "Lookup")
-        Catch
+        Finally
             currConn.Close()
-            Throw
         End Try
 
         If dsLookup.Tables(0).Rows.Count > 0 Then
@@ -530,8 +529,6 @@ Partial Public Class clsTaltavelPopulate
 
         daLookup = Nothing
         dsLookup = Nothing
-
-        currConn.Close()
 
     End Function
 
