@@ -292,13 +292,10 @@ Partial Public Class clsTaltavelLookups
             objSQLAdapter = Nothing
             objDataSet = Nothing
 
-        Catch e As Exception
+        Finally
+            'Tidy up
             objSQLConnection.Close()
-            Throw
         End Try
-
-        'Tidy up
-        objSQLConnection.Close()
 
         Return strNominal
 
@@ -363,13 +360,10 @@ Partial Public Class clsTaltavelLookups
             objSQLAdapter = Nothing
             objDataSet = Nothing
 
-        Catch e As Exception
+        Finally
+            'Tidy up
             objSQLConnection.Close()
-            Throw
         End Try
-
-        'Tidy up
-        objSQLConnection.Close()
 
         Return strNominals
 
@@ -430,13 +424,10 @@ Partial Public Class clsTaltavelLookups
             objSQLAdapter = Nothing
             objDataSet = Nothing
 
-        Catch e As Exception
+        Finally
+            'Tidy up
             objSQLConnection.Close()
-            Throw
         End Try
-
-        'Tidy up
-        objSQLConnection.Close()
         Return blnNominalInVATLedger
 
     End Function
@@ -649,13 +640,10 @@ Partial Public Class clsTaltavelLookups
             objSQLAdapter = Nothing
             objDataSet = Nothing
 
-        Catch e As Exception
+        Finally
+            'Tidy up
             objSQLConnection.Close()
-            Throw
         End Try
-
-        'Tidy up
-        objSQLConnection.Close()
 
         Return blnLedgerAccountExists
 
@@ -1006,13 +994,10 @@ Partial Public Class clsTaltavelLookups
             objSQLAdapter = Nothing
             objDataSet = Nothing
 
-        Catch e As Exception
+        Finally
+            'Tidy up
             objSQLConnection.Close()
-            Throw
         End Try
-
-        'Tidy up
-        objSQLConnection.Close()
 
         Return strAccountData
 
