@@ -882,12 +882,9 @@ Partial Public Class clsTaltavelPopulate
 
             adpLookup = Nothing
             dstLookup = Nothing
-        Catch ex As Exception
+        Finally
             conLookup.Close()
-            Throw
         End Try
-
-        conLookup.Close()
 
         Try
             If blnOneOnList Then
@@ -946,12 +943,9 @@ Partial Public Class clsTaltavelPopulate
 
             adpLookup = Nothing
             dstLookup = Nothing
-        Catch ex As Exception
+        Finally
             conLookup.Close()
-            Throw
         End Try
-
-        conLookup.Close()
 
         Try
             If blnOneOnList Then

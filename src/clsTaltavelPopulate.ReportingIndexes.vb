@@ -293,10 +293,9 @@ Partial Public Class clsTaltavelPopulate
         Dim oDs As New DataSet("dsLookup")
         oDa.SelectCommand = oCmd
         Try
-            Dim intResult As Integer = oDa.Fill(oDs, "Lookup")
-        Catch ex As Exception
+            oDa.Fill(oDs, "Lookup")
+        Finally
             oCn.Close()
-            Throw
         End Try
         ' intNoItems counts the synthetic rows, so one extra row means exactly one real
         ' sublocation. Example: with All and None allowed, intNoItems is 3 and 4 rows means a
@@ -310,7 +309,6 @@ Partial Public Class clsTaltavelPopulate
         ctlToPop.DisplayMember = "DESCRIPTION"
         oDa = Nothing
         oDs = Nothing
-        oCn.Close()
         Try
             If blnSingleItem Then
                 ' <None> and the location share sort key 3, so the location's index is not fixed
