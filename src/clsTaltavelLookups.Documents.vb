@@ -241,7 +241,6 @@ Partial Public Class clsTaltavelLookups
             End If
             objAdapter = Nothing
             objDS = Nothing
-            objCon.Close()
         Catch ex As Exception
 
         Finally
@@ -285,7 +284,6 @@ Partial Public Class clsTaltavelLookups
             End If
             objAdapter = Nothing
             objDS = Nothing
-            objCon.Close()
         Catch ex As Exception
 
         Finally
@@ -327,7 +325,6 @@ Partial Public Class clsTaltavelLookups
             intCount = objDS.Tables(0).Rows.Count
             objAdapter = Nothing
             objDS = Nothing
-            objCon.Close()
         Catch ex As Exception
 
         Finally
@@ -373,7 +370,6 @@ Partial Public Class clsTaltavelLookups
             dblQty = objDR(0)
             objAdapter = Nothing
             objDS = Nothing
-            objCon.Close()
         Catch ex As Exception
 
         Finally
@@ -416,7 +412,6 @@ Partial Public Class clsTaltavelLookups
             dblQty = objDR(0)
             objAdapter = Nothing
             objDS = Nothing
-            objCon.Close()
         Catch ex As Exception
 
         Finally
