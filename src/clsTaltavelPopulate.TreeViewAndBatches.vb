@@ -344,9 +344,7 @@ Partial Public Class clsTaltavelPopulate
                 End If
                 strSQL = strSQL & " OR IG.GROUP_LEVEL = 0)"
             End If
-            'NOTE - don't seem to remove empty groups at this point - will need
-            'some code to remove empty/unnecessary groups - left as an exercise
-            'for the reader :-)
+            ' Unless blnShowGroupsWithNoItems, groups with no items are left out.
             If blnShowGroupsWithNoItems = False Then
                 strSQL = strSQL & " AND ISNULL(IG.ITEM_COUNT,0) > 0" & vbCrLf
             End If
