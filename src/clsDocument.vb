@@ -253,7 +253,6 @@ Partial Public Class clsDocument
                 'Must pass in either a prototype_no OR template label
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1090
-                sqlConnect.Close()
                 Exit Sub
             End If
 
@@ -324,7 +323,6 @@ Partial Public Class clsDocument
             If sqlDataSet.Tables(0).Rows.Count = 0 Then
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1010
-                sqlConnect.Close()
                 Exit Sub
             End If
 
@@ -398,8 +396,8 @@ Partial Public Class clsDocument
             End If
             sqlDataAdapter = Nothing
             sqlDataSet = Nothing
-            ' Closed before GetUsingDK and GetPostingDoc run. The Close after the Try calls it
-            ' again, which SqlConnection allows.
+            ' Closed before GetUsingDK and GetPostingDoc run. The Finally closes it again,
+            ' which SqlConnection allows.
             sqlConnect.Close()
 
             'Create a legitimate Seafood document no but only if one hasn't already been created 
@@ -429,8 +427,9 @@ Partial Public Class clsDocument
             If mdl.TestMode Then
                 System.Windows.Forms.MessageBox.Show(mstrErrorMessage)
             End If
+        Finally
+            sqlConnect.Close()
         End Try
-        sqlConnect.Close()
     End Sub
 
     ''' <summary>Returns true if this document already exists on the database.</summary>
@@ -600,7 +599,6 @@ Partial Public Class clsDocument
             If mstrParentDoc = "" Then                  'SC20070723 - fault 175
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1050
-                sqlConnect.Close()
                 Exit Sub
             End If
 
@@ -660,7 +658,6 @@ Partial Public Class clsDocument
                 'JPD20040622 Fault 9989 - return code = 1060 if can't find parent doc
                 mstrImportStatus = "Failed"
                 mintReturnCode = 1060
-                sqlConnect.Close()
                 Exit Sub
             End If
             sqlRow = sqlDataSet.Tables(0).Rows(0)
@@ -672,7 +669,6 @@ Partial Public Class clsDocument
                 If sqlRow.Item(41) = "ZZ" Then
                     mstrImportStatus = "Failed"
                     mintReturnCode = 1071
-                    sqlConnect.Close()
                     Exit Sub
                 End If
             End If
@@ -690,7 +686,6 @@ Partial Public Class clsDocument
                             If sqlRow.Item(42) = "IV" Then
                                 mstrImportStatus = "Failed"
                                 mintReturnCode = 1075
-                                sqlConnect.Close()
                                 Exit Sub
                             End If
                         End If
@@ -874,8 +869,9 @@ Partial Public Class clsDocument
             If mdl.TestMode Then
                 System.Windows.Forms.MessageBox.Show(mstrErrorMessage)
             End If
+        Finally
+            sqlConnect.Close()
         End Try
-        sqlConnect.Close()
     End Sub
 
 End Class
