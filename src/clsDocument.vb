@@ -292,18 +292,14 @@ Partial Public Class clsDocument
             ' guarantees one of the two is given.
             If strTemplateLabel = "" Then       'If using prototype_no  then add the 'AND PT.PROTOTYPE_NO'
                 strSQL = strSQL & " AND PT.PROTOTYPE_NO = " & mintPrototype
-            End If
-
-            If strTemplateLabel <> "" Then         'If using in IMPORT then add in additional info
+            Else                                'If using in IMPORT then add in additional info
                 strSQL = strSQL & " AND PT.DOCUMENT_LABEL = @document_label" & vbCrLf
                 strSQL = strSQL & " AND PT.TEMPLATE_PROTOTYPE = 'T'"
             End If
 
             sqlCommand = New SqlCommand(strSQL, sqlConnect)
             If strTemplateLabel <> "" Then
-                ' Nothing is turned into "" so the parameter always carries a value; a
-                ' parameter added with Nothing is not sent to SQL Server.
-                sqlCommand.Parameters.AddWithValue("@document_label", If(strTemplateLabel, ""))
+                sqlCommand.Parameters.AddWithValue("@document_label", strTemplateLabel)
             End If
             sqlDataAdapter = New SqlDataAdapter(sqlCommand)
             sqlDataSet = New DataSet("dsLookup")
