@@ -642,10 +642,6 @@ Partial Public Class clsDocument
                     objDA = Nothing
                     objDS = Nothing
 
-                    ' The connection is also closed in the Finally block below, which covers the
-                    ' early Return statements.
-                    objConn.Close()
-
 
                 Case Else
 

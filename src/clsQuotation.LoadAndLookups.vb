@@ -396,9 +396,6 @@ TidyUpAndExit:
             da = Nothing
             ds = Nothing
 
-            ' Close the connection
-            cnT.Close()
-
         Catch excep As Exception
             MessageBox.Show(("An error occurred retrieving the quotation from the " & "database:" & vbNewLine & excep.Message), "clsQuotation.LoadFromDatabase", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
