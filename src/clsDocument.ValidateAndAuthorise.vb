@@ -217,7 +217,6 @@ Partial Public Class clsDocument
                     ' When this fails, the function returns False at once, and rows already added
                     ' in this call stay on the document.
                     If Not clsItem.SetDataFromParentItem(False, True, False, False) Then
-                        cnGetItems.Close()
                         Return False
                     End If
 

@@ -225,8 +225,6 @@ Public Class clsExportLog
             da = Nothing
             ds = Nothing
 
-            sCon.Close()
-
         Catch ex As Exception
             mstrErrorMessage = ex.Message
         Finally
