@@ -313,10 +313,10 @@ Public Class clsTaltavelCurrentUser
 
             sdaSQL = Nothing
             dsSQL = Nothing
-            cnTaltavelGeneric.Close()
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
             cnTaltavelGeneric.Close()
         End Try
 
@@ -589,10 +589,10 @@ Public Class clsTaltavelCurrentUser
 
             sdaSQL = Nothing
             dsSQL = Nothing
-            cnTaltavelGeneric.Close()
 
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
             cnTaltavelGeneric.Close()
         End Try
 

@@ -1426,13 +1426,12 @@ Public Class clsTaltavelDocument
             ' Clean up
             adpTemp = Nothing
             dstTemp = Nothing
-
-            cnTemp.Close()
         Catch exc As Exception
             ' Exceptions from the open, fill, builder or update land here. Save does not change
             ' any field of this object, so the same values can be saved again once the cause is
             ' dealt with.
             mstrErrorMessage = exc.Message
+        Finally
             If cnTemp IsNot Nothing Then cnTemp.Close()
         End Try
 
@@ -2164,12 +2163,11 @@ Public Class clsTaltavelDocument
             ' Clean up
             adpTemp = Nothing
             dstTemp = Nothing
-
-            cnTemp.Close()
         Catch exc As Exception
             ' Catches failures in the open, the fill or an unguarded column read. Retrieve stays
             ' False, and fields already assigned keep their new values.
             mstrErrorMessage = exc.Message
+        Finally
             If cnTemp IsNot Nothing Then cnTemp.Close()
         End Try
     End Function

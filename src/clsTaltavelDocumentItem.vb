@@ -1033,12 +1033,12 @@ Public Class clsTaltavelDocumentItem
             'Clear up
             dadInsert = Nothing
             dsInsert = Nothing
-            'Tidy up
-            cnSave.Close()
 
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+        Finally
+            'Tidy up
             cnSave.Dispose()
         End Try
 
@@ -1342,11 +1342,11 @@ Public Class clsTaltavelDocumentItem
             'Clear up
             dadLookup = Nothing
             dsLookup = Nothing
-            'Tidy up
-            cnLookup.Close()
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+        Finally
+            'Tidy up
             cnLookup.Dispose()
         End Try
 
@@ -1395,11 +1395,11 @@ Public Class clsTaltavelDocumentItem
             'Clear up
             dadLookup = Nothing
             dsLookup = Nothing
-            'Tidy up
-            cnLookup.Close()
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+        Finally
+            'Tidy up
             cnLookup.Dispose()
         End Try
 
@@ -1443,11 +1443,10 @@ Public Class clsTaltavelDocumentItem
             If intRecordsAffected > 0 Then
                 DeleteDocumentItemComponents = True
             End If
-
-            cnDelete.Close()
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+        Finally
             cnDelete.Dispose()
         End Try
 
@@ -1491,11 +1490,10 @@ Public Class clsTaltavelDocumentItem
             If intRecordsAffected > 0 Then
                 DeleteDocumentSubitems = True
             End If
-
-            cnDelete.Close()
         Catch e As Exception
             'An error has been found
             mstrErrorMessage = e.Message
+        Finally
             cnDelete.Dispose()
         End Try
 
