@@ -851,8 +851,8 @@ Public Class clsDreamExternalConnection
         cnADONetConnection = New SqlConnection
         cnADONetConnection.ConnectionString = strConnectstring
         cnADONetConnection.Open()
-        ' Any exception while filling the DataSet closes the connection and is passed on to
-        ' the caller.
+        ' The connection is closed whether or not the query throws. An exception while filling
+        ' the DataSet is passed on to the caller.
         Try
             'To read data we need a command object and a data adapter to fill a DataSet.
             Dim cmSelect As New SqlClient.SqlCommand(strQuery, cnADONetConnection)
@@ -870,13 +870,9 @@ Public Class clsDreamExternalConnection
             'Clean up.
             daDataAdapter = Nothing
             dsData = Nothing
-        Catch objException As Exception
+        Finally
             cnADONetConnection.Close()
-            Throw
         End Try
-        ' The connection is closed on both the success path and the caught-exception path. It
-        ' stays open only if Open itself succeeded and Close then throws.
-        cnADONetConnection.Close()
 
         Return intCount
 
@@ -925,11 +921,9 @@ Public Class clsDreamExternalConnection
             'Clean up.
             daDataAdapter = Nothing
             dsData = Nothing
-        Catch objException As Exception
+        Finally
             cnADONetConnection.Close()
-            Throw
         End Try
-        cnADONetConnection.Close()
 
         Return dblBalance
 
