@@ -1878,13 +1878,10 @@ Public Class clsDynamicItem
             daLookup = Nothing
             dsLookup = Nothing
 
-        Catch ex As Exception
+        Finally
             conn.Close()
-            Throw
 
         End Try
-
-        conn.Close()
 
         Return dt
 
