@@ -136,8 +136,6 @@ Public Class clsGenerationRuleComponent
 			oClassData = Nothing
 			oDataSet = Nothing
 
-			p_oSQLConnection.Close()
-
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message
 		Finally
@@ -208,8 +206,6 @@ Public Class clsGenerationRuleComponent
 
 			oClassData = Nothing
 			oDataSet = Nothing
-
-			p_oSQLConnection.Close()
 
 		Catch ex As Exception
 			mstrErrorMessage = ex.Message

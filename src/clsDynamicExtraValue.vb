@@ -125,11 +125,9 @@ Public Class clsDynamicExtraValue
             'close dataset
             ds = Nothing
 
-            'close connection
-            dbConnection.Close()
-
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
             dbConnection.Dispose()
         End Try
 
@@ -196,11 +194,9 @@ Public Class clsDynamicExtraValue
             da = Nothing
             ds = Nothing
 
-            'close connection
-            dbConnection.Close()
-
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
             dbConnection.Dispose()
         End Try
 

@@ -130,11 +130,9 @@ Public Class clsDynamicExtraValueType
             'close dataset
             dsNonQuery = Nothing
 
-            'close connection
-            dbConnection.Close()
-
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
             If dbConnection IsNot Nothing Then dbConnection.Dispose()
         End Try
 
@@ -200,11 +198,9 @@ Public Class clsDynamicExtraValueType
             da = Nothing
             ds = Nothing
 
-            'close connection
-            dbConnection.Close()
-
         Catch ex As Exception
             mstrErrorMessage = ex.Message
+        Finally
             If dbConnection IsNot Nothing Then dbConnection.Dispose()
         End Try
 

@@ -384,11 +384,12 @@ Public Class clsDynamicItem
                     ' *** Tidy up
                     da = Nothing
                     dsRules = Nothing
-                    conn.Close()
                 End If
             End With
             objSpecialItem = Nothing
         Catch ex As Exception
+
+        Finally
             If conn IsNot Nothing Then conn.Close()
 
         End Try
@@ -714,7 +715,6 @@ Public Class clsDynamicItem
 
                 daLookup = Nothing
                 dsLookup = Nothing
-                conn.Close()
             End If   ' *** Special / stock
             End With   ' *** objSpecialItem
 
@@ -748,6 +748,8 @@ Public Class clsDynamicItem
             blnOK = True
 
         Catch ex As Exception
+
+        Finally
             If conn IsNot Nothing Then conn.Close()
 
         End Try
@@ -1345,10 +1347,11 @@ Public Class clsDynamicItem
 
             da = Nothing
             dsRules = Nothing
-            conn.Close()
 
 
         Catch ex As Exception
+
+        Finally
             If conn IsNot Nothing Then conn.Close()
 
         End Try
