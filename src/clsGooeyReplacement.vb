@@ -92,9 +92,6 @@ Public Class clsGooeyReplacement
 
             blnReturn = True
 
-            ' Close the database connection
-            cnSQL.Close()
-
         Catch ex As Exception
 
         Finally

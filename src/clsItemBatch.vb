@@ -208,7 +208,6 @@ Public Class clsItemBatch
 
 			adLookup = Nothing
 			dsLookup = Nothing
-			cnLookup.Close()
 
 		Catch excError As Exception
 			mstrErrorMessage = excError.Message

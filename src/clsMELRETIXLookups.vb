@@ -58,8 +58,6 @@ Public Class clsMELRETIXLookups
       daLookup = Nothing
       dsLookup = Nothing
 
-      cnLookup.Close()
-
     Catch ex As Exception
       ''an error occurred
 
@@ -159,8 +157,6 @@ Public Class clsMELRETIXLookups
       End If
       daLookup = Nothing
       dsLookup = Nothing
-
-      cnLookup.Close()
 
     Catch ex As Exception
       ''an error occurred
