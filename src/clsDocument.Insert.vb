@@ -1472,6 +1472,8 @@ Insert_Exit:
             If mdl.TestMode Then
                 MessageBox.Show(mstrErrorMessage)
             End If
+        Finally
+            cnCHData.Close()
         End Try
 
         cnCHData = Nothing

@@ -123,6 +123,20 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub InvalidType_Fails1990_AndReleasesConnection()
+        ' A pool of one connection: a second save can open only if the first failed save gave its connection back.
+        Dim one = Logon()
+        one.ConnectString &= "Max Pool Size=1;Connect Timeout=3;"
+        For i = 1 To 2
+            Dim d As New clsDocument(Nothing, "")
+            d.DatabaseLogon = one
+            d.DocumentType = "XX"
+            d.Insert()
+            Assert.Equal(1990, CInt(d.ReturnCode))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ExistsAndDuplicateReference()
         MakeDoc("P4D2", "PO", "UO", reference:="DUP-1")
         Dim d As New clsDocument(Nothing, "")
