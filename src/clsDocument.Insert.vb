@@ -1397,12 +1397,13 @@ Partial Public Class clsDocument
 
                         ' Auto-numbered documents record iNextDocNo as the system last number
                         ' before the row is written. When SetNextDocumentNumber returns False, the
-                        ' row is not saved and the result is 1490.
+                        ' row is not saved, the result is 1490 and the save stops.
                         If SetNextDocumentNumber(mstrDocLabel, iNextDocNo) Then
                             iUpdated = daDocumentInsert.Update(datDocumentInsert, "Documents")
                         Else
                             mstrImportStatus = "Failed"
                             mintReturnCode = 1490 'Document no already existing.
+                            GoTo Insert_Exit
                         End If
                     End If
                 End If
@@ -1428,7 +1429,7 @@ Partial Public Class clsDocument
                         If Not clsDocumentXref.SetDocumentXref(mdl, False, mcParentDoc, mstrDocType, _
                                                                  mstrDocumentNo, mdtDocDate, strMultiSource) Then
                             ' By this point the document row has already been saved. A failure
-                            ' here only sets 4030, and the auto-authorise step below still runs.
+                            ' here sets 4030, and the auto-authorise step below is skipped.
                             mstrImportStatus = "Failed"
                             mintReturnCode = 4030 '4030 = Unable to load document XREF table
                         End If
@@ -1450,8 +1451,8 @@ Partial Public Class clsDocument
             ' 30/08/2012
             ' Expansion
             ' Auto Authorise option.
-            If mblnInsertAsAuthorised = True Then
-                ' This step does not check mstrImportStatus or mintReturnCode before authorising.
+            ' Runs only when the save and the cross-reference left the return code at 1000.
+            If mblnInsertAsAuthorised = True And mintReturnCode = 1000 Then
                 AuthoriseDocument(False, #12:00:00 AM#, blnRetail, False, blnMultiSource)
             End If
 
