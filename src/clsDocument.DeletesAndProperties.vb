@@ -238,11 +238,12 @@ Partial Public Class clsDocument
 				daUpdate.SelectCommand = cmdUpdate
 				daUpdate.Fill(dsUpdate, "NextSeq")
 				objRow = dsUpdate.Tables(0).Rows(0)
+				lngNextSeq = CLng(objRow.Item("SEQUENCE_NO"))
 				cbUpdate = New SqlCommandBuilder(daUpdate)
 				objRow.Item("SEQUENCE_NO") = lngNextSeq + 1
-				' By default the builder's UPDATE also matches the values read at the second fill.
-				' If another process changed the row in between, the update raises a concurrency
-				' exception, which is caught below and gives 0.
+				' The new value follows the second fill. By default the builder's UPDATE also
+				' matches the values read there. If another process changed the row in between,
+				' the update raises a concurrency exception, which is caught below and gives 0.
 				intCount = daUpdate.Update(dsUpdate, "NextSeq")
 				If intCount = 1 Then
 					GetNewMatchNumber = lngNextSeq + 1
