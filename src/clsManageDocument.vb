@@ -108,10 +108,10 @@ Public Class clsManageDocument
                End If
 
                If .IsNull("DUE_DATE") = False Then
-                   ' The whole-day gap between the source document date and due date. For
-                   ' example, 1 March to 31 March gives 30.
+                   ' The whole-day gap between the source document date and due date, kept from
+                   ' the new document date. For example, 1 March to 31 March gives 30 days.
                    intDaysBeforeDueDate = DateDiff(DateInterval.Day, .Item("DOCUMENT_DATE"), .Item("DUE_DATE"))
-                   dcRetrieveDocument.DueDate = DateAdd(DateInterval.Day, intDaysBeforeDueDate, .Item("DOCUMENT_DATE"))
+                   dcRetrieveDocument.DueDate = DateAdd(DateInterval.Day, intDaysBeforeDueDate, dcRetrieveDocument.DocumentDate)
                End If
 
                ' Orders get today plus the lead time. With the default of 7, a copy made on the

@@ -420,6 +420,28 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub CopyDocument_DueDateKeepsItsGapFromTheNewDate()
+        Dim proto = MakeTemplate(199)
+        Exec("DELETE FROM DSDBA.POSTING_DOC_TYPES WHERE POSTING_DOC_TYPE = 'P4PO'")
+        Exec("INSERT INTO DSDBA.POSTING_DOC_TYPES (POSTING_DOC_TYPE, REF_NO, REF_TYPE) VALUES ('P4PO', @p0, 'P')", CStr(proto))
+        MakeDoc("P4SRC33", "PO", "AO")
+        ' Dated ten days ago and due in twenty: the copy, dated today, is due in thirty.
+        Exec("UPDATE DSDBA.DOCUMENTS SET PROTOTYPE_NO = @p0, DOCUMENT_DATE = @p1, DUE_DATE = @p2 WHERE DOCUMENT_NO = 'P4SRC33'",
+             proto, Date.Today.AddDays(-10), Date.Today.AddDays(20))
+        MakeLine("P4SRC33", "ITEMA", 0, 1, 4)
+        clsFenbeNixCommonGlobals.gcPXSS = New clsPXSystemSettings
+        dl.UserName = "tester"
+
+        Dim err As Short
+        Dim newNo As String = ""
+        CloseMessageBoxes(Sub() newNo = clsManageDocument.CopyDocument(dl, err, "P4SRC33", proto))
+        Exec("DELETE FROM DSDBA.POSTING_DOC_TYPES WHERE POSTING_DOC_TYPE = 'P4PO'")
+
+        Assert.Equal("P4T200", newNo)
+        Assert.Equal(Date.Today.AddDays(30), CDate(Scalar("SELECT DUE_DATE FROM DSDBA.DOCUMENTS WHERE DOCUMENT_NO = 'P4T200'")))
+    End Sub
+
+    <Fact>
     Public Sub CopyDocument_NoLines_StopsWithMessage()
         Dim proto = MakeTemplate(199)
         MakeDoc("P4SRC19", "PO", "AO")
