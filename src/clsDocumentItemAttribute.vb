@@ -428,9 +428,9 @@ Public Class clsDocumentItemAttribute
 	''' <summary>
 	''' Copies every attribute row of strFromDocument for dl.CompanyCode to strToDocument. Item,
 	''' replica sequence, attribute and entry codes are kept. Rows already under the target document
-	''' are not removed first.
+	''' are not removed first. Returns False when a read or insert fails.
 	''' </summary>
-	Public Shared Sub CopyAttributes(ByVal dl As clsDatabaseLogon, ByVal strFromDocument As String, ByVal strToDocument As String)
+	Public Shared Function CopyAttributes(ByVal dl As clsDatabaseLogon, ByVal strFromDocument As String, ByVal strToDocument As String) As Boolean
 		'------------------------------------------------------------------------------------------------------------
 		' Copy the Attributes from one Document to another
 		'   ALERT: Currently Copies based upon using the Document Number as a Key,
@@ -502,10 +502,11 @@ Public Class clsDocumentItemAttribute
 			daUpdate = Nothing
 			dsUpdate = Nothing
 			
+			CopyAttributes = True
+			
 		Catch excep As Exception
 			
-			' Errors are shown only in TestMode. Otherwise they are discarded, and the caller gets
-			' no sign that the copy stopped.
+			' Errors are shown only in TestMode. The copy then returns False.
 			If dl.TestMode = True Then
 				MessageBox.Show(excep.Message)
 			End If
@@ -513,6 +514,6 @@ Public Class clsDocumentItemAttribute
 		
 		cnUpdate.Close()
 		
-	End Sub
+	End Function
 	
 End Class

@@ -483,8 +483,8 @@ Public Class clsManageDocument
                            GoTo closeandexit
                        End If
                End Select
-               clsDocumentItemAttribute.CopyAttributes(gdl, strTaltavelDoc, dcRetrieveDocument.DocumentNumber)
-               If dcRetrieveDocument.ReturnCode <> 1000 Then
+               If Not clsDocumentItemAttribute.CopyAttributes(gdl, strTaltavelDoc, dcRetrieveDocument.DocumentNumber) _
+                   OrElse dcRetrieveDocument.ReturnCode <> 1000 Then
                    intError = dcRetrieveDocument.ReturnCode
                Else
                    ' The only path that returns the new number. Every other exit returns an empty

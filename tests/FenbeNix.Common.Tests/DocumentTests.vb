@@ -480,8 +480,10 @@ Public Class DocumentTests
         Assert.True(r.Retrieve())
         Assert.Equal("Red", r.EntryCodeDescription)
 
-        clsDocumentItemAttribute.CopyAttributes(dl, "P4A13", "P4B13")
+        Assert.True(clsDocumentItemAttribute.CopyAttributes(dl, "P4A13", "P4B13"))
         Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM PCSDBA.D_DOCUMENT_ITEM_ATTRIBUTES WHERE DOCUMENT_NO = 'P4B13'")))
+        ' A second copy meets the row already there, and says it failed.
+        Assert.False(clsDocumentItemAttribute.CopyAttributes(dl, "P4A13", "P4B13"))
 
         ' An entry code with no ATTRIBUTE_ENTRIES row still loads, with an empty description.
         Exec("UPDATE PCSDBA.D_DOCUMENT_ITEM_ATTRIBUTES SET ENTRY_CODE = 'GONE' WHERE DOCUMENT_NO = 'P4B13'")
