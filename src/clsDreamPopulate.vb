@@ -305,9 +305,9 @@ Public Class clsDreamPopulate
                 ctlToPop.Items.Add(drRow.Item(0) & ":" & drRow.Item(1) & " : " & drRow.Item(2))
             End If
             If Format(drRow.Item(3), "yyyyMM") = Format(Date.Today, "yyyyMM") Then
-                ' The matching indices are added together, so the result names the matching row
-                ' only when exactly one row has its period end in the current month.
-                intSelectFind = intSelectFind + intLoop
+                ' When several rows have their period end in the current month, the last of them
+                ' is chosen.
+                intSelectFind = intLoop
             End If
         Next
         If blnAllowAll = True Then

@@ -260,6 +260,17 @@ Public Class LedgerTests
         Assert.Equal("ZZP7A", cbo.SelectedItem)
     End Sub
 
+    ' The period pick list selects the period ending this month, also when the rows of several companies list it.
+    <Fact> Public Sub PeriodComboSelectsThisMonthsPeriod()
+        Exec("DELETE FROM M_PERIOD WHERE YEARCODE = 'ZZP8'")
+        Exec("INSERT INTO M_PERIOD (YEARCODE, PERIOD, TITLE, PERIODEND, COMPANYCODE, ACCESS) VALUES ('ZZP8', '12', 'Now', @p0, 'T1', 0), ('ZZP8', '12', 'Now', @p0, 'P8X', 0), ('ZZP8', '12', 'Now', @p0, 'P8Y', 0), ('ZZP8', '11', 'Before', @p1, 'T1', 0)", Today, Today.AddMonths(-1))
+        Dim dl = Logon(306)
+        dl.MELRETIXDatabase = True
+        Dim cbo = OnForm(Of ComboBox)()
+        clsDreamPopulate.PopulateDreamPeriodCombo(dl, cbo, False, False, False, strYearCode:="ZZP8")
+        Assert.Equal("ZZP8:12 : Now", cbo.SelectedItem)
+    End Sub
+
     ' The next free account code after the highest of its three-letter stem; an account's access
     ' level (-2 unknown or not input-allowed, -1 found so when any is asked); a nominal's ledger; a balance; a posted ledger document.
     <Fact> Public Sub AccountFactsAndNextCode()
