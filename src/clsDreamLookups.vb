@@ -775,7 +775,7 @@ Public Class clsDreamLookups
         ' Exactly two rows means both dates were found, and UNION drops duplicate rows. When
         ' the period is missing, only the NULL row comes back and both dates stay Nothing.
         ' When the period exists but has no earlier one, DESC puts the NULL row second and
-        ' CDate below throws to the caller.
+        ' the start date stays Nothing.
         If ds.Tables(0).Rows.Count = 2 Then
 
             'Period End Date
@@ -784,7 +784,7 @@ Public Class clsDreamLookups
             'start date is previous period end date
             drRow = ds.Tables(0).Rows(1)
             ' A previous end on day 28 gives a start on day 1 of the following month.
-            datrange.dtStartDate = DateAdd(DateInterval.Day, 1, CDate(drRow(0)))
+            If Not IsDBNull(drRow(0)) Then datrange.dtStartDate = DateAdd(DateInterval.Day, 1, CDate(drRow(0)))
         End If
         da = Nothing
         ds = Nothing
@@ -849,7 +849,7 @@ Public Class clsDreamLookups
             datrange.dtEndDate = CDate(drRow(0))
             'start date is previous period end date
             drRow = ds.Tables(0).Rows(1)
-            datrange.dtStartDate = DateAdd(DateInterval.Day, 1, CDate(drRow(0)))
+            If Not IsDBNull(drRow(0)) Then datrange.dtStartDate = DateAdd(DateInterval.Day, 1, CDate(drRow(0)))
         End If
         da = Nothing
         ds = Nothing

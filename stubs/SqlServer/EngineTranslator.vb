@@ -360,6 +360,8 @@ Friend Class Translator
                         Case Else
                             If IsKeyword(u) Then
                                 sb.Append(" ").Append(u)
+                                ' SQL Server sorts NULL below every value, so a descending order puts it last
+                                If u = "DESC" Then sb.Append(" NULLS LAST")
                             ElseIf x.Text = "*" Then
                                 sb.Append(" *")
                             Else

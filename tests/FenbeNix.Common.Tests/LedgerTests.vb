@@ -219,6 +219,12 @@ Public Class LedgerTests
         Dim r = clsDreamLookups.GetDreamPeriodRange(Logon(306), "P7PR", "02")
         Assert.Equal(New Date(2031, 2, 1), r.dtStartDate)
         Assert.Equal(New Date(2031, 2, 28), r.dtEndDate)
+        ' The first period on record has no earlier end: its range has the end date and no start.
+        Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE = 'P7P0'")
+        Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7P0', '01', '1901-01-31', @p0, 0)", Company)
+        r = clsDreamLookups.GetDreamPeriodRange(Logon(306), "P7P0", "01")
+        Assert.Equal(Nothing, r.dtStartDate)
+        Assert.Equal(New Date(1901, 1, 31), r.dtEndDate)
     End Sub
 
     ' Ledger facts and the currency master's title.
@@ -244,6 +250,11 @@ Public Class LedgerTests
         Dim y = clsDreamLookups.GetDreamYearRange(dl, "P7YB")
         Assert.Equal(New Date(2099, 1, 1), y.dtStartDate)
         Assert.Equal(New Date(2099, 12, 31), y.dtEndDate)
+        Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE = '0000'")
+        Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('0000', NULL, '1900-12-31', @p0, 0)", Company)
+        y = clsDreamLookups.GetDreamYearRange(dl, "0000")
+        Assert.Equal(Nothing, y.dtStartDate)
+        Assert.Equal(New Date(1900, 12, 31), y.dtEndDate)
         Dim p = clsDreamLookups.GetThisDreamPeriodRange(dl)
         Assert.Equal(Today, p.dtStartDate)
         Assert.Equal(Today, p.dtEndDate)
