@@ -197,6 +197,9 @@ Public Class clsDreamExtDLLPosting
                 intPostingJournalNo = CInt(Mid(cPostingOptions.DocumentNo, 5))
                 If clsDreamLookups.FinanceDocumentExists(mdl, cPostingOptions.PostToDoctype, intPostingJournalNo) Then
                     strReturnMessage &= " - document '" & cPostingOptions.DocumentNo & "' cannot be posted as the Dream document already exists."
+                    cDreamExtConn.StopInput()
+                    cDreamExtConn.DisconnectExternal()
+                    PE.ssFileServices.ssSetCurrentFolder(strCurrFolder)
                     Return strReturnMessage
                 End If
             Else
@@ -983,6 +986,9 @@ Public Class clsDreamExtDLLPosting
                 intPostingJournalNo = CInt(Mid(cPostingOptions.DocumentNo, 5))
                 If clsDreamLookups.FinanceDocumentExists(mdl, cPostingOptions.PostToDoctype, intPostingJournalNo) Then
                     strReturnMessage &= " - document '" & cPostingOptions.DocumentNo & "' cannot be posted as the Dream document already exists."
+                    cDreamExtConn.StopInput()
+                    cDreamExtConn.DisconnectExternal()
+                    PE.ssFileServices.ssSetCurrentFolder(strCurrFolder)
                     Return strReturnMessage
                 End If
             Else
