@@ -1614,6 +1614,7 @@ Public Class clsPSFAPIPosting
         Dim dblItemNetTotal As Double
         Dim dblLineLimit As Double
         Dim dblDocCompare(3) As Double
+        Dim intSide As Integer
         Dim strItemNom As String
         Dim strItemAcc As String
         Dim blnImbalance As Boolean = False
@@ -1858,22 +1859,27 @@ Public Class clsPSFAPIPosting
         ' the reason.
         If Not blnImbalance Then
 
+            ' dblDocCompare(0) is the item rows' difference from the header, dblDocCompare(1) the
+            ' transfer-from rows', which is its negation.
+            dblDocCompare(1) = -dblDocCompare(0)
             For intItemIndex = 0 To dsItems.Tables(0).Rows.Count - 1
                 drItems = dsItems.Tables(0).Rows(intItemIndex)
 
                 'round to two decimal places
                 dblStockCheck = Math.Round(drItems.Item("HOME_NET_VALUE"), 2)
 
-                ' Any remaining difference is removed one cent per row, in the sorted order, until
-                ' it is within half a cent. Items summing to 100.02 against a header of 100.00
-                ' take 0.01 off each of the first two rows in that order, which are transfer-from
-                ' rows.
-                If dblDocCompare(0) > 0.005 Then
+                ' Any remaining difference is removed one cent per item row, in the sorted order,
+                ' until it is within half a cent, and the transfer-from row of the same item takes
+                ' the opposite cent, so each pair still nets to zero. Items summing to 100.02
+                ' against a header of 100.00 take 0.01 off each of the first two item rows and add
+                ' 0.01 to each of the first two transfer-from rows.
+                intSide = 2 - drItems.Item(0)
+                If dblDocCompare(intSide) > 0.005 Then
                     dblStockCheck = dblStockCheck - (0.01 * drItems.Item("ItemCount"))
-                    dblDocCompare(0) = dblDocCompare(0) - (0.01 * drItems.Item("ItemCount"))
-                ElseIf dblDocCompare(0) < -0.005 Then
+                    dblDocCompare(intSide) = dblDocCompare(intSide) - (0.01 * drItems.Item("ItemCount"))
+                ElseIf dblDocCompare(intSide) < -0.005 Then
                     dblStockCheck = dblStockCheck + (0.01 * drItems.Item("ItemCount"))
-                    dblDocCompare(0) = dblDocCompare(0) + (0.01 * drItems.Item("ItemCount"))
+                    dblDocCompare(intSide) = dblDocCompare(intSide) + (0.01 * drItems.Item("ItemCount"))
                 End If
 
                 If cPostingOptions.PostUFsToGoods = False Then

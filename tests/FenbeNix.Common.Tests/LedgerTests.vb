@@ -470,10 +470,11 @@ Public Class LedgerTests
 
     ' A purchase invoice in euros and a stock transfer go to the ledger as new documents of the
     ' given types and are marked posted; the invoice's home, nominal and account net values are first
-    ' set to its items' rounded home total (home-currency nominal and account).
+    ' set to its items' rounded home total (home-currency nominal and account). A stock transfer whose
+    ' items are a cent over its header takes the cent off an item line and its transfer-from line alike.
     <Fact> Public Sub PostTradingAndStockDocuments()
-        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PI000001', 'P7ST000001')", Company)
-        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P7PI000001', 'P7ST000001')")
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PI000001', 'P7ST000001', 'P7ST000002')", Company)
+        Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P7PI000001', 'P7ST000001', 'P7ST000002')")
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PI'", Company)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P7WIDGET'", Company)
         Exec("DELETE FROM SQSDBA.M_NOMINAL WHERE NOMINAL = 'P7N2100'")
@@ -516,6 +517,13 @@ Public Class LedgerTests
         Assert.Equal({"P7N1002", "P7N1001"}, lines.Select(Function(l) CStr(l.Value("NOMINAL"))))
         Assert.Equal(0.0, lines.Sum(Function(l) CDbl(l.Value("VALUE_HOME"))))
         Assert.Equal(newDoc, Scalar("SELECT ACCOUNTING_DOC_NUM FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7ST000001'", Company))
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, PROTOTYPE_NO, REFERENCE, DOCUMENT_CURRENCY, HOME_NET_VALUE, STATUS) VALUES (@p0, 'P7ST000002', 'ST', @p1, 'Move', 'GBP', 40, 'A')", Company, proto)
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, HOME_NET_VALUE, TRANSF_FROM_NOM) VALUES " &
+             "(@p0, 'P7ST000002', 'P7WIDGET', 0, 1, 'P7N1001', 'Widget', 20.01, 'P7N1002'), (@p0, 'P7ST000002', 'P7WIDGET', 1, 2, 'P7N1001', 'Widget', 20, 'P7N1002')", Company)
+        msg = poster.PostStockDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7ST000002", .PXDocType = "P7LST", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        Assert.True(ok, msg)
+        lines = Ledger().DataItem(MELRETIXNetObjects.DataTypes.DOCUMENT_HEADER, "P7LST", CInt(Mid(newDoc, 7)), Nothing, Nothing).AssocList(MELRETIXNetObjects.DataTypes.DOCUMENT_DETAIL).Cast(Of MELRETIXNetObjects.IPSFNetDataItem).ToList()
+        Assert.Equal({-20.0, -20.0, 20.0, 20.0}, lines.Select(Function(l) Math.Round(CDbl(l.Value("VALUE_HOME")), 2)))
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
     End Sub
 
