@@ -2210,8 +2210,8 @@ Public Class clsTaltavelSPs
         'extract the child documents into string or string array
         intDocCount = dsDocuments.Tables(0).Rows.Count
         ' Only the first related row is used, and parent_document_no is read only when that row is
-        ' DS. With no rows both entries stay Nothing, which VB compares equal to "", so nothing is
-        ' updated and True is returned.
+        ' DS and it is not NULL. With no rows both entries stay Nothing, which VB compares equal to
+        ' "", so nothing is updated and True is returned.
         If intDocCount > 0 Then
             'we assume that there will be only one child (AM)
             drDocument = dsDocuments.Tables(0).Rows(0)
@@ -2220,7 +2220,7 @@ Public Class clsTaltavelSPs
             'document types
             strDocTypes(0) = drDocument("document_type")
 
-            If strDocTypes(0) = "DS" Then
+            If strDocTypes(0) = "DS" AndAlso drDocument.IsNull("parent_document_no") = False Then
                 'and a grandchild
                 strDocuments(1) = drDocument("parent_document_no")
             End If

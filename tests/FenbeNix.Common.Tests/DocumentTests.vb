@@ -605,4 +605,19 @@ Public Class DocumentTests
         Assert.Null(clsDocumentXref.GetRelatedDocuments(dl, "P4SO", "('SI')", False, False, False, False))
     End Sub
 
+    ' An invoice adds its quantity to the matching line of the delivery in its group; a delivery
+    ' with no parent document has no order to update.
+    <Fact>
+    Public Sub InvoiceUpdatesDeliveryWithoutParent()
+        MakeDoc("P4DS2", "DS", "D")
+        MakeDoc("P4SI2", "SI")
+        MakeLine("P4DS2", "ITEMA", 1, 10, 2)
+        MakeLine("P4SI2", "ITEMA", 1, 4, 2)
+        Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET PARENT_ITEM_SEQ = 1 WHERE DOCUMENT_NO = 'P4SI2'")
+        Exec("DELETE FROM DSDBA.DOCUMENT_XREF WHERE DOCUMENT_NO IN ('P4DS2', 'P4SI2')")
+        Exec("INSERT INTO DSDBA.DOCUMENT_XREF (MATCH_NO, DOCUMENT_NO, DOCUMENT_TYPE) VALUES (437, 'P4SI2', 'SI'), (437, 'P4DS2', 'DS')")
+        Assert.True(clsTaltavelSPs.UpdateParentSaleFromInvoice(dl, "P4SI2"))
+        Assert.Equal(4.0, CDbl(Scalar("SELECT INVOICED_QUANTITY FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P4DS2'")))
+    End Sub
+
 End Class
