@@ -531,11 +531,12 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " DECLARE PROCESS_CURSOR CURSOR FOR " & vbNewLine
         sqlUpdateQry &= " SELECT DISTINCT ITEM_ID, STOCK_LOCATION, BATCH_NO" & vbNewLine
         sqlUpdateQry &= " FROM DSDBA.STOCK_TRANSACTIONS " & vbNewLine
+        sqlUpdateQry &= " WHERE COMPANY = @CompanyCode" & vbNewLine
 
-        ' Nothing and "" both mean all items, since VB compares Nothing equal to "". @FilterItemID
-        ' is bound either way and goes unused without the WHERE.
+        ' Nothing and "" both mean all the company's items, since VB compares Nothing equal to "".
+        ' @FilterItemID is bound either way and goes unused without the AND.
         If strItemID <> "" Then
-            sqlUpdateQry &= " WHERE ITEM_ID = @FilterItemID" & vbNewLine
+            sqlUpdateQry &= " AND ITEM_ID = @FilterItemID" & vbNewLine
         End If
 
         sqlUpdateQry &= " OPEN PROCESS_CURSOR" & vbNewLine
@@ -552,6 +553,7 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " IF NOT EXISTS (SELECT 'X'" & vbNewLine
         sqlUpdateQry &= " FROM DSDBA.STOCK_BALANCE" & vbNewLine
         sqlUpdateQry &= " WHERE ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND COMPANY = @CompanyCode" & vbNewLine
         sqlUpdateQry &= " AND STOCK_LOCATION = @Location)" & vbNewLine
         sqlUpdateQry &= " BEGIN" & vbNewLine
         sqlUpdateQry &= " INSERT DSDBA.STOCK_BALANCE " & vbNewLine
@@ -575,6 +577,7 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " AND T.ITEM_ID = SB.ITEM_ID" & vbNewLine
         sqlUpdateQry &= " AND T.STOCK_LOCATION = SB.STOCK_LOCATION" & vbNewLine
         sqlUpdateQry &= " WHERE T.ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND T.COMPANY = @CompanyCode" & vbNewLine
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = @Location" & vbNewLine
         ' ISNULL makes a location whose transactions all drop out of the join total 0.
         sqlUpdateQry &= " ),0))" & vbNewLine
@@ -584,6 +587,7 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " AND SB.ITEM_ID = T.ITEM_ID" & vbNewLine
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = T.STOCK_LOCATION" & vbNewLine
         sqlUpdateQry &= " WHERE SB.ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND SB.COMPANY = @CompanyCode" & vbNewLine
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = @Location" & vbNewLine
 
         ' Batch totals are kept only for non-NULL batch numbers. Transactions with no batch count
@@ -593,6 +597,7 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " IF NOT EXISTS (SELECT 'X'" & vbNewLine
         sqlUpdateQry &= " FROM DSDBA.BATCH_STOCK_BAL" & vbNewLine
         sqlUpdateQry &= " WHERE ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND COMPANY = @CompanyCode" & vbNewLine
         sqlUpdateQry &= " AND STOCK_LOCATION = @Location" & vbNewLine
         sqlUpdateQry &= " AND BATCH_NO = @Batch)" & vbNewLine
         sqlUpdateQry &= " BEGIN" & vbNewLine
@@ -613,6 +618,7 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " AND T.STOCK_LOCATION = SB.STOCK_LOCATION" & vbNewLine
         sqlUpdateQry &= " AND T.BATCH_NO = SB.BATCH_NO" & vbNewLine
         sqlUpdateQry &= " WHERE T.ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND T.COMPANY = @CompanyCode" & vbNewLine
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = @Location" & vbNewLine
         sqlUpdateQry &= " AND SB.BATCH_NO = @Batch" & vbNewLine
         sqlUpdateQry &= " ),0))" & vbNewLine
@@ -623,6 +629,7 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = T.STOCK_LOCATION" & vbNewLine
         sqlUpdateQry &= " AND T.BATCH_NO = SB.BATCH_NO" & vbNewLine
         sqlUpdateQry &= " WHERE SB.ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND SB.COMPANY = @CompanyCode" & vbNewLine
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = @Location" & vbNewLine
         sqlUpdateQry &= " AND SB.BATCH_NO = @Batch" & vbNewLine
         sqlUpdateQry &= " END" & vbNewLine
@@ -673,10 +680,11 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " DECLARE PROCESS_CURSOR CURSOR FOR " & vbNewLine
         sqlUpdateQry &= " SELECT DISTINCT ITEM_ID" & vbNewLine
         sqlUpdateQry &= " FROM DSDBA.STOCK_TRANSACTIONS " & vbNewLine
+        sqlUpdateQry &= " WHERE COMPANY = @CompanyCode" & vbNewLine
 
-        ' Nothing or "" means every item that has transactions.
+        ' Nothing or "" means every item of the company that has transactions.
         If strItemID <> "" Then
-            sqlUpdateQry &= " WHERE ITEM_ID = @FilterItemID" & vbNewLine
+            sqlUpdateQry &= " AND ITEM_ID = @FilterItemID" & vbNewLine
         End If
 
         sqlUpdateQry &= " OPEN PROCESS_CURSOR" & vbNewLine
@@ -697,11 +705,13 @@ Public Class clsTaltavelSPs
         sqlUpdateQry &= " ON SB.COMPANY = SL.COMPANY" & vbNewLine
         sqlUpdateQry &= " AND SB.STOCK_LOCATION = SL.STOCK_LOCATION" & vbNewLine
         sqlUpdateQry &= " WHERE SB.ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND SB.COMPANY = @CompanyCode" & vbNewLine
         ' This fragment has no trailing newline, but the next one starts with a space, so WHERE
         ' stays a separate word.
         sqlUpdateQry &= " AND ISNULL(SL.FREE_STOCK,'Y') = 'Y'),0))"
 
         sqlUpdateQry &= " WHERE ITEM_ID = @ItemID" & vbNewLine
+        sqlUpdateQry &= " AND COMPANY = @CompanyCode" & vbNewLine
 
         sqlUpdateQry &= " FETCH NEXT FROM PROCESS_CURSOR INTO @ItemID" & vbNewLine
         sqlUpdateQry &= " END" & vbNewLine
@@ -713,6 +723,7 @@ Public Class clsTaltavelSPs
         Try
             sqlUpdate = New System.Data.SqlClient.SqlCommand(sqlUpdateQry, sqlCon) With {.CommandTimeout = 300}
             sqlUpdate.Parameters.AddWithValue("@FilterItemID", If(strItemID, ""))
+            sqlUpdate.Parameters.AddWithValue("@CompanyCode", If(dl.CompanyCode, ""))
             sqlUpdate.ExecuteNonQuery()
         Catch ex As Exception
             Console.WriteLine(strItemID & " - " & ex.Message)

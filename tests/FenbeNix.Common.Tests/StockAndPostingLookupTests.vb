@@ -152,22 +152,30 @@ Public Class StockAndPostingLookupTests
     End Sub
 
     ' The batch recalculation makes the missing balance rows and sums each location and batch; the
-    ' total counts free-stock locations only.
+    ' total counts free-stock locations only. Company P6CO's stock of the same item and location is
+    ' neither counted nor changed.
     <Fact> Public Sub StockBalancesRecalculatedForAnItem()
         NewItem("P6SBS")
         NewDoc("P6GR57", "GR", "A")
         Move("P6GR57", "P6SBS", 1, "P6LC", 7, "B2")
         Move("P6GR57", "P6SBS", 2, "P6LD", 5)
-        Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY = @p0 AND STOCK_LOCATION IN ('P6LC', 'P6LD')", Company)
-        Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, FREE_STOCK, STATUS) VALUES (@p0, 'P6LC', 'Free', 'Y', 'A'), (@p0, 'P6LD', 'Quarantine', 'N', 'A')", Company)
+        Exec("DELETE FROM DSDBA.STOCK_LOCATIONS WHERE COMPANY IN (@p0, 'P6CO') AND STOCK_LOCATION IN ('P6LC', 'P6LD')", Company)
+        Exec("INSERT INTO DSDBA.STOCK_LOCATIONS (COMPANY, STOCK_LOCATION, DESCRIPTION, FREE_STOCK, STATUS) VALUES (@p0, 'P6LC', 'Free', 'Y', 'A'), (@p0, 'P6LD', 'Quarantine', 'N', 'A'), ('P6CO', 'P6LC', 'Free', 'Y', 'A')", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, STATUS) VALUES ('P6CO', 'P6GR57', 'GR', 'A')")
+        Exec("INSERT INTO DSDBA.STOCK_TRANSACTIONS (COMPANY, DOCUMENT_NO, ITEM_ID, SEQUENCE_NO, STOCK_LOCATION, TRANSACTION_TYPE, REVERSE_TRANSACTION, QUANTITY, BATCH_NO, TRANSACTION_DATE) VALUES ('P6CO', 'P6GR57', 'P6SBS', 1, 'P6LC', 'RE', 'N', 100, 'B2', '2026-03-10')")
+        Exec("INSERT INTO DSDBA.STOCK_BALANCE (COMPANY, ITEM_ID, STOCK_LOCATION, QUANTITY, LOCKED) VALUES ('P6CO', 'P6SBS', 'P6LC', 100, 'N')")
+        Exec("INSERT INTO DSDBA.BATCH_STOCK_BAL (COMPANY, ITEM_ID, BATCH_NO, STOCK_LOCATION, QUANTITY, LOCKED) VALUES ('P6CO', 'P6SBS', 'B2', 'P6LC', 100, 'N')")
+        Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STATUS, TOTAL_STOCK) VALUES ('P6CO', 'P6SBS', 'A', 100)")
         Dim dl = Logon(), result As Integer = 0
         CloseMessageBoxes(Sub() result = clsTaltavelSPs.UpdateStockBalances(dl, "P6", "P6SBS"))
         Assert.Equal(1, result)
-        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LC'")))
+        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE COMPANY = @p0 AND ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LC'", Company)))
         Assert.Equal(5.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE ITEM_ID = 'P6SBS' AND STOCK_LOCATION = 'P6LD'")))
-        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.BATCH_STOCK_BAL WHERE ITEM_ID = 'P6SBS' AND BATCH_NO = 'B2'")))
+        Assert.Equal(7.0, CDbl(Scalar("SELECT QUANTITY FROM DSDBA.BATCH_STOCK_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P6SBS' AND BATCH_NO = 'B2'", Company)))
+        Assert.Equal({100.0, 100.0}, {CDbl(Scalar("SELECT QUANTITY FROM DSDBA.STOCK_BALANCE WHERE COMPANY = 'P6CO'")), CDbl(Scalar("SELECT QUANTITY FROM DSDBA.BATCH_STOCK_BAL WHERE COMPANY = 'P6CO'"))})
         CloseMessageBoxes(Sub() clsTaltavelSPs.UpdateTotalStockFigure(dl, "P6", "P6SBS"))
-        Assert.Equal(7.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE ITEM_ID = 'P6SBS'")))
+        Assert.Equal(7.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P6SBS'", Company)))
+        Assert.Equal(100.0, CDbl(Scalar("SELECT TOTAL_STOCK FROM DSDBA.ITEMS WHERE COMPANY = 'P6CO'")))
     End Sub
 
     ' On-order figures from open sales, purchase and works orders; an unknown item or kind gives False.
