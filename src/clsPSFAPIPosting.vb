@@ -325,8 +325,8 @@ Public Class clsPSFAPIPosting
         strSQL = strSQL & " D.ACCOUNT_NET_VALUE," & vbCrLf
         strSQL = strSQL & " ISNULL(NA.TAXCTRYCODE,'') AS TAXCTRYCODE," & vbCrLf
         strSQL = strSQL & " D.REFERENCE_4," & vbCrLf
-        strSQL = strSQL & " D.REFERENCE_1," & vbCrLf
-        strSQL = strSQL & " D.ORIGINATING_SCREEN," & vbCrLf
+        strSQL = strSQL & " ISNULL(D.REFERENCE_1,'') AS REFERENCE_1," & vbCrLf
+        strSQL = strSQL & " ISNULL(D.ORIGINATING_SCREEN,'') AS ORIGINATING_SCREEN," & vbCrLf
         strSQL = strSQL & " ISNULL(D.EVENT_ACCOUNT,'') AS EVENT_ACCOUNT," & vbCrLf
         strSQL = strSQL & " D.DEPARTMENT," & vbCrLf
         strSQL = strSQL & " D.DIVISION" & vbCrLf

@@ -528,6 +528,7 @@ Public Class LedgerTests
     End Sub
 
     ' Each item's and surcharge's second account goes in the DAF_Account2 user field, "n" as the header account.
+    ' A document with no originating screen and no reference 1 posts too.
     <Fact> Public Sub PostItemSecondAccounts()
         Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7PJ000001'", Company)
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO = 'P7PJ000001'")
@@ -551,6 +552,20 @@ Public Class LedgerTests
         Assert.True(ok, msg)
         Dim acc2 = Table("SELECT USERFIELD_VALUE, USERFIELD_ID FROM SQSDBA.D_DETAIL_USERFIELDS WHERE USERFIELD_VALUE IN ('P7SUPP', 'P7JOB') AND DETAIL_ID IN (SELECT ID FROM SQSDBA.D_DETAILS WHERE DOCTYPE = 'P7LJ' AND DOCNUM = @p0) ORDER BY USERFIELD_VALUE DESC", Mid(newDoc, 6)).Rows.Cast(Of DataRow)
         Assert.Equal({"P7SUPP:74", "P7SUPP:74", "P7JOB:74"}, acc2.Select(Function(r) r(0) & ":" & r(1)))
+        ' With no originating screen and no reference 1 the surcharge account is asked for.
+        Exec("UPDATE DSDBA.DOCUMENTS SET ORIGINATING_SCREEN = NULL, REFERENCE_1 = NULL WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7PJ000001'", Company)
+        Dim asked As Boolean = False
+        Dim tm As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler tm.Tick, Sub()
+                                For Each f In Application.OpenForms.OfType(Of frmSearchListDouble)().ToList()
+                                    asked = True : f.DialogResult = DialogResult.Cancel
+                                Next
+                            End Sub
+        tm.Start()
+        msg = MelretixPoster(dl).PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PJ000001", .IncSurcharges = True, .PXDocType = "P7LJ", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        tm.Stop()
+        Assert.True(ok, msg)
+        Assert.True(asked)
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)
     End Sub
 
