@@ -241,8 +241,8 @@ Public Class clsTaltavelItemMatrix
 
     ''' <summary>
     ''' Returns the highest matrix code plus one, so 17 gives 18. An empty table gives 1 (0 marks
-    ''' a new matrix); any error yields 0, because exceptions are swallowed. Uses its
-    ''' own connection, separate from Save's.
+    ''' a new matrix); an error is passed on to Save, which reports it through ErrorMessage and
+    ''' writes nothing. Uses its own connection, separate from Save's.
     ''' </summary>
     Private Function GetNextMatrixCode() As Integer
 
@@ -283,6 +283,9 @@ Public Class clsTaltavelItemMatrix
             dstLookup = Nothing
 
         Catch ex As Exception
+
+            conn.Close()
+            Throw
 
         End Try
 
