@@ -359,9 +359,13 @@ Public Class frmReportingIndexValues
             Try
                 intCno = ssExecuteScript(mdl, err, strSQL, 30)
             Catch ex As Exception
-
+                err = ex.Message
             End Try
-            MessageBox.Show("Index code " & pstrIndexValueCode & " deleted!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            If err <> "" Then
+                MessageBox.Show("Error deleting index code " & pstrIndexValueCode & ": " & vbNewLine & err, mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                MessageBox.Show("Index code " & pstrIndexValueCode & " deleted!", mdl.AppAndVersion(2), MessageBoxButtons.OK, MessageBoxIcon.Information)
+            End If
             SetUpGrid()
         End If
 
