@@ -599,6 +599,9 @@ Public Class frmReportingIndexValues
                 .ReportIndexValueId = 0
             Else
                 .ReportIndexValueId = txtID.Text
+                ' An existing value keeps its own index, which in the "in both" list need not be the
+                ' selected one.
+                .Retrieve()
             End If
             .ReportIndexValueCode = mstrReportIndexValueCode
             .ReportIndexValueTitle = txtTitle.Text

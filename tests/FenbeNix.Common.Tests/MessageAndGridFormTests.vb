@@ -499,6 +499,26 @@ Public Class MessageAndGridFormTests
     End Sub
 
     <Fact>
+    Public Sub ReportingIndexValues_ValueOfOtherIndexEditedKeepsItsIndex()
+        Dim intIndex As Integer = NewReportIndex("P9B Both Index", "SANAL", "SALESSECTOR")
+        Dim intOther As Integer = NewReportIndex("P9B Other Index", "SANAL", "")
+        Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BOTH', 'P9B other', @p0, 1, 'A')", intOther)
+        Using frm As New frmReportingIndexValues With {.DatabaseLogon = P9Logon()}
+            ShowDialogWith(frm,
+                Sub(f)
+                    AnswerMessageBoxes(f, DialogResult.OK, New List(Of String))
+                    Ctl(Of ComboBox)(f, "cboIndex").SelectedValue = intIndex
+                    Ctl(Of RadioButton)(f, "rbSFT").Checked = True
+                    Dim lst As ListBox = Ctl(Of ListBox)(f, "lstAccounts")
+                    lst.SelectedItem = lst.Items.Cast(Of DataRowView).First(Function(r) CStr(r("CODE")) = "P9BOTH")
+                    Ctl(Of TextBox)(f, "txtTitle").Text = "P9B other edited"
+                    Click(Ctl(Of Button)(f, "btnAction"))
+                End Sub)
+        End Using
+        Assert.Equal(intOther & "|P9B other edited", String.Join("|", Table("SELECT REPORT_INDEX_ID, REPORT_INDEX_VALUE_TITLE FROM PCSDBA.D_REPORT_INDEX_VALUES WHERE REPORT_INDEX_VALUE_CODE = 'P9BOTH'").Rows(0).ItemArray))
+    End Sub
+
+    <Fact>
     Public Sub ReportingIndexValues_TitleChangedWithNewRowPlaceholderShownIsSaved()
         Dim intIndex As Integer = NewReportIndex("P9B Placeholder Values Index", "SANAL", "")
         Exec("INSERT INTO PCSDBA.D_REPORT_INDEX_VALUES (REPORT_INDEX_VALUE_CODE, REPORT_INDEX_VALUE_TITLE, REPORT_INDEX_ID, REPORT_INDEX_VALUE_SEQ, REPORT_INDEX_VALUE_STATUS) VALUES ('P9BPV', 'P9B old title', @p0, 1, 'A')", intIndex)
