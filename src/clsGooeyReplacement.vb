@@ -113,8 +113,8 @@ Public Class clsGooeyReplacement
             objStockItem.ConnectString = mstrConnectString
             objStockItem.Company = mstrCompany
             objStockItem.ItemID = mstrSubstituteItem
-            ' When the stock item lookup fails, the fields keep their earlier values, yet this
-            ' method still returns True, so Retrieve reports success.
+            ' When the stock item lookup fails, the fields keep their earlier values and this
+            ' method returns False, so Retrieve reports failure.
             If objStockItem.Retrieve = True Then
                 mstrSubstituteName = objStockItem.Description
                 mdblTotalStock = objStockItem.TotalStock
@@ -123,10 +123,9 @@ Public Class clsGooeyReplacement
                 ' stock figures are copied unrounded.
                 mdblSubstituteCost = Math.Round(objStockItem.AveragePrice, 4)
                 mdblSubstituteMass = Math.Round(objStockItem.Mass, 4)
+                blnReturn = True
             End If
             objStockItem = Nothing
-
-            blnReturn = True
 
             ' Close the database connection
             cnSQL.Close()

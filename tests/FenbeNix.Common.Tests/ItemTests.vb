@@ -176,6 +176,8 @@ Public Class ItemTests
         Assert.Equal(0.5, g.SubstituteMass, 4)
         Assert.Equal(50.0, g.TotalStock, 2)
         Assert.Equal(45.0, g.FreeOnSite, 2)
+        g.SubstituteItem = "TGO-NONE"
+        Assert.False(g.Retrieve())
     End Sub
 
     <Fact>
