@@ -116,11 +116,11 @@ Public Class clsSFTP
             cSFTP.Connect(mstrFTPSiteURL, mintFTPPort)
             cSFTP.Login(mstrFTPUsername, mstrFTPPassword)
             cSFTP.ChangeDirectory(strRemoteFolder)
-            Dim cListing As Rebex.Net.SftpItemCollection = cSFTP.GetList(strRemoteFolder)
+            Dim cListing As Rebex.Net.SftpItemCollection = cSFTP.GetList(".")
             Dim intItems As Integer = cListing.Count
             ' An empty listing skips the download but still counts as success.
             If intItems > 0 Then
-                cSFTP.Download(strRemoteFolder & "/*", strIncomingFolder, Rebex.IO.TraversalMode.Recursive, Rebex.IO.TransferMethod.Copy, Rebex.IO.ActionOnExistingFiles.OverwriteAll)
+                cSFTP.Download("*", strIncomingFolder, Rebex.IO.TraversalMode.Recursive, Rebex.IO.TransferMethod.Copy, Rebex.IO.ActionOnExistingFiles.OverwriteAll)
             End If
             cSFTP.Disconnect()
             cSFTP.Dispose()

@@ -136,6 +136,8 @@ Public Class BusinessClassTests
             Dim incoming = Path.Combine(work, "in")
             Assert.True(s.DownloadViaRebexSFTP(incoming, folder & "/out"), s.ErrorMessage)
             Assert.Equal("a,b", File.ReadAllText(Path.Combine(incoming, "order.csv")))
+            Assert.True(s.DownloadViaRebexSFTP(Path.Combine(work, "in2"), "out"), s.ErrorMessage)
+            Assert.Equal("a,b", File.ReadAllText(Path.Combine(work, "in2", "order.csv")))
             Assert.False(New clsSFTP With {.FTPSiteURL = "127.0.0.1", .FTPPort = port, .FTPUsername = user, .FTPPassword = "wrong"}.UploadViaRebexSFTP(local, folder))
         Finally
             StopSftpServer(user, work)
