@@ -36,7 +36,7 @@ Partial Public Class clsTaltavelPopulate
             strSQLSelect &= " WHERE COMPANY = @CompanyCode" & vbNewLine
             strSQLSelect &= " AND ITEM_ID = @ItemID" & vbNewLine
             strSQLSelect &= " AND STOCK_LOCATION = @StockLocation" & vbNewLine
-            strSQLSelect &= " AND QUANTITY > 0" & vbNewLine
+            If blnWithStock Then strSQLSelect &= " AND QUANTITY > 0" & vbNewLine
             strSQLSelect &= " ORDER BY BATCH_NO"
 
             Dim cmdPrimaryKeys As New SqlCommand(strSQLSelect, cnDB)

@@ -62,6 +62,14 @@ Public Class PopulateTests
         Assert.Equal({"<Select Batch>", "SB1", "SB2"}, Enumerable.Range(0, cbo.Items.Count).Select(Function(i) cbo.GetItemText(cbo.Items(i))).ToArray())
     End Sub
 
+    ' An item's batches at a location; only with stock asked for are empty batches left out.
+    <Fact> Public Sub BatchNumbersKeepEmptyBatchesUnlessWithStock()
+        Exec("DELETE FROM DSDBA.BATCH_STOCK_BAL WHERE COMPANY = @p0 AND ITEM_ID = 'P6BI'", Company)
+        Exec("INSERT INTO DSDBA.BATCH_STOCK_BAL (ITEM_ID, COMPANY, BATCH_NO, STOCK_LOCATION, QUANTITY) VALUES ('P6BI', @p0, 'B1', 'P6WH', 5), ('P6BI', @p0, 'B2', 'P6WH', 0)", Company)
+        Assert.Equal(1, clsTaltavelPopulate.GetBatchNumbers(Logon(), "P6BI", "P6WH", True).Rows.Count)
+        Assert.Equal(2, clsTaltavelPopulate.GetBatchNumbers(Logon(), "P6BI", "P6WH", False).Rows.Count)
+    End Sub
+
     ' Message masters: value MESSAGE_ID, text MESSAGE_NAME, sorted, filtered by type when asked.
     <Fact> Public Sub MessageListShowsNamesWithIds()
         Exec("DELETE FROM PCSDBA.M_MESSAGE_MASTERS WHERE MESSAGE_NAME LIKE 'P6%'")
