@@ -794,12 +794,13 @@ Partial Public Class clsTaltavelLookups
 
                 da = Nothing
                 ds = Nothing
-                cnn.Close()
             Catch ex As Exception
                 '------------------------------------------------------
                 ' Don't really need to give feedback here as we are
                 ' in the middle of a populate
                 '------------------------------------------------------
+            Finally
+                cnn.Close()
             End Try
 
             Return dblAccumAmount

@@ -118,6 +118,11 @@ Public Class LookupsTests
         Assert.Equal(100.0, CDbl(dt.Select("TAX_CODE = 'P6S'")(0)("GOODS_VALUE")))
         Assert.Equal(50.0, CDbl(dt.Select("TAX_CODE = 'P6Z'")(0)("GOODS_VALUE")))
         Assert.Equal("", clsTaltavelLookups.GetTaltavelStatusDescription(Logon(), "P6SI2", "P6X"))
+        ' The turnover at a code with no lines is 0 and hands its connection back, so a one-connection pool serves the next call.
+        Dim dl = Logon()
+        dl.ConnectString = ConnectString() & "Max Pool Size=1;Connect Timeout=2;"
+        Assert.Equal(0.0, clsTaltavelLookups.GetTurnoverAtVATRate(dl, "P6SI2", "P6X"))
+        Assert.Equal(100.0, clsTaltavelLookups.GetTurnoverAtVATRate(dl, "P6SI2", "P6S"))
     End Sub
 
     ' The account list price comes from the account's own price-list series only; an account item price in force comes first.
