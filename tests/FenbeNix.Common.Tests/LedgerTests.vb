@@ -555,15 +555,11 @@ Public Class LedgerTests
         ' With no originating screen and no reference 1 the surcharge account is asked for.
         Exec("UPDATE DSDBA.DOCUMENTS SET ORIGINATING_SCREEN = NULL, REFERENCE_1 = NULL WHERE COMPANY = @p0 AND DOCUMENT_NO = 'P7PJ000001'", Company)
         Dim asked As Boolean = False
-        Dim tm As New Windows.Forms.Timer With {.Interval = 300}
-        AddHandler tm.Tick, Sub()
-                                For Each f In Application.OpenForms.OfType(Of frmSearchListDouble)().ToList()
-                                    asked = True : f.DialogResult = DialogResult.Cancel
-                                Next
-                            End Sub
-        tm.Start()
+        WhenFormOpens(Of frmSearchListDouble)(Sub(f)
+                                                  asked = True
+                                                  f.DialogResult = DialogResult.Cancel
+                                              End Sub)
         msg = MelretixPoster(dl).PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PJ000001", .IncSurcharges = True, .PXDocType = "P7LJ", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
-        tm.Stop()
         Assert.True(ok, msg)
         Assert.True(asked)
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE PROTOTYPE_NO = @p0", proto)

@@ -642,25 +642,4 @@ Public Class MessageAndGridFormTests
         Loop
     End Sub
 
-    ''' <summary>Once a form of type T opens (a dialog the code under test makes itself), runs act on it and
-    ''' closes it if still open; gives up after 20 seconds.</summary>
-    Private Shared Sub WhenFormOpens(Of T As Form)(act As Action(Of T))
-        Dim tmr As New Windows.Forms.Timer With {.Interval = 200}
-        Dim dtmEnd As Date = Date.Now.AddSeconds(20)
-        AddHandler tmr.Tick, Sub()
-                               Dim frm As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                               If frm Is Nothing OrElse Not frm.Visible Then
-                                   If Date.Now > dtmEnd Then tmr.Stop()
-                                   Exit Sub
-                               End If
-                               tmr.Stop()
-                               Try
-                                   act(frm)
-                               Finally
-                                   If frm.Visible Then frm.Close()
-                               End Try
-                           End Sub
-        tmr.Start()
-    End Sub
-
 End Class

@@ -11,21 +11,6 @@ Public Class PopulateTests
         Return c
     End Function
 
-    ''' <summary>Once a dialog of type T is up, runs act on it (from a timer, inside its modal loop).</summary>
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
-        Dim tm As New Windows.Forms.Timer With {.Interval = 300}
-        AddHandler tm.Tick, Sub()
-                                For Each f As Form In Application.OpenForms
-                                    If TypeOf f Is T Then
-                                        tm.Stop()
-                                        act(CType(f, T))
-                                        Exit For
-                                    End If
-                                Next
-                            End Sub
-        tm.Start()
-    End Sub
-
     Private Shared Sub PickRow(f As Form, text As String)
         Dim lv = Ctl(Of ListView)(f, "lvwSearch")
         For Each it As ListViewItem In lv.Items
@@ -121,22 +106,22 @@ Public Class PopulateTests
         Exec("DELETE FROM SQSDBA.M_ACCOUNT WHERE LEDGER = 'P6L'")
         Exec("INSERT INTO SQSDBA.M_ACCOUNT (LEDGER, ACCOUNT, TITLE, INPUTALLOWED) VALUES ('P6L', 'ACME', 'Acme Ltd', 'Y'), ('P6L', 'SHUT', 'Closed Ltd', 'N'), ('P6L', 'BETA', 'Beta plc', 'Y')")
         Dim shown As String() = Nothing
-        WhenShown(Of frmSearchListDouble)(Sub(f)
-                                              shown = Ctl(Of ListView)(f, "lvwSearch").Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
-                                              PickRow(f, "BETA")
-                                          End Sub)
+        WhenFormOpens(Of frmSearchListDouble)(Sub(f)
+                                                  shown = Ctl(Of ListView)(f, "lvwSearch").Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
+                                                  PickRow(f, "BETA")
+                                              End Sub)
         Assert.Equal("BETA", clsTaltavelSearches.ShowAccountSearch(Logon(), "P6L", "customer"))
         Assert.Equal({"ACME", "BETA"}, shown.OrderBy(Function(s) s).ToArray())
 
-        WhenShown(Of frmSearchListDouble)(Sub(f) f.DialogResult = DialogResult.Cancel)
+        WhenFormOpens(Of frmSearchListDouble)(Sub(f) f.DialogResult = DialogResult.Cancel)
         Assert.Equal("", clsTaltavelSearches.ShowAccountSearch(Logon(), "P6L"))
     End Sub
 
     ' The duplicate-item selector shows the given codes in one column and returns the one picked.
     <Fact> Public Sub DuplicateItemSelectorReturnsPickedItem()
-        WhenShown(Of frmSearchListSingle)(Sub(f) PickRow(f, "WIDGET-2"))
+        WhenFormOpens(Of frmSearchListSingle)(Sub(f) PickRow(f, "WIDGET-2"))
         Assert.Equal("WIDGET-2", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1", "WIDGET-2"}, "item"))
-        WhenShown(Of frmSearchListSingle)(Sub(f) f.DialogResult = DialogResult.Cancel)
+        WhenFormOpens(Of frmSearchListSingle)(Sub(f) f.DialogResult = DialogResult.Cancel)
         Assert.Equal("", clsTaltavelSearches.ShowDuplicateDKItemSelector({"WIDGET-1"}))
     End Sub
 

@@ -90,6 +90,27 @@ Public Module TestDb
         End Try
     End Function
 
+    ''' <summary>Once a form of type T opens (a dialog the code under test makes itself), runs act on it and
+    ''' closes it if still open; gives up after 20 seconds.</summary>
+    Public Sub WhenFormOpens(Of T As Form)(act As Action(Of T))
+        Dim tmr As New Windows.Forms.Timer With {.Interval = 200}
+        Dim dtmEnd As Date = Date.Now.AddSeconds(20)
+        AddHandler tmr.Tick, Sub()
+                               Dim frm As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                               If frm Is Nothing OrElse Not frm.Visible Then
+                                   If Date.Now > dtmEnd Then tmr.Stop()
+                                   Exit Sub
+                               End If
+                               tmr.Stop()
+                               Try
+                                   act(frm)
+                               Finally
+                                   If frm.Visible Then frm.Close()
+                               End Try
+                           End Sub
+        tmr.Start()
+    End Sub
+
     ''' <summary>From now until owner has been shown and closed, answers each message box that comes up (Yes to a
     ''' Yes/No question when the answer is OK) and keeps its texts in seen; may start before owner is shown.</summary>
     Public Sub AnswerMessageBoxes(owner As Form, Optional answer As DialogResult = DialogResult.OK, Optional seen As List(Of String) = Nothing)
