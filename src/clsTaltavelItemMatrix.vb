@@ -282,14 +282,11 @@ Public Class clsTaltavelItemMatrix
             adpLookup = Nothing
             dstLookup = Nothing
 
-        Catch ex As Exception
+        Finally
 
             conn.Close()
-            Throw
 
         End Try
-
-        conn.Close()
 
     End Function
 
