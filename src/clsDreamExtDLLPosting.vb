@@ -940,6 +940,7 @@ Public Class clsDreamExtDLLPosting
         Dim intVatIndex As Integer
         Dim dblTotalItemCountForTolerances As Double = 0
         Dim dblDiffs(3) As Double
+        Dim intSide As Integer
 
         strCurrFolder = PE.ssFileServices.ssGetCurrentFolder
         If PE.ssTesting.AllowTestMode Then
@@ -1151,6 +1152,9 @@ Public Class clsDreamExtDLLPosting
 
             '--------------
             ' Add JE lines
+            ' dblDiffs(0) is the destination rows' difference from the header, dblDiffs(1) now the
+            ' transfer-from rows', which is its negation.
+            dblDiffs(1) = -dblDiffs(0)
             For intItemNum = 0 To dtsItems.Tables(0).Rows.Count - 1
                 WIPItemCount += 1
                 intVatIndex = intItemNum
@@ -1159,12 +1163,16 @@ Public Class clsDreamExtDLLPosting
                 drwItem = dtsItems.Tables(0).Rows(intItemNum)
                 sngLineNet = Math.Round(drwItem("HNV"), 2)
 
-                If dblDiffs(0) > 0.005 Then
+                ' The difference is removed one cent per destination row, in the sorted order,
+                ' and the transfer-from row of the same item takes the opposite cent, so each
+                ' pair still nets to zero.
+                intSide = 2 - drwItem(0)
+                If dblDiffs(intSide) > 0.005 Then
                     sngLineNet -= (0.01 * drwItem("ItemCount"))
-                    dblDiffs(0) -= (0.01 * drwItem("ItemCount"))
-                ElseIf dblDiffs(0) < -0.005 Then
+                    dblDiffs(intSide) -= (0.01 * drwItem("ItemCount"))
+                ElseIf dblDiffs(intSide) < -0.005 Then
                     sngLineNet += (0.01 * drwItem("ItemCount"))
-                    dblDiffs(0) += (0.01 * drwItem("ItemCount"))
+                    dblDiffs(intSide) += (0.01 * drwItem("ItemCount"))
                 End If
 
                 strVatNominals(intVatIndex) = drwItem("nominal")
