@@ -516,7 +516,8 @@ Public Class clsDreamExtDLLPosting
                     strSQL &= "USERFIELD3"
                 End If
                 strSQL &= " FROM DSDBA.DOCUMENT_ITEMS"
-                strSQL &= " WHERE DOCUMENT_NO = @DocumentNo"
+                strSQL &= " WHERE COMPANY = @Company"
+                strSQL &= " AND DOCUMENT_NO = @DocumentNo"
                 strSQL &= " GROUP BY NOMINAL, ACCOUNT, L3_ACCOUNT"
                 If cPostingOptions.PostUFsFromDocItems Then
                     strSQL &= ","
@@ -544,10 +545,12 @@ Public Class clsDreamExtDLLPosting
                     strSQL &= "USERFIELD3"
                 End If
                 strSQL &= " FROM DSDBA.DOCUMENT_ITEMS"
-                strSQL &= " WHERE DOCUMENT_NO = @DocumentNo"
+                strSQL &= " WHERE COMPANY = @Company"
+                strSQL &= " AND DOCUMENT_NO = @DocumentNo"
                 strSQL &= " ORDER BY LINE_NO, ITEM_ID, REPLICA_ITEM_SEQ"
             End If
             sqlCommItems = New SqlClient.SqlCommand(strSQL, sqlConn)
+            sqlCommItems.Parameters.AddWithValue("@Company", mdl.CompanyCode)
             sqlCommItems.Parameters.AddWithValue("@DocumentNo", cPostingOptions.DocumentNo)
             adItems = New SqlClient.SqlDataAdapter
             dtsItems = New DataSet("dsItems")
@@ -1056,7 +1059,8 @@ Public Class clsDreamExtDLLPosting
             strSQL &= " ISNULL(ACCOUNT_NET_VALUE,0) AS ANV," & vbCrLf
             strSQL &= " 1 AS ITEMCOUNT" & vbCrLf
             strSQL &= " FROM DSDBA.DOCUMENT_ITEMS" & vbCrLf
-            strSQL &= " WHERE DOCUMENT_NO = @DocumentNo" & vbCrLf
+            strSQL &= " WHERE COMPANY = @Company" & vbCrLf
+            strSQL &= " AND DOCUMENT_NO = @DocumentNo" & vbCrLf
             ' UNION drops duplicate rows. LINE_NO, ITEM_ID and REPLICA_ITEM_SEQ keep otherwise
             ' identical lines apart, so they must stay in both selects.
             strSQL &= " UNION" & vbCrLf
@@ -1074,11 +1078,13 @@ Public Class clsDreamExtDLLPosting
             strSQL &= " ISNULL(-ACCOUNT_NET_VALUE,0) AS ANV," & vbCrLf
             strSQL &= " 1 AS ITEMCOUNT" & vbCrLf
             strSQL &= " FROM DSDBA.DOCUMENT_ITEMS" & vbCrLf
-            strSQL &= " WHERE DOCUMENT_NO = @DocumentNo" & vbCrLf
+            strSQL &= " WHERE COMPANY = @Company" & vbCrLf
+            strSQL &= " AND DOCUMENT_NO = @DocumentNo" & vbCrLf
             ' Ordering by the tag first puts every transfer-from row before every destination
             ' row. Within each tag, rows follow line, item and replica sequence.
             strSQL &= " ORDER BY 1,2,3,4"
             sqlCommItems = New SqlClient.SqlCommand(strSQL, sqlConn)
+            sqlCommItems.Parameters.AddWithValue("@Company", mdl.CompanyCode)
             sqlCommItems.Parameters.AddWithValue("@DocumentNo", cPostingOptions.DocumentNo)
             adItems = New SqlClient.SqlDataAdapter
             dtsItems = New DataSet("dsItems")
@@ -1986,9 +1992,11 @@ Public Class clsDreamExtDLLPosting
             strSql &= " WHERE DOCTYPE + '.' + CAST(DOCNUM AS VARCHAR)" & vbCrLf
             strSql &= " = (SELECT ACCOUNTING_DOC_NUM" & vbCrLf
             strSql &= " FROM DSDBA.DOCUMENTS" & vbCrLf
-            strSql &= " WHERE DOCUMENT_NO = @DocumentNo))"
+            strSql &= " WHERE COMPANY = @Company" & vbCrLf
+            strSql &= " AND DOCUMENT_NO = @DocumentNo))"
 
             Dim sqlComm As New SqlClient.SqlCommand(strSql, cn)
+            sqlComm.Parameters.AddWithValue("@Company", dl.CompanyCode)
             ' A Nothing document number is sent as "", which matches no document and so
             ' returns False.
             sqlComm.Parameters.AddWithValue("@DocumentNo", If(strDocumentNBo, ""))

@@ -145,13 +145,14 @@ Public Class LedgerTests
     End Sub
 
     ' The posted document's period is open exactly when its SQSACCESS is 0; admin groups always pass.
+    ' Another company's document of the same number is not the one looked at.
     <Fact> Public Sub PeriodSecurity()
         Exec("DELETE FROM SQSDBA.M_PERIOD WHERE YEARCODE IN ('P7Y1', 'P7Y2')")
         Exec("DELETE FROM SQSDBA.M_DOCUMENT WHERE DOCTYPE = 'P7J'")
-        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PS1', 'P7PS2')", Company)
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY IN (@p0, 'P7X') AND DOCUMENT_NO IN ('P7PS1', 'P7PS2')", Company)
         Exec("INSERT INTO SQSDBA.M_PERIOD (YEARCODE, PERIOD, PERIODEND, COMPANYCODE, SQSACCESS) VALUES ('P7Y1', '01', '2026-01-31', @p0, 0), ('P7Y2', '01', '2027-01-31', @p0, 3)", Company)
         Exec("INSERT INTO SQSDBA.M_DOCUMENT (DOCTYPE, DOCNUM, COMPANYCODE, YEARCODE, PERIOD) VALUES ('P7J', 1, @p0, 'P7Y1', '01'), ('P7J', 2, @p0, 'P7Y2', '01')", Company)
-        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, ACCOUNTING_DOC_NUM) VALUES (@p0, 'P7PS1', 'SI', 'P7J.1'), (@p0, 'P7PS2', 'SI', 'P7J.2')", Company)
+        Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, ACCOUNTING_DOC_NUM) VALUES (@p0, 'P7PS1', 'SI', 'P7J.1'), (@p0, 'P7PS2', 'SI', 'P7J.2'), ('P7X', 'P7PS1', 'SI', 'P7J.2')", Company)
         Dim dl = Logon(306)
         dl.UserGroup = "CLERKS"
         Assert.True(clsDreamExtDLLPosting.PeriodSecurityIsZero(dl, "P7PS1"))
