@@ -1792,7 +1792,8 @@ Public Class clsPSFAPIPosting
             strSQL = strSQL & "DI.USERFIELD3" & vbCrLf
         End If
         strSQL = strSQL & " FROM DSDBA.DOCUMENT_ITEMS DI" & vbCrLf
-        strSQL = strSQL & " WHERE DOCUMENT_NO = @DocumentNo" & vbCrLf
+        strSQL = strSQL & " WHERE COMPANY = @Company" & vbCrLf
+        strSQL = strSQL & " AND DOCUMENT_NO = @DocumentNo" & vbCrLf
 
         'add UNION bit here
         strSQL = strSQL & " UNION" & vbCrLf
@@ -1813,12 +1814,14 @@ Public Class clsPSFAPIPosting
             strSQL = strSQL & "DI.USERFIELD3" & vbCrLf
         End If
         strSQL = strSQL & " FROM DSDBA.DOCUMENT_ITEMS DI" & vbCrLf
-        strSQL = strSQL & " WHERE DOCUMENT_NO = @DocumentNo" & vbCrLf
+        strSQL = strSQL & " WHERE COMPANY = @Company" & vbCrLf
+        strSQL = strSQL & " AND DOCUMENT_NO = @DocumentNo" & vbCrLf
         ' Sorting by the group marker first puts all transfer-from rows before the item rows, then
         ' orders each group by line, item and replica sequence.
         strSQL = strSQL & " ORDER BY 1,2,3,4"
 
         cmdItems = New SqlClient.SqlCommand(strSQL, cnDN)
+        AddParameter(cmdItems, "@Company", mdl.CompanyCode)
         AddParameter(cmdItems, "@DocumentNo", cPostingOptions.DocumentNo)
         daItems = New SqlClient.SqlDataAdapter
         dsItems = New DataSet("dsItems")

@@ -491,6 +491,9 @@ Public Class LedgerTests
              "(@p0, 'P7PI000001', 'PI', @p1, 'P7N2100', 'PL', 'P7SUPP', 'Widgets', 'EUR', 100.01, 120, 100.01, 100.01, 'A'), (@p0, 'P7ST000001', 'ST', @p1, NULL, NULL, NULL, 'Move', 'GBP', 40, 40, 40, 40, 'A')", Company, proto)
         Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, TAX_CODE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, VAT_VALUE, TRANSF_FROM_NOM) VALUES " &
              "(@p0, 'P7PI000001', 'P7WIDGET', 0, 1, 'P7N5000', 'Widget', '', 100.0, 120, 100.0, 100.0, 0, NULL), (@p0, 'P7ST000001', 'P7WIDGET', 0, 1, 'P7N1001', 'Widget', '', 40, 40, 40, 40, 0, 'P7N1002')", Company)
+        ' another company's documents of the same numbers, whose items are neither counted nor posted
+        Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, TAX_CODE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, VAT_VALUE, TRANSF_FROM_NOM) VALUES " &
+             "('ZZ', 'P7PI000001', 'P7WIDGET', 0, 1, 'P7N5000', 'Other', '', 25, 25, 25, 25, 0, NULL), ('ZZ', 'P7ST000001', 'P7WIDGET', 0, 1, 'P7N1003', 'Other', '', 25, 25, 25, 25, 0, 'P7N1004')")
         Dim poster = MelretixPoster(Logon(306))
         Dim ok As Boolean
         Dim newDoc As String = ""
