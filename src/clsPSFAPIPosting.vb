@@ -287,6 +287,7 @@ Public Class clsPSFAPIPosting
         ' Must run before the header SELECT below. It can rewrite HOME_NET_VALUE,
         ' NOMINAL_NET_VALUE and ACCOUNT_NET_VALUE, and the header read must pick up those values.
         If CheckNetHeaderValues(cPostingOptions.DocumentNo) = False Then
+            cnDN.Close()
             strReturn = strReturn & " - document '" & cPostingOptions.DocumentNo & "' cannot be posted as the home value rounding check failed."
             Return strReturn
         End If
@@ -2566,6 +2567,8 @@ Public Class clsPSFAPIPosting
             slDs = Nothing
 
         Catch ex As Exception
+        Finally
+            cn.Close()
         End Try
 
         Return blnReturn

@@ -474,7 +474,7 @@ Public Class LedgerTests
     ' set to its items' rounded home total (home-currency nominal and account). A stock transfer whose
     ' items are a cent over its header takes the cent off an item line and its transfer-from line alike.
     <Fact> Public Sub PostTradingAndStockDocuments()
-        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PI000001', 'P7ST000001', 'P7ST000002')", Company)
+        Exec("DELETE FROM DSDBA.DOCUMENTS WHERE COMPANY = @p0 AND DOCUMENT_NO IN ('P7PI000001', 'P7PI000002', 'P7ST000001', 'P7ST000002')", Company)
         Exec("DELETE FROM DSDBA.DOCUMENT_ITEMS WHERE DOCUMENT_NO IN ('P7PI000001', 'P7ST000001', 'P7ST000002')")
         Exec("DELETE FROM DSDBA.PROTOTYPES WHERE COMPANY = @p0 AND DOCUMENT_LABEL = 'P7PI'", Company)
         Exec("DELETE FROM DSDBA.ITEMS WHERE COMPANY = @p0 AND ITEM_ID = 'P7WIDGET'", Company)
@@ -488,16 +488,23 @@ Public Class LedgerTests
         Exec("INSERT INTO DSDBA.DOC_STATUS (STATUS, DESCRIPTION) VALUES ('P', 'Posted')")
         Exec("INSERT INTO DSDBA.ITEMS (COMPANY, ITEM_ID, STOCK_ITEM) VALUES (@p0, 'P7WIDGET', 'Y')", Company)
         Exec("INSERT INTO DSDBA.DOCUMENTS (COMPANY, DOCUMENT_NO, DOCUMENT_TYPE, PROTOTYPE_NO, NOMINAL, LEDGER, ACCOUNT, REFERENCE, DOCUMENT_CURRENCY, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, STATUS) VALUES " &
-             "(@p0, 'P7PI000001', 'PI', @p1, 'P7N2100', 'PL', 'P7SUPP', 'Widgets', 'EUR', 100.01, 120, 100.01, 100.01, 'A'), (@p0, 'P7ST000001', 'ST', @p1, NULL, NULL, NULL, 'Move', 'GBP', 40, 40, 40, 40, 'A')", Company, proto)
+             "(@p0, 'P7PI000001', 'PI', @p1, 'P7N2100', 'PL', 'P7SUPP', 'Widgets', 'EUR', 100.01, 120, 100.01, 100.01, 'A'), (@p0, 'P7PI000002', 'PI', @p1, 'P7N2100', 'PL', 'P7SUPP', 'No items', 'EUR', 0, 0, 0, 0, 'A'), (@p0, 'P7ST000001', 'ST', @p1, NULL, NULL, NULL, 'Move', 'GBP', 40, 40, 40, 40, 'A')", Company, proto)
         Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, TAX_CODE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, VAT_VALUE, TRANSF_FROM_NOM) VALUES " &
              "(@p0, 'P7PI000001', 'P7WIDGET', 0, 1, 'P7N5000', 'Widget', '', 100.0, 120, 100.0, 100.0, 0, NULL), (@p0, 'P7ST000001', 'P7WIDGET', 0, 1, 'P7N1001', 'Widget', '', 40, 40, 40, 40, 0, 'P7N1002')", Company)
         ' another company's documents of the same numbers, whose items are neither counted nor posted
         Exec("INSERT INTO DSDBA.DOCUMENT_ITEMS (COMPANY, DOCUMENT_NO, ITEM_ID, REPLICA_ITEM_SEQ, LINE_NO, NOMINAL, DESCRIPTION, TAX_CODE, HOME_NET_VALUE, DOCUMENT_NET_VALUE, NOMINAL_NET_VALUE, ACCOUNT_NET_VALUE, VAT_VALUE, TRANSF_FROM_NOM) VALUES " &
              "('ZZ', 'P7PI000001', 'P7WIDGET', 0, 1, 'P7N5000', 'Other', '', 25, 25, 25, 25, 0, NULL), ('ZZ', 'P7ST000001', 'P7WIDGET', 0, 1, 'P7N1003', 'Other', '', 25, 25, 25, 25, 0, 'P7N1004')")
-        Dim poster = MelretixPoster(Logon(306))
+        ' a two-connection pool: the posting holds one, and the rounding check and each lookup hand the other back
+        Dim dl = Logon(306)
+        dl.ConnectString = ConnectString() & "Max Pool Size=2;Connect Timeout=2;"
+        Dim poster = MelretixPoster(dl)
         Dim ok As Boolean
         Dim newDoc As String = ""
-        Dim msg = poster.PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PI000001", .PXDocType = "P7LI", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        ' an invoice with no items fails the rounding check and hands its connections back
+        Dim msg = poster.PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PI000002", .PXDocType = "P7LI", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
+        Assert.False(ok)
+        Assert.EndsWith("the home value rounding check failed.", msg)
+        msg = poster.PostCommercialDocumentToMELRETIX(ok, newDoc, New clsPostingOptions With {.DocumentNo = "P7PI000001", .PXDocType = "P7LI", .PXDocDate = New Date(2026, 2, 10), .YearCode = "2026", .Period = "02"})
         Assert.True(ok, msg)
         Assert.StartsWith("P7LI.", newDoc)
         Assert.Equal("Document P7LI.0 posted OK, as document " & newDoc & ".", msg)
