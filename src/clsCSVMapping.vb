@@ -268,8 +268,8 @@ Public Class clsCSVMapping
                 ' Set a datarow variable 
                 objDataRow = objDataSet.Tables(0).Rows(iCounter)
 
-                ' Set the field
-                strField = objDataRow.Item("YOUR_FIELD_NAME")
+                ' Set the field (a null name gives an empty field)
+                strField = If(objDataRow.IsNull("YOUR_FIELD_NAME"), "", objDataRow.Item("YOUR_FIELD_NAME"))
 
                 ' Add it to the HEADER string (add double quotes in case "commas MIGHT be present in the data")
                 strRow = strRow + chr(34)
@@ -367,8 +367,8 @@ Public Class clsCSVMapping
                 ' Assemble a single row of data
                 For iFieldCounter = 0 To iFieldCount - 1
 
-                    ' Set the field
-                    strField = objDataRow(iFieldCounter)
+                    ' Set the field (a null value gives an empty field)
+                    strField = If(objDataRow.IsNull(iFieldCounter), "", objDataRow(iFieldCounter))
 
                     ' The value is tested in its string form, so what counts as a date follows the
                     ' current culture's parsing. A date value is written as yyyy-MM-dd, which

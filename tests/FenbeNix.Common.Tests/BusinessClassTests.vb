@@ -94,6 +94,16 @@ Public Class BusinessClassTests
         Dim lines = IO.File.ReadAllLines(file)
         Assert.Equal("""Date"",""Spare"",""Qty""", lines(0))
         Assert.Equal("""2024-03-04"","""",""5""", lines(1))
+        ' A null column name or value is written as an empty field
+        Exec("UPDATE PCSDBA.D_CSV_MAPPING_ELEMENTS SET YOUR_FIELD_NAME = NULL WHERE MAPPING_ID = 901 AND FIELD_SEQUENCE = 3")
+        Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET QUANTITY = NULL WHERE DOCUMENT_NO = 'TCSV1'")
+        m.CreateFile(file)
+        Assert.True(m.WriteHeaderRow(), m.ErrorMessage)
+        Assert.True(m.WriteDataRows(), m.ErrorMessage)
+        m.Closefile()
+        lines = IO.File.ReadAllLines(file)
+        Assert.Equal("""Date"",""Spare"",""""", lines(0))
+        Assert.Equal("""2024-03-04"","""",""""", lines(1))
     End Sub
 
     <Fact>
