@@ -271,9 +271,10 @@ Public Class clsCSVMapping
                 ' Set the field (a null name gives an empty field)
                 strField = If(objDataRow.IsNull("YOUR_FIELD_NAME"), "", objDataRow.Item("YOUR_FIELD_NAME"))
 
-                ' Add it to the HEADER string (add double quotes in case "commas MIGHT be present in the data")
+                ' Add it to the HEADER string (add double quotes in case "commas MIGHT be present in the data",
+                ' and double any double quote within it)
                 strRow = strRow + chr(34)
-                strRow = strRow + strField
+                strRow = strRow + Replace(strField, chr(34), chr(34) & chr(34))
                 strRow = strRow + chr(34)
 
                 ' Only add a comma if we have more fields
@@ -380,9 +381,9 @@ Public Class clsCSVMapping
 
                     End If
 
-                    ' Add it to the data row string
+                    ' Add it to the data row string, doubling any double quote within it
                     strRow = strRow + chr(34)
-                    strRow = strRow + strField
+                    strRow = strRow + Replace(strField, chr(34), chr(34) & chr(34))
                     strRow = strRow + chr(34)
 
                     ' Only add a comma if we have more fields

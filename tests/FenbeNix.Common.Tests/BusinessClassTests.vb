@@ -94,16 +94,19 @@ Public Class BusinessClassTests
         Dim lines = IO.File.ReadAllLines(file)
         Assert.Equal("""Date"",""Spare"",""Qty""", lines(0))
         Assert.Equal("""2024-03-04"","""",""5""", lines(1))
-        ' A null column name or value is written as an empty field
+        ' A null column name or value is written as an empty field; a double quote in one is doubled
         Exec("UPDATE PCSDBA.D_CSV_MAPPING_ELEMENTS SET YOUR_FIELD_NAME = NULL WHERE MAPPING_ID = 901 AND FIELD_SEQUENCE = 3")
         Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET QUANTITY = NULL WHERE DOCUMENT_NO = 'TCSV1'")
+        Exec("UPDATE PCSDBA.D_CSV_MAPPING_ELEMENTS SET YOUR_FIELD_NAME = 'Size ""in""' WHERE MAPPING_ID = 901 AND FIELD_SEQUENCE = 2")
+        Exec("UPDATE PCSDBA.D_CSV_MAPPING_FIELDS SET MAPPING_FIELD_NAME = 'DESCRIPTION' WHERE MAPPING_FIELD_ID = 9012")
+        Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET DESCRIPTION = 'Bolt 3"" long' WHERE DOCUMENT_NO = 'TCSV1'")
         m.CreateFile(file)
         Assert.True(m.WriteHeaderRow(), m.ErrorMessage)
         Assert.True(m.WriteDataRows(), m.ErrorMessage)
         m.Closefile()
         lines = IO.File.ReadAllLines(file)
-        Assert.Equal("""Date"",""Spare"",""""", lines(0))
-        Assert.Equal("""2024-03-04"","""",""""", lines(1))
+        Assert.Equal("""Date"",""Size """"in"""""",""""", lines(0))
+        Assert.Equal("""2024-03-04"",""Bolt 3"""" long"",""""", lines(1))
     End Sub
 
     <Fact>
