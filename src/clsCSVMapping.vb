@@ -371,10 +371,10 @@ Public Class clsCSVMapping
                     ' Set the field (a null value gives an empty field)
                     strField = If(objDataRow.IsNull(iFieldCounter), "", objDataRow(iFieldCounter))
 
-                    ' The value is tested in its string form, so what counts as a date follows the
-                    ' current culture's parsing. A date value is written as yyyy-MM-dd, which
+                    ' The value is tested by its type, so a number or text that reads as a date
+                    ' (1.5) stays as it is. A date value is written as yyyy-MM-dd, which
                     ' drops any time of day.
-                    If IsDate(strField) Then
+                    If TypeOf objDataRow(iFieldCounter) Is Date Then
 
                         ' Format the date appropriately
                         strField = Format(objDataRow(iFieldCounter), "yyyy-MM-dd")

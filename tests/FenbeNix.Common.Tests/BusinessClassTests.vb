@@ -74,7 +74,7 @@ Public Class BusinessClassTests
     Public Sub CsvExport_HeaderAndQuotedLines()
         Exec("DELETE FROM PCSDBA.D_CSV_MAPPING WHERE MAPPING_ID = 901")
         Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_ELEMENTS WHERE MAPPING_ID = 901")
-        Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_FIELDS WHERE MAPPING_FIELD_ID IN (9011, 9012, 9013)")
+        Exec("DELETE FROM PCSDBA.D_CSV_MAPPING_FIELDS WHERE MAPPING_FIELD_ID IN (9011, 9012, 9013, 9014)")
         Exec("INSERT INTO PCSDBA.D_CSV_MAPPING (MAPPING_ID, MAPPING_TYPE, MAPPING_ACCOUNT, MAPPING_DOCTYPE, STATUS, MAPPING_OWNER, MAPPING_NAME) VALUES (901, 'E', 'TCSV', 'SI', 'A', 'T', 'Test')")
         Exec("INSERT INTO PCSDBA.D_CSV_MAPPING_FIELDS (MAPPING_FIELD_NAME, MAPPING_FIELD_LEVEL, MAPPING_FIELD_ID, STATUS) VALUES ('DOCUMENT_DATE', 'H', 9011, 'A'), ('OTHERS', 'I', 9012, 'A'), ('QUANTITY', 'I', 9013, 'A')")
         Exec("INSERT INTO PCSDBA.D_CSV_MAPPING_ELEMENTS (MAPPING_ID, YOUR_FIELD_NAME, OUR_FIELD_MAPPING_ID, FIELD_SEQUENCE) VALUES (901, 'Date', 9011, 1), (901, 'Spare', 9012, 2), (901, 'Qty', 9013, 3)")
@@ -100,13 +100,17 @@ Public Class BusinessClassTests
         Exec("UPDATE PCSDBA.D_CSV_MAPPING_ELEMENTS SET YOUR_FIELD_NAME = 'Size ""in""' WHERE MAPPING_ID = 901 AND FIELD_SEQUENCE = 2")
         Exec("UPDATE PCSDBA.D_CSV_MAPPING_FIELDS SET MAPPING_FIELD_NAME = 'DESCRIPTION' WHERE MAPPING_FIELD_ID = 9012")
         Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET DESCRIPTION = 'Bolt 3"" long' WHERE DOCUMENT_NO = 'TCSV1'")
+        ' A number that reads as a date in its string form (1.5) is written as the number
+        Exec("INSERT INTO PCSDBA.D_CSV_MAPPING_FIELDS (MAPPING_FIELD_NAME, MAPPING_FIELD_LEVEL, MAPPING_FIELD_ID, STATUS) VALUES ('TOTAL_NET', 'I', 9014, 'A')")
+        Exec("INSERT INTO PCSDBA.D_CSV_MAPPING_ELEMENTS (MAPPING_ID, YOUR_FIELD_NAME, OUR_FIELD_MAPPING_ID, FIELD_SEQUENCE) VALUES (901, 'Net', 9014, 4)")
+        Exec("UPDATE DSDBA.DOCUMENT_ITEMS SET HOME_NET_VALUE = 1.5 WHERE DOCUMENT_NO = 'TCSV1'")
         m.CreateFile(file)
         Assert.True(m.WriteHeaderRow(), m.ErrorMessage)
         Assert.True(m.WriteDataRows(), m.ErrorMessage)
         m.Closefile()
         lines = IO.File.ReadAllLines(file)
-        Assert.Equal("""Date"",""Size """"in"""""",""""", lines(0))
-        Assert.Equal("""2024-03-04"",""Bolt 3"""" long"",""""", lines(1))
+        Assert.Equal("""Date"",""Size """"in"""""","""",""Net""", lines(0))
+        Assert.Equal("""2024-03-04"",""Bolt 3"""" long"","""",""1.5""", lines(1))
     End Sub
 
     <Fact>
