@@ -198,7 +198,7 @@ Public Class clsDreamLookups
                 ' narrowed to the group's Accounting access on the named database.
                 If blnMELRETIXDatabase Then
                     strSQL = "SELECT U.USERID," & vbCrLf
-                    strSQL = strSQL & " U.TITLE," & vbCrLf
+                    strSQL = strSQL & " ISNULL(U.TITLE,'') AS TITLE," & vbCrLf
                     strSQL = strSQL & " UG.USERGROUP," & vbCrLf
                     strSQL = strSQL & " DA.ACCESS_LEVEL," & vbCrLf
                     strSQL = strSQL & " ISNULL(U.EMAILADDR,'') AS EMAILADDRESS," & vbCrLf
@@ -222,7 +222,7 @@ Public Class clsDreamLookups
                     ' Otherwise the order is id, title, group, read access, write access,
                     ' email.
                     strSQL = "SELECT U.USERNID," & vbCrLf
-                    strSQL = strSQL & " U.TITLE," & vbCrLf
+                    strSQL = strSQL & " ISNULL(U.TITLE,'') AS TITLE," & vbCrLf
                     strSQL = strSQL & " UG.SQSUSERGROUP," & vbCrLf
                     If objDD.Version < 210 Then
                         strSQL = strSQL & " UG.ACCESS," & vbCrLf
@@ -251,7 +251,7 @@ Public Class clsDreamLookups
                 ' UserGroupCompanyCount stays 0.
                 dr = ds.Tables(0).Rows(0)
 
-                objDD.UserInTable = (dr(1) <> "")
+                objDD.UserInTable = (dr(0) <> "")
                 objDD.UserTitle = CStr(dr(1))
                 objDD.UserGroupName = CStr(dr(2))
                 If blnMELRETIXDatabase Then

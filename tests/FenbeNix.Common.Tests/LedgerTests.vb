@@ -200,6 +200,31 @@ Public Class LedgerTests
         Assert.Equal("P7CO", dd.CompanyCode)
         Assert.Equal("P7E", dd.HomeCurrency)
         Assert.Equal("Seven Euro", dd.HomeCurrencyTitle)
+        ' A user whose title is blank or NULL is still in the table and still gets the company lookup;
+        ' so is the MELRETIX ledger's SQSDBA user.
+        Exec("DELETE FROM DBO.M_PARAMNUMS WHERE PARAMKEY = 0")
+        Exec("INSERT INTO DBO.M_PARAMNUMS (PARAMKEY, PARAMVALUE) VALUES (0, 306)")
+        Exec("DELETE FROM DBO.M_USER WHERE USERID = 'SQSDBA'")
+        Exec("DELETE FROM DBO.M_USERGROUP WHERE ID = 177")
+        Exec("DELETE FROM DBO.M_DATABASEACCESS WHERE GROUP_ID = 177")
+        Exec("DELETE FROM DBO.M_DATABASE WHERE ID = 178")
+        Exec("INSERT INTO DBO.M_USER (USERID, TITLE, GROUP_ID) VALUES ('SQSDBA', 'Admin', 177)")
+        Exec("INSERT INTO DBO.M_USERGROUP (ID, USERGROUP) VALUES (177, 'P7MXGROUP')")
+        Exec("INSERT INTO DBO.M_DATABASEACCESS (ACCESS_LEVEL, GROUP_ID, DATABASE_ID, APPLICATION) VALUES (6, 177, 178, 'Accounting')")
+        Exec("INSERT INTO DBO.M_DATABASE (ID, NAME) VALUES (178, 'P7MX')")
+        For Each title As String In {"", Nothing}
+            Exec("UPDATE SQSDBA.M_USER SET TITLE = @p0 WHERE USERNID = 'P7USER'", title)
+            dd = clsDreamLookups.GetDreamData(ConnectString(), "P7USER", False)
+            Assert.True(dd.UserInTable)
+            Assert.Equal("", dd.UserTitle)
+            Assert.Equal("P7CO", dd.CompanyCode)
+            Exec("UPDATE DBO.M_USER SET TITLE = @p0 WHERE USERID = 'SQSDBA'", title)
+            dd = clsDreamLookups.GetDreamData(ConnectString(), "P7USER", False, "", True, ConnectString(), "P7MX")
+            Assert.True(dd.UserInTable)
+            Assert.Equal("", dd.UserTitle)
+            Assert.Equal(6, dd.UserGroupWriteLevel)
+            Assert.Equal(177, dd.GroupID)
+        Next
     End Sub
 
     ' The one open default trantype (POPSOP 0 from 3.2), the doc type's reversal type.
