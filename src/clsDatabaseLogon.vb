@@ -158,7 +158,7 @@ Public Class clsDatabaseLogon
 
             Select Case intConnect
                 Case 21, 24
-                    mstrPassword = mstrPassword.ToUpper
+                    mstrPassword = If(mstrPassword, "").ToUpper
                     intConnect = Me.TryConnect(blnSilent, blnLogonAsSA, blnSkipReg, blnSeafood, blnPhoenix)
                     If intConnect = -1 Then
                         Return intConnect
